@@ -1,0 +1,7 @@
+Imports dorvoNix
+Imports System.Drawing
+
+Partial Public Class frmCutting
+    Inherits System.Windows.Window
+
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class frmCutting
+
+    Inherits System.Windows.Window
+    
+End Class

@@ -1,0 +1,5 @@
+Imports System.Windows
+
+Partial Public Class SceltaTemplate
+
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows
+
+Partial Public Class frmCutting
+    Inherits Window
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class frmCutting
+    Inherits System.Windows.Window
+End Class

@@ -1,0 +1,13 @@
+Imports System.Windows.Threading
+Imports VB = Microsoft.VisualBasic
+Imports VS.Object
+
+Partial Public Class frmCutting
+    Inherits System.Windows.Window
+
+
+#Region "inizializzazione"
+
+#End Region
+
+End Class

@@ -1,0 +1,4 @@
+Imports System.Windows
+
+Partial Class Application
+End Class

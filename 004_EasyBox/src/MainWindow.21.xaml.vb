@@ -1,0 +1,6 @@
+Imports System.Printing
+
+Partial Public Class MainWindow
+    Inherits System.Windows.Window
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class Application
+
+
+End Class

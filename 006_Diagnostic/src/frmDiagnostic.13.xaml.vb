@@ -1,0 +1,4 @@
+Partial Public Class frmDiagnostic
+    Inherits System.Windows.Window
+
+End Class

@@ -1,0 +1,3 @@
+Imports System.Management 'Add reference manually
+Partial Public Class frmDiagnostic
+End Class

@@ -1,0 +1,61 @@
+Partial Class MainWindow
+    Inherits System.Windows.Window
+
+    Friend WithEvents cboDefVFont As System.Windows.Controls.ComboBox
+    Friend WithEvents cboDefSLFont As System.Windows.Controls.ComboBox
+    Friend WithEvents TabItemEBSettings As System.Windows.Controls.TabItem
+    Friend WithEvents grpM3Path As System.Windows.Controls.GroupBox
+    Friend WithEvents cmdM3Path As System.Windows.Controls.Label
+    Friend WithEvents txtM3Path As System.Windows.Controls.TextBox
+    Friend WithEvents Button8 As System.Windows.Controls.Button
+    Friend WithEvents lblDefaultBoxPath As System.Windows.Controls.Label
+    Friend WithEvents txtDefaultBoxPath As System.Windows.Controls.TextBox
+    Friend WithEvents Button7 As System.Windows.Controls.Button
+    Friend WithEvents lblImportPath As System.Windows.Controls.Label
+    Friend WithEvents txtImportPath As System.Windows.Controls.TextBox
+    Friend WithEvents cmdImportPath As System.Windows.Controls.Button
+    Friend WithEvents TabItemEBSettingsBorder As System.Windows.Controls.TabItem
+    Friend WithEvents grpEBBorder As System.Windows.Controls.GroupBox
+    Friend WithEvents lblEBBorderLeft As System.Windows.Controls.Label
+    Friend WithEvents lblEBBorderTop As System.Windows.Controls.Label
+    Friend WithEvents lblEBBorderBottom As System.Windows.Controls.Label
+    Friend WithEvents lblEBBorderRight As System.Windows.Controls.Label
+    Friend WithEvents updEBBorderL As MyTextBox.UserControl1
+    Friend WithEvents updEBBorderR As MyTextBox.UserControl1
+    Friend WithEvents updEBBorderT As MyTextBox.UserControl1
+    Friend WithEvents updEBBorderB As MyTextBox.UserControl1
+    Friend WithEvents TabItemEBSettingsSelection As System.Windows.Controls.TabItem
+    Friend WithEvents grpSelection As System.Windows.Controls.GroupBox
+    Friend WithEvents chkSingleClick As System.Windows.Controls.CheckBox
+    Friend WithEvents Rectangle1 As System.Windows.Shapes.Rectangle
+    Friend WithEvents lblPrecision As System.Windows.Controls.Label
+    Friend WithEvents rdbSmall As System.Windows.Controls.RadioButton
+    Friend WithEvents rdbMedium As System.Windows.Controls.RadioButton
+    Friend WithEvents rdbLarge As System.Windows.Controls.RadioButton
+    Friend WithEvents Rectangle2 As System.Windows.Shapes.Rectangle
+    Friend WithEvents Rectangle3 As System.Windows.Shapes.Rectangle
+    Friend WithEvents Rectangle4 As System.Windows.Shapes.Rectangle
+    Friend WithEvents grpEBSelecionMode As System.Windows.Controls.GroupBox
+    Friend WithEvents rdbEBInteresct As System.Windows.Controls.RadioButton
+    Friend WithEvents rdbEBContain As System.Windows.Controls.RadioButton
+    Friend WithEvents TabItemEBSettingsTool As System.Windows.Controls.TabItem
+    Friend WithEvents grpEBTools As System.Windows.Controls.GroupBox
+    Friend WithEvents lbltoolFor0 As System.Windows.Controls.Label
+    Friend WithEvents imgEBCut As System.Windows.Controls.Image
+    Friend WithEvents cmdEBCut As System.Windows.Controls.Button
+    Friend WithEvents lbltoolFor1 As System.Windows.Controls.Label
+    Friend WithEvents imgEBHalfCut As System.Windows.Controls.Image
+    Friend WithEvents cmdEBHalfCut As System.Windows.Controls.Button
+    Friend WithEvents lbltoolFor2 As System.Windows.Controls.Label
+    Friend WithEvents imgEBInnerCut As System.Windows.Controls.Image
+    Friend WithEvents cmdEBInnerCut As System.Windows.Controls.Button
+    Friend WithEvents lbltoolFor3 As System.Windows.Controls.Label
+    Friend WithEvents imgEBCreasing As System.Windows.Controls.Image
+    Friend WithEvents cmdEBCreasing As System.Windows.Controls.Button
+    Friend WithEvents lbltoolFor As System.Windows.Controls.Label
+    Friend WithEvents imgEBDecor As System.Windows.Controls.Image
+    Friend WithEvents cmdEBDecor As System.Windows.Controls.Button
+    Friend WithEvents lbltoolFor5 As System.Windows.Controls.Label
+    Friend WithEvents imgEBPerforating As System.Windows.Controls.Image
+
+End Class

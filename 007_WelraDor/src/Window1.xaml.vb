@@ -1,0 +1,5 @@
+Imports System.Windows
+Public Class Window1
+
+
+End Class

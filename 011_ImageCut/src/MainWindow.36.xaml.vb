@@ -1,0 +1,5 @@
+Partial Public Class MainWindow
+    Inherits System.Windows.Window
+    Implements System.Windows.Markup.IComponentConnector
+
+End Class

@@ -1,0 +1,9 @@
+Imports Math
+Imports System.Printing
+Imports System.Windows
+
+
+Partial Public Class MainWindow
+    Inherits Window
+
+End Class

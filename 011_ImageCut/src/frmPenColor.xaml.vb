@@ -1,0 +1,99 @@
+Option Strict On
+Option Explicit On
+Imports System.Windows
+Imports System.Windows.Media
+
+''' <summary>
+''' Maps one pen colour to a machining type. The choice is applied on close, not when OK is pressed.
+''' </summary>
+Public Class frmPenColor
+    Dim Color As String
+    Public TipoLavorazione As VStudioClass.EnumClass.TypeOfCut
+
+    ''' <summary>
+    ''' Runs on every close. Cancel sets the index to -1 first, so no case matches and nothing is
+    ''' written. Any other way of closing records the current selection.
+    ''' </summary>
+    Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        Select Case lstTipoLav.SelectedIndex
+            ' Index 0 sets the type but adds the colour to no list file.
+            Case 0
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Stop_Cut
+            Case 1
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Stop_Cut
+                ' AppendAllText creates the file if it is absent and does not check for
+                ' duplicates, so repeating a colour adds another line.
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlack.ini", Color & vbCrLf)
+            Case 2
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Laser_Cut
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenRed.ini", Color & vbCrLf)
+            Case 3
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Cut
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenGreen.ini", Color & vbCrLf)
+            Case 4
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Drill_Engraving
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlue.ini", Color & vbCrLf)
+            Case 5
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.N_Tool
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenYellow.ini", Color & vbCrLf)
+            Case 6
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Dipp
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBrown.ini", Color & vbCrLf)
+            Case 7
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Intagli
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenCyan.ini", Color & vbCrLf)
+            Case 8
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Intagli
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenMagenta.ini", Color & vbCrLf)
+            Case 9
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Router_Marcatura
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenOrange.ini", Color & vbCrLf)
+            Case 10
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Tangenziale
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenPink.ini", Color & vbCrLf)
+            Case 11
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.OscillatingTool
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenIndigo.ini", Color & vbCrLf)
+            Case 12
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.NDrill
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenViolet.ini", Color & vbCrLf)
+            Case 13
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.MicroDrill
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenGray.ini", Color & vbCrLf)
+            Case 14
+                TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.CuttingPerforation
+                IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenRed2.ini", Color & vbCrLf)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Blocks until the dialog closes; read TipoLavorazione after this returns.
+    ''' </summary>
+    Public Sub open(ByVal colore As String)
+        Rectangle1.Fill = New SolidColorBrush(VStudioWDLL.FunzioniESub.Hex2RGB(colore))
+        Color = colore
+        ' The hash is dropped for display, e.g. "#FF8000" shows as "(FF8000)".
+        lblColor.Content = "(" & colore.Replace("#", "") & ")"
+        ' With this default, pressing OK unchanged writes no file.
+        lstTipoLav.SelectedIndex = 0
+        Me.ShowDialog()
+    End Sub
+
+    Private Sub cmdOk_Click(sender As Object, e As RoutedEventArgs) Handles cmdOk.Click
+        Me.Close()
+    End Sub
+
+
+    Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        ImpostaLingua(Me, Me.Title)
+
+    End Sub
+
+    Private Sub cmdCancel_Click(sender As Object, e As RoutedEventArgs) Handles cmdCancel.Click
+        lstTipoLav.SelectedIndex = -1
+        ' Callers can test for -1 to detect a cancelled choice.
+        TipoLavorazione = CType(-1, VStudioClass.EnumClass.TypeOfCut)
+        Me.Close()
+
+    End Sub
+End Class

@@ -1,0 +1,6 @@
+Imports System.Windows
+
+Partial Public Class MainWindow
+    Inherits Window
+
+End Class

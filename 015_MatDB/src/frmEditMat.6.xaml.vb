@@ -1,0 +1,6 @@
+Imports VS = VStudioClass
+
+Partial Public Class frmEditMat
+    Inherits System.Windows.Window
+
+End Class

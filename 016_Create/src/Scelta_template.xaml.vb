@@ -1,0 +1,6 @@
+Imports System.Windows.Controls
+
+Partial Public Class SceltaTemplate
+    Inherits System.Windows.Window
+
+End Class

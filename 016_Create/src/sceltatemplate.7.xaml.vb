@@ -1,0 +1,4 @@
+Partial Public Class SceltaTemplate
+    Inherits System.Windows.Window
+
+End Class

@@ -1,0 +1,16 @@
+Option Strict On
+Option Explicit On
+
+
+
+Friend Class Application
+    Inherits Global.System.Windows.Application
+    
+    <Global.System.Diagnostics.DebuggerHiddenAttribute()>  _
+    Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        Get
+            Dim mi As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo = New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly)
+            Return mi
+        End Get
+    End Property
+End Class

@@ -1,0 +1,261 @@
+Imports System.Windows.Media
+Imports System.Windows
+Imports System.Windows.Resources
+Imports System.IO.Packaging
+Imports System.IO.Packaging.PackUriHelper
+
+''' <summary>
+''' Right triangle with the right angle at the top-right corner. The top edge runs from (Ox, Oy) to
+''' (Ox + W, Oy), the right edge goes down to height H, and a diagonal closes it. Each layer is kept
+''' as its own PathGeometry.
+''' </summary>
+<System.Serializable()> Public Class S998
+
+#Region "Private member"
+
+		Private _width As Double
+		Private _height As Double
+		Private _Position As Point
+		Private _PathGeo As New List(Of PathGeometry)
+		Private _Distances As New List(Of Double)
+
+		Private _WithParameters As Boolean
+		Private _Cuttable As Boolean	 '=TRUE se anche in stampaessenziale (non serigrafia) deve essere fuStato tagliato il template (i lati hanno già il perimetro con Extra)
+		Private _LargeVG As Boolean		 'Large Voce generale !!! Unico field introdotto x aggiungere proprietà nuova SENZA rifare CPIX_GenTargaTemplate (cmq bisogna togliere il pulsante x rimetterlo tutto在
+		Private _UseSeXSeY As Boolean	' Se è TRUE allora utilizzo i sensori di se_X e Se_Y, inoltre in questo modo corretto lo scarto del sensore se_comune
+		Private _VirtualTemplate As Boolean
+		Private _ShowTransparent As Boolean
+#End Region
+
+#Region "Proprieta'"
+
+		Public Property WithParameters() As Boolean
+			Get
+				Return _WithParameters
+			End Get
+			Set(ByVal value As Boolean)
+				_WithParameters = value
+			End Set
+		End Property
+		Public Property Cuttable() As Boolean
+			Get
+				Return _Cuttable
+			End Get
+			Set(ByVal value As Boolean)
+				_Cuttable = value
+			End Set
+		End Property
+		Public Property LargeVG() As Boolean
+			Get
+				Return _LargeVG
+			End Get
+			Set(ByVal value As Boolean)
+				_LargeVG = value
+			End Set
+		End Property
+		Public Property UseSeXSeY() As Boolean
+			Get
+				Return _UseSeXSeY
+			End Get
+			Set(ByVal value As Boolean)
+				_UseSeXSeY = value
+			End Set
+		End Property
+		Public Property VirtualTemplate() As Boolean
+			Get
+				Return _VirtualTemplate
+			End Get
+			Set(ByVal value As Boolean)
+				_VirtualTemplate = value
+			End Set
+		End Property
+		Public Property ShowTransparent() As Boolean
+			Get
+				Return _ShowTransparent
+			End Get
+			Set(ByVal value As Boolean)
+				_ShowTransparent = value
+			End Set
+		End Property
+
+#End Region
+
+#Region "Costructors"
+
+		'===========================================================
+		Public Sub New()
+			WithParameters = False
+			Cuttable = True
+			LargeVG = False
+			UseSeXSeY = False
+			VirtualTemplate = True 'Se True l'handle può essere in qualsisi (unherited=the nearest way, inherited=the way (a parametri))
+			ShowTransparent = True ' Se il Template NON è un parallelepipedo allora deve essere False
+		End Sub
+
+		'===========================================================
+		Public Sub New(ByVal W As Double, ByVal H As Double, _
+				ByVal NLayer As Integer, _
+				ByVal Distances As List(Of Double))
+			MyClass.New()
+			'----------
+			_width = W
+			_height = H
+			Redraw(W, H, NLayer, Distances)
+		End Sub
+
+		'===========================================================
+		Public Sub New(ByVal W As Double, ByVal H As Double, _
+				ByVal NLayer As Integer, _
+				ByVal Distances As List(Of Double), _
+				ByVal Ox As Double, ByVal Oy As Double)
+			MyClass.New()
+			'----------
+			_width = W
+			_height = H
+			Redraw(W, H, NLayer, Distances, Ox, Oy)
+		End Sub
+
+#End Region
+
+#Region "Properties"
+
+		''' <summary>
+		''' Setting Width or Height does not rebuild PathGeo; only Redraw does.
+		''' </summary>
+		Public Property Width() As Double
+			Get
+				Return _width
+			End Get
+			Set(ByVal value As Double)
+				_width = value
+			End Set
+		End Property
+		'-----------
+		Public Property Height() As Double
+			Get
+				Return _height
+			End Get
+			Set(ByVal value As Double)
+				_height = value
+			End Set
+		End Property
+		'-----------
+		Public Property Position() As Point
+			Get
+				Return _Position
+			End Get
+			Set(ByVal value As Point)
+				_Position = value
+			End Set
+		End Property
+		'-----------
+		Public Property PathGeo() As List(Of PathGeometry)
+			Get
+				Return _PathGeo
+			End Get
+			Set(ByVal value As List(Of PathGeometry))
+				_PathGeo = value
+			End Set
+		End Property
+		'-----------
+		Public Property Distances() As List(Of Double)
+			Get
+				Return _Distances
+			End Get
+			Set(ByVal value As List(Of Double))
+				_Distances = value
+			End Set
+		End Property
+		'-----------
+
+		Public Sub Redraw(ByVal W As Double, ByVal H As Double, _
+				ByVal NLayer As Integer, ByVal DistancesVal As List(Of Double), _
+				Optional ByVal Ox As Double = 0, Optional ByVal Oy As Double = 0)
+			Dim CurrentOffset As Double
+
+			' Zero or negative sizes become 0.001 so the outline keeps an extent. Positive sizes,
+			' however small, pass unchanged.
+			If (W <= 0.0) Then
+				W = 0.001
+			End If
+			If (H <= 0.0) Then
+				H = 0.001
+			End If
+
+			'W è la lunghezza (asse X) e H è l'altezza (asse Y)
+			_width = W
+			_height = H
+
+			CurrentOffset = 0
+
+			PathGeo.Clear()
+
+			' Layer Itr is drawn at the sum of the first Itr distances, so layer 0 is the bare
+			' outline. With NLayer 0, PathGeo stays empty.
+			For Itr = 0 To NLayer - 1
+
+				Dim Pf As PathFigure = New PathFigure
+				' The start point moves up and left by the offset, the top-right corner moves up
+				' and right, and the bottom vertex moves down and left.
+				Pf.StartPoint = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
+				'Diagonale
+				Pf.Segments.Add(New LineSegment(New Point(Ox + W - CurrentOffset, Oy + H + CurrentOffset), True))
+				'Lato verticale destro
+				Pf.Segments.Add(New LineSegment(New Point(Ox + W + CurrentOffset, Oy - CurrentOffset), True))
+				'Lato orizz superiore
+				Pf.Segments.Add(New LineSegment(New Point(Ox - CurrentOffset, Oy - CurrentOffset), True))
+
+				Dim PG = New PathGeometry
+				PG.Figures.Add(Pf)
+
+				PathGeo.Add(PG)
+
+
+				' A list shorter than NLayer, or Nothing, is swallowed here. The offset stops
+				' growing and the later layers repeat the last drawn offset.
+				Try
+					CurrentOffset += DistancesVal.Item(Itr)
+				Catch ex As Exception
+				End Try
+
+			Next
+			' Position subtracts every distance read, including the one after the last layer.
+			' Example: origin (10, 10) with {2, 3} gives Position (5, 5). The caller's list
+			' instance is kept.
+			_Distances = DistancesVal
+			'----- la position è rispetto al top left
+			_Position = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
+
+		End Sub
+
+		''' <summary>
+		''' Redraw at Position plus the summed distances restores the last origin when the list had
+		''' no more entries than layers. Example: (5, 5) with {2, 3} gives (10, 10).
+		''' </summary>
+		Public Function clone() As S998
+			' Only Width, Height, Position and LargeVG are carried over; the other flags keep the
+			' values set in New().
+			Dim Res As New S998 With {.Width = Width, _
+										.Height = Height, _
+										.Position = Position}
+			Res.PathGeo.Clear()
+			Res.Distances.Clear()
+
+			For Each elem As Double In Distances
+				Res.Distances.Add(elem)
+			Next
+
+			Dim TotalDim As Double
+			For Each dist As Double In Distances
+				TotalDim += dist
+			Next
+
+			Res.LargeVG = Me.LargeVG
+			Res.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + TotalDim, Position.Y + TotalDim)
+
+			Return Res
+		End Function
+
+#End Region
+
+	End Class		'998

@@ -1,0 +1,5 @@
+''' <summary>
+''' Startup comes from StartupUri in Application.xaml; this class adds no code.
+''' </summary>
+Class Application
+End Class
