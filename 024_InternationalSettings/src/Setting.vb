@@ -21,6 +21,7 @@ Public Class Setting
         ' text, so a bad value loads as zero.
         ConvertFactor = Val(Ds.Tables("Settings").Rows(0)("ConvertFactor"))
         FormatString = CStr(Ds.Tables("Settings").Rows(0)("FormatString"))
+        UpDownIncrement = Val(Ds.Tables("Settings").Rows(0)("UpDownIncrement"))
         LayerDistances = Val(Ds.Tables("Settings").Rows(0)("LayerDistances"))
         TopBorder = Val(Ds.Tables("Settings").Rows(0)("TopBorder"))
         RightBorder = Val(Ds.Tables("Settings").Rows(0)("RightBorder"))
