@@ -19,7 +19,7 @@ Public Class PowerTextBox
     Shared Public AutoEnter As Boolean
     Dim isNumericContent As Boolean
     Dim preText As String
-    Dim IsReadOnly As Boolean
+    Dim IsReadOnlyContent As Boolean
     Public Property EnterOnKeyUp As Boolean
 #End Region
 
@@ -102,11 +102,23 @@ Public Class PowerTextBox
 
     Public Property IsReadOnlyProperty As Boolean
         Set(value As Boolean)
-            IsReadOnly = value
+            IsReadOnlyContent = value
             TextBox1.IsReadOnly = value
         End Set
         Get
-            Return IsReadOnly
+            Return IsReadOnlyContent
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The name that 002's frmWizard sets in XAML.
+    ''' </summary>
+    Public Property IsReadOnly As Boolean
+        Set(v As Boolean)
+            IsReadOnlyProperty = v
+        End Set
+        Get
+            Return IsReadOnlyProperty
         End Get
     End Property
 

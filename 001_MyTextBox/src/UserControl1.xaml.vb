@@ -22,7 +22,7 @@ Public Class UserControl1
     Dim prevText As String
     Dim IsNumericContent As Boolean
     Dim UseIncrementOfUM As Boolean
-    Dim IsReadOnly As Boolean
+    Dim IsReadOnlyContent As Boolean
 
     ''' <summary>
     ''' Returns the folder of the assembly without its trailing backslash, e.g. "\app\bin\x.dll"
@@ -58,7 +58,7 @@ Public Class UserControl1
         Min = -10000000
         IsNumericProperty = True
         UseIncrementOfUM = True
-        IsReadOnly = False
+        IsReadOnlyContent = False
         tabStopInternal = True
     End Sub
 
@@ -193,10 +193,10 @@ Public Class UserControl1
 
     Public Property IsReadOnlyProperty() As Boolean
         Get
-            Return IsReadOnly
+            Return IsReadOnlyContent
         End Get
         Set(ByVal value As Boolean)
-            IsReadOnly = value
+            IsReadOnlyContent = value
             TextBox1.IsReadOnly = value
         End Set
     End Property
@@ -249,6 +249,63 @@ Public Class UserControl1
         End Get
         Set(ByVal value As Double)
             Incr = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The names that the views of other parts set in XAML for the same values.
+    ''' </summary>
+    Public Property Value() As String
+        Get
+            Return Text
+        End Get
+        Set(ByVal v As String)
+            Text = v
+        End Set
+    End Property
+
+    Public Property Minimum() As Double
+        Get
+            Return MinValue
+        End Get
+        Set(ByVal v As Double)
+            MinValue = v
+        End Set
+    End Property
+
+    Public Property Maximum() As Double
+        Get
+            Return MaxValue
+        End Get
+        Set(ByVal v As Double)
+            MaxValue = v
+        End Set
+    End Property
+
+    Public Property [Step]() As Double
+        Get
+            Return StepValue
+        End Get
+        Set(ByVal v As Double)
+            StepValue = v
+        End Set
+    End Property
+
+    Public Property Increment() As Double
+        Get
+            Return StepValue
+        End Get
+        Set(ByVal v As Double)
+            StepValue = v
+        End Set
+    End Property
+
+    Public Property IsReadOnly() As Boolean
+        Get
+            Return IsReadOnlyProperty
+        End Get
+        Set(ByVal v As Boolean)
+            IsReadOnlyProperty = v
         End Set
     End Property
     ''' <summary>

@@ -51,7 +51,7 @@ Partial Public Class MainWindow
         End If
 
         If System.Environment.GetCommandLineArgs.Length > 1 Then
-            If System.Environment.GetCommandLineArgs.Item(1).ToString.ToUpper.Contains("SU") Then SuperUser = True
+            If System.Environment.GetCommandLineArgs(1).ToString.ToUpper.Contains("SU") Then SuperUser = True
         End If
 
 
@@ -407,7 +407,7 @@ Partial Public Class MainWindow
     End Function
 
     Private Shared Function Encode(S As String) As String
-        Dim R As New Security.Cryptography.RijndaelManaged
+        Dim R As New System.Security.Cryptography.RijndaelManaged
         R.KeySize = 128 : R.BlockSize = 128
         R.Key = System.Text.Encoding.ASCII.GetBytes(chiave)
         R.IV = System.Text.Encoding.ASCII.GetBytes(iv)
@@ -417,7 +417,7 @@ Partial Public Class MainWindow
     End Function
 
     Private Shared Function Decode(S) As String
-        Dim R As New Security.Cryptography.RijndaelManaged
+        Dim R As New System.Security.Cryptography.RijndaelManaged
         R.KeySize = 128 : R.BlockSize = 128
         R.Key = System.Text.Encoding.ASCII.GetBytes(chiave)
         R.IV = System.Text.Encoding.ASCII.GetBytes(iv)
