@@ -41,7 +41,7 @@ Public Class OCBitmapParser
         _MachineOffsetCamera = MachineOffsetCamera
         ' The paths below append "\cam\..." to this, so the trailing separator of the base
         ' directory is dropped.
-        _DirectoryPath = AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1)
+        _DirectoryPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
     End Sub
 
     ''' <summary>
@@ -51,7 +51,7 @@ Public Class OCBitmapParser
     Public Sub New(ReverseColor As String, UM As String)
         _ReversedColor = ReverseColor
         _UM = UM
-        _DirectoryPath = AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1)
+        _DirectoryPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(IO.Path.DirectorySeparatorChar)
     End Sub
 
     ''' <summary>
@@ -352,7 +352,7 @@ Public Class OCBitmapParser
             ' centre. Example: (100,100),(140,100),(100,140),(140,140) gives (120,120).
             CornerPoints.Sort(Function(p1, p2) Math.Sqrt(p1.X ^ 2 + p1.Y ^ 2).CompareTo(Math.Sqrt(p2.X ^ 2 + p2.Y ^ 2)))
 
-            If CornerPoints.Count = 0 Then Return Nothing
+            If CornerPoints.Count < 4 Then Return Nothing
 
             Dim Centro As Drawing.Point = New Drawing.Point(CInt((CornerPoints(0).X + CornerPoints(3).X) / 2), CInt((CornerPoints(0).Y + CornerPoints(3).Y) / 2))
 
@@ -551,6 +551,13 @@ Public Class OCBitmapParser
     End Sub
 
 #Region " Borders "
+
+    ''' <summary>
+    ''' The form without AForgeMode (011 ImageCut calls it so) reads with the default reader.
+    ''' </summary>
+    Public Function ParseBitmapBordo(Quale As String, Optional DbgString As String = "") As System.Windows.Point
+        Return ParseBitmapBordo(Quale, False, DbgString)
+    End Function
 
     ''' <summary>
     ''' The sub-pixel reader is used unless AForgeMode is set or the BordoVecchio.flg file exists

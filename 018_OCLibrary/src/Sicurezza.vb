@@ -143,10 +143,21 @@ Public Class Vkey
     Public Function ModuloAttivo(ByVal modulo As String) As Boolean
         Select Case modulo.ToUpper
             Case "CREATE"
+                If Moduli.ElementAt(0) = "1" Then Return True
             Case "CUT"
+                If Moduli.ElementAt(1) = "1" Then Return True
             Case "BOX"
+                If Moduli.ElementAt(2) = "1" Then Return True
             Case "SCONTORNO"
+                If Moduli.ElementAt(3) = "1" Then Return True
+            Case "CROCINI"
+                If Moduli.ElementAt(4) = "1" Then Return True
+            Case "VXML"
+                If Moduli.ElementAt(5) = "1" Then Return True
+            Case "MONITOR"
+                If Moduli.ElementAt(6) = "1" Then Return True
         End Select
+        Return False
     End Function
     Public Property KeyTemp As Boolean
     Public Property Rent As Boolean
@@ -232,7 +243,7 @@ Public Class Vkey
 
         Dim Temp = Contenuto.Substring(0, 10)
         DataScadenza = DateSerial(Temp.Substring(6, 4), CInt(Temp.Substring(0, 2)), CInt(Temp.Substring(3, 2)))
-        If DataScadenza >= "01/01/2099" Then Rent = False
+        If DataScadenza >= "01/01/2099" Then Rent = False Else Rent = True
 
         Temp = Contenuto.Substring(10, 10)
         DataUltimoAvvio = DateSerial(Temp.Substring(6, 4), CInt(Temp.Substring(0, 2)), CInt(Temp.Substring(3, 2)))
@@ -251,10 +262,10 @@ Public Class Vkey
         Dim Data1, Data2 As String
         Data1 = Format(DataScadenza, "MM/dd/yyyy")
         Data2 = Format(DataUltimoAvvio, "MM/dd/yyyy")
-        Testo = Data1 & Data2 & HHMMUltimoAvvio & KeyTemp
+        Testo = Data1 & Data2 & HHMMUltimoAvvio & IIf(KeyTemp, "1", "0")
 
         Testo = Encode(Testo)
-        Testo = Format(Testo.Length, "000") & Testo
+        Testo = Format(Testo.Length + 42, "000") & Testo
 
         Dim ret As Integer
         ret = SDX_Find()
