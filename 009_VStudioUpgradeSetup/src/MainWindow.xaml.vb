@@ -80,8 +80,7 @@ Class MainWindow
             DoEvents(Dispatcher)
             Thread.Sleep(500)
             DoEvents(Dispatcher)
-            ' The loop waits only while the thread state is exactly Running.
-            While BackupThread.ThreadState = ThreadState.Running
+            While BackupThread.IsAlive
                 aggiornaInterfaccia()
             End While
             DoEvents(Dispatcher)
@@ -93,8 +92,6 @@ Class MainWindow
             aggiornaMacchina()
 
 
-            ' This reads the installed tools and machines again, so it works from the install and
-            ' not from the merged package files.
             SpostaParametriFromMachineToTools()
             'copia tutti i file e termina
             CopiaFile()
@@ -605,7 +602,7 @@ Class MainWindow
     Private Sub SpostaParametriFromMachineToTools()
         Dim curMach As VStudioClass.MachineModel
 
-        Dim tools As List(Of VStudioClass.Tools) = VStudioClass.Tools.LoadToolsFromFile(VStudioPath & "\settings\tools.xml", False)
+        Dim tools As List(Of VStudioClass.Tools) = VStudioClass.Tools.LoadToolsFromFile(LocalPath & "\vstudio\settings\tools.xml", False)
         Dim machines As List(Of VStudioClass.MachineModel) = VStudioClass.MachineModel.GetMachineList(VStudioPath & "\settings")
         For Each mac In machines
             If mac.Selected Then
@@ -613,6 +610,7 @@ Class MainWindow
                 Exit For
             End If
         Next
+        If curMach Is Nothing Then Exit Sub
         For Each tool In tools
             ' -1000 in all three wait times marks a tool without its own blade waits, and it takes
             ' them from the first selected installed machine.
@@ -622,9 +620,7 @@ Class MainWindow
                 tool.Tempo_Attesa_Lama_Bassa_Corners = curMach.Tempo_Attesa_Lama_Bassa_Corners
             End If
         Next
-        ' This writes every listed field of each installed tool into the package tools.xml, but
-        ' only for codes already in that file. It therefore has to run after aggiornaTools has
-        ' saved its result.
+        ' The tools are the merged package list that aggiornaTools saved, so this keeps its result.
         SaveUpgToolsList(tools)
     End Sub
     Private Sub CopiaFile()

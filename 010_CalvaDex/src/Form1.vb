@@ -5,7 +5,7 @@ Public Class Form1
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
         '****Nejprve vymaz soubory
-        File.Delete(My.Application.Info.DirectoryPath & "\Serial.inf")
+        File.Delete(My.Application.Info.DirectoryPath & "\serial.inf")
         ' Any message or serial left from before launch is discarded, so only files written after
         ' start are shown.
         File.Delete(My.Application.Info.DirectoryPath & "\message.inf")
@@ -24,9 +24,9 @@ Public Class Form1
         NotifyIcon1.Visible = True
         'Legge il serial
 
-        If File.Exists(My.Application.Info.DirectoryPath & "\Serial.inf") = True Then
+        If File.Exists(My.Application.Info.DirectoryPath & "\serial.inf") = True Then
             Me.lblSerial.Visible = True
-            Me.lblSerial.Text = File.ReadAllText(My.Application.Info.DirectoryPath & "\Serial.inf")
+            Me.lblSerial.Text = File.ReadAllText(My.Application.Info.DirectoryPath & "\serial.inf")
         Else
             Me.lblSerial.Visible = False
         End If
@@ -48,7 +48,7 @@ Public Class Form1
 
     Private Sub NotifyIcon1_Click(ByVal sender As Object, _
         ByVal e As System.EventArgs) Handles NotifyIcon1.MouseClick
-        If Me.WindowState = FormWindowState.Normal Then
+        If Me.WindowState = FormWindowState.Normal AndAlso Me.Visible Then
             Me.Visible = False
             Me.NotifyIcon1.Visible = True
             Me.NotifyIcon1.Visible = True
@@ -69,9 +69,9 @@ Public Class Form1
 
     Private Sub Timer2_Tick(sender As System.Object, e As System.EventArgs) Handles Timer2.Tick
         'Controlla il serial
-        If File.Exists(My.Application.Info.DirectoryPath & "\Serial.inf") = True Then
+        If File.Exists(My.Application.Info.DirectoryPath & "\serial.inf") = True Then
             Me.lblSerial.Visible = True
-            Me.lblSerial.Text = File.ReadAllText(My.Application.Info.DirectoryPath & "\Serial.inf")
+            Me.lblSerial.Text = File.ReadAllText(My.Application.Info.DirectoryPath & "\serial.inf")
         Else
             Me.lblSerial.Visible = False
         End If
@@ -87,9 +87,9 @@ Public Class Form1
                 Exit Sub
             End If
 
-            ' Only a minimized window is brought back. A window hidden while still Normal stays
-            ' hidden.
-            If Me.WindowState = FormWindowState.Minimized Then
+            ' A window in the tray is brought back: minimized, or hidden (Mono keeps no Minimized
+            ' state on a hidden form).
+            If Me.WindowState = FormWindowState.Minimized OrElse Not Me.Visible Then
                 'Visualizza la finestra
                 Me.Visible = True
                 Me.WindowState = FormWindowState.Normal

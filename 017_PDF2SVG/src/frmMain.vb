@@ -33,7 +33,6 @@ Public Class frmMain
                 Dim NbPagePDF As Integer = objPDF.Pages.Count
                 ' Dimensions de la page
                 Dim DimW As Double = objPDF.Pages(0).ActualSize.Width
-                ' Only the first page's size is kept, so every page gets it.
                 Dim DimH As Double = objPDF.Pages(0).ActualSize.Height
                 ' Ici 0 représente les dimensions de la première page (0: Premiere Page / 1 : seconde Page / 2: Troisième page , etc..)
 
@@ -54,6 +53,8 @@ Public Class frmMain
                 Else
                     ' Multi Pages
                     For i As Integer = 1 To NbPagePDF
+                        DimW = objPDF.Pages(i - 1).ActualSize.Width
+                        DimH = objPDF.Pages(i - 1).ActualSize.Height
                         ' Pages are read as Import_1.SVG to Import_N.SVG, counted from 1. A
                         ' missing file makes ReadAllLines throw.
                         Dim lstFile As List(Of String) = IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\Import_" & i & ".SVG").ToList

@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports System.Collections.Generic
 
-Namespace GalreFen
+Namespace VStudioClass
     ''' <summary>
     ''' Points starts as an empty list, so it is never Nothing unless reassigned; Color and Layer
     ''' start as "" rather than Nothing.

@@ -1,7 +1,7 @@
 Option Explicit On
 
 
-Namespace GalreFen
+Namespace VStudioClass
     ''' <summary>
     ''' The shape properties start as Nothing, so check one for Nothing before reading its members.
     ''' </summary>

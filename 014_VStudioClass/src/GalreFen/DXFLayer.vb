@@ -1,7 +1,7 @@
 Option Explicit On
 
 
-Namespace GalreFen
+Namespace VStudioClass
     Public Class DXFLayer
 
         Public Property LayerName() As String = ""

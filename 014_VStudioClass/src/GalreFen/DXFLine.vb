@@ -1,7 +1,7 @@
 Option Explicit On
 
 
-Namespace GalreFen
+Namespace VStudioClass
     Public Class DXFLine
 
         Public Property Color() As String = ""

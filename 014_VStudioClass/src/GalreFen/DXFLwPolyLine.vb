@@ -2,7 +2,7 @@ Option Explicit On
 
 Imports System.Collections.Generic
 
-Namespace GalreFen
+Namespace VStudioClass
     Public Class DXFLwPolyLine
 
         Public Property Color() As String = ""

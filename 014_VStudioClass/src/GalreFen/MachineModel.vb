@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Xml.Linq
 
-Namespace GalreFen
+Namespace VStudioClass
 Partial Public Class MachineModel
 
 

@@ -11,7 +11,7 @@ Imports Microsoft.Win32
 
 Imports System.Text.RegularExpressions
 Imports System.Drawing.Imaging
-Namespace GalreFen
+Namespace VStudioClass
 Public Class SanitizeSVGClass
     Public Shared Function SanitizeSvg(rawSvgPath As String) As String
         ' XmlResolver is Nothing so Load does not fetch external DTDs or entities referenced by

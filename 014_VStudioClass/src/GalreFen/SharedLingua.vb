@@ -10,7 +10,7 @@ Imports System.Configuration
 
 Imports Microsoft.Win32
 Imports System.Data
-Namespace GalreFen
+Namespace VStudioClass
 Public Class SharedLingua
     Public Shared tabLinguaMessaggi As New DataTable
     Public Shared Function MLingua(codice As Integer, originalText As String) As String

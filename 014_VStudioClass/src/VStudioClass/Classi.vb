@@ -188,7 +188,19 @@ Public Class ToolAccessories
     End Function
 
     Public Shared Sub AggiornaStruttura(ByVal NomeFile As String)
-
+        ' Adds each numeric setting an older file lacks as 0, so the load finds every element. The
+        ' file is saved only when something was added.
+        Dim Modificato As Boolean = False
+        Dim dox As XDocument = XDocument.Load(NomeFile)
+        For Each acc In dox.Descendants("ToolAccessories")
+            For Each campo In {"Offset", "OffsetL", "Radius", "RadiusOffset", "Lenght"}
+                If acc.Element(campo) Is Nothing Then
+                    Modificato = True
+                    acc.SetElementValue(campo, 0)
+                End If
+            Next
+        Next
+        If Modificato Then dox.Save(NomeFile)
     End Sub
 End Class
 Public Class ToolsDetail

@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography
 
 Namespace VStudioClass
-Module Sicurezza
+Public Module Sicurezza
 
     Private chiave As String = "PLACEHOLDER_KEY1"
     Private iv As String = "PLACEHOLDER_IV01"

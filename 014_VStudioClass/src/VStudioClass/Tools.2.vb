@@ -55,7 +55,7 @@ Partial Public Class Tools
                     elemento.Element("OscillatingMode").SetValue(.OscillatingMode)
                     elemento.Element("RoxyZCorrection2").SetValue(Str(.RoxyZCorrection2))
                     elemento.Element("OpenAngleCorrectionRevC").SetValue(Str(.OpenAngleCorrectionRevC))
-                    elemento.Element("OpenAngleCorrectionEndRevC").SetValue(Str(.OpenAngleCorrectionRevC))
+                    elemento.Element("OpenAngleCorrectionEndRevC").SetValue(Str(.OpenAngleCorrectionEndRevC))
                     elemento.Element("ZeroHeadDepth").SetValue(Str(.ZeroHeadDepth))
                     elemento.Element("Tempo_Attesa_Lama_Alta").SetValue(Str(.Tempo_Attesa_Lama_Alta))
                     elemento.Element("Tempo_Attesa_Lama_Bassa").SetValue(Str(.Tempo_Attesa_Lama_Bassa))

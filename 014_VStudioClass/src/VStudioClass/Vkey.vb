@@ -265,10 +265,21 @@ Public Class Vkey
         moduloUpper = modulo.ToUpper
         Select Case moduloUpper
             Case "CREATE"
+                If Moduli.ElementAt(0) = "1" Then Return True
             Case "CUT"
+                If Moduli.ElementAt(1) = "1" Then Return True
             Case "BOX"
+                If Moduli.ElementAt(2) = "1" Then Return True
             Case "SCONTORNO"
+                If Moduli.ElementAt(3) = "1" Then Return True
+            Case "CROCINI"
+                If Moduli.ElementAt(4) = "1" Then Return True
+            Case "VXML"
+                If Moduli.ElementAt(5) = "1" Then Return True
+            Case "MONITOR"
+                If Moduli.ElementAt(6) = "1" Then Return True
         End Select
+        Return False
     End Function
     ''' <summary>
     ''' Rebuilds both blocks in the layout the constructor reads and writes them only when the
