@@ -20,7 +20,7 @@ Partial Public Class C999
     ''' <summary>
     ''' LargeVG is not a parameter and stays False until set.
     ''' </summary>
-    Public Sub New(ByVal Cc As String, ByVal NLayer As Integer, ByVal PDistances As List(Of Double), ByVal pp1 As Double, ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Double, ByVal pp6 As Double, ByVal pp7 As Double, ByVal pp8 As Double, ByVal pp9 As Double, ByVal pp10 As Double)
+    Public Sub New(ByVal Cc As String, ByVal NLayer As Integer, ByVal PDistances As List(Of Double), ByVal pp1 As Double, ByVal pp2 As Double, Optional ByVal pp3 As Double = 0, Optional ByVal pp4 As Double = 0, Optional ByVal pp5 As Double = 0, Optional ByVal pp6 As Double = 0, Optional ByVal pp7 As Double = 0, Optional ByVal pp8 As Double = 0, Optional ByVal pp9 As Double = 0, Optional ByVal pp10 As Double = 0)
         Layers = NLayer
         ' Keeps the caller's list itself, not a copy, so later changes to it show here; passing
         ' Nothing replaces the default empty list.

@@ -5,6 +5,118 @@ Imports System.Windows
 Imports System.Math
 
 Partial Public Module CaricaESalva
+
+    ''' <summary>
+    ''' Writes Pel's template into dt (the "Template-PelID-" table) as CaricaCase reads it back:
+    ''' the same columns for each TemplateCode, numbers as Str, Position and paths as XAML,
+    ''' Distances joined by ";" (DBNull when there are none, which CaricaCase reads as an empty list).
+    ''' </summary>
+    Public Sub salvaCase(ByRef dt As DataTable, ByRef Pel As Object, ByVal PelID As Integer)
+        Dim OT As Object = Pel.ObjTemplate
+        Dim code As String = Pel.TemplateCode
+        Dim cols As New List(Of String)
+        cols.AddRange({"PelID", "width", "height", "position"})
+        Dim nP As Integer = 0
+        Select Case code
+            Case "S001", "S002", "S003", "S004", "S005", "S006", "S007", "S008", "S009", "S010", "S011", "S999", "S998"
+                cols.Add("LargeVG")
+            Case "C000", "P014", "P015"
+                For c As Integer = 1 To 4
+                    cols.Add("C" & c & "Code")
+                    cols.Add("C" & c & "Layer")
+                    For k As Integer = 1 To 10
+                        cols.Add("C" & c & "P" & k)
+                    Next
+                Next
+            Case "X004", "X005", "X009", "X012", "X027"
+                nP = 1
+            Case "X013", "X014", "X015", "X016", "X017", "X018", "X019", "X020", "X021", "X022", "X026", "M008", "M009"
+                nP = 2
+            Case "X001", "X002", "X003", "X006", "X007", "X008", "X010", "X011", "X023", "X024", "M001", "M002", "M003", "M020"
+                nP = 3
+            Case "M004", "M013", "M014"
+                nP = 4
+            Case "M005", "M012"
+                nP = 5
+            Case "M015", "M016", "M017", "M019"
+                nP = 6
+            Case "M006", "M007", "M010", "M011"
+                nP = 7
+            Case "X025", "M018"
+                nP = 8
+            Case "M021"
+                nP = 9
+            Case "F000"
+                cols.AddRange({"P1", "P2", "OriginalCornerPath", "ActualCornerPath"})
+            Case "Testo"
+                cols.AddRange({"DimensioneFont", "InitialHeight", "InitialWidth", "NomeFont", "Testo", "InternalMode", "FontFamily"})
+            Case "V000"
+                cols.AddRange({"InitialHeight", "InitialWidth", "LargeVG"})
+        End Select
+        For k As Integer = 1 To nP
+            cols.Add("P" & k)
+        Next
+        cols.Add("Distances")
+
+        For Each c As String In cols
+            If Not dt.Columns.Contains(c) Then dt.Columns.Add(c)
+        Next
+        If dt.Rows.Count = 0 Then dt.Rows.Add()
+        Dim r As DataRow = dt.Rows(0)
+
+        r("PelID") = PelID
+        r("width") = Str(OT.Width)
+        r("height") = Str(OT.Height)
+        r("position") = XamlWriter.Save(OT.Position)
+        If OT.Distances Is Nothing OrElse OT.Distances.Count = 0 Then
+            r("Distances") = DBNull.Value
+        Else
+            r("Distances") = String.Join(";", CType(OT.Distances, List(Of Double)).ConvertAll(Of String)(Function(d) Str(d).Trim).ToArray)
+        End If
+        For k As Integer = 1 To nP
+            r("P" & k) = Str(CallByName(OT, "P" & k, CallType.Get))
+        Next
+        Select Case code
+            Case "S001", "S002", "S003", "S004", "S005", "S006", "S007", "S008", "S009", "S010", "S011", "S999", "S998"
+                r("LargeVG") = OT.LargeVG
+            Case "C000", "P014", "P015"
+                Dim corners() As C999 = {OT.C1, OT.C2, OT.C3, OT.C4}
+                For c As Integer = 1 To 4
+                    Dim cn As C999 = corners(c - 1)
+                    If cn Is Nothing Then
+                        r("C" & c & "Code") = "0"
+                        r("C" & c & "Layer") = 0
+                        For k As Integer = 1 To 10
+                            r("C" & c & "P" & k) = 0
+                        Next
+                    Else
+                        r("C" & c & "Code") = cn.CornerCode
+                        r("C" & c & "Layer") = cn.Layers
+                        For k As Integer = 1 To 10
+                            r("C" & c & "P" & k) = Str(CallByName(cn, "P" & k, CallType.Get))
+                        Next
+                    End If
+                Next
+            Case "F000"
+                r("P1") = Str(OT.P1)
+                r("P2") = Str(OT.P2)
+                r("OriginalCornerPath") = XamlWriter.Save(OT.OriginalCornerPath)
+                r("ActualCornerPath") = XamlWriter.Save(OT.ActualCornerPath)
+            Case "Testo"
+                r("DimensioneFont") = OT.DimensioneFont
+                r("InitialHeight") = Str(OT.InitialHeight)
+                r("InitialWidth") = Str(OT.InitialWidth)
+                r("NomeFont") = OT.NomeFont
+                r("Testo") = OT.fv
+                r("InternalMode") = OT.InternalMode
+                r("FontFamily") = OT.FontFamily
+            Case "V000"
+                r("InitialHeight") = Str(OT.InitialHeight)
+                r("InitialWidth") = Str(OT.InitialWidth)
+                r("LargeVG") = OT.LargeVG
+        End Select
+    End Sub
+
 End Module
 
 #Region "Classes"
@@ -325,17 +437,17 @@ Public Class C000
                                                               (br.Bounds.Height - sBR.Height)) +
                                                               C1.OffsetBoundsStartPoint.Height +
                                                               C2.OffsetBoundsStartPoint.Height
-                    lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
+                    lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
 
-                    lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                    lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
                 Else
                     lasth = (H + 2 * roffset - (br.Bounds.Height - sBR.Height)) + C2.OffsetBoundsStartPoint.Height
                 End If
 
                 pc.Segments.Add(New LineSegment(New Point(lastX, lastY - lasth), True))
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
 
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
 
                 ' Each corner figure is shifted so its own start point lands on the current
                 ' pen position; the segments are cloned first so the corner's geometries keep
@@ -362,8 +474,8 @@ Public Class C000
                 End If
                 ' With no TR segments, lastX and lastY keep the zeros set above.
                 If pc.Segments.Count > 0 Then
-                    lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                    lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                    lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                    lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
                 End If
                 pc.Segments.Add(New LineSegment(New Point(lastX, lastY - lasth), True))
             End If
@@ -377,13 +489,13 @@ Public Class C000
                 Else
                     lastw = (W + 2 * roffset - (bl.Bounds.Width - sBL.Width)) + C3.OffsetBoundsStartPoint.Width
                 End If
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
 
                 pc.Segments.Add(New LineSegment(New Point(lastX - lastw, lastY), True))
 
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
 
 
                 Dim startAtZero As Point = New Point(bl.Figures(0).StartPoint.X,
@@ -404,8 +516,8 @@ Public Class C000
                 Else
                     lastw = W + 2 * roffset
                 End If
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
                 pc.Segments.Add(New LineSegment(New Point(lastX - lastw, lastY), True))
             End If
             Dim lastk As Double
@@ -418,13 +530,13 @@ Public Class C000
                 Else
                     lastk = (H + 2 * roffset - (tl.Bounds.Height - sTL.Height)) + C4.OffsetBoundsStartPoint.Height
                 End If
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
 
                 pc.Segments.Add(New LineSegment(New Point(lastX, lastY + lastk), True))
 
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
 
                 Dim startAtZero As Point = New Point(tl.Figures(0).StartPoint.X,
                                                      tl.Figures(0).StartPoint.Y)
@@ -443,8 +555,8 @@ Public Class C000
                 Else
                     lastk = H + 2 * roffset
                 End If
-                lastY = pc.Segments(pc.Segments.Count - 1).Point.Y
-                lastX = pc.Segments(pc.Segments.Count - 1).Point.X
+                lastY = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.Y
+                lastX = CType(pc.Segments(pc.Segments.Count - 1), LineSegment).Point.X
                 pc.Segments.Add(New LineSegment(New Point(lastX, lastY + lastk), True))
             End If
 

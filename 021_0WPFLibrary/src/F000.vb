@@ -460,10 +460,10 @@ Public Class F000
             CA(0, 6) = 0
             ' An unknown unit leaves MM at 0, so every coordinate reads as 0. ConvertFact must be
             ' set before loading.
-            If s0 = Chr$(34) + "MILLIMETRI" + Chr$(34) Then
+            If s0 = Chr(34) + "MILLIMETRI" + Chr(34) Then
                 MM = 1 / ConvertFact
             End If
-            If s0 = Chr$(34) + "POLLICI" + Chr$(34) Then
+            If s0 = Chr(34) + "POLLICI" + Chr(34) Then
                 MM = 25.4 / ConvertFact
             End If
 

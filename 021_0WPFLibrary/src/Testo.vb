@@ -10,6 +10,12 @@ Imports System.Globalization
 ''' </summary>
 Public Class Testo
 
+    ' Create passes AlignType.Left where this version takes FontFam: Left is 0, the plain split of
+    ' outer and inner contours.
+    Public Enum AlignType
+        Left = 0
+    End Enum
+
     Private _width As Double
     Public Property Width() As Double
         Get
@@ -63,6 +69,12 @@ Public Class Testo
         Set(ByVal value As String)
             _Testo = value
         End Set
+    End Property
+    ' Create reads the text as Testo.
+    Public ReadOnly Property Testo() As String
+        Get
+            Return _Testo
+        End Get
     End Property
     Private _NomeFont As String
     Public Property NomeFont() As String
