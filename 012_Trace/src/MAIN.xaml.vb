@@ -27,11 +27,8 @@ Partial Public Class MainWindow
     Private Prj As Project
     Private SelectedNode As String
 
-    Friend WithEvents CanvasPP As System.Windows.Controls.Canvas
 
-    Friend WithEvents CanvasFMD As System.Windows.Controls.Canvas
 
-    Friend WithEvents dopGuide As System.Windows.Controls.Primitives.StatusBarItem
 
 #Region "Sub- Disegna line e polyline"
 

@@ -44,7 +44,7 @@ Partial Public Class MainWindow
                                 Exit For
                             End If
                             Dim shapeElement As ShapeElement = BuildingShape.ShapeElements.Find(Function(item)
-                                                                                                    Return item.ParentShapeTag = DirectCast(UIElem, Image).Tag
+                                                                                                    Return item.Tag = DirectCast(UIElem, Image).Tag
                                                                                                 End Function)
                             ' Absolute differences between the first two nodes. Example: nodes
                             ' (10,5) and (4,9) give 6 and 4.
@@ -191,7 +191,7 @@ Partial Public Class MainWindow
                                                                   Return item.Tag = UIStr
                                                               End Function)
                                         SelectedShapeElement = shp.ShapeElements.Find(Function(item)
-                                                                                          Return item.ParentShapeTag = DirectCast(UIElem, Image).Tag
+                                                                                          Return item.Tag = DirectCast(UIElem, Image).Tag
                                                                                       End Function)
                                         cmdSwap.IsEnabled = True
                                         Exit For

@@ -10,17 +10,6 @@ Imports System.Windows.Shapes
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents DockPanelPLInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents DockPanel3PArcInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents DockPanel2PArcInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents upd2PArcW As MyTextBox.UserControl1
-    Friend WithEvents upd2PArcH As MyTextBox.UserControl1
-    Friend WithEvents DockPanelSegmentInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents updSegW As MyTextBox.UserControl1
-    Friend WithEvents updSegH As MyTextBox.UserControl1
-    Friend WithEvents DockPanelPageInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents DockPanelLineInfo As System.Windows.Controls.DockPanel
-    Friend WithEvents DockPanelAreaLavoro As System.Windows.Controls.DockPanel
 
 #Region "Form Cariche"
 

@@ -8,13 +8,6 @@ Imports VStudioClass.EnumClass
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents cmdShapP As System.Windows.Controls.Button
-    Friend WithEvents cmdElementP As System.Windows.Controls.Button
-    Friend WithEvents cmdSegment As System.Windows.Controls.Button
-    Friend WithEvents cmdPoly As System.Windows.Controls.Button
-    Friend WithEvents cmd3Point As System.Windows.Controls.Button
-    Friend WithEvents cmd2Point As System.Windows.Controls.Button
-    Friend WithEvents cmdSwap As System.Windows.Controls.Button
 
     Private Sub NodeMouseRightButtonDown(sender As Object, e As RoutedEventArgs)
         ' The node tag is fixed-width. Characters 0-6 are the shape tag ("SH_0003"), 8-23 are the

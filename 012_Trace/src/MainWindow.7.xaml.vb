@@ -13,37 +13,6 @@ Imports VStudioClass
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents Selnovel_Path_Trace As MainWindow
-    Friend WithEvents grdMain As System.Windows.Controls.Grid
-    Friend WithEvents DockPanelMenu As System.Windows.Controls.DockPanel
-    Friend WithEvents mnuFile As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemNew As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemOpen As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemSave As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemSaveAs As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemExportPLT As System.Windows.Controls.MenuItem
-    Friend WithEvents mnuItemImage As System.Windows.Controls.MenuItem
-    Friend WithEvents [Exit] As System.Windows.Controls.MenuItem
-    Friend WithEvents lblPL As System.Windows.Controls.Label
-    Friend WithEvents lblPLW As System.Windows.Controls.Label
-    Friend WithEvents lblPLH As System.Windows.Controls.Label
-    Friend WithEvents lbl3PArc As System.Windows.Controls.Label
-    Friend WithEvents lbl3PP2 As System.Windows.Controls.Label
-    Friend WithEvents lbl3PArcW As System.Windows.Controls.Label
-    Friend WithEvents lbl3PArcH As System.Windows.Controls.Label
-    Friend WithEvents lbl3PP3 As System.Windows.Controls.Label
-    Friend WithEvents lbl3PArcW2 As System.Windows.Controls.Label
-    Friend WithEvents lbl3PArcH2 As System.Windows.Controls.Label
-    Friend WithEvents lbl2PArc As System.Windows.Controls.Label
-    Friend WithEvents lbl2PArcW As System.Windows.Controls.Label
-    Friend WithEvents lbl2PArcH As System.Windows.Controls.Label
-    Friend WithEvents lblSegment As System.Windows.Controls.Label
-    Friend WithEvents lblSegW As System.Windows.Controls.Label
-    Friend WithEvents lblSegH As System.Windows.Controls.Label
-    Friend WithEvents cmdPageSize As System.Windows.Controls.Button
-    Friend WithEvents lblGrid As System.Windows.Controls.Label
-    Friend WithEvents chkGrid As System.Windows.Controls.CheckBox
-    Friend WithEvents imgOcchio As System.Windows.Controls.Image
 
     Private Sub cmdOcchio_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdOcchio.Click
         Dim ImgNormaleURI As New Uri("Immagini\eye.ico",

@@ -21,18 +21,6 @@ Imports Trace.WPFDemo
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents updPLW As MyTextBox.UserControl1
-    Friend WithEvents updPLH As MyTextBox.UserControl1
-    Friend WithEvents upd3PArcW As MyTextBox.UserControl1
-    Friend WithEvents upd3PArcH As MyTextBox.UserControl1
-    Friend WithEvents upd3PArcW2 As MyTextBox.UserControl1
-    Friend WithEvents upd3PArcH2 As MyTextBox.UserControl1
-    Friend WithEvents updGridStep As MyTextBox.UserControl1
-    Friend WithEvents ScrollView As WPFDemo.DragScrollViewer
-    Friend WithEvents TreeViewStruct As TreeView
-    Friend WithEvents lblMode As Label
-    Friend WithEvents cmdOcchio As Button
-    Friend WithEvents sldZoom As Slider
 
 #Region " Disegnare Shape Project "
 
@@ -592,6 +580,8 @@ Partial Public Class MainWindow
             ' Cancel keeps the window open. No closes without saving.
             If Rspt = MsgBoxResult.Cancel Then Exit Sub
             If Rspt = vbYes Then SalvaProgetto(VariabiliGlobali.CurrentProjectPath = "" Or VariabiliGlobali.CurrentProjectPath = My.Application.Info.DirectoryPath & "\AutoSaved.ptp")
+            ' Answered here: MainWindow_Closing must not ask a second time.
+            If Rspt = vbNo Then VariabiliGlobali.PrjChanged = False
         End If
 
         Me.Close()

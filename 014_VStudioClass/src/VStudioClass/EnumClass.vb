@@ -860,22 +860,22 @@ Public Class EnumClass
         SH_Pointer
         Start_P
         ' Members other parts use that have no match above (new values).
-        ARCO = 9
-        Arc = 10
         Circle = 11
-        DRAWSHAPE = 12
-        DRAWSHAPEARC90 = 13
-        DRAWSHAPEARCTREE = 14
-        DRAWSHAPEELEMENT = 15
-        DRAWSHAPEELEMENTRIGHT = 16
         Ellipse = 17
-        FREE = 18
-        POL_EDIT = 19
-        POL_VIEW = 20
-        Rectangle = 21
-        Selection = 22
         Spline = 23
         ' Other names the parts use for the members above (aliases).
+        ARCO = Point2Arc
+        Arc = Point2Arc
+        DRAWSHAPE = SH_Pointer
+        DRAWSHAPEARC90 = Point2Arc
+        DRAWSHAPEARCTREE = Point3Arc
+        DRAWSHAPEELEMENT = Segment
+        DRAWSHAPEELEMENTRIGHT = PolyLine
+        FREE = Start_P
+        POL_EDIT = SHE_Pointer
+        POL_VIEW = SH_Pointer
+        Rectangle = Segment
+        Selection = SHE_Pointer
         AR2 = Point2Arc
         AR3 = Point3Arc
         ARCO3PTS = Point3Arc
@@ -884,7 +884,7 @@ Public Class EnumClass
         Arc_2P = Point2Arc
         Arc_3P = Point3Arc
         BuildingFreePoly = PolyLine
-        BuildingPoly = PolyLine
+        BuildingPoly = SH_Pointer
         BuildingSegment = Segment
         BuildingThreePointsArc = Point3Arc
         BuildingTwoPointsPath = Point2Arc

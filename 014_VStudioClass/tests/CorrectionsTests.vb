@@ -1,0 +1,65 @@
+Public Class CorrectionsTests
+    Private Const CP As String = "Icon=i|Description=d|EndAdjustment=0|InternalAdjustmentX=0|InternalAdjustmentY=0|KnobDepth=0|" &
+        "OffsetZCCWCorner=0|OffsetZCCWNoCorner=0|OffsetZCWCorner=0|OffsetZCWNoCorner=0|SpeedReduction=0|BladeExitRotation=0"
+
+    ''' <summary>An old installation: tools.xml with corrections on the tools and cuttingparameter.xml per material.</summary>
+    Private Shared Sub OldFiles(f As Fixture)
+        f.Write("tools.xml", Fixture.Doc("Tools",
+            "ToolCode=T90GREY|Enabled=True|" & ToolsTests.Campi.Replace("CorrectionStart=0", "CorrectionStart=0.5"),
+            "ToolCode=T45RED|Enabled=True|" & ToolsTests.Campi))
+        f.Write("cuttingparameter.xml", Fixture.Doc("CuttingParameter",
+            "Key=M1_T90GREY|MatCode=M1|ToolCode=T90GREY|StartAdjustment=0.25|BitCode=12-5|" & CP,
+            "Key=M1_T45RED_R|MatCode=M1|ToolCode=T45RED|StartAdjustment=0|" & CP.Replace("KnobDepth=0", "KnobDepth=1.5")))
+    End Sub
+
+    <Fact>
+    Public Sub CuttingParametersLoadWithDefaultsAndGhostMaterial()
+        Using f As New Fixture
+            OldFiles(f)
+            Dim l = CuttingParameter.loadMatDet(f.PathOf("cuttingparameter.xml"))
+            Dim g = l.Single(Function(c) c.Key = "M1_T90GREY")
+            Assert.Equal(0.25, g.StartAdjustment)
+            Assert.Equal("12.5", g.BitCode)
+            Assert.Equal(0.0, g.StartAdjustmentReverse)
+            Assert.Equal("-----", l.Single(Function(c) c.Key = "M1_T45RED_R").BitCode)
+            Assert.Contains(l, Function(c) c.MatCode = "GHOST_MATERIAL" AndAlso c.ToolCode = "ROUTERBRONZE")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MaterialCorrectionsAreBuiltFromOldFilesThenFound()
+        Using f As New Fixture
+            OldFiles(f)
+            Dim p = f.PathOf("MatdbCorrections.xml")
+            Dim l = MatDBCorrections.LoadFromFile(p)
+            Assert.True(File.Exists(p))
+            Assert.Equal(2, l.Count)
+            Dim red = MatDBCorrections.LoadFromFile(p, "M1", "T45RED", EnumClass.TypeOfCut.normalCut, "FaceDOWN", "")
+            Assert.Equal(1.5, red.KnobDepth)
+            Dim none = MatDBCorrections.LoadFromFile(p, "M2", "T45RED", EnumClass.TypeOfCut.normalCut, "FaceUP", "")
+            Assert.True(none.AllZero())
+            red.StartAdjustment = 0.75
+            MatDBCorrections.WriteToXml(p, {red}.ToList())
+            Assert.Equal(0.75, MatDBCorrections.LoadFromFile(p).Single().StartAdjustment)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ToolCorrectionsAreBuiltFromOldToolsThenSaved()
+        Using f As New Fixture
+            OldFiles(f)
+            Dim p = f.PathOf("toolcorrections.xml")
+            Dim l = ToolCorrections.LoadFromFile(p)
+            Dim c = l.Single()
+            Assert.Equal("T90GREY", c.ToolCode)
+            Assert.Equal(EnumClass.TypeOfCut.normalCut, c.CutTypeCode)
+            Assert.Equal(0.5, c.CorrectionStart)
+            c.OffsetZ = 0.125
+            c.CorrectionEnd = -0.25
+            ToolCorrections.WriteToXml(p, l)
+            Dim r = ToolCorrections.LoadFromFile(p).Single()
+            Assert.Equal(0.125, r.OffsetZ)
+            Assert.Equal(-0.25, r.CorrectionEnd)
+        End Using
+    End Sub
+End Class
