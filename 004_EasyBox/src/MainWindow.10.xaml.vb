@@ -58,7 +58,7 @@ Partial Public Class MainWindow
                         dlg.FilterIndex = 2
                     Case "CF2"
                         dlg.FilterIndex = 3
-                    Case "XML"
+                    Case "XML", "PLTS"
                         dlg.FilterIndex = 4
                     Case "PDF"
                         dlg.FilterIndex = 5
@@ -82,7 +82,7 @@ Partial Public Class MainWindow
                 Exit Sub
             Else
                 FileResult = dlg.FileName
-                If FileResult.EndsWith(".PLT") Then
+                If FileResult.ToUpper.EndsWith(".PLT") Then
                     addTo10Recent(FileResult + "S")
                 Else
                     addTo10Recent(FileResult)
@@ -97,9 +97,9 @@ Partial Public Class MainWindow
 
 
             ' Both outputs are removed first, so the wait loop below only sees a marker and an
-            ' Import.SVG from this run.
+            ' Import.svg from this run.
             File.Delete(My.Application.Info.DirectoryPath & "\semaforo.done")
-            File.Delete(My.Application.Info.DirectoryPath & "\Import.SVG")
+            File.Delete(My.Application.Info.DirectoryPath & "\Import.svg")
             If (FileResult.ToUpper.EndsWith("DXF")) Then
                 LoadDXF(FileResult)
                 SetZindex()
@@ -155,12 +155,12 @@ Partial Public Class MainWindow
 
             End If
             ' Polls for up to about 15 seconds, pumping the dispatcher so the window keeps
-            ' responding. On timeout, loading goes on with whatever Import.SVG holds.
+            ' responding. On timeout, loading goes on with whatever Import.svg holds.
             Dim t0 As Long = Timer
             Do Until File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done") Or Timer - t0 >= 15
                 DoEvents(Me.Dispatcher)
             Loop
-            FileResult = My.Application.Info.DirectoryPath & "\Import.SVG"
+            FileResult = My.Application.Info.DirectoryPath & "\Import.svg"
         End If
         If UseGeneric Then
             CanvasPP.Children.Clear()
@@ -247,19 +247,19 @@ Partial Public Class MainWindow
         If Visual = 0 Then
             Dim SVGContent As String = File.ReadAllText(FileResult)
             If SVGContent.Contains("mm" & Chr(34)) Then
-                If VSettings.UnitOfMeasure.ToUpper = "MM" Then Fattore = 1 / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "INCH" Then Fattore = (1 / 25.4) / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "CM" Then Fattore = (1 / 10) / ImportedRatio
+                If VSettings.UM.ToUpper = "MM" Then Fattore = 1 / ImportedRatio
+                If VSettings.UM.ToUpper = "INCH" Then Fattore = (1 / 25.4) / ImportedRatio
+                If VSettings.UM.ToUpper = "CM" Then Fattore = (1 / 10) / ImportedRatio
             End If
             If SVGContent.Contains("in" & Chr(34)) Then
-                If VSettings.UnitOfMeasure.ToUpper = "MM" Then Fattore = 25.4 / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "INCH" Then Fattore = 1 / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "CM" Then Fattore = 2.54 / ImportedRatio
+                If VSettings.UM.ToUpper = "MM" Then Fattore = 25.4 / ImportedRatio
+                If VSettings.UM.ToUpper = "INCH" Then Fattore = 1 / ImportedRatio
+                If VSettings.UM.ToUpper = "CM" Then Fattore = 2.54 / ImportedRatio
             End If
             If SVGContent.Contains("cm" & Chr(34)) Then
-                If VSettings.UnitOfMeasure.ToUpper = "MM" Then Fattore = 10 / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "INCH" Then Fattore = (1 / 2.54) / ImportedRatio
-                If VSettings.UnitOfMeasure.ToUpper = "CM" Then Fattore = 1 / ImportedRatio
+                If VSettings.UM.ToUpper = "MM" Then Fattore = 10 / ImportedRatio
+                If VSettings.UM.ToUpper = "INCH" Then Fattore = (1 / 2.54) / ImportedRatio
+                If VSettings.UM.ToUpper = "CM" Then Fattore = 1 / ImportedRatio
             End If
         Else
             ' 0.352777… equals 25.4 / 72.

@@ -310,7 +310,7 @@ Partial Public Class MainWindow
                             P.Figures.Item(0).Segments.Add(New LineSegment(P.Figures.Item(0).StartPoint, True))
                         End If
                         Draw_Paths.Add(P)
-                        Dim holder = New _0_WPFLibrary.PathGeometryHolder(Draw_Paths)
+                        Dim holder = New _0_WPFLibrary.V000(Draw_Paths)
                         Dim m As Integer = FunzioniGeneriche.GetMaxLayer()
                         Dim ln As New List(Of Short)
                         ln.Add(CType(m, Short))

@@ -368,7 +368,7 @@ Partial Public Class MainWindow
         lblMatWValue.Content = MyPassP.Width
         CalcolaCanvasSize()
         DoEvents(Me.Dispatcher)
-        Dim coll As New List(Of PathGeometry), v As PathGeometryHolder
+        Dim coll As New List(Of PathGeometry), v As V000
         Dim layer As Integer
         Dim lstLayers As List(Of Short)
         Dim lsttypeOfCut As List(Of TypeOfCut)
@@ -380,7 +380,7 @@ Partial Public Class MainWindow
             UNDO = False
             coll = New List(Of PathGeometry)
             coll.Add(TrasformGeo.FromStringToGeo(ds.Tables(i).Rows(0)("Geometry"), conversion))
-            v = New PathGeometryHolder(coll)
+            v = New V000(coll)
 
             layer = ds.Tables(i).Rows(0)("Layer")
             lstLayers = New List(Of Short)

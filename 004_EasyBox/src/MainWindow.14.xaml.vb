@@ -383,7 +383,7 @@ Partial Public Class MainWindow
                 Next
                 mySerie.Figures.Add(tmpFig)
 
-                Dim myVect As New _0_WPFLibrary.PathGeometryHolder(New List(Of PathGeometry)(New PathGeometry() {mySerie}))
+                Dim myVect As New _0_WPFLibrary.V000(New List(Of PathGeometry)(New PathGeometry() {mySerie}))
                 Dim newElement As New PassElement(myVect, listIntForLayer, listCutTypeForLayer, listUtensileForLayer)
                 For Each singleApertura As Apertura In newElement.Apertures
                     singleApertura.CuttingGroup = cuttingGroup
@@ -560,7 +560,7 @@ Partial Public Class MainWindow
                 Next
                 mySerie.Figures.Add(tmpFig)
 
-                Dim myVect As New _0_WPFLibrary.PathGeometryHolder(New List(Of PathGeometry)(New PathGeometry() {mySerie}))
+                Dim myVect As New _0_WPFLibrary.V000(New List(Of PathGeometry)(New PathGeometry() {mySerie}))
                 Dim newElement As New PassElement(myVect, listIntForLayer, listCutTypeForLayer, listUtensileForLayer)
                 ' CutIndex is copied to the element and to each aperture, so the merged result
                 ' stays in its original cut index.

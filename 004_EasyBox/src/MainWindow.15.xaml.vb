@@ -194,7 +194,7 @@ Partial Public Class MainWindow
 
         Dim TmpPE As List(Of PathGeometry) = New List(Of PathGeometry)
         Dim tmpPG As PathGeometry
-        Dim GrGr As _0_WPFLibrary.PathGeometryHolder
+        Dim GrGr As _0_WPFLibrary.V000
         Dim cpStyles As List(Of Short) = New List(Of Short)
         Dim fsKind As List(Of EnumClass.TypeOfCut) = New List(Of EnumClass.TypeOfCut)
         Dim myToolsCodes As List(Of String) = New List(Of String)
@@ -221,10 +221,10 @@ Partial Public Class MainWindow
 
 
         For A = 0 To myfile.Entities.Count - 1
-            Dim entita As DXFEntity = myfile.Entities(A)
+            Dim entita As DXFEntitie = myfile.Entities(A)
 
             ' Troviamo il layer e vediamo se il layer è selezionato
-            Dim layerEntita As DXFLayer = myfile.Layers.Find(Function(p) p.Name = entita.Layer)
+            Dim layerEntita As DXFLayer = myfile.Layers.Find(Function(p) p.LayerName = entita.Layer)
             Dim intoImport As Boolean = True
             ' An entity whose layer is not in the file's layer table is still imported.
             If layerEntita IsNot Nothing Then intoImport = layerEntita.ToImport
@@ -322,7 +322,7 @@ Partial Public Class MainWindow
                     tmpPG.Figures.Add(myPathlg)
                     TmpPE = New List(Of System.Windows.Media.PathGeometry)
                     TmpPE.Add(tmpPG)
-                    GrGr = New _0_WPFLibrary.PathGeometryHolder(TmpPE)
+                    GrGr = New _0_WPFLibrary.V000(TmpPE)
                     cpStyles = New List(Of Short)
                     ' Every entity from this file gets the same layer, the one from GetMaxLayer
                     ' taken before the loop.

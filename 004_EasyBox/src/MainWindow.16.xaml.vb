@@ -337,7 +337,7 @@ Partial Public Class MainWindow
                 PG.Figures.Add(PF)
                 NPGS = New List(Of PathGeometry)
                 NPGS.Add(PG)
-                Dim DS As New PathGeometryHolder(NPGS)
+                Dim DS As New V000(NPGS)
                 Dim NPA As New PassElement(DS, Ilayers, eCutType, cTool)
                 NPA.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, True) : MyPassP.PassElements.Add(NPA)
                 ' Selects the last canvas child, relying on Draw having just appended this

@@ -269,7 +269,7 @@ Partial Public Class MainWindow
             Next
             ' Geometries, layers, cut types and tool codes are added per aperture in the same
             ' order, so index k in each list belongs to aperture k.
-            Dim NewV As New PathGeometryHolder(_geoms)
+            Dim NewV As New V000(_geoms)
             Dim newpel As New PassElement(NewV, _lays, _cutTy, _cod)
             newpel.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VariabiliGlobali.VSettings.ShowPelLabel)
             MyPassP.PassElements.Add(newpel)

@@ -189,7 +189,7 @@ Partial Public Class MainWindow
             If modificato = True Then
                 ' Counts elements, not figures or apertures.
                 analizzato += 1
-                Dim nv As New PathGeometryHolder(lgeometry)
+                Dim nv As New V000(lgeometry)
                 pe.ReBuild(nv, spessori, tipo_tagli, utc)
                 pe.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, True)
             End If

@@ -17,10 +17,6 @@ Imports _0_WPFLibrary
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents CanvasPP As System.Windows.Controls.Canvas
-    Friend WithEvents lblMatWValue As System.Windows.Controls.Label
-    Friend WithEvents lblMatHValue As System.Windows.Controls.Label
-    Friend WithEvents txtNotes As System.Windows.Controls.TextBox
 
 #Region "Salva Selected"
     Private Sub SalvaSelected(ByVal path As String)
@@ -352,6 +348,94 @@ Partial Public Class MainWindow
             Canvas.SetLeft(selrec, Math.Min(startpoint.X, e.GetPosition(CanvasPP).X))
             Canvas.SetTop(selrec, Math.Min(startpoint.Y, e.GetPosition(CanvasPP).Y))
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Left press on the board. After cmdSquare it places the test square. Otherwise it selects through
+    ''' the same body as the right click (Control adds to the selection, a plain click starts a new one),
+    ''' and a press on bare canvas starts the rubber band that CanvasPP_MouseMove draws.
+    ''' </summary>
+    Private Sub CanvasPP_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles CanvasPP.MouseLeftButtonDown
+        If PosizionaQuadratino Then
+            PosizionaQuadratino = False
+            CanvasPP.Cursor = Nothing
+            PosizionaQuadrato(e.GetPosition(CanvasPP))
+            e.Handled = True
+            Exit Sub
+        End If
+        If TypeOf e.Source Is Canvas Then
+            ClickatoNelVuoto = True
+            startpoint = e.GetPosition(CanvasPP)
+            DisegnatoRettangolo = False
+        End If
+        If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
+        CanvasPP_MouseRightButtondown(sender, e)
+        If SelectedPassElements.Count = 1 And mnuItemStartingPoint.IsChecked Then AdornSelectePel()
+    End Sub
+
+    ''' <summary>
+    ''' End of the rubber band: images whose drawing lies inside the box (or touches it, with
+    ''' rdbIntersect) join the selection.
+    ''' </summary>
+    Private Sub CanvasPP_MouseLeftButtonUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CanvasPP.MouseLeftButtonUp
+        ClickatoNelVuoto = False
+        If DisegnatoRettangolo = True Then
+            DisegnatoRettangolo = False
+            Dim rctsize As New Rect(Canvas.GetLeft(selrec), Canvas.GetTop(selrec), selrec.Width, selrec.Height)
+            CanvasPP.Children.Remove(selrec)
+            For Each ui As UIElement In CanvasPP.Children
+                If TypeOf ui Is Image And Not selectedElements.Contains(ui) Then
+                    If rdbIntersect.IsChecked Then
+                        If rctsize.IntersectsWith(FunzioniGrafiche.DrGr(ui).Bounds) Then SelectUIElement(ui, False, True)
+                    Else
+                        If rctsize.Contains(FunzioniGrafiche.DrGr(ui).Bounds) Then SelectUIElement(ui, False, True)
+                    End If
+                End If
+            Next
+            For Each FP As PassElement In MyPassP.PassElements
+                FP.isSelected = SelectedPassElements.Contains(FP)
+            Next
+            For Each ui As UIElement In CanvasPP.Children
+                If TypeOf ui Is Image Then
+                    For Each FP As PassElement In MyPassP.PassElements
+                        If UiElementContainsPassElement(FP, FunzioniGrafiche.DrGr(ui)) Then
+                            FP.redraw(CanvasPP, MyPassP.Width, MyPassP.Height)
+                            CType(FunzioniGrafiche.DrGr(ui).Children(FunzioniGrafiche.DrGr(ui).Children.Count - 1), DrawingGroup).Children(0) = FP.Apertures(0).GeoDrawVideo
+                            Exit For
+                        End If
+                    Next
+                End If
+            Next
+            AggiornaInterfaccia()
+            AggiornaStatusBar()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Test square (cmdSquare): a closed 10 mm square centred on the clicked point, cut as Normal Cut
+    ''' with its default tool.
+    ''' </summary>
+    Private Sub PosizionaQuadrato(ByVal pVideo As Point)
+        addStepToUndoRedoList(True)
+        UNDO = False
+        Dim lato As Double = FunzioniGeneriche.ConvertUM("mm", 10)
+        Dim cx As Double = FunzioniGrafiche.XReal(pVideo.X, CanvasPP, MyPassP.Width)
+        Dim cy As Double = FunzioniGrafiche.YReal(pVideo.Y, CanvasPP, MyPassP.Height)
+        Dim fig As New PathFigure With {.StartPoint = New Point(cx - lato / 2, cy - lato / 2), .IsClosed = True}
+        fig.Segments.Add(New LineSegment(New Point(cx + lato / 2, cy - lato / 2), True))
+        fig.Segments.Add(New LineSegment(New Point(cx + lato / 2, cy + lato / 2), True))
+        fig.Segments.Add(New LineSegment(New Point(cx - lato / 2, cy + lato / 2), True))
+        fig.Segments.Add(New LineSegment(New Point(cx - lato / 2, cy - lato / 2), True))
+        Dim pg As New PathGeometry
+        pg.Figures.Add(fig)
+        Dim pelem As New PassElement(New V000(New List(Of PathGeometry) From {pg}), New List(Of Short) From {CShort(GetMaxLayer())}, New List(Of EnumClass.TypeOfCut) From {EnumClass.TypeOfCut.NormalCut}, New List(Of String) From {GetToolDefaultPerTipoTaglio(EnumClass.TypeOfCut.NormalCut)})
+        pelem.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, True)
+        MyPassP.PassElements.Add(pelem)
+        UNDO = True
+        SetZindex()
+        AggiornaInterfaccia()
+        AggiornacboSelectCutType()
+        AggiornaStatusBar()
     End Sub
 
 #End Region

@@ -205,9 +205,11 @@ Partial Public Class MainWindow
 #End Region
 
     Private Sub mnuItemNew_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemNew.Click
-        ListForUndoRedo.Clear()
-        ActualUndoStep = -1000
         Dim returnValue As Integer = MsgBox(Lingua.MLingua(5, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
+        If returnValue <> vbCancel Then
+            ListForUndoRedo.Clear()
+            ActualUndoStep = -1000
+        End If
         ' Cancel leaves the current drawing untouched. No discards it without saving.
         If returnValue = vbCancel Then
             Exit Sub
@@ -253,7 +255,7 @@ Partial Public Class MainWindow
                 ' A "0" in the third position of Moduli blocks saving, the same as a missing
                 ' dongle.
                 If Dongle.Moduli.ElementAt(2) = "0" Then
-                    MsgBox(MsgBox(Lingua.MLingua(13, "Licenza non valida per easy box"), 0), 48)
+                    MsgBox(Lingua.MLingua(13, "Licenza non valida per easy box"), 48)
                 Else
                     '''''' fine verifica licenza
 
@@ -417,7 +419,7 @@ Partial Public Class MainWindow
             Exit Sub
         Else
             If Dongle.Moduli.ElementAt(2) = "0" Then
-                MsgBox(MsgBox(Lingua.MLingua(13, "Licenza non valida per easy box"), 0), 48)
+                MsgBox(Lingua.MLingua(13, "Licenza non valida per easy box"), 48)
                 Exit Sub
             End If
         End If
@@ -471,8 +473,8 @@ Partial Public Class MainWindow
                 End If
                 Salva(saveFileD1.FileName)
                 addTo10Recent(saveFileD1.FileName)
+                dopNamePass.Content = saveFileD1.SafeFileName
             End If
-            dopNamePass.Content = saveFileD1.SafeFileName
         Else
             ' With a known path, Save only asks for confirmation and writes to that path.
             If MsgBox(Lingua.MLingua(7, "Sure to save and overwrite the file?"), vbYesNo + vbQuestion) = vbYes Then

@@ -340,7 +340,7 @@ Partial Public Class MainWindow
         ' The video point from pos becomes the lower edge: the shape is raised by its own video
         ' height, so pos names its lower-left corner. For example, top 400 and height 50 put the
         ' upper edge at 350.
-        TrasformGeo.moveToXYGroup(FunzioniGrafiche.DrGr(Uiel), left, top - (BoundVideo(CType(Uiel, Image)).Height), tempPos)
+        FunzioniGrafiche.moveToXYGroup(FunzioniGrafiche.DrGr(Uiel), left, top - (BoundVideo(CType(Uiel, Image)).Height), tempPos)
 
 
         'Setto le nuove coordinate nella canvas

@@ -96,7 +96,7 @@ Partial Public Class MainWindow
                                         ' at least one aperture. Exit For stops at the first
                                         ' matching PassElement, so each image updates at most
                                         ' once.
-                                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = CType(pe.Apertures(0).GeoDrawVideo, DrawingGroup)
+                                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = pe.Apertures(0).GeoDrawVideo
                                         Exit For
 
                                     End If
@@ -114,7 +114,7 @@ Partial Public Class MainWindow
                                     'l(immagine na o selezionata colorare in Bianco..
                                     If UiElementContainsPassElement(pe, FunzioniGrafiche.DrGr(bello)) Then
                                         pe.redrawWithColor(Me.CanvasPP, MyPassP.Width, MyPassP.Height)
-                                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = CType(pe.Apertures(0).GeoDrawVideo, DrawingGroup)
+                                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = pe.Apertures(0).GeoDrawVideo
                                         Exit For
                                     End If
                                 Next
@@ -184,7 +184,7 @@ Partial Public Class MainWindow
                 For Each pe As PassElement In MyPassP.PassElements
                     If UiElementContainsPassElement(pe, FunzioniGrafiche.DrGr(bello)) Then
                         pe.redraw(Me.CanvasPP, MyPassP.Width, MyPassP.Height)
-                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = CType(pe.Apertures(0).GeoDrawVideo, DrawingGroup)
+                        CType(FunzioniGrafiche.DrGr(bello).Children(FunzioniGrafiche.DrGr(bello).Children.Count - 1), DrawingGroup).Children(0) = pe.Apertures(0).GeoDrawVideo
                         Exit For
                     End If
                 Next
@@ -221,6 +221,13 @@ Partial Public Class MainWindow
         Next
 
     End Sub
+    ''' <summary>
+    ''' Orders images by the area of their drawing's bounds (as OpenSave and frmPrintXml do), so after
+    ''' the reverse the smallest shapes are drawn on top.
+    ''' </summary>
+    Private Function Bulbeggi(ByVal x As Image, ByVal y As Image) As Integer
+        Return (FunzioniGrafiche.DrGr(x).Bounds.Width * FunzioniGrafiche.DrGr(x).Bounds.Height).CompareTo(FunzioniGrafiche.DrGr(y).Bounds.Width * FunzioniGrafiche.DrGr(y).Bounds.Height)
+    End Function
     Private Sub AggiornaStatusBar()
         dopShape.Content = MLingua(8, "Shapes : ") & " " & MyPassP.PassElements.Count
         dopSelShape.Content = MLingua(9, "Selected shapes : ") & " " & selectedElements.Count
@@ -434,7 +441,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub cboL1_DropDownOpened(sender As Object, e As System.EventArgs) Handles cboL1.DropDownOpened
+    Private Sub cboL1_DropDownOpened(sender As Object, e As System.EventArgs) Handles LayerComboBox.DropDownOpened
         'Controlla se il template é cuttable
         If SelectedPassElements(0).ObjTemplate.cuttable = False Then
             DirectCast(DirectCast(sender, ComboBox).Items(0), ComboBoxItem).IsEnabled = False
@@ -562,6 +569,10 @@ Partial Public Class MainWindow
         If Keyboard.FocusedElement Is Nothing OrElse (Not Keyboard.FocusedElement.[GetType]().Name.ToString().ToUpper() = "TEXTBOX" AndAlso Not Keyboard.FocusedElement.[GetType]().Name.ToString().ToUpper() = "TABITEM") Then
             OpenHelp(1)
         End If
+    End Sub
+
+    Private Sub MainWin_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
+        If e.Key = Key.F1 Then help()
     End Sub
 
     Private Sub tabItemNotes_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles tabItemNotes.KeyDown

@@ -293,7 +293,7 @@ Partial Public Class MainWindow
             Dim appPathGC As New List(Of PathGeometry)
             appPathGC.Add(newPathGeo)
 
-            Dim myGeometryHolder As New _0_WPFLibrary.PathGeometryHolder(appPathGC)
+            Dim myGeometryHolder As New _0_WPFLibrary.V000(appPathGC)
 
             'Gestione Layers
             Dim newLayerC As New List(Of Short)

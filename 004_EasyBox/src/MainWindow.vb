@@ -487,14 +487,14 @@ Partial Public Class MainWindow
             W = template.Width : H = template.Height
         End If
         Dim tname2 As String = template.GetType.Name.ToUpper
-        ' The type name is compared in upper case, and only PathGeometryHolder is redrawn.
+        ' The type name is compared in upper case, and only V000 (the path-geometry holder) is redrawn.
         ' Templates of any other type are left unchanged.
         Select Case tname2
-            Case "PATHGEOMETRYHOLDER"
+            Case "V000"
                 If PosX = -1 And PosY = -1 Then
-                    CType(template, PathGeometryHolder).Redraw(W, H, -1, -1, Nothing)
+                    CType(template, V000).Redraw(W, H, -1, -1, Nothing)
                 Else
-                    CType(template, PathGeometryHolder).Redraw(W, H, PosX, PosY, scala)
+                    CType(template, V000).Redraw(W, H, PosX, PosY, scala)
                 End If
         End Select
 

@@ -75,7 +75,7 @@ Public Class OpenPlt
                 ' Under the debugger, settings live in VirtualApplicationPath three folders above
                 ' the exe. Window_Closing must resolve the same folder, or the favourites are
                 ' written somewhere else.
-                PathSettings = Directory.GetParent((Directory.GetParent((Directory.GetParent(My.Application.Info.DirectoryPath)).FullName))).FullName
+                PathSettings = Directory.GetParent((Directory.GetParent((Directory.GetParent(My.Application.Info.DirectoryPath)).FullName)).FullName).FullName
                 PathSettings = PathSettings + "\VirtualApplicationPath"
             Else
                 PathSettings = My.Application.Info.DirectoryPath
@@ -421,7 +421,7 @@ Public Class OpenPlt
                 Dim GeoList As New List(Of PathGeometry)
                 GeoList.Add(GeoSingle)
 
-                Dim v0 As New PathGeometryHolder(GeoList)
+                Dim v0 As New V000(GeoList)
 
                 maxLayer = FunzioniGeneriche.GetMaxLayer
 
@@ -493,7 +493,7 @@ Public Class OpenPlt
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
 
         If Debugger.IsAttached Then
-            PathSettings = Directory.GetParent((Directory.GetParent((Directory.GetParent(My.Application.Info.DirectoryPath)).FullName))).FullName
+            PathSettings = Directory.GetParent((Directory.GetParent((Directory.GetParent(My.Application.Info.DirectoryPath)).FullName)).FullName).FullName
             PathSettings = PathSettings + "\VirtualApplicationPath"
         Else
             PathSettings = My.Application.Info.DirectoryPath

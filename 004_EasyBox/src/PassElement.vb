@@ -109,7 +109,7 @@ Public Class PassElement
             Dim ap As New Apertura(el, Layers(ind), _ObjTemplate, CutTypes(ind), Utensili(ind), ind + 1)
             ' Or evaluates both sides, so largeVG is read even when the type name already matches.
             ' Upper-casing makes the type-name test case-insensitive.
-            If TemplateCode.ToUpper = "PATHGEOMETRYHOLDER" Or TemplateCode.ToUpper = "TESTO" Or ObjTemplate.largeVG Then
+            If TemplateCode.ToUpper = "V000" Or TemplateCode.ToUpper = "TESTO" Or ObjTemplate.largeVG Then
                 ap.RedrawForCCW(1)
             Else
                 ap.RedrawForCCW(2)
@@ -140,7 +140,7 @@ Public Class PassElement
         _Apertures.Clear()
         For Each el As PathGeometry In CType(_ObjTemplate.pathgeo, List(Of PathGeometry))
             Dim ap As New Apertura(el, Layers(ind), _ObjTemplate, CutTypes(ind), Utensili(ind), ind + 1)
-            If TemplateCode.ToUpper = "PATHGEOMETRYHOLDER" Or TemplateCode.ToUpper = "TESTO" Or ObjTemplate.largeVG Then
+            If TemplateCode.ToUpper = "V000" Or TemplateCode.ToUpper = "TESTO" Or ObjTemplate.largeVG Then
                 ap.RedrawForCCW(1)
             Else
                 ap.RedrawForCCW(2)
@@ -169,7 +169,7 @@ Public Class PassElement
     End Sub
     ''' <summary>
     ''' The video geometry is rebuilt from the real geometry every time. When Rebuilded is set and
-    ''' the template is not a PathGeometryHolder, mirroring and then the stored rotation are
+    ''' the template is not a V000, mirroring and then the stored rotation are
     ''' applied. On exit, TopBounds and bottomBounds hold video bounds.
     ''' </summary>
     Public Sub Draw(ByRef DrawCanvas As Canvas, RealXcanv As Double, RealYcanv As Double, Optional Rebuilded As Boolean = True)
@@ -189,7 +189,7 @@ Public Class PassElement
         gr.Opacity = 0.99
         UpdatePositionAndBounds()
 
-        If Not TemplateCode.ToUpper = "PATHGEOMETRYHOLDER" And Rebuilded Then
+        If Not TemplateCode.ToUpper = "V000" And Rebuilded Then
             If _VMirrored Then
                 ' The mirror axis is the midpoint of the top bounds, e.g. Top 10 and Bottom 50
                 ' give 30.
@@ -294,7 +294,7 @@ Public Class PassElement
     End Sub
     ''' <summary>
     ''' With OnCenterPass the centre is the video centre of the whole mat; otherwise it is the
-    ''' centre of this pass's top video bounds. ObjTemplate must be a PathGeometryHolder, or
+    ''' centre of this pass's top video bounds. ObjTemplate must be a V000, or
     ''' DirectCast throws.
     ''' </summary>
     Public Sub Rotate(ByVal Ang As Double, MyPassp As Passepartout, OnCenterPass As Boolean)
@@ -315,10 +315,10 @@ Public Class PassElement
             _Apertures(c).GeoDrawVideo.Geometry = TrasformGeo.RotateGeometry(pg, CorentAngle)
             _Apertures(c).GeoDraw.Geometry = FunzioniGrafiche.PathGeometryToRealCoord(_Apertures(c).GeoDrawVideo.Geometry, MyPassp.MyCanvas, MyPassp.Width, MyPassp.Height)
             ' The rotated real geometry is copied back into the template at the same index.
-            DirectCast(ObjTemplate, PathGeometryHolder).PathGeo(c) = _Apertures(c).GeoDraw.Geometry.Clone
-            Dim myWidth = DirectCast(ObjTemplate, PathGeometryHolder).Width
-            DirectCast(ObjTemplate, PathGeometryHolder).Width = DirectCast(ObjTemplate, PathGeometryHolder).Height
-            DirectCast(ObjTemplate, PathGeometryHolder).Height = myWidth
+            DirectCast(ObjTemplate, V000).PathGeo(c) = _Apertures(c).GeoDraw.Geometry.Clone
+            Dim myWidth = DirectCast(ObjTemplate, V000).Width
+            DirectCast(ObjTemplate, V000).Width = DirectCast(ObjTemplate, V000).Height
+            DirectCast(ObjTemplate, V000).Height = myWidth
         Next
 
         UpdatePositionAndBounds()

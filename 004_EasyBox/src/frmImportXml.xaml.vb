@@ -392,7 +392,7 @@ Partial Public Class ImportXmlWindow
 
                 Dim listaPG As New List(Of PathGeometry)
                 listaPG.Add(TrasformGeo.FromStringToGeo(CStr(ds.Tables(i).Rows(0)("Geometry")), scaleCorrector))
-                Dim grd As New PathGeometryHolder(listaPG)
+                Dim grd As New V000(listaPG)
                 Dim Layer As Integer = (CInt(ds.Tables(i).Rows(0)("Layer")))
                 Dim ListLayer As New List(Of Short)
                 ListLayer.Add(Layer)

@@ -174,7 +174,7 @@ Public Class frmPrintXml
                 VariabiliGlobali.UNDO = False
                 Dim geo As New List(Of PathGeometry)
                 geo.Add(_0_WPFLibrary.TrasformGeo.FromStringToGeo(myDS.Tables(j).Rows(0).Item("Geometry"), k))
-                Dim pathHolder As New _0_WPFLibrary.PathGeometryHolder(geo)
+                Dim pathHolder As New _0_WPFLibrary.V000(geo)
 
 
                 Dim l As Integer = CInt(myDS.Tables(j).Rows(0).Item("Layer"))

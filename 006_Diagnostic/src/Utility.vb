@@ -346,7 +346,7 @@ Module Utility
         If macchina.XTastatore < 0 Then
             If Head = 1 Then
                 CallTxCnc("M38" & Chr(13), PlcResponse)
-                CallTxCnc("G0 V0", PlcResponse)
+                CallTxCnc("G0 V0" & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_LAMA.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_TESTA.ToString & Chr(13), PlcResponse)
                 ' Str adds a leading space to non-negative numbers, so Str(93) is " 93". Only the
@@ -354,7 +354,7 @@ Module Utility
                 CallTxCnc("G0 X" & Str(macchina.XTastatore + dX - XOffsetT) & " Y" & Str(macchina.YTastatore + dY + YOffsetT) & " Z" & Str(dZ).Trim & " F" & macchina.Velocità_G0.ToString & Chr(13), PlcResponse)
             Else
                 CallTxCnc("M39" & Chr(13), PlcResponse)
-                CallTxCnc("G0 V0", PlcResponse)
+                CallTxCnc("G0 V0" & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_LAMA_2.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_TESTA_2.ToString & Chr(13), PlcResponse)
                 ' Head 2 adds OffsetTesta2 on both axes on top of the head 1 position.
@@ -363,13 +363,13 @@ Module Utility
         Else
             If Head = 1 Then
                 CallTxCnc("M38" & Chr(13), PlcResponse)
-                CallTxCnc("G0 V0", PlcResponse)
+                CallTxCnc("G0 V0" & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_LAMA.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_TESTA.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G0 X" & Str(macchina.XTastatore - dY - YOffsetT) & " Y" & Str(macchina.YTastatore + dX - XOffsetT) & " Z" & Str(dZ + 90).Trim & " F" & macchina.Velocità_G0.ToString & Chr(13), PlcResponse)
             Else
                 CallTxCnc("M39" & Chr(13), PlcResponse)
-                CallTxCnc("G0 V0", PlcResponse)
+                CallTxCnc("G0 V0" & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_LAMA_2.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G67 P" & macchina.ABBASSA_TESTA_2.ToString & Chr(13), PlcResponse)
                 CallTxCnc("G0 X" & Str(macchina.XTastatore - dY + macchina.OffsetTesta2.X - YOffsetT) & " Y" & Str(macchina.YTastatore + dX + macchina.OffsetTesta2.Y - XOffsetT) & " Z" & Str(dZ + 90).Trim & " F" & macchina.Velocità_G0.ToString & Chr(13), PlcResponse)
@@ -416,7 +416,7 @@ Module Utility
         End If
         If Head = 1 Then CallTxCnc("G67 P" & macchina.ABBASSA_TESTA.ToString & Chr(13), PlcResponse) Else CallTxCnc("G67 P" & macchina.ABBASSA_TESTA_2.ToString & Chr(13), PlcResponse)
         ' Head 1 moves back with V0, head 2 with U0.
-        If Head = 1 Then CallTxCnc("G0 V0", PlcResponse) Else CallTxCnc("G0 U0" & Chr(13), PlcResponse)
+        If Head = 1 Then CallTxCnc("G0 V0" & Chr(13), PlcResponse) Else CallTxCnc("G0 U0" & Chr(13), PlcResponse)
         CallTxCnc("M38" & Chr(13), PlcResponse)
         ' Returns the controller's reading as is, without the tool offsets.
         Return Trov

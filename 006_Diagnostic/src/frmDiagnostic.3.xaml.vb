@@ -22,7 +22,7 @@ Partial Public Class frmDiagnostic
 
         Dim LetteraM As System.Text.StringBuilder = New StringBuilder(200)
 
-        If ControlloBy() <> EnumClass.PLCBYCODE.MACCHINEGENERALSTATUS Then
+        If ControlloBy <> EnumClass.PLCBYCODE.MACCHINEGENERALSTATUS Then
 
             SendCommand("%99")
 
@@ -46,7 +46,7 @@ Partial Public Class frmDiagnostic
         If RisultatoConnessione = 1 Then
 
             ' When this check fails with the connection up, the labels keep their previous values.
-            If ControlloBy() <> EnumClass.PLCBYCODE.MACCHINEGENERALSTATUS Then
+            If ControlloBy <> EnumClass.PLCBYCODE.MACCHINEGENERALSTATUS Then
 
                 SendCommand("%54")
 
@@ -152,11 +152,6 @@ Partial Public Class frmDiagnostic
             MsgBox(MLingua(3, "Campo 'OGGETTO' obbligatorio"))
             Exit Sub
         End If
-
-        ' The prefix is written back into the text box before the e-mail check, so it stays there
-        ' even when that check stops the send. The mail subject below adds the serial a second
-        ' time.
-        txtSubject.Text = "(" & lblMatricolaDongle.Content & ") " & txtSubject.Text
 
         If txtMail.Text.Trim() = "" Then
             MsgBox(MLingua(14, "Campo 'e-mail' obbligatorio"))

@@ -190,7 +190,7 @@ Partial Public Class frmDiagnostic
     End Sub
     ''' <summary>
     ''' Each input index lights its ellipse bright green and shows 1 when set, and dark green with 0
-    ''' when clear. Indices 0–28, 30 and 31 have controls, but 29 has none.
+    ''' when clear, for the inputs 0 to 31.
     ''' </summary>
     Private Sub LeggiIngressi()
         If Ingresso(0) Then
@@ -422,12 +422,12 @@ Partial Public Class frmDiagnostic
             lblINV28.Content = 0
         End If
 
-        If Ingresso(28) Then
-            Ellipse28.Fill = New SolidColorBrush(Colors.LimeGreen)
-            lblINV28.Content = 1
+        If Ingresso(29) Then
+            Ellipse29.Fill = New SolidColorBrush(Colors.LimeGreen)
+            lblINV29.Content = 1
         Else
-            Ellipse28.Fill = New SolidColorBrush(Colors.DarkGreen)
-            lblINV28.Content = 0
+            Ellipse29.Fill = New SolidColorBrush(Colors.DarkGreen)
+            lblINV29.Content = 0
         End If
         If Ingresso(30) Then
             Ellipse30.Fill = New SolidColorBrush(Colors.LimeGreen)

@@ -538,7 +538,7 @@ Partial Public Class frmDiagnostic
             Dim arr() As String = tmpstr.Split(CChar("@"))
             Dim skstart As Date = DateSerial(Microsoft.VisualBasic.Right(arr(1), 4), Mid(arr(1), 3, 2), Microsoft.VisualBasic.Left(arr(1), 2))
             Dim skstop As Date = DateSerial(Microsoft.VisualBasic.Right(arr(2), 4), Mid(arr(2), 3, 2), Microsoft.VisualBasic.Left(arr(2), 2))
-            Dim DueDateDiff As Int32 = 4
+            Dim DueDateDiff As DateInterval = DateInterval.Day
             If Math.Abs(DateDiff(DueDateDiff, Now.Date, skstart)) > 2 Then
                 MsgBox("Error: File expired or invalid PC date", MsgBoxStyle.Critical)
                 Exit Sub

@@ -92,7 +92,7 @@ Partial Public Class frmDiagnostic
             If PlcResponse.ToString.ToUpper.Contains("E-") Then
                 LeggiE0 = "0"
             Else
-                ValueString = Left$(PlcResponse.ToString, Index - 1)
+                ValueString = Strings.Left(PlcResponse.ToString, Index - 1)
                 If Not IsNumeric(ValueString) Then
                     ' A bad value writes two log lines. AppendAllText creates Sincro.log when it
                     ' is missing and throws when the folder does not exist.
@@ -100,7 +100,7 @@ Partial Public Class frmDiagnostic
                     File.AppendAllText(PathSettings + "\Sincro.log", " SETTINGS Leggi E0 di " & ValueString & " Risultato " & IsNumeric(ValueString).ToString & vbCrLf)
                     LeggiE0 = "0"
                 Else
-                    LeggiE0 = Left$(PlcResponse.ToString, Index - 1)
+                    LeggiE0 = Strings.Left(PlcResponse.ToString, Index - 1)
                 End If
 
             End If
@@ -420,7 +420,7 @@ Partial Public Class frmDiagnostic
         End If
         ' AGGIORNA VALORI
 
-        CallTxCnc("E0[995][2]=0", PlcResponse)
+        CallTxCnc("E0[995][2]=0" & Chr(13), PlcResponse)
 
 
         ' The marker file, backup mode and LAN path change only after every check has passed.

@@ -22,15 +22,6 @@ Imports System.Windows.Media
 Partial Public Class frmDiagnostic
     Inherits System.Windows.Window
 
-    Friend WithEvents StatusBar1 As System.Windows.Controls.Primitives.StatusBar
-    Friend WithEvents stpPlaceHolder As System.Windows.Controls.Primitives.StatusBarItem
-    Friend WithEvents stbItemConnected As System.Windows.Controls.Primitives.StatusBarItem
-    Friend WithEvents tabControlMain As System.Windows.Controls.TabControl
-    Friend WithEvents tabItemInfo As System.Windows.Controls.TabItem
-    Friend WithEvents grdInfo As System.Windows.Controls.Grid
-    Friend WithEvents grpVstudioVersion As System.Windows.Controls.GroupBox
-    Friend WithEvents lblCreate As System.Windows.Controls.Label
-
 
 #Region "Eventi"
 
@@ -204,7 +195,7 @@ Partial Public Class frmDiagnostic
             DoEvents(Me.Dispatcher)
             Thread.Sleep(1500)
             DoEvents(Me.Dispatcher)
-            My.Application.Shutdown()
+            Application.Current.Shutdown()
         Catch ex As Exception
             MsgBox(ex.Message, , )
         End Try
@@ -271,7 +262,7 @@ Partial Public Class frmDiagnostic
              "ATTENTION, statistics  restoring overwrites definitively the recordings currently present on the PC." & vbCrLf &
               "Procedere / Proceed ?", MsgBoxStyle.YesNo) <> MsgBoxResult.No Then
             ' Restoring replaces the statistics stored on this PC. Only an explicit No skips it.
-            SincroBackup.RestoreBackupStatistiche(EnumClass.BackupMode.Restore, lblVSerial.Content, VStudioClass.Utility.PathSettings, "")
+            SincroBackup.RestoreBackupStatistiche(EnumClass.BackupMode.Restore, lblVSerial.Content, PathSettings, "")
         End If
     End Sub
 
@@ -304,9 +295,9 @@ Partial Public Class frmDiagnostic
         sl.Add("  </ELEMENT-0001>")
         sl.Add("</SELNOVEL-EXPORT-FILE>")
 
-        Dim w As Double = Utility.ConvertUM("mm", macchina.Dimensione.Width)
-        Dim h As Double = Utility.ConvertUM("mm", macchina.Dimensione.Height)
-        Dim x0 As Double = Utility.ConvertUM("mm", macchina.X_ZeroPezzoDX)
+        Dim w As Double = VStudioClass.Utility.ConvertUM("mm", macchina.Dimensione.Width)
+        Dim h As Double = VStudioClass.Utility.ConvertUM("mm", macchina.Dimensione.Height)
+        Dim x0 As Double = VStudioClass.Utility.ConvertUM("mm", macchina.X_ZeroPezzoDX)
 
         ' These indices depend on the order of the Add calls above. Index 4 is Width, 5 is Height,
         ' 17 is Geometry and 18 is ToolCode. Inserting or removing a template line shifts all of

@@ -169,7 +169,7 @@ Public Class frmOffsetTastatore
         ' This releases what G68 in cmdH_Click sets, using the same ABBASSA_TESTA parameter,
         ' before V returns to 0.
         CallTxCnc("G67 P" & macchina.ABBASSA_TESTA.ToString & vbCr, PlcResponse)
-        CallTxCnc("G0 V0", PlcResponse)
+        CallTxCnc("G0 V0" & Chr(13), PlcResponse)
 
         Me.Close()
         

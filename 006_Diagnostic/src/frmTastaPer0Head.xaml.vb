@@ -39,7 +39,7 @@ Partial Public Class frmTastaPer0Head
         If rbH1.IsChecked Then
             CallTxCnc("G67 P" & macchina.ABBASSA_LAMA.ToString & vbCr, PlcResponse)
             CallTxCnc("G67 P" & macchina.ABBASSA_TESTA.ToString & vbCr, PlcResponse)
-            CallTxCnc("G0 V0", PlcResponse)
+            CallTxCnc("G0 V0" & vbCr, PlcResponse)
         Else
             CallTxCnc("G67 P" & macchina.ABBASSA_LAMA_2.ToString & vbCr, PlcResponse)
             CallTxCnc("G67 P" & macchina.ABBASSA_TESTA_2.ToString & vbCr, PlcResponse)

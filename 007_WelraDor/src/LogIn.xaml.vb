@@ -20,10 +20,10 @@ Partial Public Class LogIn
             If Decode(riga("Username")) = txtUser.Text Then
                 If Decode(riga("Pwd")) = TxtPwd.Password Then
 
-                    utente.UserName = Decode(riga("Username"))
-                    utente.Pwd = Decode(riga("Pwd"))
+                    Sicurezza.utente.UserName = Decode(riga("Username"))
+                    Sicurezza.utente.Pwd = Decode(riga("Pwd"))
 
-                    utente.Role = Decode(CStr(riga("Role")), utente.Pwd, utente.Pwd)
+                    Sicurezza.utente.Role = Decode(CStr(riga("Role")), Sicurezza.utente.Pwd, Sicurezza.utente.Pwd)
                     Me.Close()
                     Exit Sub
                 End If

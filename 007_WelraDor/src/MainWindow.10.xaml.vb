@@ -284,9 +284,9 @@ Partial Public Class MainWindow
             updStepRatioV.Text = Format(m.StepRatioV, "0.00")
         End If
 
-        ' The park position picks a radio button by name, e.g. ParkPosition 2 selects "rdb2". A
+        ' The park position picks a radio button by name, e.g. ParkPosition 2 selects "ParkPositionRadio2". A
         ' control with that name must exist in the window, or IsChecked is set on Nothing.
-        CType(FindName("rdb" & CInt(m.ParkPosition)), RadioButton).IsChecked = True
+        CType(FindName("ParkPositionRadio" & CInt(m.ParkPosition)), RadioButton).IsChecked = True
 
         ' The probe offset is shown with three decimals, unlike the other fields.
         updOffsetTast.Text = Format(m.OffsetTastatore, "0.000")

@@ -71,10 +71,10 @@ Partial Public Class MainWindow
                 foundedNode.Element("StepRatioU").SetValue(Str(CDbl(updStepRatioU.Text)))
                 foundedNode.Element("StepRatioV").SetValue(Str(CDbl(updStepRatioV.Text)))
 
-                ' The first checked radio button among rdb0 to rdb8 sets ParkPosition. If none is
+                ' The first checked radio button among ParkPositionRadio0 to 8 sets ParkPosition. If none is
                 ' checked, the stored value is kept.
                 For i As Integer = 0 To 8
-                    Dim MyCurrRdb As RadioButton = DirectCast(Me.FindName("rdb" & i), RadioButton)
+                    Dim MyCurrRdb As RadioButton = DirectCast(Me.FindName("ParkPositionRadio" & i), RadioButton)
                     If MyCurrRdb.IsChecked Then
                         foundedNode.Element("ParkPosition").SetValue(Str(i))
                         Exit For

@@ -14,7 +14,7 @@ Imports System.Xml.XPath
 Imports System.Windows.Markup
 Imports VStudioClass
 Imports VStudioClassFW4
-Imports IFW4 = VStudioClassFW4.Utility
+Imports IFW4 = WelraDor.Utility
 Imports IX = VStudioClass.XMLData
 
 Imports System.Windows.Threading

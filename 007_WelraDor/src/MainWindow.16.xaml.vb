@@ -486,4 +486,18 @@ Partial Public Class MainWindow
     Private Sub Grid701_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Grid701.Loaded
         Lingua.ImpostaLingua(TabControl1, Me.Title)
     End Sub
+    ''' <summary>
+    ''' Orders tool corrections by tool code, then by cut type code, then by cut side text.
+    ''' </summary>
+    Public Function CompareToolCorr(ByVal x As ToolCorrections, ByVal y As ToolCorrections) As Integer
+        Dim temp As Integer
+        temp = String.Compare(x.ToolCode, y.ToolCode)
+        If temp = 0 Then temp = (x.CutTypeCode).CompareTo(y.CutTypeCode)
+        If temp = 0 Then
+            Return String.Compare(x.CutSide, y.CutSide)
+        Else
+            Return temp
+        End If
+    End Function
+
 End Class

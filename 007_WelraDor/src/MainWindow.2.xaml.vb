@@ -24,6 +24,114 @@ Partial Public Class MainWindow
     Public Sub New()
         InitializeComponent()
     End Sub
+
+    ''' <summary>
+    ''' Start of the program: paths, single instance, structure check, login, connection with the
+    ''' PLC sync and the ISO command file, then the fill of every page.
+    ''' </summary>
+    Private Sub MainWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        Try
+            If System.Diagnostics.Debugger.IsAttached Then
+                PathSettings = IO.Directory.GetParent(IO.Directory.GetParent(IO.Directory.GetParent(My.Application.Info.DirectoryPath).FullName).FullName).FullName
+                PathSettings += "\VirtualApplicationPath"
+            Else
+                PathSettings = My.Application.Info.DirectoryPath
+            End If
+
+            Dim instanza As Process = Process.GetCurrentProcess()
+            If Process.GetProcessesByName(instanza.ProcessName).Length > 1 Then
+                For Each isa As Process In Process.GetProcessesByName(instanza.ProcessName)
+                    If isa.Id <> instanza.Id Then
+                        AppActivate(isa.Id)
+                        End
+                    End If
+                Next
+            End If
+
+            If Not (BackupFiles.CheckFilesStructure(PathSettings)) Then
+                Dim App As New frmRestoreFromMirror
+                App.ShowDialog()
+                End
+            End If
+
+            ParametriMacchina.frmS = Me
+
+            Dim frmLogIn As New LogIn
+            frmLogIn.ShowDialog()
+            ' LogIn closes itself only on a valid user (its Exit ends the program): closing the
+            ' dialog any other way leaves no user and ends the program too.
+            If Sicurezza.utente.UserName Is Nothing Then End
+
+            Me.Cursor = Cursors.Wait
+            DoEvents(Me.Dispatcher)
+            Connessione()
+            If RisultatoConnessione = 1 Then
+                AggiornaParametriMacchinaDaPLC()
+                EseguiFileComandiISO()
+                VelocitàMaxG0 = LeggiVelocitàMassimaXY()
+            End If
+            Select Case RisultatoConnessione
+                Case 0
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Content = "DISCONNECTED"
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Foreground = New SolidColorBrush(Colors.Red)
+                Case 1
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Content = "CONNECTED"
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Foreground = New SolidColorBrush(Colors.Green)
+                Case 2
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Content = "BATCH MODE"
+                    CType(StatusBar.Items(StatusBar.Items.Count - 1), System.Windows.Controls.Primitives.StatusBarItem).Foreground = New SolidColorBrush(Colors.LightBlue)
+            End Select
+
+            ' The sync may have rewritten the settings files: they are read again here.
+            MySettings = New Setting(PathSettings & "\settings\settings.xml")
+            If MyCrSettings Is Nothing Then MyCrSettings = New CropMarkSettings(PathSettings + "\settings\cropmark.xml")
+            MyEBSettings = New VStudioClass.EBSettings(PathSettings & "\settings\EBSettings.xml")
+            MyICSettings = New VStudioClass.ICSettings(PathSettings & "\settings\ICSettings.xml")
+            lstToolCorrections = ToolCorrections.LoadFromFile(PathSettings & "\settings\ToolCorrections.xml")
+            lstToolAccessories = ToolAccessories.LoadFromFile(PathSettings & "\settings\ToolAccessories.xml")
+            ConnectToolAccColumnStyles(FindResource("ToolAccEditStyle"), FindResource("ToolAccDeleteStyle"), FindResource("ToolAccAdvancedStyle"))
+
+            CaricaTema()
+            CaricaSettingsTextBox()
+            ' Tool filters of the corrections and accessories grids (index 0 = All).
+            For Each t As Tools In ParametriMacchina.listaTools
+                cboToolCode.Items.Add(t.ToolCode)
+                cboToolCodeA.Items.Add(New ComboBoxItem With {.Content = t.ToolCode})
+            Next
+            LoadMachineParam()
+            PopolaGrigliaTools()
+            LoadDefMatInGridFromFile()
+            LoadDefOpenInGridFromFile()
+            AggiornaInterfacciaEBSettings()
+            AggiornaInterfacciaICSettings()
+            AggiornaInterfacciaCRSettings()
+            PopolaGrigliaToolCorrections()
+            PopolaGrigliaToolAccessories()
+            CaricaUtenti()
+
+            ' Velocità G0 of the selected machine model (saved back by SalvaVelocitàG0).
+            Dim macchina As New MachineModel(True)
+            updSpeedG0.Text = macchina.Velocità_G0
+            updSpeedG0Park.Text = macchina.Velocità_G0_Park
+
+            ' Until a backup mode is saved only the backup settings can be used (cmdSaveSettings
+            ' enables the rest).
+            If Me.MySettings.BackupMode = 0 Then
+                Me.trvPreferences.IsEnabled = False
+                Me.TabItemMachineSettings.IsEnabled = False
+                Me.TabItemUser.IsEnabled = False
+                Me.grpLanguagesEMeasurement.IsEnabled = False
+                Me.grpPos.IsEnabled = False
+                Me.cmdSaveExit.IsEnabled = False
+            End If
+
+            Lingua.GeneraFileLingua(Me, Me.Title)
+            Lingua.ImpostaLingua(Me, Me.Title)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+        End Try
+        Me.Cursor = Nothing
+    End Sub
     
     Private Sub MainWindow_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         
@@ -45,7 +153,7 @@ Partial Public Class MainWindow
     Private Sub MainWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
 
         ' A failed backup ends the program via End, skipping any remaining close handling.
-        If Not AutoBackupFile(PathSettings) Then
+        If Not BackupFiles.AutoBackupFile(PathSettings) Then
             End
         End If
 

@@ -576,6 +576,215 @@ Partial Public Class MainWindow
 
     End Sub
 
+    ''' <summary>
+    ''' Salva i *TextBox nei settings: the inverse of CaricaSettingsTextBox, field for field, then
+    ''' writes settings.xml and the G0 speeds of the selected machine model.
+    ''' </summary>
+    Private Sub SalvaSetting()
+        'Lingua
+        If lstLanguages.SelectedItem IsNot Nothing Then Me.MySettings.Language = DirectCast(lstLanguages.SelectedItem, ListBoxItem).Content
+
+        'Unità di misura, conversione, incremento
+        Me.MySettings.UM = Me.cboUm.Text
+        Me.MySettings.ConvertFactor = Val(Me.txtConvertFactor.Text)
+        Me.MySettings.UpDownIncrement = Val(Me.txtUpDownIncrement.Text)
+
+        'textbox misure
+        If cboFormatString.SelectedItem Is cboItemFormatStringSingle Then Me.MySettings.FormatString = "0.0"
+        If cboFormatString.SelectedItem Is cboItemFormatStringDouble Then Me.MySettings.FormatString = "0.00"
+        If cboFormatString.SelectedItem Is cboItemFormatStringTriple Then Me.MySettings.FormatString = "0.000"
+        If cboFormatString.SelectedItem Is cboItemFormatStringQuad Then Me.MySettings.FormatString = "0.0000"
+
+        'Tema colore
+        If cboThemeColors.SelectedItem IsNot Nothing Then Me.MySettings.ColorTheme = CType(cboThemeColors.SelectedItem, PropertyInfo).Name
+
+        'Path LAN, Backup Mode
+        Me.MySettings.LanBackupPath = Me.txtLanPAth.Text
+        If Me.cboBackupMode.SelectedIndex <> -1 Then Me.MySettings.BackupMode = Me.cboBackupMode.SelectedIndex + 1
+
+        'Cornici Dinamiche
+        Me.MySettings.DynamicOutside = Me.chkDynamicOutside.IsChecked
+        Me.MySettings.SnapToBorder = Me.chkSnapToBorder.IsChecked
+        If Me.cboReferencedLayer.SelectedItem Is Me.cboItemRefLayerTop Then Me.MySettings.ReferencedLayer = "Top"
+        If Me.cboReferencedLayer.SelectedItem Is Me.cboItemRefLayerBottom Then Me.MySettings.ReferencedLayer = "Bottom"
+
+        'Modalità selezione forme
+        If Me.rdbInterscet.IsChecked Then
+            Me.MySettings.SelectionMode = "I"
+        Else
+            Me.MySettings.SelectionMode = "C"
+        End If
+
+        'Modalità Quick Split
+        If Me.rdbFree.IsChecked Then Me.MySettings.QuickCutMode = "F"
+        If Me.rdbAutoSize.IsChecked Then Me.MySettings.QuickCutMode = "A"
+        If Me.rdbBorder.IsChecked Then Me.MySettings.QuickCutMode = "B"
+        If Me.rdbExt.IsChecked Then Me.MySettings.QuickCutMode = "E"
+
+        'Modalità SmartCut
+        If Me.rdbTraditional.IsChecked Then Me.MySettings.SmarCutExternalMode = "T"
+        If Me.rdbLinear.IsChecked Then Me.MySettings.SmarCutExternalMode = "L"
+        If Me.rdbLMode.IsChecked Then Me.MySettings.SmarCutExternalMode = "M"
+        If Me.rdbLModeTL.IsChecked Then Me.MySettings.SmarCutExternalMode = "R"
+        If Me.rdbTraditionalCCW.IsChecked Then Me.MySettings.SmarCutExternalMode = "B"
+
+        'Modalità Annidamento
+        If Me.rdbNestingNested.IsChecked Then Me.MySettings.NestingMode = "N"
+        If Me.rdbNestingTool.IsChecked Then Me.MySettings.NestingMode = "T"
+
+        'Layer, cornici esterne
+        Me.MySettings.DefaultLayerNumber = Val(Me.updDefLayer.Text)
+        Me.MySettings.LayerDistances = Val(Me.updLayerDistances.Text)
+        Me.MySettings.TopBorder = Val(Me.updTopBorder.Text)
+        Me.MySettings.RightBorder = Val(Me.updRightBorder.Text)
+        Me.MySettings.BottomBorder = Val(Me.updBottomBorder.Text)
+        Me.MySettings.LeftBorder = Val(Me.updLeftBorder.Text)
+
+        'Rapporto PLT-UI
+        If Me.cboRatioPltUi.SelectedItem Is Me.cboItemRatioPltUI10 Then Me.MySettings.RatioPLTUI = 10
+        If Me.cboRatioPltUi.SelectedItem Is Me.cboItemRatioPltUI16 Then Me.MySettings.RatioPLTUI = 16
+
+        'Path di spostamento
+        Me.MySettings.DefaultPasspartoutPath = Me.txtDefaultPasspartoutPath.Text
+        Me.MySettings.BoxPath = Me.txtDefaultBoxPath.Text
+        Me.MySettings.DefaultCornerPath = Me.txtDefaultCornerPath.Text
+        Me.MySettings.DefaultPLTPath = Me.txtDefaultPLTPath.Text
+
+        'Porta seriale di comunicazione
+        If Me.cboSerialComPort.SelectedIndex <> -1 Then Me.MySettings.SerialComPort = "COM " & (Me.cboSerialComPort.SelectedIndex + 1)
+
+        'Cutting Speed, V-Grove, protezione, upstroke ovale
+        Me.MySettings.CuttingSpeedStraightLines = Val(Me.updCuttingSpeedStraightLines.Text)
+        Me.MySettings.CuttingSpeedRadialCuts = Val(Me.updCuttingSpeedRadialCuts.Text)
+        Me.MySettings.CuttingSpeedDiagonalLines = Val(Me.updCuttingSpeedDiagonalLines.Text)
+        Me.MySettings.VGrooveWidthOffsetCW = Val(Me.updVGrooveWidthOffseteCW.Text)
+        Me.MySettings.VGrooveWidthOffsetCCW = Val(Me.updVGrooveWidthOffseteCCW.Text)
+        Me.MySettings.ProtectionThickness = Val(Me.updProtection.Text)
+        Me.MySettings.OvalOvercutLenght = Val(Me.updOvalOvercut.Text)
+        Me.MySettings.TraceDefaultPath = Me.txtDefaultTracePath.Text
+        Me.MySettings.AutoSaveDelay = Val(Me.updAutoSave.Text)
+
+        'SmartText
+        Me.MySettings.TextCutInternal = Me.chkCutInternal.IsChecked
+        Me.MySettings.DefFontFamily = Me.cboDefFontFamily.SelectedIndex
+        Me.MySettings.TextCutModeInt = Me.cboDefIntCut.SelectedIndex
+        Me.MySettings.TextCutModeExt = Me.cboDefExtCut.SelectedIndex
+        Me.MySettings.TextToolExt = Me.imgExtTool.Tag
+        Me.MySettings.TextToolInt = Me.imgIntTool.Tag
+        Me.MySettings.DefTTFFont = Me.cboDefTTFFont.SelectedIndex
+        Me.MySettings.DefVFont = Me.cboDefVFont.SelectedIndex
+        Me.MySettings.DefSLFont = Me.cboDefSLFont.SelectedIndex
+
+        'SmartMultiply
+        Me.MySettings.MultipleW = Val(Me.updMultipleW.Text)
+        Me.MySettings.MultipleH = Val(Me.updMultipleH.Text)
+        Me.MySettings.MultipleSpace = Val(Me.updMultipleSpace.Text)
+
+        'Autocicle
+        If Me.rdbStacked.IsChecked Then
+            Me.MySettings.StackedAutocicle = "S"
+        Else
+            Me.MySettings.StackedAutocicle = "A"
+        End If
+        Me.MySettings.LeaveItClamped = Me.chkLeaveClamp.IsChecked
+        Me.MySettings.BottomUp = Me.chkBottomUp.IsChecked
+        Me.MySettings.CutExternal = Me.chkCutExternal.IsChecked
+        Me.MySettings.ExternalAutocicleAtEnd = Me.chkExternalAtEnd.IsChecked
+
+        Me.MySettings.ShowPelLabel = Me.chkShowLabel.IsChecked
+        Me.MySettings.AutoEnter = Me.chkAutoEnter.IsChecked
+        Me.MySettings.ReversedLayer = Me.chkReversedLayer.IsChecked
+        Me.MySettings.AutoZIndex = Me.chkAutoZindex.IsChecked
+        Me.MySettings.SmartCutOnlyPadMode = Me.chkReduced.IsChecked
+
+        'Path vxml, hot folder
+        Me.MySettings.VXMLDefaultPAth = Me.txtDefaultVXMLPath.Text
+        Me.MySettings.VXMLDeletedDefaultPath = Me.txtDefaultDeletedVXMLPath.Text
+        Me.MySettings.VXMLAutoDeleteFile = Me.chkAutoDeleteVXML.IsChecked
+        Me.MySettings.HotFolder = Me.txtHotFolderPath.Text
+        Me.MySettings.SmartCutMaximized = Me.chkMaximized.IsChecked
+        Me.MySettings.MaxTransparency = Val(Me.updMaxTrasp.Text)
+        Me.MySettings.RectStartPoint = Me.cboStartP.SelectedIndex
+        Me.MySettings.APMode = Me.chkAPMode.IsChecked
+        Me.MySettings.IgnoreHeadDepthMessage = Me.chkIgnoraPomellone.IsChecked
+        Me.MySettings.AutoEllipseStartPoint = Me.chkEllipseStart.IsChecked
+        Me.MySettings.FillMode = Me.chkFill.IsChecked
+        Me.MySettings.PrimaProfiloLMode = Me.chkPrimaProfili.IsChecked
+        Me.MySettings.UnioneTracciatiAuto = Me.chkUnioneTracciati.IsChecked
+        Me.MySettings.ChiusuraOggettiAuto = Me.chkChiusuraAuto.IsChecked
+        Me.MySettings.IgnoraCuttingGroup = Me.chkIgnoraCuttingG.IsChecked
+        Me.MySettings.MessaggiRidotti = Me.chkMessRidotti.IsChecked
+        Me.MySettings.FineLavorazioneOgniPezzo = Me.chkFineLav.IsChecked
+        Me.MySettings.OpenFileStandard = Me.chkOpenStd.IsChecked
+        Me.MySettings.InvertedVGroove = Me.chkInvertedVG.IsChecked
+        Me.MySettings.Virtual2Stations = Me.chkVirtual2Stations.IsChecked
+        Me.MySettings.ConveyorOffset = Val(Me.updConveyorOffset.Text)
+        Me.MySettings.ImportDaBarQRCodeParlante = Me.chkQRParlante.IsChecked
+
+        'Modalità Installazione
+        If Me.rdbHoriz.IsChecked Then
+            Me.MySettings.InstallationMode = "H"
+        ElseIf Me.rdbVert.IsChecked Then
+            Me.MySettings.InstallationMode = "V"
+        Else
+            Me.MySettings.InstallationMode = "O"
+        End If
+
+        'Cutting Ratio: the tool codes are kept in each image's Tag
+        Me.MySettings.CutTool = Me.imgCRCut.Tag
+        Me.MySettings.HalfCutTool = Me.imgCRHalfCut.Tag
+        Me.MySettings.InnerCutTool = Me.imgCRInnerCut.Tag
+        Me.MySettings.CreasingTool = Me.imgCRCreasing.Tag
+        Me.MySettings.DecorTool = Me.imgCRDecor.Tag
+        Me.MySettings.PerforatingCutTool = Me.imgCRPerforating.Tag
+        Me.MySettings.VCutTool = Me.imgCRVCut.Tag
+        Me.MySettings.OscillatingCutTool = Me.imgCROsccillating.Tag
+        Me.MySettings.DebossingTool = Me.imgCRDebossing.Tag
+        Me.MySettings.ReverseCutTool = Me.imgCRReverse.Tag
+        Me.MySettings.VGrooveTool = Me.imgCRVGroove.Tag
+        Me.MySettings.BevelCutTool = Me.imgCRBevel.Tag
+        Me.MySettings.KissCutTool = Me.imgCRKiss.Tag
+        Me.MySettings.DropTool = Me.imgCRDrop.Tag
+
+        'TypeOfCutOrder
+        Dim arList As New List(Of String)
+        For Each item In Me.lstTypeOfCutOrder.Items
+            arList.Add(GeEnumtCode(item.ToString))
+        Next
+        Me.MySettings.TypeOfCutOrder = Join(arList.ToArray, ";")
+
+        Me.MySettings.BackupAlertMessage = Me.chkMessageBackup.IsChecked
+        Me.MySettings.MinutiOFFPompa = Val(Me.updMinutiPompa.Text)
+        Me.MySettings.HExtCutsDirection = Me.cboHCuts.SelectedIndex
+        Me.MySettings.VExtCutsDirection = Me.cboVCuts.SelectedIndex
+        Me.MySettings.UsaSoloStazione = Me.cboUsaSoloStazione.SelectedIndex
+
+        'MatCode: index 0 is the "-----" placeholder
+        If Me.cboMatCode.SelectedIndex > 0 Then
+            Me.MySettings.MatCode = Me.cboMatCode.SelectedItem.ToString
+        Else
+            Me.MySettings.MatCode = ""
+        End If
+        Me.MySettings.Pos = Me.cboPos.Text
+        Me.MySettings.PosCommonPath = Me.txtPosCommonPath.Text
+        Me.MySettings.DataRecordingPath = Me.txtDataRecordingPath.Text
+        Me.MySettings.SharingMode = Me.cboShareMode.SelectedIndex
+        Me.MySettings.SharingCode = Me.txtShareCode.Text
+
+        Me.MySettings.WriteToXml()
+        SalvaVelocitàG0()
+    End Sub
+
+    ''' <summary>
+    ''' Fills listaMatCode with the code of every material in mats.xml.
+    ''' </summary>
+    Private Sub LoadMat()
+        listaMatCode.Clear()
+        For Each m As Mat In Mat.LoadFromFile(VariabiliGlobali.PathSettings & "\settings\mats.xml", False)
+            listaMatCode.Add(New MatCode With {.MaterialCode = m.MatCode})
+        Next
+    End Sub
+
 #End Region
 
 End Class

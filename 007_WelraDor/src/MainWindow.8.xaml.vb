@@ -162,7 +162,13 @@ Partial Public Class MainWindow
         Dim risp As Integer
         risp = MsgBox(MLingua(18, "Restore user configuration to precedent settings?"), vbQuestion + vbYesNo)
         If risp = vbNo Then Exit Sub
+        CaricaUtenti()
+    End Sub
 
+    ''' <summary>
+    ''' Fills the user tab from user.xml (one user per role A, S, U).
+    ''' </summary>
+    Private Sub CaricaUtenti()
         '// carico il file utente     
         Dim dUser As New DataSet
         dUser.ReadXml(PathSettings & "\user.xml")

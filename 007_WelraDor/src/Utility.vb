@@ -75,7 +75,7 @@ Module Utility
         For Each t As Tools In ParametriMacchina.listaTools
             If t.ToolCode = ToolCode Then
 
-                If CanCut(t, TipoTaglio) Then Return True
+                If VStudioClass.Utility.CanCut(t, TipoTaglio) Then Return True
                 Return False
             End If
         Next

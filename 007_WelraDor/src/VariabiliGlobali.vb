@@ -28,7 +28,7 @@ Module VariabiliGlobali
     ''' comcnc.dll. The reply is written into Risposta.
     ''' </summary>
     Function CallTxCnc(ByVal Comando As String, ByRef Risposta As System.Text.StringBuilder) As Long
-        If ControlloBy = EnumClass.PLCBYCODE.Beldeno Then
+        If ControlloBy = EnumClass.PLCBYCODE.PLCBYMW Then
             Return dorvoNix.beldenoISOClass.inTxCnc(Comando, Risposta)
 
         Else

@@ -529,7 +529,7 @@ Partial Public Class MainWindow
     ''' Moves the selected cut type down one place: selecting index 1 in A,B,C,D gives A,C,B,D with
     ''' index 2 selected.
     ''' </summary>
-    Private Sub cmdgiu_Click(sender As Object, e As RoutedEventArgs) Handles cmdgiu.Click
+    Private Sub cmdgiu_Click(sender As Object, e As RoutedEventArgs) Handles MoveDownButton.Click
         Dim ItemList As New List(Of String)
         ' Nothing happens when nothing is selected or the last item is selected.
         If lstTypeOfCutOrder.SelectedIndex <> -1 And lstTypeOfCutOrder.SelectedIndex < lstTypeOfCutOrder.Items.Count - 1 Then

@@ -28,7 +28,7 @@ Public Class SincroBackup
         PathSettings = PathSettingsApp
         MySettings = New VStudioClass.Setting(PathSettings & "\settings\settings.xml")
         Dim PathFile As String = PathSettings & "\settings\" & SerialNumber & ".gz"
-        If SerialNumber = 0 Then
+        If Val(SerialNumber) = 0 Then
             Return 1001
         End If
         Try
@@ -102,7 +102,7 @@ Public Class SincroBackup
             MySettings.LanBackupPath = PathMirroring
         End If
         Dim PathFile As String = PathSettings & "\settings\" & SerialNumber & ".gz"
-        If SerialNumber = 0 Then
+        If Val(SerialNumber) = 0 Then
             Return 1001
         End If
 
@@ -236,7 +236,7 @@ Public Class SincroBackup
         PathSettings = PathSettingsApp
 
         Dim PathFile As String = PathSettings & "\settings\" & SerialNumber & ".gz"
-        If SerialNumber = 0 Then
+        If Val(SerialNumber) = 0 Then
             Return 1001
         End If
 
@@ -247,6 +247,8 @@ Public Class SincroBackup
         Catch ex As Exception
             Return 1002
         End Try
+
+        Compress("PreviousSettings")
 
         Try
             Dim MyDir As New IO.DirectoryInfo(PathSettings & "\Settings")
@@ -545,7 +547,7 @@ Public Class SincroBackup
         If Mode = BackupMode.DISABLED Then
             Return 1000
         End If
-        If SerialNumber = 0 Then
+        If Val(SerialNumber) = 0 Then
             Return 1001
         End If
         PathSettings = PathSettingsApp
@@ -615,7 +617,7 @@ Public Class SincroBackup
             MySettings.LanBackupPath = PathMirroring
         End If
         Dim PathFile As String = PathSettings & "\statistic_" & SerialNumber & ".gz"
-        If SerialNumber = 0 Then
+        If Val(SerialNumber) = 0 Then
             Return 1001
         End If
 

@@ -1,13 +1,13 @@
 Public Class CorrectionsTests
-    Private Const CP As String = "Icon=i|Description=d|EndAdjustment=0|InternalAdjustmentX=0|InternalAdjustmentY=0|KnobDepth=0|" &
-        "OffsetZCCWCorner=0|OffsetZCCWNoCorner=0|OffsetZCWCorner=0|OffsetZCWNoCorner=0|SpeedReduction=0|BladeExitRotation=0"
+    Friend Const CP As String = "Icon=i|Description=d|EndAdjustment=0|InternalAdjustmentX=0|InternalAdjustmentY=0|KnobDepth=0|" &
+        "OffsetZCCWCorner=0|OffsetZCCWNoCorner=0|OffsetZCWCorner=0|OffsetZCWNoCorner=0|SpeedReduction=0|BladeExitRotation=0|ExternalAdjustmentX=0|ExternalAdjustmentY=0"
 
     ''' <summary>An old installation: tools.xml with corrections on the tools and cuttingparameter.xml per material.</summary>
     Private Shared Sub OldFiles(f As Fixture)
-        f.Write("tools.xml", Fixture.Doc("Tools",
+        f.Write("TOOLS.XML", Fixture.Doc("Tools",
             "ToolCode=T90GREY|Enabled=True|" & ToolsTests.Campi.Replace("CorrectionStart=0", "CorrectionStart=0.5"),
             "ToolCode=T45RED|Enabled=True|" & ToolsTests.Campi))
-        f.Write("cuttingparameter.xml", Fixture.Doc("CuttingParameter",
+        f.Write("CUTTINGPARAMETER.XML", Fixture.Doc("CuttingParameter",
             "Key=M1_T90GREY|MatCode=M1|ToolCode=T90GREY|StartAdjustment=0.25|BitCode=12-5|" & CP,
             "Key=M1_T45RED_R|MatCode=M1|ToolCode=T45RED|StartAdjustment=0|" & CP.Replace("KnobDepth=0", "KnobDepth=1.5")))
     End Sub
@@ -16,7 +16,7 @@ Public Class CorrectionsTests
     Public Sub CuttingParametersLoadWithDefaultsAndGhostMaterial()
         Using f As New Fixture
             OldFiles(f)
-            Dim l = CuttingParameter.loadMatDet(f.PathOf("cuttingparameter.xml"))
+            Dim l = CuttingParameter.loadMatDet(f.PathOf("CUTTINGPARAMETER.XML"))
             Dim g = l.Single(Function(c) c.Key = "M1_T90GREY")
             Assert.Equal(0.25, g.StartAdjustment)
             Assert.Equal("12.5", g.BitCode)
@@ -28,25 +28,27 @@ Public Class CorrectionsTests
 
     <Fact>
     Public Sub MaterialCorrectionsAreBuiltFromOldFilesThenFound()
-        Using f As New Fixture
+        Using f As New Fixture(True)
             OldFiles(f)
             Dim p = f.PathOf("MatdbCorrections.xml")
             Dim l = MatDBCorrections.LoadFromFile(p)
             Assert.True(File.Exists(p))
-            Assert.Equal(2, l.Count)
+            Assert.Equal(2, l.Where(Function(c) c.MatCode = "M1").Count())
+            ' The router's half cut on the ghost material is always there.
+            Assert.Contains(l, Function(c) c.MatCode = "GHOST_MATERIAL" AndAlso c.CutTypeCode = EnumClass.TypeOfCut.HalfCut)
             Dim red = MatDBCorrections.LoadFromFile(p, "M1", "T45RED", EnumClass.TypeOfCut.normalCut, "FaceDOWN", "")
             Assert.Equal(1.5, red.KnobDepth)
             Dim none = MatDBCorrections.LoadFromFile(p, "M2", "T45RED", EnumClass.TypeOfCut.normalCut, "FaceUP", "")
             Assert.True(none.AllZero())
             red.StartAdjustment = 0.75
             MatDBCorrections.WriteToXml(p, {red}.ToList())
-            Assert.Equal(0.75, MatDBCorrections.LoadFromFile(p).Single().StartAdjustment)
+            Assert.Equal(0.75, MatDBCorrections.LoadFromFile(p).Single(Function(c) c.MatCode = "M1").StartAdjustment)
         End Using
     End Sub
 
     <Fact>
     Public Sub ToolCorrectionsAreBuiltFromOldToolsThenSaved()
-        Using f As New Fixture
+        Using f As New Fixture(True)
             OldFiles(f)
             Dim p = f.PathOf("toolcorrections.xml")
             Dim l = ToolCorrections.LoadFromFile(p)

@@ -1,12 +1,18 @@
 ''' <summary>
-''' Writes the small settings files the tests load, in a fresh temporary folder per test.
+''' Writes the small settings files the tests load, in a fresh folder per test.
 ''' </summary>
 Public Class Fixture
     Implements IDisposable
 
-    Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "vsc_" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Dir As String
 
-    Public Sub New()
+    ''' <summary>
+    ''' upper: a folder under the current one whose path is all capitals, for the loaders that look for
+    ''' an older file under the upper-cased path (those files are named in capitals too: Linux names
+    ''' are case-sensitive).
+    ''' </summary>
+    Public Sub New(Optional upper As Boolean = False)
+        Dir = If(upper, "VSC_" & Guid.NewGuid().ToString("N").ToUpper(), Path.Combine(Path.GetTempPath(), "vsc_" & Guid.NewGuid().ToString("N")))
         Directory.CreateDirectory(Dir)
     End Sub
 
@@ -33,6 +39,14 @@ Public Class Fixture
         d.Save(p)
         Return p
     End Function
+
+    ''' <summary>The program's settings\settings.xml next to VStudioClass.dll, which unit conversion reads.</summary>
+    Public Shared Sub AppSettings()
+        Dim dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "settings")
+        Directory.CreateDirectory(dir)
+        Dim p = Path.Combine(dir, "settings.xml")
+        If Not File.Exists(p) Then Doc("Settings", SettingTests.Base).Save(p)
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try

@@ -1,5 +1,5 @@
 Public Class SettingTests
-    Private Const Base As String = "Language=English|UM=mm|ConvertFactor=1|FormatString=0.0|UpDownIncrement=0.5|ColorTheme=Blue|" &
+    Friend Const Base As String = "Language=English|UM=mm|ConvertFactor=1|FormatString=0.0|UpDownIncrement=0.5|ColorTheme=Blue|" &
         "DynamicOutside=False|SnapToBorder=True|ReferencedLayer=1|DefaultLayerNumber=2|LayerDistances=3|TopBorder=10|RightBorder=11|" &
         "BottomBorder=12|LeftBorder=13|RatioPLTUI=40|DefaultPasspartoutPath=p|DefaultFigurePath=f|DefaultCornerPath=|DefaultPLTPath=plt|" &
         "SerialComPort=|MatCode=M1|CuttingSpeedStraightLines=100|CuttingSpeedRadialCuts=50|CuttingSpeedDiagonalLines=70|" &

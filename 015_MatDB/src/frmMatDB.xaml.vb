@@ -430,7 +430,7 @@ Class MainWindow
         'verify the uniqueness of the Mat Code
         Dim ListaMatsFile As List(Of Mat) = Mat.LoadFromFile(pathSettings & "\settings\mats.xml", False)
         For Each tmat As Mat In ListaMatsFile
-            If tmat.MatCode.ToUpper = NewMatCode Then
+            If tmat.MatCode.ToUpper = NewMatCode.ToUpper Then
                 MsgBox(MLingua(4, "Duplicate Mat Code"), MsgBoxStyle.Exclamation)
                 Return
             End If
@@ -676,26 +676,26 @@ Class MainWindow
 
 
         'filter with datasources
-        Dim NewlistaMats As Object
+        Dim NewlistaMats As IEnumerable(Of Mat)
         NewlistaMats = From mats In ListaMats Select mats
 
         If Me.txtMatCode.Text <> "" Then
-            NewlistaMats = From mats In ListaMats Where mats.MatCode.ToUpper.Contains(Me.txtMatCode.Text.ToUpper) Select mats
+            NewlistaMats = From mats In NewlistaMats Where mats.MatCode.ToUpper.Contains(Me.txtMatCode.Text.ToUpper) Select mats
         End If
 
 
         If Me.txtBrand.Text <> "" Then
-            NewlistaMats = From mats In ListaMats Where mats.Brand.ToUpper.Contains(Me.txtBrand.Text.ToUpper) Select mats
+            NewlistaMats = From mats In NewlistaMats Where mats.Brand.ToUpper.Contains(Me.txtBrand.Text.ToUpper) Select mats
         End If
 
         If Me.txtDescription.Text <> "" Then
-            NewlistaMats = From mats In ListaMats Where mats.Description.ToUpper.Contains(Me.txtDescription.Text.ToUpper) Select mats
+            NewlistaMats = From mats In NewlistaMats Where mats.Description.ToUpper.Contains(Me.txtDescription.Text.ToUpper) Select mats
         End If
 
         ' Thickness is filtered only on numeric text, comparing for exact Double equality after
         ' CDbl, which parses in the current culture.
         If IsNumeric(Me.updThickness.Text) Then
-            NewlistaMats = From mats In ListaMats Where mats.Thickness = CDbl(Me.updThickness.Text) Select mats
+            NewlistaMats = From mats In NewlistaMats Where mats.Thickness = CDbl(Me.updThickness.Text) Select mats
         End If
 
         Try
@@ -771,7 +771,7 @@ Class MainWindow
         'verify the uniqueness of the Mat Code
         Dim ListaMatsFile As List(Of Mat) = Mat.LoadFromFile(pathSettings & "\settings\mats.xml", False)
         For Each tmat As Mat In ListaMatsFile
-            If tmat.MatCode.ToUpper = NewMatCode Then
+            If tmat.MatCode.ToUpper = NewMatCode.ToUpper Then
                 MsgBox(MLingua(4, "Duplicate Mat Code"), MsgBoxStyle.Exclamation)
                 Return
             End If
@@ -909,7 +909,7 @@ Class MainWindow
     Private Sub DuplicaMatDBCorr(OldMatCode As String, NewMatCode As String)
         'carico le matdbcorrections del materiale orginale 
         Dim matdbcorrections As New List(Of MatDBCorrections)
-        matdbcorrections = MatDBCorrections.LoadFromFile(pathSettings & "\Settings\MatDBCorrections.xml")
+        matdbcorrections = VStudioClass.MatDBCorrections.LoadFromFile(pathSettings & "\Settings\MatDBCorrections.xml")
 
         Dim copiedmdbc As New List(Of MatDBCorrections)
 
@@ -924,7 +924,7 @@ Class MainWindow
         For Each row As MatDBCorrections In copiedmdbc
             matdbcorrections.Add(row)
         Next
-        MatDBCorrections.WriteToXml(pathSettings & "\Settings\MatDbCorrections.xml", matdbcorrections)
+        VStudioClass.MatDBCorrections.WriteToXml(pathSettings & "\Settings\MatDbCorrections.xml", matdbcorrections)
 
     End Sub
 
@@ -935,7 +935,7 @@ Class MainWindow
     Private Sub DeleteMatDBCorr(MatCode As String)
         'carico le matdbcorrections del materiale orginale 
         Dim matdbcorrections As New List(Of MatDBCorrections)
-        matdbcorrections = MatDBCorrections.LoadFromFile(pathSettings & "\Settings\MatDBCorrections.xml")
+        matdbcorrections = VStudioClass.MatDBCorrections.LoadFromFile(pathSettings & "\Settings\MatDBCorrections.xml")
 
         Dim dmdbc As New List(Of MatDBCorrections)
 
@@ -948,7 +948,7 @@ Class MainWindow
         For Each row As MatDBCorrections In dmdbc
             matdbcorrections.Remove(row)
         Next
-        MatDBCorrections.WriteToXml(pathSettings & "\Settings\MatDbCorrections.xml", matdbcorrections)
+        VStudioClass.MatDBCorrections.WriteToXml(pathSettings & "\Settings\MatDbCorrections.xml", matdbcorrections)
 
     End Sub
 
@@ -1250,12 +1250,12 @@ Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' frmMatDB is this window's own x:Name. The list is reloaded because a restore can replace the
+    ''' The dialog is kept off the taskbar. The list is reloaded because a restore can replace the
     ''' data files.
     ''' </summary>
     Private Sub MenuRestorePoint_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuRestorePoint.Click
         Dim frm As New frmRestorePoint
-        frmMatDB.ShowInTaskbar = False
+        frm.ShowInTaskbar = False
         frm.ShowDialog()
         'NOTE: Prevengo dal non visualizzare la schermata delle scelte di programma
         LoadMat()

@@ -41,10 +41,10 @@ Partial Public Class frmRestorePoint
         IO.File.Copy(pathSettings + "\settings\cuttingparameter.xml", pathSettings + "\settings\cuttingparameter-old.xml", True)
         IO.File.Copy(pathSettings + "\settings\MatDBCorrections.xml", pathSettings + "\settings\MatDBCorrections-old.xml", True)
         IO.File.Copy(Path, pathSettings + "\settings\mats.xml", True)
-        ' The companion files are found by replacing "Mats" in the path, which is case-sensitive,
-        ' so snapshot names must use that exact casing.
-        IO.File.Copy(Path.Replace("Mats", "CuttingParameter"), pathSettings + "\settings\cuttingparameter.xml", True)
-        IO.File.Copy(Path.Replace("Mats", "MatDBCorrections"), pathSettings + "\settings\MatDBCorrections.xml", True)
+        ' The companion files are found by replacing "Mats" in the file name, in any case.
+        Dim Cartella As String = pathSettings + "\RestorePoint\"
+        IO.File.Copy(Cartella & Text.RegularExpressions.Regex.Replace(lstRestorePoint.SelectedItem, "Mats", "CuttingParameter", Text.RegularExpressions.RegexOptions.IgnoreCase), pathSettings + "\settings\cuttingparameter.xml", True)
+        IO.File.Copy(Cartella & Text.RegularExpressions.Regex.Replace(lstRestorePoint.SelectedItem, "Mats", "MatDBCorrections", Text.RegularExpressions.RegexOptions.IgnoreCase), pathSettings + "\settings\MatDBCorrections.xml", True)
         Me.Close()
     End Sub
 

@@ -380,11 +380,11 @@ Public Class FunzioniESub
         ElseIf (index = (points.Count - 1)) AndAlso Not isClosed Then
             Return cur + offset * seg1Normal
         Else
-            Dim line1 As New VStudioWDLL.Petzold.Shapes.Line2D(cur, prev)
-            Dim line2 As New VStudioWDLL.Petzold.Shapes.Line2D(cur, nxt)
+            Dim line1 As New _0_WPFLibrary.Petzold.Shapes.Line2D(cur, prev)
+            Dim line2 As New _0_WPFLibrary.Petzold.Shapes.Line2D(cur, nxt)
 
-            Dim line1Up As VStudioWDLL.Petzold.Shapes.Line2D = line1 + (offset * seg1Normal)
-            Dim line2Up As VStudioWDLL.Petzold.Shapes.Line2D = line2 + (offset * seg2Normal)
+            Dim line1Up As _0_WPFLibrary.Petzold.Shapes.Line2D = line1 + (offset * seg1Normal)
+            Dim line2Up As _0_WPFLibrary.Petzold.Shapes.Line2D = line2 + (offset * seg2Normal)
 
             Return line1Up * line2Up
         End If

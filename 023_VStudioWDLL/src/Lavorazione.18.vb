@@ -419,7 +419,7 @@ Partial Public Class Lavorazione
                 SetVelocità(EnumClass.Velocità.Bassa, EnumClass.TipoTratto.Normale, 0)
                 GoToParkPosition()
                 If WriteFileIso Then
-                    msgLav.Type = MessaggioLavorazione.enuType.NoBlockingPanel_SolaScelta
+                    msgLav.Type = VStudioClass.EnumClass.TypeMsgLavorazione.NoBlockingPanel_SolaScelta
                     msgLav.SendMsgMonitor = True
                     msgLav.lblMessVarie_V = Windows.Visibility.Visible
                     msgLav.lblMessVarie_C = MLingua(11, "Remove scrap cut-outs")
@@ -458,7 +458,7 @@ Partial Public Class Lavorazione
             End If
             GoToParkPosition()
             If WriteFileIso Then
-                msgLav.Type = MessaggioLavorazione.enuType.NoBlockingPanel_UnicaScelta
+                msgLav.Type = VStudioClass.EnumClass.TypeMsgLavorazione.NoBlockingPanel_UnicaScelta
                 msgLav.SendMsgMonitor = True
                 msgLav.lblMessVarie_V = Windows.Visibility.Visible
                 msgLav.lblMessVarie_C = MLingua(12, "Place next mat")

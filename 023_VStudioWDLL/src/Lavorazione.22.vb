@@ -17,7 +17,6 @@ Imports System.Windows.Controls
 
 Partial Public Class Lavorazione
 #Region "Membri"
-        Public Property ServerMode As Boolean
 
 
 #End Region

@@ -406,7 +406,7 @@ SkipOver:
                 Next
 
                 'qui tagliamo i fori esterni
-                If TagliaEsterna(Stazione) And ((Not Stacked() And Not VSettings.ExternalAutocicleAtEnd) Or (LayerToCut Is ListaLayerDaLavorare(0) And Not _BottomUp) Or (LayerToCut Is ListaLayerDaLavorare(ListaLayerDaLavorare.Count - 1) And _BottomUp)) Then
+                If TagliaEsterna(Stazione) And ((Not Stacked() And Not VSettings.ExternalAutocicleAtEnd) Or (LayerToCut = ListaLayerDaLavorare(0) And Not _BottomUp) Or (LayerToCut = ListaLayerDaLavorare(ListaLayerDaLavorare.Count - 1) And _BottomUp)) Then
 
                     ' The external cut uses two passes only when the layers are not stacked.
                     If Not PercPrimoTaglio(MatCode(LayerToCut)) = 100 And Not Stacked Then

@@ -136,7 +136,7 @@ Partial Public Class Lavorazione
         End If
 
         If WriteFileIso Then
-            msgLav.Type = Lavorazione.TipoMessaggio.mMontaTesta
+            msgLav.Type = VStudioClass.EnumClass.TypeMsgLavorazione.mMontaTesta
             msgLav.SendMsgMonitor = True
             msgLav.Pausa = True
             msgLav.hc = hConf
@@ -182,7 +182,7 @@ Partial Public Class Lavorazione
                 Next
             End If
         Else 'Non WriteFileIso
-            MsgMonitor(MLingua(80, "necessario intervento operatore"))
+            MsgMonitor(MLingua(80, "necessario intervento operatore"), False)
             RaiseEvent SetObjVisibility(Me, "lstvMess", Visibility.Visible)
             ' This blocks until start is pressed on the active station. CallDoEvents then lets the
             ' UI repaint before the gauging moves.
@@ -240,7 +240,7 @@ Partial Public Class Lavorazione
         End If
         If WriteFileIso Then
             Dim MsgCut As New MessaggioLavorazione
-            MsgCut.Type = Lavorazione.TipoMessaggio.mCutting
+            MsgCut.Type = VStudioClass.EnumClass.TypeMsgLavorazione.mCutting
             MsgCut.SendMsgMonitor = False
             If Not Machine.TastieraABordo Then
                 MsgCut.cmdStop_V = Visibility.Visible

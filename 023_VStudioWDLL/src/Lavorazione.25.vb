@@ -171,7 +171,7 @@ Partial Public Class Lavorazione
                         End If
 
                         Dim CurToolConf As HeadConfig
-                        Dim CurTool As Tool = GetToolByCode(TestaPerEsterna(Stazioni.Undefined))
+                        Dim CurTool As Tools = GetToolByCode(TestaPerEsterna(Stazioni.Undefined))
                         Dim CurHeadsConf As HeadsConfig
 
                         ' These loops only set the per-slip and per-step state and look up the
@@ -224,7 +224,7 @@ Partial Public Class Lavorazione
                         ' comparison with the machine dimensions or clamp positions. The
                         ' conversion must therefore come first, and must not run twice on the same
                         ' objects.
-                        For Each cut In ListaTagliEsterni
+                        For Each cut As LineGeometry In ListaTagliEsterni
                             cut.StartPoint = New Point(ConvertToMm(cut.StartPoint.X), ConvertToMm(cut.StartPoint.Y))
                             cut.EndPoint = New Point(ConvertToMm(cut.EndPoint.X), ConvertToMm(cut.EndPoint.Y))
                         Next
@@ -1020,7 +1020,7 @@ Partial Public Class Lavorazione
                         Next
 
                         If ListaTagliEsterni.Count > 0 Then
-                            For Each cut In ListaTagliEsterni
+                            For Each cut As LineGeometry In ListaTagliEsterni
                                 cut.StartPoint = New Point(ConvertToMm(cut.StartPoint.X), ConvertToMm(cut.StartPoint.Y))
                                 cut.EndPoint = New Point(ConvertToMm(cut.EndPoint.X), ConvertToMm(cut.EndPoint.Y))
                             Next

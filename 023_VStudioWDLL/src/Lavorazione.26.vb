@@ -52,13 +52,8 @@ Partial Public Class Lavorazione
 
 #Region "Proprieta'"
 
-    Public Property AspiratoreOK As Boolean
 
     'Utilizzato per preventivi o ordine elementi
-    Public Property _TagliaEsternaSX As Boolean
-    Public Property _TagliaEsternaDX As Boolean
-    Public Property _TestaPerEsternaSX As String
-    Public Property _TestaPerEsternaDX As String
 #End Region
 
 #Region "Metodi"

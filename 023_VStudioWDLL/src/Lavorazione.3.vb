@@ -115,7 +115,7 @@ Partial Public Class Lavorazione
             If Machine.lastRoxyZ = 0 And Not Machine.RoxyZIndipendenteTesta2 Then
                 ' Head 2 is sent to Roxy Z zero before the blade command and before the Z offset
                 ' is computed from lastRoxyZ.
-                RoxyZ(0)
+                RoxyZ(0, 0, 0)
             End If
 
             '                REM ===========================================================
@@ -352,7 +352,7 @@ Partial Public Class Lavorazione
 
             RampsCorrectionPerc = RiduzioneVelocitàEsterna()
 
-            Velocita = VelocitàDaMateriale(MatCode(LayerToCut), TestaPerEsterna)
+            Velocita = VelocitàDaMateriale(MatCode(LayerToCut), TestaPerEsterna, TypeOfCut.ESTERNA, TipoTratto.Rettilineo, StepToCut)
 
             If Velocita = 0 Then
                 Velocita = GetToolByCode(TestaPerEsterna).SAFE_StraightLineSpeed

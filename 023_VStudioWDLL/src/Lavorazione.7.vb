@@ -114,9 +114,9 @@ Partial Public Class Lavorazione
                     InizioLavorazioneLayer(LayerToCut)
                 End If ' messaggio lavorazione
 
-                SelettoriPompaEVuoto()
+                SelettoriPompaEVuoto(False)
 
-                TagliaEsterniProfilo()
+                TagliaEsterniProfilo(False, Nothing)
 
                 LayerVuoto = False
 

@@ -67,7 +67,7 @@ Partial Public Class Lavorazione
         ' If no accessory matches the tool, both offsets stay 0 and @201 is still sent, e.g.
         ' "@201#0#0".
         If Machine.PLCBy = PLCBYCODE.Pilz Then
-            Dim unTA As ToolAccessories = ListaToolAccessories.Find(Function(item) item.UtensileCode = AperturaToCut.UtensileCode)
+            Dim unTA As ToolAccessories = ListaToolAccessories.Find(Function(item) item.Code = GetAccessoryCodeByToolCode(AperturaToCut.UtensileCode))
             If unTA IsNot Nothing Then
                 offSetUtensileX = unTA.Offset
                 OffsetLaterale = unTA.OffsetL
@@ -86,7 +86,7 @@ Partial Public Class Lavorazione
         If UsoTesta2(AperturaToCut.UtensileCode) Then
 
             If Machine.lastRoxyZ = 0.0 And Machine.RoxyZIndipendenteTesta2 = False Then
-                RoxyZ(0.0)
+                RoxyZ(0.0, 0, 0)
             End If
 
             ' Head selection is sent only after the queued instructions have finished.
@@ -178,7 +178,7 @@ Partial Public Class Lavorazione
         ' The previous temporary Z offset is cleared before the new one is applied, so offsets
         ' from consecutive figures are not added together.
         DisattivaOffsetZTemp()
-        AttivaOffsetZTemp(OffsetZ(FiguraToCut, AperturaToCut) + OffsetZ_Seconda_Testa)
+        AttivaOffsetZTemp(Me.OffsetZ(FiguraToCut, AperturaToCut, False) + OffsetZ_Seconda_Testa)
 
         If T.TangenzaAuto = False Then
             ' Without automatic tangential control, the blade is raised only when a raise is
@@ -198,8 +198,8 @@ Partial Public Class Lavorazione
             End If
         End If
 
-        Accelerazione()
-        SetVelocità()
+        Accelerazione(EnumClass.Accelerazioni.G0)
+        SetVelocità(EnumClass.Velocità.G0)
 
 
         If Machine.PLCBy = PLCBYCODE.Pilz Then OutCommand(vbLf)
@@ -234,7 +234,7 @@ Partial Public Class Lavorazione
 
 
             'passo g501 allineamento lavoro aria custom
-            T1010 = CalcolaPosizionePOMELLONE(AperturaToCut.UtensileCode, MatCode(LayerToCut), LayerFaceDown(LayerToCut), , True) + Machine.OffsetTastatore / 10 + SpessoreCartone(MatCode(AperturaToCut.Layer)) + OffsetQuotaAria
+            T1010 = CalcolaPosizionePOMELLONE(AperturaToCut.UtensileCode, MatCode(LayerToCut), LayerFaceDown(LayerToCut), AperturaToCut.CutType, True) + Machine.OffsetTastatore / 10 + SpessoreCartone(MatCode(AperturaToCut.Layer)) + OffsetQuotaAria
             t1011 = CalcolaPosizionePOMELLONE(AperturaToCut.UtensileCode, MatCode(LayerToCut), LayerFaceDown(LayerToCut), AperturaToCut.CutType) + Machine.OffsetTastatore / 10
             OutCommand("G501" & " " & "L" & Str(T1010).Trim & " " & "K" & Str(t1011).Trim & " " & "F" & velocitàCustom.ToString)
 
@@ -259,8 +259,8 @@ Partial Public Class Lavorazione
             OutCommand("G503")
         End If
 
-        Accelerazione()
-        SetVelocità()
+        Accelerazione(EnumClass.Accelerazioni.G0)
+        SetVelocità(EnumClass.Velocità.G0)
 
 
         If T.TangenzaAuto Then 'se è tangenzia auto si fa prima la correzione e poi lo spegnimento

@@ -132,7 +132,7 @@ Partial Public Class Lavorazione
             ' IntagliInclinatiSaldati, which goes through the direction test instead.
             If VSTudioClass.Utility.Distanza(Tratto.StartPoint, Tratto.EndPoint) < 10 And
                  (AperturaCorrente.CutType <> EnumClass.TypeOfCut.IntagliAVento Or
-                UtensileCorrente.CanCut(EnumClass.TypeOfCut.IntagliInclinatiSaldati) = False) Then
+                CanCut(UtensileCorrente, EnumClass.TypeOfCut.IntagliInclinatiSaldati) = False) Then
 
                 CurrentVC = CLng(VelocitàCurve)
                 A_XY_TEMP = CInt(Machine.AccelerazioneXY_G1_Misto)
@@ -533,7 +533,7 @@ Partial Public Class Lavorazione
                     ' This blocks the calling thread, polling every 100 ms until the pause is
                     ' released.
                     While Machine.Pause
-                        Threading.Thread.Sleep(100)
+                        System.Threading.Thread.Sleep(100)
                     End While
 
                 End If

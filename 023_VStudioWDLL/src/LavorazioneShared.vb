@@ -15,6 +15,16 @@ Public Class LavorazioneShared
     ''' -100 is used across this class as the "not set" marker, here and for PLC addresses.
     ''' </summary>
     Public Shared StazioneAttiva As EnumClass.Stazioni = -100
+    Public Const StazioneInesistente As EnumClass.Stazioni = -100
+    ''' <summary>
+    ''' Setting.SharingMode of the material list (015 frmMatDB): 0 not shared, 1 this machine shares
+    ''' its list, 2 it downloads the shared list.
+    ''' </summary>
+    Public Enum eSharingMode
+        None = 0
+        Sharing = 1
+        [Shared] = 2
+    End Enum
     Public Shared MatDBCorrectionsList As New List(Of MatDBCorrections)
     Public Shared MoltiplicatoreVelocità As Integer = 1
     Public Shared MachinePreset As New HeadsConfig
@@ -91,6 +101,8 @@ Public Class LavorazioneShared
     Public Shared TipoTaglioToCut As EnumClass.TypeOfCut
     Public Shared PausaFinePezzo As Boolean
     Public Shared CurrentCuttingCycle As DataRecordingCuttingCycle
+    ''' <summary>Sheet position found by the camera (002 cut/frmCutting), applied to the ISO file.</summary>
+    Public Shared SheetPositioningTransform As MatrixTransform
     Public Shared LayerToCut As Integer
     Public Shared lstMessaggi As New List(Of MessaggioLavorazione)
     Public Shared lstMessaggiSX As New List(Of MessaggioLavorazione)
@@ -556,7 +568,7 @@ Public Class LavorazioneShared
                 Next
                 File.Delete(System.AppDomain.CurrentDomain.BaseDirectory.Remove(System.AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\COMANDI_ISO.TXT")
                 MsgBox("PLC Parameters Updated. Restart needed...")
-                My.Application.Shutdown()
+                System.Windows.Application.Current.Shutdown()
             End If
         Catch ex As Exception
             MsgBox(Err.Description & vbCr & vbCr & "(Error #" & Err.Number _
@@ -1287,8 +1299,9 @@ Public Class LavorazioneShared
     ''' <remarks></remarks>
     Public Shared Sub StatoMacchina(ByVal status As EnumClass.MachineStatus)
         ' The event is raised before the file write. The file must already exist, because
-        ' FileMode.Open does not create it and errors are swallowed. A status without a mapped
-        ' text writes nothing.
+        ' FileMode.Truncate does not create it and errors are swallowed; the old text is cleared so a
+        ' shorter status does not leave the tail of a longer one. A status without a mapped text
+        ' writes nothing.
         RaiseEvent MachineStatusChanged(CInt(status))
         Dim txStatus As String
         Try
@@ -1303,8 +1316,8 @@ Public Class LavorazioneShared
                 Case Is = EnumClass.MachineStatus.Emergenza : txStatus = "EMERGENCY"
             End Select
             Directory.CreateDirectory(VSettings.DataRecordingPath)
-            Dim fs As New FileStream(VSettings.DataRecordingPath & "\MachineStatus.Dat", FileMode.Open)
             Dim mydata As Byte() = Encoding.Default.GetBytes(txStatus)
+            Dim fs As New FileStream(VSettings.DataRecordingPath & "\MachineStatus.Dat", FileMode.Truncate)
             fs.Write(mydata, 0, Encoding.Default.GetByteCount(txStatus))
             fs.Flush()
             fs.Close()

@@ -766,9 +766,8 @@ namespace SybeTo
             if (AddBoardHandler(eTBoardType.BOARDTYPE_EI1616, "DRVERA", out h_ext) == false)
             {
                 int ret = ErrBoardHandler();
-                // This comparison with null is always true for an IntPtr. DelBoardHandler is
-                // therefore called whenever the open fails.
-                if (h_ext != null)
+                // A handle the failed open left behind is released.
+                if (h_ext != IntPtr.Zero)
                 {
                     DelBoardHandler(out h_ext);
                 }
@@ -779,7 +778,7 @@ namespace SybeTo
             Thread.Sleep(100);
             if (CheckConnect(h_ext) == true)
                 return 0;
-            if (h_ext != null)
+            if (h_ext != IntPtr.Zero)
             {
                 DelBoardHandler(out h_ext);
             }
@@ -800,7 +799,7 @@ namespace SybeTo
 
             if (AddBoardHandler(eTBoardType.BOARDTYPE_EI0100, "DRVERA", out h_ext) == false)
             {
-                if (h_ext != null)
+                if (h_ext != IntPtr.Zero)
                 {
                     DelBoardHandler(out h_ext);
                 }
@@ -810,7 +809,7 @@ namespace SybeTo
             Thread.Sleep(100);
             if (CheckConnect(h_ext) == true)
                 return 0;
-            if (h_ext != null)
+            if (h_ext != IntPtr.Zero)
             {
                 DelBoardHandler(out h_ext);
             }
@@ -831,7 +830,7 @@ namespace SybeTo
 
             if (AddBoardHandler(eTBoardType.BOARDTYPE_EI0103, "DRVERA", out h_ext) == false)
             {
-                if (h_ext != null)
+                if (h_ext != IntPtr.Zero)
                 {
                     DelBoardHandler(out h_ext);
                 }
@@ -841,7 +840,7 @@ namespace SybeTo
             Thread.Sleep(100);
             if (CheckConnect(h_ext) == true)
                 return 0;
-            if (h_ext != null)
+            if (h_ext != IntPtr.Zero)
             {
                 DelBoardHandler(out h_ext);
             }

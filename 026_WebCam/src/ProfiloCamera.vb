@@ -61,7 +61,7 @@ Module ProfiloCamera
         Dim Flag As Boolean
 
         Regolazione = New WebCam.RegolazioneCamera(NomeTelecamera, Tipo)
-        PossoScrivere = Regolazione.LeggiIntervallo(Min, Max, Prdef, Step_, Flag)
+        PossoScrivere = Regolazione.LeggiIntervallo(Min, Max, Step_, Prdef, Flag)
         If PossoScrivere Then
             Dim ValoreVero As Integer
             ValoreVero = CInt(Valore)

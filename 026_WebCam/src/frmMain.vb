@@ -288,7 +288,7 @@ Public Class frmMain
                     Dim g As Graphics
                     Dim output As Bitmap
                     Dim input As Bitmap
-                    input = New Bitmap(My.Application.Info.DirectoryPath & "\click.bmp")
+                    input = New Bitmap(New IO.MemoryStream(IO.File.ReadAllBytes(My.Application.Info.DirectoryPath & "\click.bmp")))
                     output = New Bitmap(ResX, ResY)
                     g = Graphics.FromImage(output)
                     ' The source is drawn one pixel wider and taller than output, so the last row
@@ -297,7 +297,11 @@ Public Class frmMain
                     ' The Bitmap loaded from a file keeps that file locked until disposed. It must
                     ' be released before output.Save overwrites the same path.
                     input.Dispose()
-                    output.Save(My.Application.Info.DirectoryPath & "\click.bmp")
+                    ' Read and written through IO.File, as the other files of the program, so the path also works under Mono.
+                    ' Saving a new Bitmap by name writes PNG data; the stream save keeps that.
+                    Using f As IO.FileStream = IO.File.Create(My.Application.Info.DirectoryPath & "\click.bmp")
+                        output.Save(f, Imaging.ImageFormat.Png)
+                    End Using
                 End If
 
                 ' "GO" is sent for every capture not started by the button (pipe requests pass Me
@@ -456,8 +460,8 @@ Public Class frmMain
             Case "CAPTURE"
 
                 Try
-                    If pars(1).Contains(";") Then
-                        Dim res() As String = Split(pars(1), ";")
+                    If pars.Length > 2 Then
+                        Dim res() As String = {pars(1), pars(2)}
                         ResX = res(0)
                         ResY = res(1)
                     End If

@@ -399,9 +399,9 @@ Public Class frmMainR
             Case "CAPTURE"
                 Try
 
-                    If msgvett(1).Contains(";") Then
+                    If msgvett.Length > 2 Then
                         'vecchio formato ax;ay;bx;by 
-                        Dim coord As String() = Split(msgvett(1), ";")
+                        Dim coord As String() = {msgvett(1), msgvett(2)}
 
                         ResX = coord(1)
                         ResY = coord(0)

@@ -5,7 +5,6 @@ using System.Xml.Serialization;
 using System.IO;
 using System.Windows.Forms;
 using dorvoNix;
-using Tornenex.IOConfig;
 
 namespace LansaTra
 {

@@ -36,7 +36,7 @@ namespace dorvoNix
                 // pointer is valid only inside this block.
                 fixed (beldenoISOClass.TInfoAxisDataType* _infoAxis = &beldenoISOClass.InfoAxis[0])
                 {
-                    ret = beldenoISOClass.ReadInfoExtended(beldenoISOClass.h1, out Vel, _infoAxis, beldenoISOClass.inp, beldenoISOClass.outp, beldenoISOClass.dacext);
+                    ret = beldenoISOClass.ReadInfoExtended(beldenoISOClass.h1, &Vel, _infoAxis, beldenoISOClass.inp, beldenoISOClass.outp, beldenoISOClass.dacext);
                 }
                 bool retEx;
                 bool retIOEx;
@@ -48,7 +48,7 @@ namespace dorvoNix
                         // fSistema. InfoAxisExp is otherwise left as last read.
                         fixed (beldenoISOClass.TInfoAxisDataType* _infoAxisExp = &beldenoISOClass.InfoAxisExp[0])
                         {
-                            retIOEx = beldenoISOClass.ReadInfoExtended(beldenoISOClass.h_exp, out Vel, _infoAxisExp, beldenoISOClass.inpexp, beldenoISOClass.outpexp, beldenoISOClass.dacextexp);
+                            retIOEx = beldenoISOClass.ReadInfoExtended(beldenoISOClass.h_exp, &Vel, _infoAxisExp, beldenoISOClass.inpexp, beldenoISOClass.outpexp, beldenoISOClass.dacextexp);
                         }
                         retEx = beldenoISOClass.ReadInfo(beldenoISOClass.h_expIO1, null, beldenoISOClass.inpexpIO1, beldenoISOClass.outpexpIO1);
                     }
@@ -67,7 +67,7 @@ namespace dorvoNix
                         if (beldenoISOClass.qualeM == 52 && beldenoISOClass.fConveyorLenght == 29)
                         {
                             float fMeasure;
-                            beldenoISOClass.Tastatura_GetPos(beldenoISOClass.h1, (short)beldenoISOClass.ASSEC, out fMeasure);
+                            beldenoISOClass.Tastatura_GetPos(beldenoISOClass.h1, (short)beldenoISOClass.ASSEC, &fMeasure);
                             // A length of 0 or less is logged as an error. Either way the
                             // conveyor-length sequence and qualeM are cleared.
                             if (fMeasure > 0)
@@ -92,7 +92,7 @@ namespace dorvoNix
                         else if (beldenoISOClass.qualeM == 50)
                         {
                             float fMeasure;
-                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, out fMeasure);
+                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, &fMeasure);
                             beldenoISOClass.QtaTastatura = fMeasure;
                             // qualeM stays 50 here, with inTastatura = 2. It is qualeM 150 that
                             // clears both.
@@ -102,7 +102,7 @@ namespace dorvoNix
                         else if (beldenoISOClass.qualeM == 150)
                         {
                             float fMeasure;
-                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, out fMeasure);
+                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, &fMeasure);
                             beldenoISOClass.QtaTastatura = fMeasure;
                             beldenoISOClass.inTastatura = 0;
                             beldenoISOClass.qualeM = 0;
@@ -124,8 +124,8 @@ namespace dorvoNix
                         else
                         {
                             float fMeasure;
-                            beldenoISOClass.Tastatura_GetPos(beldenoISOClass.h1, (short)beldenoISOClass.ASSEC, out fMeasure);
-                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, out fMeasure);
+                            beldenoISOClass.Tastatura_GetPos(beldenoISOClass.h1, (short)beldenoISOClass.ASSEC, &fMeasure);
+                            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, &fMeasure);
                             beldenoISOClass.ReportCmd("***** Tastatura a vuoto ", true);
                         }
                     }
@@ -739,7 +739,7 @@ namespace dorvoNix
                                         beldenoISOClass._subBoard == beldenoISOClass.TBoardType.BOARDTYPE_EI0800_EXT_IP))
                                     {
                                         bool bTemp = true;
-                                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_M46), out bTemp);
+                                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_M46), &bTemp);
                                         if (!bTemp)
                                         {
                                             beldenoISOClass.ReportCmd("***** Fase M200" + beldenoISOClass.fM200.ToString() + " - trovata fotocellula - fine Inibit time", true);
@@ -1588,7 +1588,7 @@ namespace dorvoNix
                     // B_STATUS_PAUSA_VUOTO is seen, because VuotoOff latches until the bit clears.
                     // Saving on every cycle would overwrite the saved head states with the already
                     // reset outputs.
-                    beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA_VUOTO), out bTemp);
+                    beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA_VUOTO), &bTemp);
                     if (bTemp)
                     {
                         if (!beldenoISOClass.VuotoOff)
@@ -1740,7 +1740,7 @@ namespace dorvoNix
                             if (beldenoISOClass.inWorkSX)
                             {
                                 bool bTemp = false;
-                                beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_BARRIERE), out bTemp);
+                                beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_BARRIERE), &bTemp);
                                 // Resume is allowed when B_BARRIERE is off or input 38 is on. The
                                 // order of tests picks the single resume action: clear the
                                 // interpolator hold, else clear the end-of-piece pause bits, else
@@ -1808,7 +1808,7 @@ namespace dorvoNix
                             if (beldenoISOClass.inWorkDX)
                             {
                                 bool bTemp = false;
-                                beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_BARRIERE), out bTemp);
+                                beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_BARRIERE), &bTemp);
                                 if (!bTemp || beldenoISOClass.ReadInput(beldenoISOClass.Input2Input(38)))
                                 {
                                     beldenoISOClass.ReportCmd("***** Resume DX ", true);
@@ -1877,7 +1877,7 @@ namespace dorvoNix
                     else if (beldenoISOClass.inWorkSX)
                     {
                         bool bTemp = false;
-                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA), out bTemp);
+                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA), &bTemp);
                         if (bTemp)
                         {
                             // Pause blink with the same counter: lamp on for counts 0 to 19 and
@@ -1921,7 +1921,7 @@ namespace dorvoNix
                     else if (beldenoISOClass.inWorkDX)
                     {
                         bool bTemp = false;
-                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA), out bTemp);
+                        beldenoISOClass.PLCGetBit(beldenoISOClass.h1, beldenoISOClass.Bit2Bit(beldenoISOClass.plcBit.B_STATUS_PAUSA), &bTemp);
                         if (bTemp)
                         {
                             if (fScambioDesraM < 20)

@@ -56,7 +56,7 @@ namespace dorvoNix
                 else
                 {
                     beldenoISOClass.ReportCmd("### " + Comando + " ###", true);
-                    beldenoISOClass.sb_Trim(Comando);
+                    Comando = beldenoISOClass.sb_Trim(Comando);
                     flag2 = true;
                     // Only a false result from ListRemove aborts the line. An exception from it is
                     // swallowed and parsing goes on.

@@ -169,7 +169,7 @@ namespace dorvoNix
             // Sends only one command at a time. The mutex is held during the whole exchange.
             mut.WaitOne();
 
-            res = inTxCnc(Comando, ref Risposta, ".");
+            res = (int)inTxCnc(Comando, ref Risposta, ".");
 
             mut.ReleaseMutex();
             return res;

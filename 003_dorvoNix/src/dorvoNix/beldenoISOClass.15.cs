@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Text;
 using System.Windows.Forms;
-using teltefenVsaw;
 
 
 using System.Linq;
@@ -10,8 +9,6 @@ using System.Linq;
 
 using System.Threading;
 
-using Ini;
-using GlobalVar;
 
 
 namespace dorvoNix

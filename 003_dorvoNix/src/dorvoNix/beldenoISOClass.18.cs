@@ -158,7 +158,8 @@ namespace dorvoNix
 			/// <summary>
 			/// ERR_MAX is one past the last code (29), so it can size arrays indexed by e_errors.
 			/// </summary>
-			ERR_MAX };
+			ERR_MAX,
+			error_bad_config = ERR_CONFIG, error_network_status = ERR_LINNETWORK, error_card_generic = ERR_FAULT };
         public enum e_errors_config {
 			ERRCONFIG_GEN = 1,
 			ERRCONFIG_USR, ERRCONFIG_PLC, 
@@ -177,6 +178,7 @@ namespace dorvoNix
 			LIN_ERR_EMERGENCY,
 			LIN_ERR_FAULT = 10, LIN_ERR_LIMIT_MIN, LIN_ERR_LIMIT_MAX, LIN_ERR_LIMIT_DRV, LIN_ERR_LIMIT_INS, LIN_ERR_LIMIT_TOL, 
 			LIN_ERR_MOTION_CMD, LIN_ERR_CALIBRA, LIN_ERR_TASTA, LIN_FREE19, LIN_ERR_PESO,
+			error_lin_driver = LIN_ERR_FAULT, error_lin_programmingprogram = LIN_ERR_MOTION_CMD,
 			LIN_ERR_MAX = 100 };
         public enum e_communication_errors_lin {
 			ERR_COMMUNICATION_NONE = 0,

@@ -174,6 +174,8 @@ namespace dorvoNix
         /// matters: fSistema wins over fFresa, fFresa over fGeminus, and fGeminus over fVseries. If
         /// you reorder them, machines with more than one flag set will resolve differently.
         /// </summary>
+        public static byte Input2Input(uint n) { return Input2Input((byte)n); }
+
         public static byte Input2Input(byte n)
         {
             switch (board)
@@ -671,6 +673,8 @@ namespace dorvoNix
         /// </summary>
         /// <param name="n"></param>
         /// <returns>nimero dell'input logico o 0 di errore.</returns>
+        public static byte Output2Output(uint n) { return Output2Output((byte)n); }
+
         public static byte Output2Output(byte n)
         {
             // Output tables are chosen in the same flag order as Input2Input, with fSistema first.

@@ -6,7 +6,6 @@ using System.Runtime.InteropServices;
 
 using LogMessage;
 
-using iniParser;
 using Ionic.Zip;
 
 

@@ -8,12 +8,9 @@ using System.IO;
 using System.Threading;
 using Microsoft.VisualBasic.FileIO;
 using Microsoft.Win32;
-using IniFile;
 using System.Reflection;
 using System.Security.Cryptography;
 using System.Globalization;
-using ExceptionLibrary;
-using ExceptionLibrary.Lib;
 using TCP = Remoto.TCP;
 
 
@@ -34,7 +31,7 @@ namespace dorvoNix
             int Cont = 0;
 
             SetBoardBooting(h1);
-            Message frmMessage = new Message();
+            LogMessage.Message frmMessage = new LogMessage.Message();
             frmMessage.Show();
             frmMessage.SetString("BOOT T1006!");
 

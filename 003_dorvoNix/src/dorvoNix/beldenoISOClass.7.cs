@@ -164,7 +164,6 @@ namespace dorvoNix
                 module = LoadInDLL(pathDll);
 
                 module1 = LoadPluginIPDLL(pathDll);
-                module = LoadLibrary("PlugIn_IP.dll");
 
                 DebugConnectLog("in Open CNC 6 (Caricamento DLL dinamico OK) ");
 

@@ -7,7 +7,6 @@ using Microsoft.Win32;
 using System.Security;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using varie;
 using LansaTra;
 
 namespace dorvoNix

@@ -5,542 +5,443 @@ using System.Text;
 using System.Windows.Forms;
 using System.Threading;
 using System.Net.Sockets;
-using queueClass;
-using PowerControl_offline.Core;
-using PowerControl_offline;
 using Remoto;
 
 namespace dorvoNix
 {
   public partial class beldenoISOClass
   {
-    /// <summary>
-    /// Sequential layout keeps X, Y, Z in this order as three consecutive 4-byte floats. The native
-    /// side must see the same order.
-    /// </summary>
-    [StructLayout(LayoutKind.Sequential)]
-    public struct ProbeTab_t
-    {
-      public float X;
-      public float Y;
-      public float Z;
-    }
-
     #region DELEGATE
     /// <summary>
     /// Every delegate field below starts as null and must be assigned from the native library
     /// before use. Calling one that was not bound throws NullReferenceException. C# long is 64
     /// bits, so each return type must match a 64-bit native return.
     /// </summary>
-    public delegate long GetVerSoftDelegate();
+    public delegate IntPtr GetVerSoftDelegate(IntPtr handler);
     public static GetVerSoftDelegate GetVerSoft;
 
-    public delegate long DelComHandlerDelegate(uint handle);
+    public delegate bool DelComHandlerDelegate(out IntPtr handler);
     public static DelComHandlerDelegate DelComHandler;
 
-    public delegate long GetVerDLLDelegate(StringBuilder buff);
+    public delegate IntPtr GetVerDLLDelegate();
     public static GetVerDLLDelegate GetVerDLL;
 
-    public delegate long CheckComHandlerDelegate(uint handle);
+    public delegate bool CheckComHandlerDelegate(IntPtr handler);
     public static CheckComHandlerDelegate CheckComHandler;
 
-    public delegate long GetLastErrorCodeDelegate();
+    public delegate int GetLastErrorCodeDelegate(IntPtr handler);
     public static GetLastErrorCodeDelegate GetLastErrorCode;
 
-    public delegate long SetStatsDelegate(int val);
     public static SetStatsDelegate SetStats;
 
-    public delegate long GetStatsDelegate();
+    public delegate bool GetStatsDelegate(IntPtr handler, out UInt32 cntTX, out UInt32 cntRX, out UInt32 cntTO, out UInt32 cntCRC);
     public static GetStatsDelegate GetStats;
 
-    public delegate long SetBoardBootingDelegate();
     public static SetBoardBootingDelegate SetBoardBooting;
 
-    public delegate long SetBoardResettingDelegate();
     public static SetBoardResettingDelegate SetBoardResetting;
 
-    public delegate long GetBoardVersionDelegate();
+    public delegate bool GetBoardVersionDelegate(IntPtr handler);
     public static GetBoardVersionDelegate GetBoardVersion;
 
-    public delegate long SetWorkDelegate(int val);
     public static SetWorkDelegate SetWork;
 
-    public delegate long ForceComDelegate(IntPtr port, StringBuilder setup);
+    public delegate void ForceComDelegate(Int16 com);
     public static ForceComDelegate ForceCom;
 
-    public delegate long AddComHandlerDelegate(IntPtr port, StringBuilder setup);
+    public delegate bool AddComHandlerDelegate(TBoardType t, String idKey, out IntPtr handler);
     public static AddComHandlerDelegate AddComHandler;
 
-    public delegate long SetSetupDelegate(int option, double dataOut);
     public static SetSetupDelegate SetSetup;
 
-    public delegate long GetSetupDelegate(int option, double dataOut);
+    public delegate bool GetSetupDelegate(IntPtr handler);
     public static GetSetupDelegate GetSetup;
 
-    public delegate long SetParamDelegate(int option, double dataOut);
     public static SetParamDelegate SetParam;
 
-    public delegate long GetParamDelegate(int option, double dataOut);
+    public delegate bool GetParamDelegate(IntPtr handler);
     public static GetParamDelegate GetParam;
 
-    public delegate long LoadSetupFileDelegate(string fname);
     public static LoadSetupFileDelegate LoadSetupFile;
 
-    public delegate long SaveSetupFileDelegate(string fname);
     public static SaveSetupFileDelegate SaveSetupFile;
 
-    public delegate long LoadParamFileDelegate(string fname);
     public static LoadParamFileDelegate LoadParamFile;
 
-    public delegate long SaveParamFileDelegate(string fname);
     public static SaveParamFileDelegate SaveParamFile;
 
-    public delegate long FormSetupParamDelegate();
+    public delegate bool FormSetupParamDelegate(IntPtr handler, IntPtr MainApp, String nameSetup, String nameParam, bool nocheck, bool ftouch);
     public static FormSetupParamDelegate FormSetupParam;
 
-    public delegate long SetDataMemDelegate(int i, int dataOut);
     public static SetDataMemDelegate SetDataMem;
 
-    public delegate long GetDataMemDelegate(int i, int dataOut);
+    public unsafe delegate bool GetDataMemDelegate(IntPtr handler, void *data, Int32 offset, Int32 size);
     public static GetDataMemDelegate GetDataMem;
 
-    public delegate long SetDataUserDelegate(int i, int val);
     public static SetDataUserDelegate SetDataUser;
 
-    public delegate long GetDataUserDelegate(int i, int val);
+    public unsafe delegate bool GetDataUserDelegate(IntPtr handler, void *data, Int32 offset, Int32 size);
     public static GetDataUserDelegate GetDataUser;
 
-    public delegate long GetPLCBitDelegate(int i, int val);
+    public unsafe delegate bool GetPLCBitDelegate(IntPtr handler, int mem, bool* state);
     public static GetPLCBitDelegate GetPLCBit;
 
-    public delegate long SetPLCBitDelegate(int i);
     public static SetPLCBitDelegate SetPLCBit;
 
-    public delegate long ResetPLCBitDelegate(int i);
     public static ResetPLCBitDelegate ResetPLCBit;
 
-    public delegate long ResetUserMemoryDelegate();
     public static ResetUserMemoryDelegate ResetUserMemory;
 
-    public delegate long ClearPLCMemDelegate();
+    public delegate bool ClearPLCMemDelegate(IntPtr handler);
     public static ClearPLCMemDelegate ClearPLCMem;
 
-    public delegate long SetOutputDelegate(int i, int val);
     public static SetOutputDelegate SetOutput;
 
-    public delegate long SetDecimalsDelegate(ushort minusculeDecimal);
     public static SetDecimalsDelegate SetDecimals;
 
-    public delegate long GetVerKernelDelegate();
+    public delegate IntPtr GetVerKernelDelegate(IntPtr handler);
     public static GetVerKernelDelegate GetVerKernel;
 
-    public delegate long GetVerSysLibDelegate();
+    public delegate IntPtr GetVerSysLibDelegate(IntPtr handler);
     public static GetVerSysLibDelegate GetVerSysLib;
 
-    public delegate long GetSerialNumberDelegate();
+    public delegate IntPtr GetSerialNumberDelegate(IntPtr handler);
     public static GetSerialNumberDelegate GetSerialNumber;
 
-    public delegate long GetLinkParamDelegate();
+    public delegate IntPtr GetLinkParamDelegate(IntPtr handler);
     public static GetLinkParamDelegate GetLinkParam;
 
-    public delegate long GetEmergencyDelegate();
+    public delegate bool GetEmergencyDelegate(IntPtr handler);
     public static GetEmergencyDelegate GetEmergency;
 
-    public delegate long GetEmergencyListDelegate();
+    public unsafe delegate UInt32 GetEmergencyListDelegate(IntPtr handler, UInt32* extended);
     public static GetEmergencyListDelegate GetEmergencyList;
 
-    public delegate long GetEmergencyListSpecialDelegate();
+    public unsafe delegate UInt32 GetEmergencyListSpecialDelegate(IntPtr handler, UInt64* extended);
     public static GetEmergencyListSpecialDelegate GetEmergencyListSpecial;
 
-    public delegate long GetBoardSerialDelegate();
+    public delegate bool GetBoardSerialDelegate(IntPtr handler);
     public static GetBoardSerialDelegate GetBoardSerial;
 
-    public delegate long GetWorkDelegate();
+    public delegate bool GetWorkDelegate(IntPtr handler);
     public static GetWorkDelegate GetWork;
 
-    public delegate long SetPVTDelegate(int i);
     public static SetPVTDelegate SetPVT;
 
-    public delegate long SetHwOverrideDelegate(int i);
     public static SetHwOverrideDelegate SetHwOverride;
 
-    public delegate long GetHwOverrideDelegate(int i);
+    public delegate bool GetHwOverrideDelegate(IntPtr handler, UInt16 i);
     public static GetHwOverrideDelegate GetHwOverride;
 
-    public delegate long SetOverrideValueDelegate(double valore);
     public static SetOverrideValueDelegate SetOverrideValue;
 
-    public delegate long GetOverrideValueDelegate(double valore);
+    public delegate UInt16 GetOverrideValueDelegate(IntPtr handler, UInt16 i);
     public static GetOverrideValueDelegate GetOverrideValue;
 
-    public delegate long PauseOverrideDelegate();
     public static PauseOverrideDelegate PauseOverride;
 
-    public delegate long ResumeOverrideDelegate();
     public static ResumeOverrideDelegate ResumeOverride;
 
-    public delegate long GetOutputDelegate(int i, int val);
+    public delegate bool GetOutputDelegate(IntPtr handler, UInt16 n);
     public static GetOutputDelegate GetOutput;
 
-    public delegate long GetOutputByteDelegate(int i, int val);
+    public delegate byte GetOutputByteDelegate(IntPtr handler, UInt16 i);
     public static GetOutputByteDelegate GetOutputByte;
 
-    public delegate long SetOutputMaskDelegate(int i, int val);
     public static SetOutputMaskDelegate SetOutputMask;
 
-    public delegate long GetOutputMaskDelegate(int i, int val);
+    public delegate bool GetOutputMaskDelegate(IntPtr handler, UInt16 i);
     public static GetOutputMaskDelegate GetOutputMask;
 
-    public delegate long GetInputDelegate(int i, int val);
+    public delegate bool GetInputDelegate(IntPtr handler, UInt16 n);
     public static GetInputDelegate GetInput;
 
-    public delegate long GetInputByteDelegate(int i, int val);
+    public delegate byte GetInputByteDelegate(IntPtr handler, UInt16 n);
     public static GetInputByteDelegate GetInputByte;
 
-    public delegate long SetInputMaskDelegate(int i, int val);
     public static SetInputMaskDelegate SetInputMask;
 
-    public delegate long GetInputMaskDelegate(int i, int val);
+    public delegate bool GetInputMaskDelegate(IntPtr handler, UInt16 i);
     public static GetInputMaskDelegate GetInputMask;
 
-    public delegate long ResetAErrorDelegate(int i);
     public static ResetAErrorDelegate ResetAError;
 
-    public delegate long SetAEnableDelegate(int i);
     public static SetAEnableDelegate SetAEnable;
 
-    public delegate long GetAEnableDelegate(int i);
+    public delegate bool GetAEnableDelegate(IntPtr handler, UInt16 i);
     public static GetAEnableDelegate GetAEnable;
 
-    public delegate long PresetADelegate(int i, float val);
     public static PresetADelegate PresetA;
 
-    public delegate long SetACalibrationDelegate(int i);
     public static SetACalibrationDelegate SetACalibration;
 
-    public delegate long GetACalibrationDelegate(int i);
+    public delegate bool GetACalibrationDelegate(IntPtr handler, UInt16 i);
     public static GetACalibrationDelegate GetACalibration;
 
-    public delegate long GetACalibrationRunningDelegate(int i);
+    public delegate bool GetACalibrationRunningDelegate(IntPtr handler, UInt16 i);
     public static GetACalibrationRunningDelegate GetACalibrationRunning;
 
-    public delegate long SetACalibrationParamDelegate(int i, float val);
     public static SetACalibrationParamDelegate SetACalibrationParam;
 
-    public delegate long StartJogDelegate(int i, float vel, float spazio);
     public static StartJogDelegate StartJog;
 
-    public delegate long StopJogDelegate(int i);
     public static StopJogDelegate StopJog;
 
-    public delegate long GetJogDelegate(int i);
+    public delegate bool GetJogDelegate(IntPtr handler, UInt16 i);
     public static GetJogDelegate GetJog;
 
-    public delegate long StartADelegate(int i);
     public static StartADelegate StartA;
 
-    public delegate long StopADelegate(int i);
     public static StopADelegate StopA;
 
-    public delegate long StopAEDelegate(int i);
     public static StopAEDelegate StopAE;
 
-    public delegate long StopAllDelegate();
     public static StopAllDelegate StopAll;
 
-    public delegate long SuspendInterpDelegate(int i);
     public static SuspendInterpDelegate SuspendInterp;
 
-    public delegate long ResumeInterpDelegate(int i);
     public static ResumeInterpDelegate ResumeInterp;
 
-    public delegate long ResetExecutedDelegate(int i);
     public static ResetExecutedDelegate ResetExecuted;
 
-    public delegate long ResetHoldDelegate(int i);
     public static ResetHoldDelegate ResetHold;
 
     /// <summary>
     /// StringBuilder lets the native side read the text, and write into it within the builder's
     /// capacity.
     /// </summary>
-    public delegate long SetIsoDelegate(int i, StringBuilder valore);
     public static SetIsoDelegate SetIso;
 
     /// <summary>
     /// The IntPtr is handed to native code as is. Whatever it points to must stay valid for the
     /// duration of the call.
     /// </summary>
-    public delegate long SetIsoListDelegate(int i, IntPtr valore);
     public static SetIsoListDelegate SetIsoList;
 
-    public delegate long ResetIsoListDelegate();
     public static ResetIsoListDelegate ResetIsoList;
 
-    public delegate long GetIsoLoadingDelegate();
+    public delegate bool GetIsoLoadingDelegate(IntPtr handler);
     public static GetIsoLoadingDelegate GetIsoLoading;
 
-    public delegate long GetIsoProgressDelegate();
+    public delegate UInt32 GetIsoProgressDelegate(IntPtr handler);
     public static GetIsoProgressDelegate GetIsoProgress;
 
-    public delegate long AddItemIsoListDelegate(StringBuilder valore);
+    public delegate bool AddItemIsoListDelegate(IntPtr handler, String line, Int32 size);
     public static AddItemIsoListDelegate AddItemIsoList;
 
-    public delegate long GetARunningDelegate(int i);
+    public delegate bool GetARunningDelegate(IntPtr handler, UInt16 i);
     public static GetARunningDelegate GetARunning;
 
-    public delegate long GetAInPosDelegate(int i);
+    public delegate bool GetAInPosDelegate(IntPtr handler, UInt16 i);
     public static GetAInPosDelegate GetAInPos;
 
-    public delegate long GetAInTolDelegate(int i);
+    public delegate bool GetAInTolDelegate(IntPtr handler, UInt16 i);
     public static GetAInTolDelegate GetAInTol;
 
-    public delegate long GetAPosDelegate(int i);
+    public delegate float GetAPosDelegate(IntPtr handler, UInt16 i);
     public static GetAPosDelegate GetAPos;
 
-    public delegate long GetAVelDelegate(int i);
+    public delegate float GetAVelDelegate(IntPtr handler, UInt16 i);
     public static GetAVelDelegate GetAVel;
 
-    public delegate long GetAAccDelegate(int i);
+    public delegate float GetAAccDelegate(IntPtr handler, UInt16 i);
     public static GetAAccDelegate GetAAcc;
 
-    public delegate long GetAErrDelegate(int i);
+    public delegate float GetAErrDelegate(IntPtr handler, UInt16 i);
     public static GetAErrDelegate GetAErr;
 
-    public delegate long GetAOutDelegate(int i);
+    public delegate Int32 GetAOutDelegate(IntPtr handler, UInt16 i);
     public static GetAOutDelegate GetAOut;
 
-    public delegate long GetAdcDelegate(int i);
+    public delegate UInt16 GetAdcDelegate(IntPtr handler, UInt16 i);
     public static GetAdcDelegate GetAdc;
 
-    public delegate long GetAuxAdcDelegate(int i);
+    public delegate Int32 GetAuxAdcDelegate(IntPtr handler, UInt16 i);
     public static GetAuxAdcDelegate GetAuxAdc;
 
-    public delegate long GetAuxDacDelegate(int i);
+    public delegate Int32 GetAuxDacDelegate(IntPtr handler, UInt16 i);
     public static GetAuxDacDelegate GetAuxDac;
 
-    public delegate long IsoBufferCountDelegate();
     public static IsoBufferCountDelegate IsoBufferCount;
 
-    public delegate long IsoBufferMaxDelegate();
     public static IsoBufferMaxDelegate IsoBufferMax;
 
-    public delegate long IsoBufferFreeDelegate();
     public static IsoBufferFreeDelegate IsoBufferFree;
 
-    public delegate long ProgBufferCountDelegate();
     public static ProgBufferCountDelegate ProgBufferCount;
 
-    public delegate long ProgBufferMaxDelegate();
     public static ProgBufferMaxDelegate ProgBufferMax;
 
-    public delegate long ProgBufferFreeDelegate();
     public static ProgBufferFreeDelegate ProgBufferFree;
 
-    public delegate long TrajBufferCountDelegate();
     public static TrajBufferCountDelegate TrajBufferCount;
 
-    public delegate long TrajBufferMaxDelegate();
     public static TrajBufferMaxDelegate TrajBufferMax;
 
-    public delegate long TrajBufferFreeDelegate();
     public static TrajBufferFreeDelegate TrajBufferFree;
 
-    public delegate long GetInterpOnDelegate();
+    public delegate bool GetInterpOnDelegate(IntPtr handler);
     public static GetInterpOnDelegate GetInterpOn;
 
-    public delegate long GetInterpRunDelegate();
+    public delegate bool GetInterpRunDelegate(IntPtr handler);
     public static GetInterpRunDelegate GetInterpRun;
 
-    public delegate long GetInterpEndDelegate();
+    public delegate bool GetInterpEndDelegate(IntPtr handler);
     public static GetInterpEndDelegate GetInterpEnd;
 
-    public delegate long GetInterpEmptyDelegate();
+    public delegate bool GetInterpEmptyDelegate(IntPtr handler);
     public static GetInterpEmptyDelegate GetInterpEmpty;
 
-    public delegate long GetInterpHoldDelegate();
+    public delegate bool GetInterpHoldDelegate(IntPtr handler);
     public static GetInterpHoldDelegate GetInterpHold;
 
-    public delegate long GetInterpUpDownDelegate();
+    public delegate bool GetInterpUpDownDelegate(IntPtr handler);
     public static GetInterpUpDownDelegate GetInterpUpDown;
 
-    public delegate long GetInterpBreakPointDelegate();
+    public delegate bool GetInterpBreakPointDelegate(IntPtr handler);
     public static GetInterpBreakPointDelegate GetInterpBreakPoint;
 
-    public delegate long GetIsoErrorClassDelegate();
+    public delegate Int16 GetIsoErrorClassDelegate(IntPtr handler);
     public static GetIsoErrorClassDelegate GetIsoErrorClass;
 
-    public delegate long GetIsoErrorCodeDelegate();
+    public delegate Int16 GetIsoErrorCodeDelegate(IntPtr handler);
     public static GetIsoErrorCodeDelegate GetIsoErrorCode;
 
-    public delegate long GetIsoErrorValueDelegate(int i);
+    public delegate Int16 GetIsoErrorValueDelegate(IntPtr handler);
     public static GetIsoErrorValueDelegate GetIsoErrorValue;
 
-    public delegate long GetIsoErrorIsoLineDelegate();
+    public delegate UInt32 GetIsoErrorIsoLineDelegate(IntPtr handler);
     public static GetIsoErrorIsoLineDelegate GetIsoErrorIsoLine;
 
-    public delegate long ReadInfoDelegate(int delta);
     public static ReadInfoDelegate ReadInfo;
 
-    public delegate long ReadInfoExtendedDelegate(int delta);
     public static ReadInfoExtendedDelegate ReadInfoExtended;
 
-    public delegate long ReadInfoAxisDelegate(int delta);
     public static ReadInfoAxisDelegate ReadInfoAxis;
 
     /// <summary>
     /// Converts in the opposite direction to LongToFloat, which is the only delegate here returning
     /// double.
     /// </summary>
-    public delegate long FloatToLongDelegate(double val);
+    public delegate int FloatToLongDelegate(IntPtr handler, float x);
     public static FloatToLongDelegate FloatToLong;
 
-    public delegate double LongToFloatDelegate(long val);
     public static LongToFloatDelegate LongToFloat;
 
-    public delegate long TrajStartDelayDelegate(int time, StringBuilder text);
     public static TrajStartDelayDelegate TrajStartDelay;
 
-    public delegate long TrajGetEntityDelegate();
     public static TrajGetEntityDelegate TrajGetEntity;
 
-    public delegate long TrajSetCyclePollingDelegate();
     public static TrajSetCyclePollingDelegate TrajSetCyclePolling;
 
-    public delegate long TrajSetCycleInterruptDelegate();
     public static TrajSetCycleInterruptDelegate TrajSetCycleInterrupt;
 
-    public delegate long DEBUG_SetCalibrationStateDelegate(int state);
+    public delegate bool DEBUG_SetCalibrationStateDelegate(IntPtr handler, UInt16 i, bool on);
     public static DEBUG_SetCalibrationStateDelegate DEBUG_SetCalibrationState;
 
-    public delegate long SelectZWDelegate(StringBuilder zw);
     public static SelectZWDelegate SelectZW;
 
-    public delegate long GetErrorCodesDelegate(uint handle, int delta);
+    public delegate int GetErrorCodesDelegate(IntPtr handler, short ch, int[] param);
     public static GetErrorCodesDelegate GetErrorCodes;
 
-    public delegate long SetOutputAxeDelegate(int axe, int i, int val);
     public static SetOutputAxeDelegate SetOutputAxe;
 
-    public delegate long GetOutputAxeDelegate(int axe, int i, int val);
+    public delegate bool GetOutputAxeDelegate(IntPtr handler, UInt16 axe, int i);
     public static GetOutputAxeDelegate GetOutputAxe;
 
-    public delegate long SetOutputAxeMaskDelegate(int axe, int i, int val);
     public static SetOutputAxeMaskDelegate SetOutputAxeMask;
 
-    public delegate long GetOutputAxeMaskDelegate(int axe, int i, int val);
+    public delegate bool GetOutputAxeMaskDelegate(IntPtr handler, UInt16 axe, int i);
     public static GetOutputAxeMaskDelegate GetOutputAxeMask;
 
-    public delegate long GetInputAxeDelegate(int axe, int i, int val);
+    public delegate bool GetInputAxeDelegate(IntPtr handler, UInt16 axe, int i);
     public static GetInputAxeDelegate GetInputAxe;
 
-    public delegate long SetInputAxeMaskDelegate(int axe, int i, int val);
     public static SetInputAxeMaskDelegate SetInputAxeMask;
 
-    public delegate long GetInputAxeMaskDelegate(int axe, int i, int val);
+    public delegate bool GetInputAxeMaskDelegate(IntPtr handler, UInt16 axe, int i);
     public static GetInputAxeMaskDelegate GetInputAxeMask;
 
-    public delegate long GetVerMotLibDelegate();
+    public delegate IntPtr GetVerMotLibDelegate(IntPtr handler);
     public static GetVerMotLibDelegate GetVerMotLib;
 
-    public delegate long SetBlockedCmdDelegate(int value, int p);
     public static SetBlockedCmdDelegate SetBlockedCmd;
 
-    public delegate long GetBlockedCmdDelegate(int p);
+    public delegate bool GetBlockedCmdDelegate(IntPtr handler);
     public static GetBlockedCmdDelegate GetBlockedCmd;
 
-    public delegate long GetInitDoneDelegate();
+    public delegate bool GetInitDoneDelegate(IntPtr handler);
     public static GetInitDoneDelegate GetInitDone;
 
-    public delegate long SetOverrideScaleDelegate(int i);
     public static SetOverrideScaleDelegate SetOverrideScale;
 
-    public delegate long GetOverrideScaleDelegate();
+    public unsafe delegate bool GetOverrideScaleDelegate(IntPtr handler, float* scale);
     public static GetOverrideScaleDelegate GetOverrideScale;
 
-    public delegate long SetAxisPhyDelegate(int axis, int i, float val);
     public static SetAxisPhyDelegate SetAxisPhy;
 
-    public delegate long SetAxisIntDelegate(int axis, int i, float val);
     public static SetAxisIntDelegate SetAxisInt;
 
-    public delegate long SetAxisOffsetDelegate(int axis, float val);
     public static SetAxisOffsetDelegate SetAxisOffset;
 
-    public delegate long GetAxisOffsetDelegate(int axis);
+    public unsafe delegate bool GetAxisOffsetDelegate(IntPtr handler, Int16 i, float* offset);
     public static GetAxisOffsetDelegate GetAxisOffset;
 
-    public delegate long ResetPLCMemoryDelegate();
     public static ResetPLCMemoryDelegate ResetPLCMemory;
 
-    public delegate long PLCSetMemDelegate(int add, int val);
     public static PLCSetMemDelegate PLCSetMem;
 
-    public delegate long PLCGetMemDelegate(int add, int val);
     public static PLCGetMemDelegate PLCGetMem;
 
-    public delegate long PLCGetBitDelegate(int add, int val);
     public static PLCGetBitDelegate PLCGetBit;
 
-    public delegate long PLCSetBitDelegate(int add, int i);
     public static PLCSetBitDelegate PLCSetBit;
 
-    public delegate long PLCResetBitDelegate(int add, int i);
     public static PLCResetBitDelegate PLCResetBit;
 
-    public delegate long PLCNotBitDelegate(int add, int i);
     public static PLCNotBitDelegate PLCNotBit;
 
-    public delegate long GetFeedDelegate();
+    public delegate float GetFeedDelegate(IntPtr handler);
     public static GetFeedDelegate GetFeed;
 
-    public delegate long SetInputEmergencyMaskDelegate(int i, int val);
     public static SetInputEmergencyMaskDelegate SetInputEmergencyMask;
 
-    public delegate long GetEmergencyLatchDelegate(int i, int val);
+    public unsafe delegate bool GetEmergencyLatchDelegate(IntPtr handler, short i, bool* state);
     public static GetEmergencyLatchDelegate GetEmergencyLatch;
 
-    public delegate long SetEmergencyLatchDelegate(int i, int val);
     public static SetEmergencyLatchDelegate SetEmergencyLatch;
 
-    public delegate long SetACalibrationStopDelegate(int i);
     public static SetACalibrationStopDelegate SetACalibrationStop;
 
-    public delegate long SetACalibrationTimeImpegnoDelegate(int i, float val);
     public static SetACalibrationTimeImpegnoDelegate SetACalibrationTimeImpegno;
 
-    public delegate long SetACalibrationTimeRilascioDelegate(int i, float val);
     public static SetACalibrationTimeRilascioDelegate SetACalibrationTimeRilascio;
 
-    public delegate long ResetErrorDelegate(int i);
     public static ResetErrorDelegate ResetError;
 
-    public delegate long SetTastTabDelegate(int val);
     public static SetTastTabDelegate SetTastTab;
 
-    public delegate long GetTastTabDelegate(int val);
+    public unsafe delegate bool GetTastTabDelegate(IntPtr handler, Int16 i, Int16* dirOn, float* velOn, Int16* dirOff, float* velOff, Int16* nInp, Int16* nAxe);
     public static GetTastTabDelegate GetTastTab;
 
-    public delegate long GetProbeZeroDelegate();
+    public unsafe delegate bool GetProbeZeroDelegate(IntPtr handler, float* len);
     public static GetProbeZeroDelegate GetProbeZero;
 
-    public delegate long GetProbeZeroSyncDelegate();
+    public delegate bool GetProbeZeroSyncDelegate(IntPtr handler);
     public static GetProbeZeroSyncDelegate GetProbeZeroSync;
 
-    public delegate long Tastatura_SetDelegate();
     public static Tastatura_SetDelegate Tastatura_Set;
 
-    public delegate long Tastatura_GetPosDelegate();
     public static Tastatura_GetPosDelegate Tastatura_GetPos;
 
     /// <summary>
     /// The struct is passed by value. Whatever the native function writes into probe_dat is not
     /// seen by the caller's copy.
     /// </summary>
-    public delegate long GetProbeDelegate(ProbeTab_t probe_dat);
+    public unsafe delegate bool GetProbeDelegate(IntPtr handler, float* len);
     public static GetProbeDelegate GetProbe;
 
-    public delegate long GetProbeSyncDelegate(ProbeTab_t probe_dat);
+    public delegate bool GetProbeSyncDelegate(IntPtr handler);
     public static GetProbeSyncDelegate GetProbeSync;
     #endregion DELEGATE
 
@@ -751,11 +652,21 @@ namespace dorvoNix
 
     #region IMPORT-API-WIN-LIBRARY
     /// <summary>
-    /// Resets the C runtime floating-point state through msvcr100. That DLL must be present at call
-    /// time, or the call throws DllNotFoundException. Cdecl matches the C runtime export.
+    /// Resets the C runtime floating-point state through msvcr100 (Cdecl, the C runtime export).
     /// </summary>
-    [DllImport("msvcr100.dll", CallingConvention = CallingConvention.Cdecl)]
-    public static extern int _fpreset();
+    [DllImport("msvcr100.dll", CallingConvention = CallingConvention.Cdecl, EntryPoint = "_fpreset")]
+    private static extern int _fpresetCrt();
+
+    /// <summary>
+    /// Where msvcr100 is not there (no Windows C runtime) there is no FPU state of its own to
+    /// reset, and the call does nothing.
+    /// </summary>
+    public static int _fpreset()
+    {
+      try { return _fpresetCrt(); }
+      catch (DllNotFoundException) { return 0; }
+      catch (EntryPointNotFoundException) { return 0; }
+    }
 
     /// <summary>
     /// Returns IntPtr.Zero on failure. Because SetLastError is set, the reason can be read with
@@ -836,33 +747,33 @@ namespace dorvoNix
     {
       switch (n)
       {
-        case plcBit.B_INGRESSI: return (int)TPLCBit1.B_INGRESSI;
-        case plcBit.B_TESTA_ALTA_1: return (int)TPLCBit1.B_TESTA_ALTA_1;
-        case plcBit.B_TESTA_ALTA_2: return (int)TPLCBit1.B_TESTA_ALTA_2;
-        case plcBit.B_BARRIERE: return (int)TPLCBit1.B_BARRIERE;
-        case plcBit.B_PEDANA: return (int)TPLCBit1.B_PEDANA;
-        case plcBit.B_SISTEMA: return (int)TPLCBit1.B_SISTEMA;
-        case plcBit.B_FRESA: return (int)TPLCBit1.B_FRESA;
-        case plcBit.B_GEMINUS: return (int)TPLCBit1.B_GEMINUS;
-        case plcBit.B_STATUS_PAUSA: return (int)TPLCBit1.B_STATUS_PAUSA;
-        case plcBit.B_MESSAGE: return (int)TPLCBit1.B_MESSAGE;
-        case plcBit.B_RIC_PAUSA_FINE_PEZZO: return (int)TPLCBit1.B_RIC_PAUSA_FINE_PEZZO;
-        case plcBit.B_PAUSA_FINE_PEZZO: return (int)TPLCBit1.B_PAUSA_FINE_PEZZO;
-        case plcBit.B_TIME_COOL_SP_ON: return (int)TPLCBit1.B_TIME_COOL_SP_ON;
-        case plcBit.B_TIME_COOL_SP_OFF: return (int)TPLCBit1.B_TIME_COOL_SP_OFF;
-        case plcBit.B_ATTESA_TASTATURA: return (int)TPLCBit1.B_ATTESA_TASTATURA;
-        case plcBit.B_SINK: return (int)TPLCBit1.B_SINK;
-        case plcBit.B_STATUS_PAUSA_VUOTO: return (int)TPLCBit1.B_STATUS_PAUSA_VUOTO;
-        case plcBit.B_M46: return (int)TPLCBit1.B_M46;
-        case plcBit.B_2ND_POMPA: return (int)TPLCBit1.B_2ND_POMPA;
-        case plcBit.B_SISTEMA_PLUS: return (int)TPLCBit1.B_SISTEMA_PLUS;
-        case plcBit.B_CONFIG_CHANGE: return (int)TPLCBit1.B_CONFIG_CHANGE;
-        case plcBit.B_CHECK_TPOMPA: return (int)TPLCBit1.B_CHECK_TPOMPA;
-        case plcBit.B_CHECK_LIMIT_TRATTO: return (int)TPLCBit1.B_CHECK_LIMIT_TRATTO;
-        case plcBit.B_VSERIES: return (int)TPLCBit1.B_VSERIES;
-        case plcBit.B_DIS_INVERTER: return (int)TPLCBit1.B_DIS_INVERTER;
-        // The logical B_COIL bit maps to the board's B_COIL12 entry. GetBitV2 does the same.
-        case plcBit.B_COIL: return (int)TPLCBit1.B_COIL12;
+        case plcBit.B_INGRESSI: return (int)plcBit_V1.B_INGRESSI;
+        case plcBit.B_TESTA_ALTA_1: return (int)plcBit_V1.B_TESTA_ALTA_1;
+        case plcBit.B_TESTA_ALTA_2: return (int)plcBit_V1.B_TESTA_ALTA_2;
+        case plcBit.B_BARRIERE: return (int)plcBit_V1.B_BARRIERE;
+        case plcBit.B_PEDANA: return (int)plcBit_V1.B_PEDANA;
+        case plcBit.B_SISTEMA: return (int)plcBit_V1.B_SISTEMA;
+        case plcBit.B_FRESA: return (int)plcBit_V1.B_FRESA;
+        case plcBit.B_GEMINUS: return (int)plcBit_V1.B_GEMINUS;
+        case plcBit.B_STATUS_PAUSA: return (int)plcBit_V1.B_STATUS_PAUSA;
+        case plcBit.B_MESSAGE: return (int)plcBit_V1.B_MESSAGE;
+        case plcBit.B_RIC_PAUSA_FINE_PEZZO: return (int)plcBit_V1.B_RIC_PAUSA_FINE_PEZZO;
+        case plcBit.B_PAUSA_FINE_PEZZO: return (int)plcBit_V1.B_PAUSA_FINE_PEZZO;
+        case plcBit.B_TIME_COOL_SP_ON: return (int)plcBit_V1.B_TIME_COOL_SP_ON;
+        case plcBit.B_TIME_COOL_SP_OFF: return (int)plcBit_V1.B_TIME_COOL_SP_OFF;
+        case plcBit.B_ATTESA_TASTATURA: return (int)plcBit_V1.B_ATTESA_TASTATURA;
+        case plcBit.B_SINK: return (int)plcBit_V1.B_SINK;
+        case plcBit.B_STATUS_PAUSA_VUOTO: return (int)plcBit_V1.B_STATUS_PAUSA_VUOTO;
+        case plcBit.B_M46: return (int)plcBit_V1.B_M46;
+        case plcBit.B_2ND_POMPA: return (int)plcBit_V1.B_2ND_POMPA;
+        case plcBit.B_SISTEMA_PLUS: return (int)plcBit_V1.B_SISTEMA_PLUS;
+        case plcBit.B_CONFIG_CHANGE: return (int)plcBit_V1.B_CONFIG_CHANGE;
+        case plcBit.B_CHECK_TPOMPA: return (int)plcBit_V1.B_CHECK_TPOMPA;
+        case plcBit.B_CHECK_LIMIT_TRATTO: return (int)plcBit_V1.B_CHECK_LIMIT_TRATTO;
+        case plcBit.B_VSERIES: return (int)plcBit_V1.B_VSERIES;
+        case plcBit.B_DIS_INVERTER: return (int)plcBit_V1.B_DIS_INVERTER;
+        // The logical B_COIL bit maps to the board's B_COIL entry. GetBitV2 does the same.
+        case plcBit.B_COIL: return (int)plcBit_V1.B_COIL;
 
         // Any logical bit not listed returns 0. A bit added to plcBit must be added here and in
         // GetBitV2.
@@ -873,32 +784,32 @@ namespace dorvoNix
     {
       switch (n)
       {
-        case plcBit.B_INGRESSI: return (int)TPLCBit2.B_INGRESSI;
-        case plcBit.B_TESTA_ALTA_1: return (int)TPLCBit2.B_TESTA_ALTA_1;
-        case plcBit.B_TESTA_ALTA_2: return (int)TPLCBit2.B_TESTA_ALTA_2;
-        case plcBit.B_BARRIERE: return (int)TPLCBit2.B_BARRIERE;
-        case plcBit.B_PEDANA: return (int)TPLCBit2.B_PEDANA;
-        case plcBit.B_SISTEMA: return (int)TPLCBit2.B_SISTEMA;
-        case plcBit.B_FRESA: return (int)TPLCBit2.B_FRESA;
-        case plcBit.B_GEMINUS: return (int)TPLCBit2.B_GEMINUS;
-        case plcBit.B_STATUS_PAUSA: return (int)TPLCBit2.B_STATUS_PAUSA;
-        case plcBit.B_MESSAGE: return (int)TPLCBit2.B_MESSAGE;
-        case plcBit.B_RIC_PAUSA_FINE_PEZZO: return (int)TPLCBit2.B_RIC_PAUSA_FINE_PEZZO;
-        case plcBit.B_PAUSA_FINE_PEZZO: return (int)TPLCBit2.B_PAUSA_FINE_PEZZO;
-        case plcBit.B_TIME_COOL_SP_ON: return (int)TPLCBit2.B_TIME_COOL_SP_ON;
-        case plcBit.B_TIME_COOL_SP_OFF: return (int)TPLCBit2.B_TIME_COOL_SP_OFF;
-        case plcBit.B_ATTESA_TASTATURA: return (int)TPLCBit2.B_ATTESA_TASTATURA;
-        case plcBit.B_SINK: return (int)TPLCBit2.B_SINK;
-        case plcBit.B_STATUS_PAUSA_VUOTO: return (int)TPLCBit2.B_STATUS_PAUSA_VUOTO;
-        case plcBit.B_M46: return (int)TPLCBit2.B_M46;
-        case plcBit.B_2ND_POMPA: return (int)TPLCBit2.B_2ND_POMPA;
-        case plcBit.B_SISTEMA_PLUS: return (int)TPLCBit2.B_SISTEMA_PLUS;
-        case plcBit.B_CONFIG_CHANGE: return (int)TPLCBit2.B_CONFIG_CHANGE;
-        case plcBit.B_CHECK_TPOMPA: return (int)TPLCBit2.B_CHECK_TPOMPA;
-        case plcBit.B_CHECK_LIMIT_TRATTO: return (int)TPLCBit2.B_CHECK_LIMIT_TRATTO;
-        case plcBit.B_VSERIES: return (int)TPLCBit2.B_VSERIES;
-        case plcBit.B_DIS_INVERTER: return (int)TPLCBit2.B_DIS_INVERTER;
-        case plcBit.B_COIL: return (int)TPLCBit2.B_COIL12;
+        case plcBit.B_INGRESSI: return (int)plcBit_V2.B_INGRESSI;
+        case plcBit.B_TESTA_ALTA_1: return (int)plcBit_V2.B_TESTA_ALTA_1;
+        case plcBit.B_TESTA_ALTA_2: return (int)plcBit_V2.B_TESTA_ALTA_2;
+        case plcBit.B_BARRIERE: return (int)plcBit_V2.B_BARRIERE;
+        case plcBit.B_PEDANA: return (int)plcBit_V2.B_PEDANA;
+        case plcBit.B_SISTEMA: return (int)plcBit_V2.B_SISTEMA;
+        case plcBit.B_FRESA: return (int)plcBit_V2.B_FRESA;
+        case plcBit.B_GEMINUS: return (int)plcBit_V2.B_GEMINUS;
+        case plcBit.B_STATUS_PAUSA: return (int)plcBit_V2.B_STATUS_PAUSA;
+        case plcBit.B_MESSAGE: return (int)plcBit_V2.B_MESSAGE;
+        case plcBit.B_RIC_PAUSA_FINE_PEZZO: return (int)plcBit_V2.B_RIC_PAUSA_FINE_PEZZO;
+        case plcBit.B_PAUSA_FINE_PEZZO: return (int)plcBit_V2.B_PAUSA_FINE_PEZZO;
+        case plcBit.B_TIME_COOL_SP_ON: return (int)plcBit_V2.B_TIME_COOL_SP_ON;
+        case plcBit.B_TIME_COOL_SP_OFF: return (int)plcBit_V2.B_TIME_COOL_SP_OFF;
+        case plcBit.B_ATTESA_TASTATURA: return (int)plcBit_V2.B_ATTESA_TASTATURA;
+        case plcBit.B_SINK: return (int)plcBit_V2.B_SINK;
+        case plcBit.B_STATUS_PAUSA_VUOTO: return (int)plcBit_V2.B_STATUS_PAUSA_VUOTO;
+        case plcBit.B_M46: return (int)plcBit_V2.B_M46;
+        case plcBit.B_2ND_POMPA: return (int)plcBit_V2.B_2ND_POMPA;
+        case plcBit.B_SISTEMA_PLUS: return (int)plcBit_V2.B_SISTEMA_PLUS;
+        case plcBit.B_CONFIG_CHANGE: return (int)plcBit_V2.B_CONFIG_CHANGE;
+        case plcBit.B_CHECK_TPOMPA: return (int)plcBit_V2.B_CHECK_TPOMPA;
+        case plcBit.B_CHECK_LIMIT_TRATTO: return (int)plcBit_V2.B_CHECK_LIMIT_TRATTO;
+        case plcBit.B_VSERIES: return (int)plcBit_V2.B_VSERIES;
+        case plcBit.B_DIS_INVERTER: return (int)plcBit_V2.B_DIS_INVERTER;
+        case plcBit.B_COIL: return (int)plcBit_V2.B_COIL;
 
         // Keep the case list identical to GetBitV1 so both layouts cover the same logical bits.
         default: return 0;
@@ -909,26 +820,26 @@ namespace dorvoNix
     {
       switch (n)
       {
-        case plcMem.M_MESSAGE: return (int)TPLCMem1.M_MESSAGE;
-        case plcMem.M_TIME_SPINDLE: return (int)TPLCMem1.M_TIME_SPINDLE;
-        case plcMem.M_COUNT_PEZZI: return (int)TPLCMem1.M_COUNT_PEZZI;
-        case plcMem.M_TIME_M46: return (int)TPLCMem1.M_TIME_M46;
-        case plcMem.M_TIME_2ND_POMPA: return (int)TPLCMem1.M_TIME_2ND_POMPA;
-        case plcMem.M_ING_TPOMPA: return (int)TPLCMem1.M_ING_TPOMPA;
-        case plcMem.M_ING_SPOMPA: return (int)TPLCMem1.M_ING_SPOMPA;
-        case plcMem.M_FREE8: return (int)TPLCMem1.M_FREE8;
-        case plcMem.M_FREE9: return (int)TPLCMem1.M_FREE9;
-        case plcMem.M_FREE10: return (int)TPLCMem1.M_FREE10;
-        case plcMem.M_CONFIG_SUFFIX: return (int)TPLCMem1.M_CONFIG_SUFFIX;
-        case plcMem.M_CONFIG_SUFFIX_1: return (int)TPLCMem1.M_CONFIG_SUFFIX_1;
-        case plcMem.M_CONFIG_SUFFIX_2: return (int)TPLCMem1.M_CONFIG_SUFFIX_2;
-        case plcMem.M_CONFIG_SUFFIX_3: return (int)TPLCMem1.M_CONFIG_SUFFIX_3;
-        case plcMem.M_CONFIG_SUFFIX_4: return (int)TPLCMem1.M_CONFIG_SUFFIX_4;
-        case plcMem.M_CONFIG_SUFFIX_5: return (int)TPLCMem1.M_CONFIG_SUFFIX_5;
-        case plcMem.M_CONFIG_SUFFIX_6: return (int)TPLCMem1.M_CONFIG_SUFFIX_6;
-        case plcMem.M_CONFIG_SUFFIX_7: return (int)TPLCMem1.M_CONFIG_SUFFIX_7;
-        case plcMem.M_CONFIG_SUFFIX_8: return (int)TPLCMem1.M_CONFIG_SUFFIX_8;
-        case plcMem.M_CONFIG_SUFFIX_9: return (int)TPLCMem1.M_CONFIG_SUFFIX_9;
+        case plcMem.M_MESSAGE: return (int)plcMem_V1.M_MESSAGE;
+        case plcMem.M_TIME_SPINDLE: return (int)plcMem_V1.M_TIME_SPINDLE;
+        case plcMem.M_COUNT_PEZZI: return (int)plcMem_V1.M_COUNT_PEZZI;
+        case plcMem.M_TIME_M46: return (int)plcMem_V1.M_TIME_M46;
+        case plcMem.M_TIME_2ND_POMPA: return (int)plcMem_V1.M_TIME_2ND_POMPA;
+        case plcMem.M_ING_TPOMPA: return (int)plcMem_V1.M_ING_TPOMPA;
+        case plcMem.M_ING_SPOMPA: return (int)plcMem_V1.M_ING_SPOMPA;
+        case plcMem.M_FREE8: return (int)plcMem_V1.M_FREE8;
+        case plcMem.M_FREE9: return (int)plcMem_V1.M_FREE9;
+        case plcMem.M_FREE10: return (int)plcMem_V1.M_FREE10;
+        case plcMem.M_CONFIG_SUFFIX: return (int)plcMem_V1.M_CONFIG_SUFFIX;
+        case plcMem.M_CONFIG_SUFFIX_1: return (int)plcMem_V1.M_CONFIG_SUFFIX_1;
+        case plcMem.M_CONFIG_SUFFIX_2: return (int)plcMem_V1.M_CONFIG_SUFFIX_2;
+        case plcMem.M_CONFIG_SUFFIX_3: return (int)plcMem_V1.M_CONFIG_SUFFIX_3;
+        case plcMem.M_CONFIG_SUFFIX_4: return (int)plcMem_V1.M_CONFIG_SUFFIX_4;
+        case plcMem.M_CONFIG_SUFFIX_5: return (int)plcMem_V1.M_CONFIG_SUFFIX_5;
+        case plcMem.M_CONFIG_SUFFIX_6: return (int)plcMem_V1.M_CONFIG_SUFFIX_6;
+        case plcMem.M_CONFIG_SUFFIX_7: return (int)plcMem_V1.M_CONFIG_SUFFIX_7;
+        case plcMem.M_CONFIG_SUFFIX_8: return (int)plcMem_V1.M_CONFIG_SUFFIX_8;
+        case plcMem.M_CONFIG_SUFFIX_9: return (int)plcMem_V1.M_CONFIG_SUFFIX_9;
         // Unlisted addresses, including M_TASTATURA_COIL, come back as 0.
         default: return 0;
       }
@@ -937,29 +848,29 @@ namespace dorvoNix
     {
       switch (n)
       {
-        case plcMem.M_MESSAGE: return (int)TPLCMem2.M_MESSAGE;
-        case plcMem.M_TIME_SPINDLE: return (int)TPLCMem2.M_TIME_SPINDLE;
-        case plcMem.M_COUNT_PEZZI: return (int)TPLCMem2.M_COUNT_PEZZI;
-        case plcMem.M_TIME_M46: return (int)TPLCMem2.M_TIME_M46;
-        case plcMem.M_TIME_2ND_POMPA: return (int)TPLCMem2.M_TIME_2ND_POMPA;
-        case plcMem.M_ING_TPOMPA: return (int)TPLCMem2.M_ING_TPOMPA;
-        case plcMem.M_ING_SPOMPA: return (int)TPLCMem2.M_ING_SPOMPA;
-        case plcMem.M_FREE8: return (int)TPLCMem2.M_FREE8;
-        case plcMem.M_FREE9: return (int)TPLCMem2.M_FREE9;
-        case plcMem.M_FREE10: return (int)TPLCMem2.M_FREE10;
-        case plcMem.M_CONFIG_SUFFIX: return (int)TPLCMem2.M_CONFIG_SUFFIX;
-        case plcMem.M_CONFIG_SUFFIX_1: return (int)TPLCMem2.M_CONFIG_SUFFIX_1;
-        case plcMem.M_CONFIG_SUFFIX_2: return (int)TPLCMem2.M_CONFIG_SUFFIX_2;
-        case plcMem.M_CONFIG_SUFFIX_3: return (int)TPLCMem2.M_CONFIG_SUFFIX_3;
-        case plcMem.M_CONFIG_SUFFIX_4: return (int)TPLCMem2.M_CONFIG_SUFFIX_4;
-        case plcMem.M_CONFIG_SUFFIX_5: return (int)TPLCMem2.M_CONFIG_SUFFIX_5;
-        case plcMem.M_CONFIG_SUFFIX_6: return (int)TPLCMem2.M_CONFIG_SUFFIX_6;
-        case plcMem.M_CONFIG_SUFFIX_7: return (int)TPLCMem2.M_CONFIG_SUFFIX_7;
-        case plcMem.M_CONFIG_SUFFIX_8: return (int)TPLCMem2.M_CONFIG_SUFFIX_8;
-        case plcMem.M_CONFIG_SUFFIX_9: return (int)TPLCMem2.M_CONFIG_SUFFIX_9;
+        case plcMem.M_MESSAGE: return (int)plcMem_V2.M_MESSAGE;
+        case plcMem.M_TIME_SPINDLE: return (int)plcMem_V2.M_TIME_SPINDLE;
+        case plcMem.M_COUNT_PEZZI: return (int)plcMem_V2.M_COUNT_PEZZI;
+        case plcMem.M_TIME_M46: return (int)plcMem_V2.M_TIME_M46;
+        case plcMem.M_TIME_2ND_POMPA: return (int)plcMem_V2.M_TIME_2ND_POMPA;
+        case plcMem.M_ING_TPOMPA: return (int)plcMem_V2.M_ING_TPOMPA;
+        case plcMem.M_ING_SPOMPA: return (int)plcMem_V2.M_ING_SPOMPA;
+        case plcMem.M_FREE8: return (int)plcMem_V2.M_FREE8;
+        case plcMem.M_FREE9: return (int)plcMem_V2.M_FREE9;
+        case plcMem.M_FREE10: return (int)plcMem_V2.M_FREE10;
+        case plcMem.M_CONFIG_SUFFIX: return (int)plcMem_V2.M_CONFIG_SUFFIX;
+        case plcMem.M_CONFIG_SUFFIX_1: return (int)plcMem_V2.M_CONFIG_SUFFIX_1;
+        case plcMem.M_CONFIG_SUFFIX_2: return (int)plcMem_V2.M_CONFIG_SUFFIX_2;
+        case plcMem.M_CONFIG_SUFFIX_3: return (int)plcMem_V2.M_CONFIG_SUFFIX_3;
+        case plcMem.M_CONFIG_SUFFIX_4: return (int)plcMem_V2.M_CONFIG_SUFFIX_4;
+        case plcMem.M_CONFIG_SUFFIX_5: return (int)plcMem_V2.M_CONFIG_SUFFIX_5;
+        case plcMem.M_CONFIG_SUFFIX_6: return (int)plcMem_V2.M_CONFIG_SUFFIX_6;
+        case plcMem.M_CONFIG_SUFFIX_7: return (int)plcMem_V2.M_CONFIG_SUFFIX_7;
+        case plcMem.M_CONFIG_SUFFIX_8: return (int)plcMem_V2.M_CONFIG_SUFFIX_8;
+        case plcMem.M_CONFIG_SUFFIX_9: return (int)plcMem_V2.M_CONFIG_SUFFIX_9;
         // M_TASTATURA_COIL exists only in the V2 layout. GetMemV1 returns 0 for it through its
         // default branch.
-        case plcMem.M_TASTATURA_COIL: return (int)TPLCMem2.M_TASTATURA_COIL;
+        case plcMem.M_TASTATURA_COIL: return (int)plcMem_V2.M_TASTATURA_COIL;
         default: return 0;
       }
     }

@@ -79,7 +79,7 @@ namespace dorvoNix
             // force logging for the rest of that call.
             fForceWrite = false;
 
-            sb_Trim(Comando);
+            Comando = sb_Trim(Comando);
             // OldComando is captured only when logging is active, so the dump below always reads
             // this call's command.
             if (fStartUp || (fReportMask & DEF_REPORT_CMD) != 0)
@@ -874,6 +874,7 @@ namespace dorvoNix
 
         // Arrotonda i valori specificati in ingresso secondo la precisione dei movimenti macchina.
         // Serve per mandare alla dll le quote della stessa precisione richiesta da Beldeno.
+        public static double TOPRECISION(double v) { return TOPRECISION((float)v); }
         public static double TOPRECISION(float v) { return (1.0 * (long)(v * powerConst[(int)PRECISION] + (v < 0 ? -0.5f : 0.5f))) / (double)powerConst[(int)PRECISION]; }
 
         public static void TCP_Close()

@@ -8,8 +8,6 @@ using System.Windows.Forms;
 
 using System.Windows.Forms.DataVisualization.Charting;
 
-using MicroLibrary;
-using static ISOVisual.frmConfig;
 using dorvoNix;
 
 
@@ -330,7 +328,7 @@ namespace ISOVisual
                                 Pin25, Pin26, Pin27, Pin28, Pin29, Pin30, Pin31, Pin32
                             };
                             for (int i = 0; i < inputPins.Length; i++)
-                                inputPins[i].BackColor = ReadInput(i + 1) ? Color.Lime : Color.Green;
+                                inputPins[i].BackColor = ReadInput((byte)(i + 1)) ? Color.Lime : Color.Green;
 
                             Control[] outputPins =
                             {
@@ -340,7 +338,7 @@ namespace ISOVisual
                                 Pout25, Pout26, Pout27, Pout28, Pout29, Pout30, Pout31, Pout32
                             };
                             for (int i = 0; i < outputPins.Length; i++)
-                                outputPins[i].BackColor = ReadOutput(i + 1) ? Color.Red : Color.Brown;
+                                outputPins[i].BackColor = ReadOutput((byte)(i + 1)) ? Color.Red : Color.Brown;
                         }
 
                         // Live state
@@ -449,7 +447,7 @@ namespace ISOVisual
                                 lbIn25, lbIn26, lbIn27, lbIn28, lbIn29, lbIn30, lbIn31, lbIn32
                             };
                             for (int i = 0; i < inLabels.Length; i++)
-                                inLabels[i].BackColor = ReadBit(inMask, i + 1) ? Color.Yellow : Color.White;
+                                inLabels[i].BackColor = ReadBit(inMask, (byte)(i + 1)) ? Color.Yellow : Color.White;
                         }
 
                         reply = Exchange("MONITOR_OUT_MASK");
@@ -468,7 +466,7 @@ namespace ISOVisual
                                 lbOut25, lbOut26, lbOut27, lbOut28, lbOut29, lbOut30, lbOut31, lbOut32
                             };
                             for (int i = 0; i < outLabels.Length; i++)
-                                outLabels[i].BackColor = ReadBit(outMask, i + 1) ? Color.Yellow : Color.White;
+                                outLabels[i].BackColor = ReadBit(outMask, (byte)(i + 1)) ? Color.Yellow : Color.White;
                         }
                         cmd = string.Empty;
                     }

@@ -1,6 +1,4 @@
 using dorvoNix;
-using ISOVisual.ContributeScambioCoil;
-using ISOVisual.ContributeScope;
 using System;
 using System.Drawing;
 using System.Globalization;

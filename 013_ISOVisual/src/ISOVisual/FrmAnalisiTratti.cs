@@ -1,5 +1,3 @@
-using CameraVision;
-using HaasPlugIn;
 using dorvoNix;
 using System;
 using System.Collections.Generic;

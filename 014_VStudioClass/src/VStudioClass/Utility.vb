@@ -86,7 +86,7 @@ Public Class Utility
         Dim i As Integer
         Tmp = System.Reflection.Assembly.GetExecutingAssembly.Location
         i = Tmp.Length - 1
-        While Not Tmp.Substring(i, 1) = "\"
+        While Not (Tmp.Substring(i, 1) = "\" Or Tmp.Substring(i, 1) = "/")
             i = i - 1
         End While
         Tmp = Tmp.Substring(0, i)

@@ -1,9 +1,9 @@
 Imports VStudioWDLL
 Imports System.Windows.Data
 Imports System.Windows.Media
-Imports ZenviTroClass
+Imports VStudioClass
 
-Namespace Global.GalraNor
+Namespace Global.VStudioWDLL
 Public Class DataRecordingProject
     Public Property Name As String
     Public Property Done As Long

@@ -2,9 +2,9 @@ Imports VStudioWDLL
 Imports System.Windows.Media
 Imports System.Windows
 Imports System.Windows.Controls
-Imports ZenviTroClass
+Imports VStudioClass
 
-Namespace Global.GalraNor
+Namespace Global.VStudioWDLL
 ''' <summary>
 ''' One element of a passepartout, holding one Apertura per path geometry of its template. Index 0
 ''' is the first template path (bottom) and the last index is the top. GeoDraw holds real
@@ -584,7 +584,7 @@ Public Class PassElement
             If ForSelection Then
                 Apertures(i).ReColor(CutIndex = -100, ForSelection, isSelected)
             Else
-                Apertures(i).ReColor(CutIndex = -100)
+                Apertures(i).ReColor(CutIndex = -100, ForSelection)
             End If
         Next
     End Sub

@@ -3,9 +3,9 @@ Imports System.IO
 Imports System.Xml
 Imports System.Xml.Serialization
 Imports System.Windows.Media
-Imports ZenviTroClass
+Imports VStudioClass
 
-Namespace Global.GalraNor
+Namespace Global.VStudioWDLL
 ''' <summary>
 ''' One head's setup in the preset: the tool mounted on it and its two knob positions. It is
 ''' serialized as an element of HeadsConfig.

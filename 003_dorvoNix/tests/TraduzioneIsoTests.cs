@@ -1,0 +1,173 @@
+using System;
+using System.Globalization;
+using Xunit;
+
+namespace dorvoNix.Tests
+{
+    public class TraduzioneIsoTests
+    {
+        static bool Traduci(string riga, out string comando)
+        {
+            comando = riga;
+            string risposta;
+            return ISOtraslate.ParseCmd(ref comando, out risposta);
+        }
+
+        [Fact]
+        public void ParseCmd_SostaInSecondiDiventaMillisecondi()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            string c;
+            Assert.True(Traduci("G04 F0.5", out c));
+            Assert.Equal("G04 F500", c);
+        }
+
+        [Fact]
+        public void ParseCmd_ZeroVelNorm_DipendeDalLivelloFirmware()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.ZeroVelNorm = 0.25f;
+            beldenoISOClass.board = beldenoISOClass.TBoardType.BOARDTYPE_T1110;
+            string c;
+            beldenoISOClass.Livello = 3;
+            Assert.False(Traduci("(ZEROVELNORM)", out c));
+            Assert.Equal("", c);
+            beldenoISOClass.Livello = 4;
+            Assert.True(Traduci("(ZEROVELNORM)", out c));
+            Assert.Equal("G615 F250", c.Trim());
+        }
+
+        [Fact]
+        public void InTxCnc_RigheDelProgrammaTradotteENumerateNelFileIso()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.board = beldenoISOClass.TBoardType.BOARDTYPE_T1100_6_EXT_IP;
+            beldenoISOClass.ZeroVelNorm = 0.1f;
+            beldenoISOClass.KVelG2G3Norm = 1000;
+            // the board side: idle (no work running)
+            beldenoISOClass.GetWork = h => false;
+            beldenoISOClass.inISO = true;
+            beldenoISOClass.lineNum = 0;
+            ISOtraslate.fileisodst.Clear();
+            try
+            {
+                System.Text.StringBuilder sb = new System.Text.StringBuilder();
+                foreach (string riga in new[] { "M10", "G04 F0.5", "*commento", "(ZEROVELNORM)" })
+                {
+                    Assert.Equal(0u, ISOtraslate.inTxCnc(riga, ref sb, "."));
+                    Assert.Equal("$", sb.ToString());
+                }
+                Assert.Equal(new[] { "N0M10\r\n", "N1G04 F500\r\n", "N2G615 F100\r\n", "N3G630F1000\r\n" }, ISOtraslate.fileisodst.ToArray());
+            }
+            finally
+            {
+                beldenoISOClass.inISO = false;
+                beldenoISOClass.GetWork = null;
+                ISOtraslate.fileisodst.Clear();
+            }
+        }
+
+        [Fact]
+        public void ISOWorkThread_TraduceTempIsoEInviaIlFileTemp()
+        {
+            string dir = Comune.Cartella();
+            beldenoISOClass.Init(dir);
+            beldenoISOClass.pathExe = dir;
+            System.IO.Directory.CreateDirectory(beldenoISOClass.BASETEMPFILE);
+            System.IO.File.WriteAllLines(dir + "TEMP.ISO", new[] { "M10", "G04 F0.5", "M11" });
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.board = beldenoISOClass.TBoardType.BOARDTYPE_T1100_6_EXT_IP;
+            beldenoISOClass.Livello = 10;
+            beldenoISOClass.lookaheadMode = false;
+            beldenoISOClass.fIsoLinePack = 0;
+            beldenoISOClass.fError = 0;
+            beldenoISOClass.lineNum = 0;
+            beldenoISOClass.statistiche.outputOnOffCounter = new int[beldenoISOClass.statOutputMax];
+            // the board side: idle, takes every chunk file it is given
+            System.Collections.Generic.List<string> inviati = new System.Collections.Generic.List<string>();
+            beldenoISOClass.GetWork = h => false;
+            beldenoISOClass.GetIsoLoading = h => false;
+            beldenoISOClass.PLCSetMem = (h, m, v) => 0;
+            beldenoISOClass.SetIsoList = (h, f) => { inviati.Add(System.IO.File.ReadAllText(f)); return true; };
+            try
+            {
+                // what ISOWorkThreadInit does before starting the thread (it also pumps the UI
+                // messages, which needs a display)
+                beldenoISOClass.fisosrc = System.IO.File.ReadAllLines(beldenoISOClass.pathExe + "TEMP.ISO");
+                Comune.Entro(10000, () => { ISOtraslate.ISOWorkThread(); return 0; });
+                Assert.False(beldenoISOClass.inISO);
+                string chunk = Assert.Single(inviati);
+                string[] righe = chunk.Split(new[] { "\r\n", "\n" }, StringSplitOptions.RemoveEmptyEntries);
+                Assert.Contains("M10", righe[2]);
+                Assert.Contains("G04 F500", righe[3]);
+                Assert.Contains("M11", righe[4]);
+                Assert.True(System.IO.File.Exists(beldenoISOClass.BASETEMPFILE + "\\temp$1.iso"));
+                // recovery rebuilds the program from the chunks
+                ISOtraslate.RecoveryIsoFile();
+                Assert.Contains("M11", System.IO.File.ReadAllText(beldenoISOClass.BASETEMPFILE + "\\tempIsoRecovery.iso"));
+            }
+            finally
+            {
+                beldenoISOClass.fTrajRun = false;
+                beldenoISOClass.fWaitEnd = false;
+                beldenoISOClass.GetWork = null;
+                beldenoISOClass.GetIsoLoading = null;
+                beldenoISOClass.PLCSetMem = null;
+                beldenoISOClass.SetIsoList = null;
+            }
+        }
+
+        [Fact]
+        public void Lookahead_RallentaPrimaDelloSpigoloEDellaFine()
+        {
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            // deceleration 1, window of 30 moves, corners from 20 degrees
+            ISOtraslate.Lookahead la = new ISOtraslate.Lookahead(1, 30, 20);
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.NONE, la.Add("G01 X100 Y0 F10"));
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.NONE, la.Add("G01 X101 Y0"));
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.NONE, la.Add("N3G01 X101 Y50"));
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.GETLINE, la.Add("M11"));
+            string[] righe = la.GetLine();
+            Assert.Equal(4, righe.Length);
+            // the 1 mm move before the 90 degree corner (corner speed cos(45)*10 = 7.071) may only go
+            // as fast as it can brake to it: sqrt(7.071^2 + 2*1*1) = 7.211; the last move brakes to a
+            // stop over 50 mm (sqrt(100) = 10, the programmed feed)
+            Assert.Equal("G01 X100 Y0 F10.000", righe[0]);
+            Assert.Equal("G01 X101 Y0 F7.211", righe[1]);
+            Assert.Equal("N3G01 X101 Y50 F10.000", righe[2]);
+            Assert.Equal("M11", righe[3]);
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.GETLINE_NoMov, la.Add("M13"));
+            Assert.Equal(new[] { "M13" }, la.GetLine_NoMov());
+        }
+
+        [Fact]
+        public void Lookahead_FinestraPienaRilasciaLaPrimaMossa()
+        {
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            ISOtraslate.Lookahead la = new ISOtraslate.Lookahead(1, 2, 20);
+            la.Add("G01 X10 Y0 F5");
+            la.Add("G01 X20 Y0");
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.GETLINE_MOV, la.Add("G01 X30 Y0"));
+            Assert.Equal(new[] { "G01 X10 Y0 F5.000" }, la.GetLine(false, false));
+            la.SetLookaheadTotalFeed(true);
+            la.Add("M5");
+            Assert.Equal(new[] { "G01 X20 Y0 F5.000", "G01 X30 Y0 F5.000", "M5" }, la.GetLine());
+        }
+
+        [Fact]
+        public void Lookahead_ModoSemplice_APacchi()
+        {
+            ISOtraslate.Lookahead la = new ISOtraslate.Lookahead(1, 30, 20);
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.NONE, la.Add("G01 X1 Y1", 2));
+            Assert.Equal(ISOtraslate.Lookahead.RESULT.GETLINE, la.Add("M11", 2));
+            Assert.Equal(new[] { "G01 X1 Y1", "M11" }, la.GetLine());
+        }
+    }
+}

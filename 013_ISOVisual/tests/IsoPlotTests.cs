@@ -1,0 +1,108 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using System.Windows.Forms.DataVisualization.Charting;
+using Xunit;
+
+namespace ISOVisual.Tests
+{
+    /// <summary>
+    /// The ISO plot job: the file is read again and drawn by timer1_Tick, as "Load ISO" and "Replot" start it.
+    /// </summary>
+    public class IsoPlotTests : IClassFixture<XvfbFixture>
+    {
+        const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
+
+        static object Field(Form1 f, string name) => typeof(Form1).GetField(name, Any).GetValue(f);
+        static void SetField(Form1 f, string name, object v) => typeof(Form1).GetField(name, Any).SetValue(f, v);
+        static void Call(Form1 f, string handler) => typeof(Form1).GetMethod(handler, Any).Invoke(f, new object[] { f, EventArgs.Empty });
+
+        /// <summary>Loads the lines as the first ISO path (what Load ISO does after its dialog) and plots them.</summary>
+        static Chart Plot(Form1 f, params string[] iso)
+        {
+            string path = Path.Combine(Path.GetTempPath(), "isovisual_test_" + Guid.NewGuid().ToString("N") + ".iso");
+            File.WriteAllLines(path, iso);
+            try
+            {
+                SetField(f, "qualeISO", (short)1);
+                SetField(f, "ISOpath", path);
+                Call(f, "button13_Click");
+                Assert.True(((Timer)Field(f, "timer1")).Enabled);
+                Call(f, "timer1_Tick");
+                return (Chart)Field(f, "chart1");
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        static double Dist(DataPoint p, double cx, double cy) => Math.Sqrt(Math.Pow(p.XValue - cx, 2) + Math.Pow(p.YValues[0] - cy, 2));
+
+        [Fact]
+        public void PlotsRapidsLinesAndArcsInXY()
+        {
+            using (Form1 f = new Form1())
+            {
+                Chart chart = Plot(f, "(pezzo)", "G00 X0 Y0", "G01 X10 Y0 F3000", "G02 X20 Y0 R5", "G03 X30 Y0 R5", "M30");
+
+                // The rapid goes to series 3 too; the trace (series 1) holds the rapid, the line end and both arcs.
+                Assert.Equal(new[] { 0.0, 0.0 }, new[] { chart.Series[3].Points.Single().XValue, chart.Series[3].Points.Single().YValues[0] });
+                var trace = chart.Series[1].Points.ToList();
+                Assert.Equal(10.0, trace[1].XValue);
+                Assert.Equal(0.0, trace[1].YValues[0]);
+
+                // G02 from (10,0) to (20,0) R5: half circle round (15,0) over the top; G03 R5 to (30,0): round (25,0) below.
+                var g02 = trace.Skip(2).TakeWhile(p => p.XValue <= 20.0001).ToList();
+                var g03 = trace.Skip(2 + g02.Count).ToList();
+                Assert.All(g02, p => Assert.InRange(Dist(p, 15, 0), 4.99, 5.01));
+                Assert.All(g03, p => Assert.InRange(Dist(p, 25, 0), 4.99, 5.01));
+                Assert.InRange(g02.Max(p => p.YValues[0]), 4.99, 5.01);
+                Assert.InRange(g03.Min(p => p.YValues[0]), -5.01, -4.99);
+                Assert.InRange(g03.Last().XValue, 29.99, 30.01);
+                Assert.InRange(g03.Last().YValues[0], -0.01, 0.01);
+
+                // The list shows the program, the last line selected once the plot is done.
+                ListBox list = (ListBox)Field(f, "listBox1");
+                Assert.Equal(6, list.Items.Count);
+                Assert.Equal(5, list.SelectedIndex);
+            }
+        }
+
+        [Fact]
+        public void NegatedRadiusMovesTheArcCentreAcrossTheChord()
+        {
+            using (Form1 f = new Form1())
+            {
+                // R10 over a chord of 10: the centre lies 8.66 off the chord, on the side the radius sign picks.
+                Chart chart = Plot(f, "G00 X10 Y0", "G02 X20 Y0 R10");
+                var arc = chart.Series[1].Points.Skip(1).ToList();
+                Assert.All(arc, p => Assert.InRange(Dist(p, 15, 8.66), 9.99, 10.01));
+
+                Call(f, "raggioNegatoToolStripMenuItem_Click");
+                chart.Series[1].Points.Clear();
+                Plot(f, "G00 X10 Y0", "G02 X20 Y0 R10");
+                arc = chart.Series[1].Points.Skip(1).ToList();
+                Assert.All(arc, p => Assert.InRange(Dist(p, 15, -8.66), 9.99, 10.01));
+            }
+        }
+
+        [Fact]
+        public void XZPlanePlotsXAgainstZ()
+        {
+            using (Form1 f = new Form1())
+            {
+                Call(f, "xZToolStripMenuItem_Click");
+                Chart chart = Plot(f, "G00 X0 Y50 Z0", "G01 X10 Y60 Z-3", "G01 Z-5");
+
+                // The line with Z only carries no X or Y, so it draws nothing.
+                var trace = chart.Series[1].Points.ToList();
+                Assert.Equal(2, trace.Count);
+                Assert.Equal(10.0, trace[1].XValue);
+                Assert.Equal(-3.0, trace[1].YValues[0]);
+            }
+        }
+    }
+}
