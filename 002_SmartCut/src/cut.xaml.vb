@@ -14,32 +14,6 @@ Partial Public Class frmCutting
     Private Const NOME_PROCESSO_WEBCAM As String = "webcam"
     Public WithEvents Lav As Lavorazione
 
-    Friend WithEvents cbxRifiloL As System.Windows.Controls.CheckBox
-    Friend WithEvents cbxOutsidecut As System.Windows.Controls.CheckBox
-    Friend WithEvents updDistX As MyTextBox.UserControl1
-    Friend WithEvents updDistY As MyTextBox.UserControl1
-    Friend WithEvents cboOutMode As System.Windows.Controls.ComboBox
-    Friend WithEvents updMatSizeX1 As MyTextBox.UserControl1
-    Friend WithEvents updMatSizeY1 As MyTextBox.UserControl1
-    Friend WithEvents cboCutOnlyL As System.Windows.Controls.ComboBox
-    Friend WithEvents rdbUgualeL As System.Windows.Controls.RadioButton
-    Friend WithEvents rdbDiversoL As System.Windows.Controls.RadioButton
-    Friend WithEvents cbxRifiloR As System.Windows.Controls.CheckBox
-    Friend WithEvents cbxOutsideCut1 As System.Windows.Controls.CheckBox
-    Friend WithEvents updDistX1 As MyTextBox.UserControl1
-    Friend WithEvents updDistY1 As MyTextBox.UserControl1
-    Friend WithEvents cboOutMode1 As System.Windows.Controls.ComboBox
-    Friend WithEvents updMatSizeX2 As MyTextBox.UserControl1
-    Friend WithEvents updMatSizeY2 As MyTextBox.UserControl1
-    Friend WithEvents cboCutOnlyR As System.Windows.Controls.ComboBox
-    Friend WithEvents rdbUgualeR As System.Windows.Controls.RadioButton
-    Friend WithEvents rdbDiversoR As System.Windows.Controls.RadioButton
-    Friend WithEvents rdbStacked As System.Windows.Controls.RadioButton
-    Friend WithEvents cbxBottomUp As System.Windows.Controls.CheckBox
-    Friend WithEvents chkClamped As System.Windows.Controls.CheckBox
-    Friend WithEvents cmdEnd As System.Windows.Controls.Button
-    Friend WithEvents cmdUnlock As System.Windows.Controls.Button
-    Friend WithEvents updMoltTempi As MyTextBox.UserControl1
 
     Private Function NewLavorazioneClass() As Lavorazione
         Dim L As New Lavorazione()

@@ -78,6 +78,7 @@ namespace dorvoNix.Tests
             beldenoISOClass.Init(dir);
             beldenoISOClass.pathExe = dir;
             System.IO.Directory.CreateDirectory(beldenoISOClass.BASETEMPFILE);
+            System.IO.Directory.CreateDirectory(beldenoISOClass.REPORTDIR);
             System.IO.File.WriteAllLines(dir + "TEMP.ISO", new[] { "M10", "G04 F0.5", "M11" });
             beldenoISOClass.nDecIn = '.';
             beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];

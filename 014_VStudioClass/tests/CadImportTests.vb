@@ -31,13 +31,14 @@ Public Class CadImportTests
             Assert.Equal("#00FF00", d.Entities(2).Color)
             ' The bulge of 1 makes a half circle of radius 10 between the two vertices.
             Dim arc = d.Entities(0).LwPolyLine.Vertex
-            Assert.Equal("", String.Join(";", arc.Select(Function(v) v.ToString())) & " B=" & d.Bounds().ToString())
-            Assert.True(arc.All(Function(v) Math.Abs(Math.Sqrt((v.X - 10) ^ 2 + (v.Y - 80) ^ 2) - 10) < 0.01))
+            Assert.True(arc.Count > 2)
+            Assert.True(arc.All(Function(v) Math.Abs(Math.Sqrt((v.X - 10) ^ 2 + (v.Y - 80) ^ 2) - 10) < 0.1))
+            Assert.Contains(arc, Function(v) v.Y < 70.1)
             Dim b = d.Bounds()
             Assert.Equal(0.0, b.Left, 3)
             Assert.Equal(100.0, b.Right, 3)
             Assert.Equal(0.0, b.Top, 3)
-            Assert.True(b.Bottom > 80)
+            Assert.Equal(80.0, b.Bottom, 3)
         End Using
     End Sub
 

@@ -10,83 +10,44 @@ Imports System.Windows.Media.Effects
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents cmdFloat As System.Windows.Controls.Button
 
-    Friend WithEvents WireImage As System.Windows.Controls.Image
 
-    Friend WithEvents cmdPrecisionSelection As System.Windows.Controls.Primitives.ToggleButton
 
-    Friend WithEvents SelImage As System.Windows.Controls.Image
 
-    Friend WithEvents txtTemplate As MyTextBox.PowerTextBox
 
-    Friend WithEvents txtC1 As System.Windows.Controls.TextBox
 
-    Friend WithEvents txtC2 As System.Windows.Controls.TextBox
 
-    Friend WithEvents txtC3 As System.Windows.Controls.TextBox
 
-    Friend WithEvents txtC4 As System.Windows.Controls.TextBox
 
-    Friend WithEvents UpdActiveCorner As MyTextBox.UserControl1
 
-    Friend WithEvents TabStrumenti As System.Windows.Controls.TabControl
 
-    Friend WithEvents TabStrumenti2 As System.Windows.Controls.TabControl
 
-    Friend WithEvents sldTL1 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L1 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L1 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL2 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L2 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L2 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL3 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L3 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L3 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL4 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L4 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L4 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL5 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L5 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L5 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL6 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L6 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L6 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL7 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L7 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L7 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL8 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L8 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L8 As System.Windows.Controls.Button
 
-    Friend WithEvents sldTL9 As System.Windows.Controls.Slider
 
-    Friend WithEvents cmd0L9 As System.Windows.Controls.Button
 
-    Friend WithEvents cmd100L9 As System.Windows.Controls.Button
 
     Private Sub cmdWire_Unchecked(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmdWire.Unchecked
         Dim uri3 As New Uri("immagini\wire.ico", UriKind.Relative)

@@ -335,7 +335,7 @@ Partial Public Class MainWindow
         End If
     End Sub
     Private Sub mnuItemRecent_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemRecent.Click
-        Dim verif As New q
+        Dim verif As New frmRecents
         verif.ShowDialog()
         If IsNothing(verif.chosenFile) = False Then
             If verif.chosenFile <> "" Then

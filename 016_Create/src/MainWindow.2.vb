@@ -12,19 +12,12 @@ Imports _0_WPFLibrary
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents updMatW As MyTextBox.UserControl1
 
-    Friend WithEvents updMatH As MyTextBox.UserControl1
 
-    Friend WithEvents updTopB As MyTextBox.UserControl1
 
-    Friend WithEvents updBottomB As MyTextBox.UserControl1
 
-    Friend WithEvents updLeftB As MyTextBox.UserControl1
 
-    Friend WithEvents updRightB As MyTextBox.UserControl1
 
-    Friend WithEvents lblFanSize As System.Windows.Controls.Label
 
     Private alayer As AdornerLayer
     Private NonAggiornareSlideRotation As Boolean

@@ -32,11 +32,6 @@ Partial Public Class MainWindow
     Inherits System.Windows.Window
 #Region "variabili"
 
-    Friend WithEvents CanvasPP As Canvas
-    Friend WithEvents updPosXBottom As UserControl1
-    Friend WithEvents updPosYBottom As UserControl1
-    Friend WithEvents updPosX As UserControl1
-    Friend WithEvents updPosY As UserControl1
 
 #End Region
 #Region "FUNZIONI ZONA"

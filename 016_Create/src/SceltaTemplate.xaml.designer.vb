@@ -1,49 +1,4 @@
 Partial Public Class SceltaTemplate
     Inherits System.Windows.Window
 
-    Friend WithEvents Labe107 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox107 As System.Windows.Controls.GroupBox
-    Friend WithEvents M035 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe108 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox108 As System.Windows.Controls.GroupBox
-    Friend WithEvents M036 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe109 As System.Windows.Controls.Label
-    Friend WithEvents Cancel1 As System.Windows.Controls.Button
-    Friend WithEvents TabItemSpecial As System.Windows.Controls.TabItem
-    Friend WithEvents grdSPecial As System.Windows.Controls.Grid
-    Friend WithEvents GroupBox109 As System.Windows.Controls.GroupBox
-    Friend WithEvents X001 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe110 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox110 As System.Windows.Controls.GroupBox
-    Friend WithEvents X002 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe111 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox111 As System.Windows.Controls.GroupBox
-    Friend WithEvents X003 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe112 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox112 As System.Windows.Controls.GroupBox
-    Friend WithEvents X004 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe113 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox113 As System.Windows.Controls.GroupBox
-    Friend WithEvents X005 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe114 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox114 As System.Windows.Controls.GroupBox
-    Friend WithEvents X006 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe115 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox115 As System.Windows.Controls.GroupBox
-    Friend WithEvents X007 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe116 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox116 As System.Windows.Controls.GroupBox
-    Friend WithEvents X008 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe117 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox117 As System.Windows.Controls.GroupBox
-    Friend WithEvents X009 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe118 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox118 As System.Windows.Controls.GroupBox
-    Friend WithEvents X010 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe119 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox119 As System.Windows.Controls.GroupBox
-    Friend WithEvents X011 As System.Windows.Controls.Canvas
-    Friend WithEvents Labe120 As System.Windows.Controls.Label
-    Friend WithEvents GroupBox120 As System.Windows.Controls.GroupBox
-    Friend WithEvents X012 As System.Windows.Controls.Canvas
 End Class

@@ -14,10 +14,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents updGrpHeight As MyTextBox.UserControl1
-    Friend WithEvents updGrpWidth As MyTextBox.UserControl1
-    Friend WithEvents cbxGroupProportional As System.Windows.Controls.CheckBox
-    Friend WithEvents TabItemCutIndex As System.Windows.Controls.TabItem
 
     ''' <summary>
     ''' incolla gli elementi copiati

@@ -16,23 +16,6 @@ Partial Public Class MainWindow
     ''' select on the canvas, and it fails when nothing is selected.
     ''' </summary>
     Private BloccaEventoSelChange As Boolean
-    Friend WithEvents mnuFile As MenuItem
-    Friend WithEvents mnuEdit As MenuItem
-    Friend WithEvents mnuObject As MenuItem
-    Friend WithEvents DockPanelTool As DockPanel
-    Friend WithEvents TopRuler As MyTextBox.MyRuler
-    Friend WithEvents BottomRuler As MyTextBox.MyRuler
-    Friend WithEvents leftRuler As MyTextBox.MyRuler
-    Friend WithEvents RightRuler As MyTextBox.MyRuler
-    Friend WithEvents TabControlProprieta As TabControl
-    Friend WithEvents TabControl1 As TabControl
-    Friend WithEvents tabitemPosit As TabItem
-    Friend WithEvents tabitemOpenings As TabItem
-    Friend WithEvents tabitemAdvance As TabItem
-    Friend WithEvents lstCutIndex As ListBox
-    Friend WithEvents tabitemP1 As TabItem
-    Friend WithEvents tabitemText As TabItem
-    Friend WithEvents TabPreferiti As TabControl
 
     Private Sub cmdOutline_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdOutline.Click
         Dim myJoinType As JoinType

@@ -18,17 +18,11 @@ Partial Public Class MainWindow
 
     Dim SelectedTest As Testo
 
-    Friend WithEvents imgGroup As System.Windows.Controls.Image
 
-    Friend WithEvents txtText As System.Windows.Controls.TextBox
 
-    Friend WithEvents updTextSize As MyTextBox.UserControl1
 
-    Friend WithEvents cboTextFont As System.Windows.Controls.ComboBox
 
-    Friend WithEvents cboFontFamily As System.Windows.Controls.ComboBox
 
-    Friend WithEvents chkTextInternal As System.Windows.Controls.CheckBox
 
     Private Sub cmdGroup_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdGroup.Click
 

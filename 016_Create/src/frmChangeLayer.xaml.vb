@@ -4,7 +4,7 @@ Imports System.Windows.Media
 Imports Create.VariabiliGlobali
 Imports VStudioClass.EnumClass
 
-Partial Public Class k
+Partial Public Class frmChangeLayer
 
     ''' <summary>
     ''' Filled only by OK, from the checked rows in row order. lstReveal skips row 1, so it holds

@@ -8,7 +8,7 @@ Imports VStudioClass
 ''' Modal dialog. After apri returns, the caller reads ok, then layer and tipoLavorazione. ok stays
 ''' False on Cancel, on focus loss or when the layer is 0.
 ''' </summary>
-Public Class m
+Public Class frmChangeLayerClipArt
     Public ok As Boolean = False
     Public layer As Integer = 0
     Public tipoLavorazione As EnumClass.TypeOfCut

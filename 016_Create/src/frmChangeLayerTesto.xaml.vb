@@ -1,4 +1,4 @@
-Public Class f
+Public Class frmChangeLayerTesto
     Public ok As Boolean = False
     Public layerInt As Integer = 0
     Public layerExt As Integer = 0

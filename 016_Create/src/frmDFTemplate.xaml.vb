@@ -4,7 +4,7 @@ Imports System.Windows
 ''' Dialog that collects opening and outer sizes, thickness, opening shape and three tool codes; the
 ''' numeric results are written only when OK becomes True.
 ''' </summary>
-Public Class g
+Public Class frmDFTemplate
     Inherits Window
     Private _OK As Boolean
     Public Property OK() As Boolean

@@ -14,7 +14,7 @@ Imports System.Windows.Markup
 Imports _0_WPFLibrary
 
 
-Partial Public Class j
+Partial Public Class frmImportXml
 
     ''' <summary>
     ''' Sentinel child placed under unlisted folders so they show an expand arrow. folder_Expanded

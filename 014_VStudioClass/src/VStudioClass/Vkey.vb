@@ -162,7 +162,13 @@ Public Class Vkey
         End If
 #End If
         ' SDX_Find returns the device count: negative is an error, zero means no key is attached.
-        openResult = SDX_Find()
+        Try
+            openResult = SDX_Find()
+        Catch ex As DllNotFoundException
+            ' No dongle driver installed (SDX.dll missing): the same as no key attached.
+            NoKeyFound = True
+            Exit Sub
+        End Try
         If openResult < 0 Then
             MsgBox(SharedLingua.MLingua(22, "Errore nel cercare dongle"))
             NoKeyFound = True
