@@ -145,14 +145,9 @@ Public Class EnumClass
         CONDOR = 108
         CW500_D2E1 = 109
         CW500_D2E_TS = 110
-        GSK = 111
         ROXY10 = 112
         ROXY6 = 113
         Simulated = 114
-        StihlaCNC = 115
-        StihlaCNCX = 116
-        StihlaCNCX_A = 117
-        StihlaNC = 118
         TS09 = 119
         TS12 = 120
         TS14THIN = 121
@@ -166,6 +161,11 @@ Public Class EnumClass
         Rubens3 = Rubens
         T1006 = T1600
         T1100 = T1110
+        GSK = Botticelli
+        StihlaNC = T1110
+        StihlaCNC = T1600
+        StihlaCNCX = EI400
+        StihlaCNCX_A = EI800
     End Enum
 
     Public Enum PosizioneBottoni
@@ -327,7 +327,6 @@ Public Class EnumClass
         LASY = 17
         MACCHINEGENERALSTATUS = 18
         MITSUBISHI = 19
-        NOCNCAPI = 20
         PLCBYCODE = 21
         PLCBYMW = 22
         PLCBYVB = 23
@@ -352,6 +351,7 @@ Public Class EnumClass
         PC = BELDENO
         beldenoISO = BELDENO
         PLC = SEH
+        NOCNCAPI = BELDENO
     End Enum
 
     ''' <summary>
@@ -484,24 +484,18 @@ Public Class EnumClass
         ''' </summary>
         CropMark = 10000
         ' Members other parts use that have no match above (new values).
-        AGGRESSIVE_CUT = 10001
         AdjustPerforating = 10002
         Angolo_Frame = 10003
         ArrayLine = 10004
         AssistedPerforating = 10005
         Balconette = 10006
-        Black = 10007
-        Blue = 10008
         BorderKissCut = 10009
-        Brown = 10010
         CD = 10011
-        CHAMFER = 10012
         CICLO1 = 10013
         CICLO3 = 10014
         CICLO4 = 10015
         CICLO5 = 10016
         CICLO6 = 10017
-        COMPRA = 10018
         CaveOdRing = 10019
         Circular = 10020
         ClockCut = 10021
@@ -534,15 +528,12 @@ Public Class EnumClass
         CuttingLeft = 10048
         CuttingRight = 10049
         Cutting_Slitting = 10050
-        Cyan = 10051
         DISCOSTORDITO = 10052
         DragKniefendControlledXY = 10053
         DrawLine = 10054
         Drilling = 10055
         E0013010 = 10056
         E0013020 = 10057
-        ENGRAVING = 10058
-        ENGRAVING_INC_TG = 10059
         ESTERNA = 10060
         ExtOvalCut = 10061
         ExternalContinue = 10062
@@ -557,19 +548,13 @@ Public Class EnumClass
         Ghost = 10071
         Ghost_Slitting = 10072
         GravuraBorso = 10073
-        Gray = 10074
         Grazing = 10075
-        Green = 10076
         Grooving = 10077
         HalfCut45 = 10078
         HorizontalCut = 10079
         HorizontalNoPow = 10080
-        INCISIONE_AG_DISC = 10081
-        INNER_CUT_QUOTES = 10082
-        INNER_CUT_SPONCES = 10083
         ImmediateJoin = 10084
         IncisioneConV = 10085
-        Indigo = 10086
         IntOvalCut = 10087
         IntagliAVento = 10088
         IntagliInclinatiSaldati = 10089
@@ -582,8 +567,6 @@ Public Class EnumClass
         Lavorazione = 10096
         Leather_Cut = 10097
         Line = 10098
-        MARKING = 10099
-        Magenta = 10100
         MarkingPencil = 10101
         MicroDepth = 10102
         Mill = 10103
@@ -597,13 +580,11 @@ Public Class EnumClass
         MillVLineG1 = 10111
         Moving = 10112
         MySpecies = 10113
-        NOCUT = 10114
         Native = 10115
         Nesting = 10116
         NotFoundUser = 10117
         Notch = 10118
         Opening45 = 10119
-        Orange = 10120
         OutRing = 10121
         OutWard = 10122
         Overcut = 10123
@@ -614,15 +595,12 @@ Public Class EnumClass
         PerforantedPart = 10128
         PerforantedZipper = 10129
         PerforatedFolding = 10130
-        Pink = 10131
         Plotter = 10132
         Pocket = 10133
         Printing_Carving = 10134
         Punta = 10135
         ROUTER = 10136
         Raschiatura = 10137
-        Red = 10138
-        Red2 = 10139
         RefilePocket = 10140
         Rettilineo = 10141
         RevCutBrown = 10142
@@ -644,21 +622,6 @@ Public Class EnumClass
         SlotCut = 10158
         Straight = 10159
         StraightLf = 10160
-        TAGLIO_INCIDE_AG_DISC = 10161
-        TC_PEN0 = 10162
-        TC_PEN1 = 10163
-        TC_PEN10 = 10164
-        TC_PEN11 = 10165
-        TC_PEN12 = 10166
-        TC_PEN13 = 10167
-        TC_PEN2 = 10168
-        TC_PEN3 = 10169
-        TC_PEN4 = 10170
-        TC_PEN5 = 10171
-        TC_PEN6 = 10172
-        TC_PEN7 = 10173
-        TC_PEN8 = 10174
-        TC_PEN9 = 10175
         TEXT = 10176
         TP2PRIMO = 10177
         TagliaNotTemplated = 10178
@@ -676,14 +639,11 @@ Public Class EnumClass
         TondinoConV = 10190
         TopGroove = 10191
         Tracciatura = 10192
-        Unknow1 = 10193
         VARIABLE = 10194
         VLine = 10195
         VerticalCut = 10196
         VerticalNoPow = 10197
-        Violet = 10198
         Voolgroove = 10199
-        Yellow = 10200
         _new = 10201
         arc = 10202
         bridging = 10203
@@ -750,13 +710,11 @@ Public Class EnumClass
         Tangenziale = 10264
         ' Other names the parts use for the members above (aliases).
         Bevel = BevelCut
-        CUTTING = normalCut
         Cordonatura = Creasing
         Crease = Creasing
         CreasingCut = Creasing
         Cut = normalCut
         CutRev = ReverseCut
-        DRILL = Drilling
         Decor = Decoration
         DefaultCut = normalCut
         DrillingTool = Drilling
@@ -798,6 +756,48 @@ Public Class EnumClass
         Engrave = Engraving
         Oscillating = OscillatingCut
         OscillatingTool = OscillatingCut
+        TC_PEN0 = normalCut
+        TC_PEN1 = ReverseCut
+        TC_PEN2 = VGroove
+        TC_PEN3 = Decoration
+        TC_PEN4 = Creasing
+        TC_PEN5 = Debossing
+        TC_PEN6 = InnerCut
+        TC_PEN7 = HalfCut
+        TC_PEN8 = PerforatingCut
+        TC_PEN9 = VCut
+        TC_PEN10 = OscillatingCut
+        TC_PEN11 = BevelCut
+        TC_PEN12 = KissCut
+        TC_PEN13 = Drop
+        Black = normalCut
+        Brown = ReverseCut
+        Orange = VGroove
+        Blue = Decoration
+        Red = Creasing
+        Magenta = Debossing
+        Green = InnerCut
+        Yellow = HalfCut
+        Indigo = PerforatingCut
+        Cyan = VCut
+        Pink = OscillatingCut
+        Violet = BevelCut
+        Gray = KissCut
+        Red2 = Drop
+        NOCUT = normalCut
+        CUTTING = Creasing
+        MARKING = InnerCut
+        ENGRAVING = Decoration
+        COMPRA = HalfCut
+        DRILL = ReverseCut
+        TAGLIO_INCIDE_AG_DISC = VCut
+        INCISIONE_AG_DISC = Debossing
+        ENGRAVING_INC_TG = VGroove
+        INNER_CUT_SPONCES = PerforatingCut
+        INNER_CUT_QUOTES = BevelCut
+        CHAMFER = KissCut
+        AGGRESSIVE_CUT = Drop
+        Unknow1 = Unknown1
     End Enum
     Public Enum TipoTratto
         Lineare
