@@ -145,8 +145,6 @@ Public Class EnumClass
         CONDOR = 108
         CW500_D2E1 = 109
         CW500_D2E_TS = 110
-        ROXY10 = 112
-        ROXY6 = 113
         Simulated = 114
         TS09 = 119
         TS12 = 120
@@ -166,6 +164,8 @@ Public Class EnumClass
         StihlaCNC = T1600
         StihlaCNCX = EI400
         StihlaCNCX_A = EI800
+        ROXY10 = T1110
+        ROXY6 = T1600
     End Enum
 
     Public Enum PosizioneBottoni
@@ -204,9 +204,9 @@ Public Class EnumClass
         CUT
         SAVEONLY
         USOINTERNO
-        ' Members other parts use that have no match above (new values).
-        FullSviluppo = 3
-        LicenzaIntelligente = 4
+        ' Other names the parts use for the members above (aliases).
+        FullSviluppo = USOINTERNO
+        LicenzaIntelligente = CUT
     End Enum
 
     ''' <summary>
@@ -322,7 +322,6 @@ Public Class EnumClass
         HMACHINE = 12
         IFA = 13
         IPC = 14
-        ISO = 15
         Keba = 16
         LASY = 17
         MACCHINEGENERALSTATUS = 18
@@ -352,6 +351,7 @@ Public Class EnumClass
         beldenoISO = BELDENO
         PLC = SEH
         NOCNCAPI = BELDENO
+        ISO = BELDENO
     End Enum
 
     ''' <summary>
