@@ -48,11 +48,7 @@ Partial Public Class Application
         'so that if he/she is only going to interact with the top of a dialog in needs to rendere only that part the rest can be done while they are fiddleling with 
         'the controlf at the top.
 
-        Dim viewbox As Viewbox = New Viewbox()
-        viewbox.Child = wndCut.grdPrincipale
-        viewbox.Measure(New Size(wndCut.grdPrincipale.Width, wndCut.grdPrincipale.Height))
-        viewbox.Arrange(New Rect(0, 0, wndCut.grdPrincipale.Width, wndCut.grdPrincipale.Height))
-        viewbox.UpdateLayout()
+        wndCut.UpdateLayout()
     End Sub
 
     Private Sub Application_DispatcherUnhandledException(sender As Object, e As System.Windows.Threading.DispatcherUnhandledExceptionEventArgs) Handles Me.DispatcherUnhandledException

@@ -774,10 +774,10 @@ Partial Public Class frmCutting
             jj += 1
             ' Kept in a field; CreateNamedPipeServer runs on a pool thread, and DoWorkCompleted
             ' runs back on the UI thread.
-            bw = New System.ComponentModel.BackgroundWorker
-            AddHandler bw.DoWork, AddressOf CreateNamedPipeServer
-            AddHandler bw.RunWorkerCompleted, AddressOf DoWorkCompleted
-            bw.RunWorkerAsync()
+            _backgroundWorker = New System.ComponentModel.BackgroundWorker
+            AddHandler _backgroundWorker.DoWork, AddressOf CreateNamedPipeServer
+            AddHandler _backgroundWorker.RunWorkerCompleted, AddressOf DoWorkCompleted
+            _backgroundWorker.RunWorkerAsync()
 
         Catch ex As Exception
             ' jj tells which stage failed. Inside the Try it is 3 until the first increment, then

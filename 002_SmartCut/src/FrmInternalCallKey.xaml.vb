@@ -73,7 +73,7 @@ Public Class KeyRequestWindow
                 End If
                 IsAccepted = True
                 VChiave.DataUltimoAvvio = Now.Date
-                VChiave.HHMMUltimoAvvio = Format(Now, "hh:mm")
+                VChiave.HHMMUltimoAvvio = Format(Now, "HH:mm")
                 VChiave.salva("YOUR_STORAGE_KEY")
 
 

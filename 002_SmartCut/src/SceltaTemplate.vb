@@ -49,7 +49,7 @@ Public Class SceltaTemplate
         Dim dbl As New List(Of Double) From {10}
         ' The layout is drawn 20 smaller than the canvas in each direction. For example, a 140 by
         ' 120 canvas gives a 120 by 100 layout.
-        Dim layout01 As New CutLayout01(TemplateCanvas01.ActualWidth - 20, TemplateCanvas01.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout01 As New S001(TemplateCanvas01.ActualWidth - 20, TemplateCanvas01.ActualHeight - 20, 1, dbl, 10, 10)
         ' List, type and sens each have two entries.
         Dim list As New List(Of Short) From {1, 2}
         Dim type As New List(Of TypeOfCut) From {0, 0}
@@ -59,61 +59,61 @@ Public Class SceltaTemplate
         TemplateCanvas02.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas02.Width = TemplateCanvas02.ActualWidth
         TemplateCanvas02.Height = TemplateCanvas02.ActualHeight
-        Dim layout02 As New CutLayout02(TemplateCanvas02.ActualWidth - 20, TemplateCanvas02.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout02 As New S002(TemplateCanvas02.ActualWidth - 20, TemplateCanvas02.ActualHeight - 20, 1, dbl, 10, 10)
         Call (New PassElement(layout02, list, type, sens, False, Nothing)).Draw(TemplateCanvas02, TemplateCanvas02.ActualWidth, TemplateCanvas02.ActualHeight, True)
 
         TemplateCanvas03.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas03.Width = TemplateCanvas03.ActualWidth
         TemplateCanvas03.Height = TemplateCanvas03.ActualHeight
-        Dim layout03 As New CutLayout03(TemplateCanvas03.ActualWidth - 20, TemplateCanvas03.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout03 As New S003(TemplateCanvas03.ActualWidth - 20, TemplateCanvas03.ActualHeight - 20, 1, dbl, 10, 10)
         Call (New PassElement(layout03, list, type, sens, False, Nothing)).Draw(TemplateCanvas03, TemplateCanvas03.ActualWidth, TemplateCanvas03.ActualHeight, True)
 
         TemplateCanvas04.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas04.Width = TemplateCanvas04.ActualWidth
         TemplateCanvas04.Height = TemplateCanvas04.ActualHeight
-        Dim layout04 As New CutLayout04(TemplateCanvas04.ActualWidth - 20, TemplateCanvas04.ActualHeight - 20, 1, dbl, 10, 55)
+        Dim layout04 As New S004(TemplateCanvas04.ActualWidth - 20, TemplateCanvas04.ActualHeight - 20, 1, dbl, 10, 55)
         Call (New PassElement(layout04, list, type, sens, False, Nothing)).Draw(TemplateCanvas04, TemplateCanvas04.ActualWidth, TemplateCanvas04.ActualHeight, True)
 
         TemplateCanvas05.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas05.Width = TemplateCanvas05.ActualWidth
         TemplateCanvas05.Height = TemplateCanvas05.ActualHeight
-        Dim layout05 As New CutLayout05(TemplateCanvas05.ActualWidth - 20, TemplateCanvas04.ActualHeight - 25, 1, dbl, 10, 60)
+        Dim layout05 As New S005(TemplateCanvas05.ActualWidth - 20, TemplateCanvas05.ActualHeight - 25, 1, dbl, 10, 60)
         Call (New PassElement(layout05, list, type, sens, False, Nothing)).Draw(TemplateCanvas05, TemplateCanvas05.ActualWidth, TemplateCanvas05.ActualHeight, True)
 
         TemplateCanvas06.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas06.Width = TemplateCanvas06.ActualWidth
         TemplateCanvas06.Height = TemplateCanvas06.ActualHeight
-        Dim layout06 As New CutLayout06(TemplateCanvas06.ActualWidth - 20, TemplateCanvas06.ActualHeight - 20, 1, dbl, 10, 55)
+        Dim layout06 As New S006(TemplateCanvas06.ActualWidth - 20, TemplateCanvas06.ActualHeight - 20, 1, dbl, 10, 55)
         Call (New PassElement(layout06, list, type, sens, False, Nothing)).Draw(TemplateCanvas06, TemplateCanvas06.ActualWidth, TemplateCanvas06.ActualHeight, True)
 
         TemplateCanvas07.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas07.Width = TemplateCanvas07.ActualWidth
         TemplateCanvas07.Height = TemplateCanvas07.ActualHeight
-        Dim layout07 As New CutLayout07(TemplateCanvas07.ActualWidth - 20, TemplateCanvas06.ActualHeight - 20, 1, dbl, 10, 40)
+        Dim layout07 As New S007(TemplateCanvas07.ActualWidth - 20, TemplateCanvas07.ActualHeight - 20, 1, dbl, 10, 40)
         Call (New PassElement(layout07, list, type, sens, False, Nothing)).Draw(TemplateCanvas07, TemplateCanvas07.ActualWidth, TemplateCanvas07.ActualHeight, True)
 
         TemplateCanvas08.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas08.Width = TemplateCanvas08.ActualWidth
         TemplateCanvas08.Height = TemplateCanvas08.ActualHeight
-        Dim layout08 = New CutLayout08(TemplateCanvas08.ActualWidth - 20, TemplateCanvas08.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout08 = New S008(TemplateCanvas08.ActualWidth - 20, TemplateCanvas08.ActualHeight - 20, 1, dbl, 10, 10)
         Call (New PassElement(layout08, list, type, sens, False, Nothing)).Draw(TemplateCanvas08, TemplateCanvas08.ActualWidth, TemplateCanvas08.ActualHeight, True)
 
         TemplateCanvas09.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas09.Width = TemplateCanvas09.ActualWidth
         TemplateCanvas09.Height = TemplateCanvas09.ActualHeight
-        Dim layout09 = New CutLayout09(TemplateCanvas09.ActualWidth - 20, TemplateCanvas09.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout09 = New S009(TemplateCanvas09.ActualWidth - 20, TemplateCanvas09.ActualHeight - 20, 1, dbl, 10, 10)
         Call (New PassElement(layout09, list, type, sens, False, Nothing)).Draw(TemplateCanvas09, TemplateCanvas09.ActualWidth, TemplateCanvas09.ActualHeight, True)
 
         TemplateCanvas10.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas10.Width = TemplateCanvas10.ActualWidth
         TemplateCanvas10.Height = TemplateCanvas10.ActualHeight
-        Dim layout10 = New CutLayout10(TemplateCanvas10.ActualWidth - 20, TemplateCanvas12.ActualHeight - 40, 1, dbl, 10, 20)
+        Dim layout10 = New S010(TemplateCanvas10.ActualWidth - 20, TemplateCanvas10.ActualHeight - 40, 1, dbl, 10, 20)
         Call (New PassElement(layout10, list, type, sens, False, Nothing)).Draw(TemplateCanvas10, TemplateCanvas10.ActualWidth, TemplateCanvas10.ActualHeight, True)
 
         TemplateCanvas11.Background = New SolidColorBrush(Hex2RGB(colore))
         TemplateCanvas11.Width = TemplateCanvas11.ActualWidth
         TemplateCanvas11.Height = TemplateCanvas11.ActualHeight
-        Dim layout11 = New CutLayout11(TemplateCanvas11.ActualWidth - 20, TemplateCanvas11.ActualHeight - 20, 1, dbl, 10, 10)
+        Dim layout11 = New S011(TemplateCanvas11.ActualWidth - 20, TemplateCanvas11.ActualHeight - 20, 1, dbl, 10, 10)
         Call (New PassElement(layout11, list, type, sens, False, Nothing)).Draw(TemplateCanvas11, TemplateCanvas11.ActualWidth, TemplateCanvas11.ActualHeight, True)
 
         'Imposta Lingua *****************************

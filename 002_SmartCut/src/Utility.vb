@@ -2,7 +2,7 @@ Imports VStudioClass
 Imports VStudioWDLL
 Imports VStudioClassFW4
 Imports _0_WPFLibrary
-Imports SmartCut.Petzold.Shapes
+Imports _0_WPFLibrary.Petzold.Shapes
 Module Utility
     Public Servizio As New WSGetKey.Service1SoapClient
     Public Const PUNTIARCO = 100
@@ -16,7 +16,7 @@ Module Utility
     ''' Real to screen X is x × canvas width / real width. Example with width 800 and real 2000: 500
     ''' becomes 200.
     ''' </summary>
-    Function XVideo(x As Double, plotCanvas As Windows.Controls.Canvas, RealXCanv As Double) As Double
+    <System.Runtime.CompilerServices.Extension()> Function XVideo(x As Double, plotCanvas As Windows.Controls.Canvas, RealXCanv As Double) As Double
         Return x * plotCanvas.Width / RealXCanv
     End Function
 
@@ -24,14 +24,14 @@ Module Utility
     ''' Flips Y because WPF screen Y grows downward while real Y grows upward. Example with height
     ''' 600 and real 1500: 500 becomes 400.
     ''' </summary>
-    Function YVideo(y As Double, plotCanvas As Windows.Controls.Canvas, RealYCanv As Double) As Double
+    <System.Runtime.CompilerServices.Extension()> Function YVideo(y As Double, plotCanvas As Windows.Controls.Canvas, RealYCanv As Double) As Double
         Return plotCanvas.Height - y * plotCanvas.Height / RealYCanv
     End Function
 
     ''' <summary>
     ''' No flip here, for values already measured from the top.
     ''' </summary>
-    Function YVideoTop(y As Double, plotCanvas As Windows.Controls.Canvas, RealYCanv As Double) As Double
+    <System.Runtime.CompilerServices.Extension()> Function YVideoTop(y As Double, plotCanvas As Windows.Controls.Canvas, RealYCanv As Double) As Double
         Return y * plotCanvas.Height / RealYCanv
     End Function
     ''' <summary>
@@ -680,9 +680,43 @@ Module Utility
     ''' caught at once, so no failure ever reaches the caller.
     ''' </summary>
     Sub PipeMessageToServer(mess As String)
+        PipeMessageToServer("PipeServerIC", mess)
+    End Sub
+
+    ''' <summary>
+    ''' Sends mess to ImageCut (PipeServerIC); SmartCut's Lavorazione messages come here.
+    ''' </summary>
+    Sub MessaggioAImageCut(mess As String)
+        PipeMessageToServer(mess)
+    End Sub
+
+    ''' <summary>
+    ''' Set when the webcam answers "GO": the photo asked by RichiediFotoAWebCam is in cam\click.bmp.
+    ''' </summary>
+    Public FotoPronta As Boolean = False
+
+    ''' <summary>
+    ''' Asks the webcam (PipeServerCAM) for a photo of resX x resY pixels; it answers "GO" to PipeServerSC.
+    ''' </summary>
+    Sub RichiediFotoAWebCam(resX As Integer, resY As Integer)
+        FotoPronta = False
+        PipeMessageToServer("PipeServerCAM", "CAPTURE;" & resX.ToString & ";" & resY.ToString & ";PipeServerSC")
+    End Sub
+
+    ''' <summary>
+    ''' Waits up to 8 seconds, pumping the window's messages, for the webcam's "GO".
+    ''' </summary>
+    Sub AspettaFoto()
+        Dim startT As Double = Timer
+        Do While Not FotoPronta And Timer - startT < 8
+            Delay(0.05)
+        Loop
+    End Sub
+
+    Sub PipeMessageToServer(pipe As String, mess As String)
         Try
 
-            Dim pipeClient As New System.IO.Pipes.NamedPipeClientStream(".", "PipeServerIC",
+            Dim pipeClient As New System.IO.Pipes.NamedPipeClientStream(".", pipe,
                                                     System.IO.Pipes.PipeDirection.InOut,
                                                     System.IO.Pipes.PipeOptions.None,
                                                     Security.Principal.TokenImpersonationLevel.Impersonation)
@@ -856,7 +890,7 @@ Module Utility
                 newpg.Figures.Add(newPf)
 
                 'nuovo pinput da inserire
-                Dim newHolder As New GeometryHolder(New List(Of Windows.Media.PathGeometry) From {newpg})
+                Dim newHolder As New V000(New List(Of Windows.Media.PathGeometry) From {newpg})
                 newPassE = New PassElement(newHolder, layers, tytocut, utens, False, Nothing)
                 newPassE.CutIndex = indexcut
 

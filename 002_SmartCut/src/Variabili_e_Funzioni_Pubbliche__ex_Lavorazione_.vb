@@ -655,14 +655,14 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
 
 
     ''' <summary>
-    ''' Maps a control group name (case-insensitive) and a 1-based index to a form control. ssRight
+    ''' Maps a control group name (case-insensitive) and a 1-based index to a form control. SINISTRA (left)
     ''' gets the plain controls, every other station the "_2" ones. Unmatched names or indexes
     ''' return Nothing, except CBOLREV, which returns cbxReverse1 for any index outside 1 to 12. The
     ''' dispatcher is pumped before the lookup.
     ''' </summary>
     Public Function LayerGetObject(Oggetto As String, Index As Integer, station As VStudioClass.EnumClass.Stazioni) As Object
         DoEvents(frmC.Dispatcher)
-        If station = VStudioClass.EnumClass.Stazioni.ssRight Then
+        If station = VStudioClass.EnumClass.Stazioni.SINISTRA Then
             Select Case Oggetto.ToUpper
                 Case "CBOLEN"
                     Select Case Index
@@ -970,23 +970,23 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
                 Case "IMG"
                     Select Case Index
                         Case 1
-                            Return frmC.imgL1
+                            Return frmC.imgL1_2
                         Case 2
-                            Return frmC.imgL2
+                            Return frmC.imgL2_2
                         Case 3
-                            Return frmC.imgL3
+                            Return frmC.imgL3_2
                         Case 4
-                            Return frmC.imgL4
+                            Return frmC.imgL4_2
                         Case 5
-                            Return frmC.imgL5
+                            Return frmC.imgL5_2
                         Case 6
-                            Return frmC.imgL6
+                            Return frmC.imgL6_2
                         Case 7
-                            Return frmC.imgL7
+                            Return frmC.imgL7_2
                         Case 8
-                            Return frmC.imgL8
+                            Return frmC.imgL8_2
                         Case 9
-                            Return frmC.imgL9
+                            Return frmC.imgL9_2
                     End Select
 
             End Select
@@ -2231,5 +2231,51 @@ ErrHandler:
     End Function
 
 #End Region
+
+#Region "Lettura bordi (telecamera)"
+    ''' <summary>
+    ''' Edge reading with the camera for this session (from VSettings.LetturaBordi at start).
+    ''' </summary>
+    Public LetturaBordiSessione As Boolean = False
+
+    ''' <summary>
+    ''' Switches the camera light output (Machine.LUCE_TELECAMERA) on or off, as the vacuum output is.
+    ''' </summary>
+    Public Sub SharedLuceTelecamera(accesa As Boolean)
+        If Not Machine.Connected OrElse Machine.LUCE_TELECAMERA = -100 Then Exit Sub
+        If accesa Then
+            LavorazioneShared.OutCommand("G67 P" & Machine.LUCE_TELECAMERA.ToString, False)
+        Else
+            LavorazioneShared.OutCommand("G68 P" & Machine.LUCE_TELECAMERA.ToString, False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Rapid XY move (as LavorazioneShared.G0(X, Y)) at feed F; F = 0 sends no feed word.
+    ''' </summary>
+    Public Sub G0XYConVelocità(ByVal X As Double, ByVal Y As Double, ByVal F As Long)
+        X = Format(X, "0.000")
+        Y = Format(Y, "0.000")
+        Dim Comando As String = "G0 X" & X.ToString & " Y" & Y.ToString
+        If F <> 0 Then Comando &= " F" & F.ToString.Trim
+        LavorazioneShared.OutCommand(Comando)
+    End Sub
+
+    ''' <summary>
+    ''' The machine's present X, Y position.
+    ''' </summary>
+    Public Function PositioneMacchina() As Point
+        Return New Point(LavorazioneShared.LetturaQuota("X"), LavorazioneShared.LetturaQuota("Y"))
+    End Function
+#End Region
+
+    ''' <summary>
+    ''' Outside-cut output modes in the item order of cboOutMode/cboOutMode1 (T, L, M, R, B = 0-4):
+    ''' L cuts open lines across the sheet, M mixes closed and open paths.
+    ''' </summary>
+    Public Enum ModOutput
+        MOOpenPath = 1
+        MOCloseOpenPath = 2
+    End Enum
 
 End Module

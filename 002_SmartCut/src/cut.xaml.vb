@@ -99,7 +99,7 @@ Partial Public Class frmCutting
                     SharedLuceTelecamera(False)
                     ' And binds tighter than Or here, so the rototranslation runs on the PC when
                     ' the PLC is driven by PC, or under a debugger with no machine connected.
-                    If LavorazioneON AndAlso (Machine.PLCBy = EnumClass.PLCBYCODE.PC Or Diagnostics.Debugger.IsAttached And Not Machine.Connected) Then
+                    If LavorazioneON AndAlso (Machine.PLCBy = EnumClass.PLCBYCODE.PC Or System.Diagnostics.Debugger.IsAttached And Not Machine.Connected) Then
                         RototraslaFileISO(SheetPositioningTransform)
                     End If
                     Exit Sub
@@ -116,7 +116,7 @@ Partial Public Class frmCutting
                 End If
             Else
                 SheetPositioningTransform = Nothing
-                If LavorazioneON AndAlso (Machine.PLCBy = EnumClass.PLCBYCODE.PC Or Diagnostics.Debugger.IsAttached And Not Machine.Connected) Then
+                If LavorazioneON AndAlso (Machine.PLCBy = EnumClass.PLCBYCODE.PC Or System.Diagnostics.Debugger.IsAttached And Not Machine.Connected) Then
                     RototraslaFileISO(Nothing)
                 End If
                 Exit Sub
@@ -159,7 +159,7 @@ Partial Public Class frmCutting
         PositionList.Add(New System.Windows.Point(LL - 40, 0))
 
         'start webcam
-        If Diagnostics.Process.GetProcessesByName(NOME_PROCESSO_WEBCAM).Length = 0 Then
+        If System.Diagnostics.Process.GetProcessesByName(NOME_PROCESSO_WEBCAM).Length = 0 Then
             Dim appPath As String = My.Application.Info.DirectoryPath
             System.Diagnostics.Process.Start(appPath & "\cam\webcam.exe")
         End If
@@ -284,8 +284,8 @@ Partial Public Class frmCutting
                     BordiTrovati.Add(ret)
                     Exit Do
                 End If
-                ' A corner still unread ends the corner loop, so later corners are not visited.
-                If ret.X = -100 Then Exit For
+                ' A corner still unread after the last try ends the corner loop, so later corners are not visited.
+                If ret.X = -100 AndAlso attemptcount >= 5 Then Exit For
                 If Not LavorazioneON Then Return False
             Loop
 
@@ -314,7 +314,7 @@ Partial Public Class frmCutting
         Const SW_MINIMIZE As Integer = 7
 
         Try
-            For Each processo As Diagnostics.Process In Diagnostics.Process.GetProcessesByName(NOME_PROCESSO_WEBCAM)
+            For Each processo As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName(NOME_PROCESSO_WEBCAM)
                 ' Processes without a main window are skipped. Any error while minimizing is
                 ' ignored so it cannot stop the job.
                 If processo.MainWindowHandle <> IntPtr.Zero Then
@@ -325,8 +325,4 @@ Partial Public Class frmCutting
         End Try
 
     End Sub
-    <Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="ShowWindow")>
-    Private Shared Function ShowWindow(ByVal hWnd As System.IntPtr,
-                                       ByVal nCmdShow As Integer) As Boolean
-    End Function
 End Class

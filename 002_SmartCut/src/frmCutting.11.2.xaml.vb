@@ -414,7 +414,7 @@ Partial Public Class frmCutting
             x.StartInfo = New ProcessStartInfo(My.Application.Info.DirectoryPath & "\Create.exe")
             x.Start()
             DoEvents(Me.Dispatcher)
-            Threading.Thread.Sleep(2000)
+            System.Threading.Thread.Sleep(2000)
             DoEvents(Me.Dispatcher)
             Me.cmdCreate.IsEnabled = True
             DoEvents(Me.Dispatcher)
@@ -434,7 +434,7 @@ Partial Public Class frmCutting
             x.StartInfo = New ProcessStartInfo(My.Application.Info.DirectoryPath & "\WelraDor.exe")
             x.Start()
             DoEvents(Me.Dispatcher)
-            Threading.Thread.Sleep(2000)
+            System.Threading.Thread.Sleep(2000)
             DoEvents(Me.Dispatcher)
             Me.cmdSettings.IsEnabled = True
             DoEvents(Me.Dispatcher)

@@ -124,7 +124,7 @@ Partial Public Class frmCutting
             TrasformGeo.AddValToPoint(geo, EBSetting.LeftBorder - PLTMinX, EBSetting.BottomBorder - PLTMinY)
             Dim geoColl As New List(Of PathGeometry)
             geoColl.Add(geo)
-            Dim vcollPathGeo As New _0_WPFLibrary.GeometryHolder(geoColl)
+            Dim vcollPathGeo As New _0_WPFLibrary.V000(geoColl)
 
             Dim ListInt As New List(Of Short)
             ListInt.Add(1)

@@ -85,8 +85,8 @@ Partial Public Class frmCutting
             Dim geoDrawLocList As New List(Of System.Windows.Media.PathGeometry)
             ' The geometry is scaled by the same ratio as the mat, so the openings stay in
             ' proportion to the mat.
-            geoDrawLocList.Add(TrasformGeo.FromStringToGeo(CStr(myDataSet.Tables(m).Rows(0)("Geometry")), ratio))
-            Dim GeometryHolderLoc As New GeometryHolder(geoDrawLocList)
+            geoDrawLocList.Add(_0_WPFLibrary.TrasformGeo.FromStringToGeo(CStr(myDataSet.Tables(m).Rows(0)("Geometry")), ratio))
+            Dim GeometryHolderLoc As New V000(geoDrawLocList)
             Dim LayerLoc As Integer = CInt(myDataSet.Tables(m).Rows(0)("Layer"))
             Dim LayerListLoc As New List(Of Short)
             LayerListLoc.Add(LayerLoc)

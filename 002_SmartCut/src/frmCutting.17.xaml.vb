@@ -8,7 +8,6 @@ Imports System.Windows.Shapes
 Partial Public Class frmCutting
     Inherits System.Windows.Window
 
-    Public WithEvents Processing As VStudioWDLL.Lavorazione
 
 #Region " Disegna Pool "
 
@@ -279,8 +278,8 @@ Partial Public Class frmCutting
 
         If LavorazioneShared.VSettings IsNot Nothing Then
             If LavorazioneShared.VSettings.ImportDaBarQRCodeParlante Then
-                If Processing IsNot Nothing Then
-                    Processing.ResetBloccaggiDaAbbassare()
+                If Lav IsNot Nothing Then
+                    Lav.ResetBloccaggiDaAbbassare()
                 End If
                 SetActiveMessageGrid(TabItemMessLav)
                 ' Pending dispatcher work is processed before and after moving focus, so the grid

@@ -33,8 +33,8 @@ Partial Public Class frmCutting
                 ' File.Move throws if the target already exists, so a file of the same name in the
                 ' deleted folder is removed first and then overwritten by the move.
                 If LavorazioneShared.VSettings.VXMLAutoDeleteFile = True And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
-                    If File.Exists(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(_f.fileName)) = True Then File.Delete(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(_f.fileName))
-                    File.Move(_f.fileName, LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(_f.fileName))
+                    If File.Exists(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName)) = True Then File.Delete(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName))
+                    File.Move(_f.fileName, LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName))
                 End If
                 ' From here on the job is loaded from the imported VDS, because the source VXML
                 ' may already have been moved away.

@@ -16,7 +16,7 @@ Partial Public Class frmCutting
     Private Sub AvviaCreaFileIso()
 
         ' The ISO file is built for the cutting station only.
-        Processing.CreaFileISO(VStudioClass.EnumClass.Stazioni.Taglio)
+        Lav.CreaFileISO(VStudioClass.EnumClass.Stazioni.Taglio)
 
     End Sub
 

@@ -23,13 +23,6 @@ Partial Public Class frmCutting
     ''' Writes today's date as unpadded day/month/year text, e.g. "5/3/" followed by the four-digit
     ''' year. Any write failure is ignored, so an older file stays as it was.
     ''' </summary>
-    Private Sub BackupStatFinished()
-        Try
-            System.IO.File.WriteAllText(My.Application.Info.DirectoryPath & "\" & "_statbkpdate.dat", Now.Day.ToString & "/" & Now.Month.ToString & "/" & Now.Year.ToString)
-        Catch ex As Exception
-
-        End Try
-    End Sub
 
 
     Private Sub aaaa(ByVal te As TestEvent, ByVal i As Boolean) Handles abcde.Evento

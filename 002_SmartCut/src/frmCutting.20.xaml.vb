@@ -340,7 +340,7 @@ Partial Public Class frmCutting
                         End If
 
                         _pathgeo.Add(OGgeo)
-                        Dim currGeometryHolder As New GeometryHolder(_pathgeo)
+                        Dim currGeometryHolder As New V000(_pathgeo)
 
 
                         ' The three lists are parallel, with one entry each: tool number 1, the

@@ -24,7 +24,6 @@ Partial Public Class frmCutting
     Dim _backgroundWorker As BackgroundWorker
 
 #Region "PROPRIETA"
-    Public Overridable Property Processing As VStudioWDLL.Lavorazione
 
 #Region "IN CORSO DI LAVORAZIONE"
     ''' <summary>
@@ -422,14 +421,14 @@ Partial Public Class frmCutting
 #Region "TAGLIO OFF"
     ''' <summary>
     ''' When clamping is turned off, Bloccaggio is called for every installed station before the
-    ''' flag is set. The Processing copy of the flag is kept in step only while a job object exists.
+    ''' flag is set. The Lav copy of the flag is kept in step only while a job object exists.
     ''' </summary>
     Private Sub cmdBlocOFF_PreviewMouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles cmdBlocOFF.PreviewMouseLeftButtonUp
         If VStudioWDLL.LavorazioneShared.BloccaggiOFF Then
             VStudioWDLL.LavorazioneShared.BloccaggiOFF = False
             Dim bloccaggiON As New Uri("immagini\blocon.ico", UriKind.Relative)
             imgBlocOnOff.Source = New Imaging.BitmapImage(bloccaggiON)
-            If Processing IsNot Nothing Then Processing._BloccaggiOFF = False
+            If Lav IsNot Nothing Then Lav._BloccaggiOFF = False
         Else
 
             If VStudioWDLL.LavorazioneShared.Machine.Stations = 1 Then
@@ -441,7 +440,7 @@ Partial Public Class frmCutting
             VStudioWDLL.LavorazioneShared.BloccaggiOFF = True
             Dim bloccaggiOFF As New Uri("immagini\blocoff.ico", UriKind.Relative)
             imgBlocOnOff.Source = New Imaging.BitmapImage(bloccaggiOFF)
-            If Processing IsNot Nothing Then Processing._BloccaggiOFF = True
+            If Lav IsNot Nothing Then Lav._BloccaggiOFF = True
         End If
 
     End Sub
@@ -537,6 +536,10 @@ Partial Public Class frmCutting
                 cmdToRight_PreviewMouseLeftButtonUp(Me, Nothing)
             Case "TOLEFT"
                 cmdToLeft_PreviewMouseLeftButtonUp(Me, Nothing)
+            Case "CAMISSTARTED"
+                CamAttiva = True
+            Case "GO"
+                FotoPronta = True
         End Select
     End Sub
 #End Region

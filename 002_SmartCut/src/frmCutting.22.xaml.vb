@@ -282,7 +282,7 @@ Partial Public Class frmCutting
                 x = (n1.Width - cx) / 2
                 y = (n1.Height - cy) / 2
 
-                Dim t1 As New _0_WPFLibrary.CutLayout01(cx, cy, prs.Count + 1, prs, x, y)
+                Dim t1 As New _0_WPFLibrary.S001(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(t1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S002"
@@ -293,7 +293,7 @@ Partial Public Class frmCutting
                 x = (n1.Width - cx) / 2
                 y = (n1.Height - cy) / 2
 
-                Dim t1 As New _0_WPFLibrary.CutLayout02(cx, cy, prs.Count + 1, prs, x, y)
+                Dim t1 As New _0_WPFLibrary.S002(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(t1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S003"
@@ -301,7 +301,7 @@ Partial Public Class frmCutting
 
                 cx = W
                 cy = H
-                Dim t1 As New _0_WPFLibrary.CutLayout03(cx, cy, prs.Count + 1, prs, 0, 0)
+                Dim t1 As New _0_WPFLibrary.S003(cx, cy, prs.Count + 1, prs, 0, 0)
                 ' Layouts 03 to 07 are first built at the origin only to read their offsets. The
                 ' size shrinks by OffsetGlobalInternalSize and the origin shifts by
                 ' OffsetOriginPosition. Example: board 500, W 300, internal offset 10 gives cx 290
@@ -310,7 +310,7 @@ Partial Public Class frmCutting
                 cy -= t1.OffsetGlobalInternalSize.Height
                 x = (n1.Width - cx) / 2 + t1.OffsetOriginPosition.Width
                 y = (n1.Height - cy) / 2 + t1.OffsetOriginPosition.Height
-                Dim pcv1 As New _0_WPFLibrary.CutLayout03(cx, cy, prs.Count + 1, prs, x, y)
+                Dim pcv1 As New _0_WPFLibrary.S003(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(pcv1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
 
@@ -319,12 +319,12 @@ Partial Public Class frmCutting
 
                 cx = W
                 cy = H
-                Dim pcv1a = New _0_WPFLibrary.CutLayout04(cx, cy, prs.Count + 1, prs, 0, 0)
+                Dim pcv1a = New _0_WPFLibrary.S004(cx, cy, prs.Count + 1, prs, 0, 0)
                 cx -= pcv1a.OffsetGlobalInternalSize.Width
                 cy -= pcv1a.OffsetGlobalInternalSize.Height
                 x = (n1.Width - cx) / 2 + pcv1a.OffsetOriginPosition.Width
                 y = (n1.Height - cy) / 2 + pcv1a.OffsetOriginPosition.Height
-                Dim pcv12 As _0_WPFLibrary.CutLayout04 = New _0_WPFLibrary.CutLayout04(cx, cy, prs.Count + 1, prs, x, y)
+                Dim pcv12 As _0_WPFLibrary.S004 = New _0_WPFLibrary.S004(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(pcv12, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S005"
@@ -332,15 +332,15 @@ Partial Public Class frmCutting
 
                 cx = W
                 cy = H
-                Dim t1 As New _0_WPFLibrary.CutLayout05(cx, cy, prs.Count + 1, prs, 0, 0)
+                Dim t1 As New _0_WPFLibrary.S005(cx, cy, prs.Count + 1, prs, 0, 0)
                 cx -= t1.OffsetGlobalInternalSize.Width
                 cy -= t1.OffsetGlobalInternalSize.Height
                 ' Layouts 05 to 07 are rebuilt at the reduced size before OffsetOriginPosition is
                 ' read. Layouts 03 and 04 read it from the full-size instance.
-                t1 = New _0_WPFLibrary.CutLayout05(cx, cy, prs.Count + 1, prs, 0, 0)
+                t1 = New _0_WPFLibrary.S005(cx, cy, prs.Count + 1, prs, 0, 0)
                 x = (n1.Width - cx) / 2 + t1.OffsetOriginPosition.Width
                 y = (n1.Height - cy) / 2 + t1.OffsetOriginPosition.Height
-                Dim pcv1 As _0_WPFLibrary.CutLayout05 = New _0_WPFLibrary.CutLayout05(cx, cy, prs.Count + 1, prs, x, y)
+                Dim pcv1 As _0_WPFLibrary.S005 = New _0_WPFLibrary.S005(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(pcv1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S006"
@@ -348,13 +348,13 @@ Partial Public Class frmCutting
 
                 cx = W
                 cy = H
-                Dim t1 As _0_WPFLibrary.CutLayout06 = New _0_WPFLibrary.CutLayout06(cx, cy, prs.Count + 1, prs, 0, 0)
+                Dim t1 As _0_WPFLibrary.S006 = New _0_WPFLibrary.S006(cx, cy, prs.Count + 1, prs, 0, 0)
                 cx -= t1.OffsetGlobalInternalSize.Width
                 cy -= t1.OffsetGlobalInternalSize.Height
-                t1 = New _0_WPFLibrary.CutLayout06(cx, cy, prs.Count + 1, prs, 0, 0)
+                t1 = New _0_WPFLibrary.S006(cx, cy, prs.Count + 1, prs, 0, 0)
                 x = (n1.Width - cx) / 2 + t1.OffsetOriginPosition.Width
                 y = (n1.Height - cy) / 2 + t1.OffsetOriginPosition.Height
-                Dim pcv1 As _0_WPFLibrary.CutLayout06 = New _0_WPFLibrary.CutLayout06(cx, cy, prs.Count + 1, prs, x, y)
+                Dim pcv1 As _0_WPFLibrary.S006 = New _0_WPFLibrary.S006(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(pcv1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S007"
@@ -362,13 +362,13 @@ Partial Public Class frmCutting
 
                 cx = W
                 cy = H
-                Dim pc1 As New _0_WPFLibrary.CutLayout07(cx, cy, prs.Count + 1, prs, 0, 0)
+                Dim pc1 As New _0_WPFLibrary.S007(cx, cy, prs.Count + 1, prs, 0, 0)
                 cx -= pc1.OffsetGlobalInternalSize.Width
                 cy -= pc1.OffsetGlobalInternalSize.Height
-                pc1 = New _0_WPFLibrary.CutLayout07(cx, cy, prs.Count + 1, prs, 0, 0)
+                pc1 = New _0_WPFLibrary.S007(cx, cy, prs.Count + 1, prs, 0, 0)
                 x = (n1.Width - cx) / 2 + pc1.OffsetOriginPosition.Width
                 y = (n1.Height - cy) / 2 + pc1.OffsetOriginPosition.Height
-                Dim pcv1 As _0_WPFLibrary.CutLayout07 = New _0_WPFLibrary.CutLayout07(cx, cy, prs.Count + 1, prs, x, y)
+                Dim pcv1 As _0_WPFLibrary.S007 = New _0_WPFLibrary.S007(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(pcv1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S008"
@@ -379,7 +379,7 @@ Partial Public Class frmCutting
                 x = (n1.Width - cx) / 2
                 y = (n1.Height - cy) / 2
 
-                Dim t1 As New _0_WPFLibrary.CutLayout08(cx, cy, prs.Count + 1, prs, x, y)
+                Dim t1 As New _0_WPFLibrary.S008(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(t1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S009"
@@ -390,7 +390,7 @@ Partial Public Class frmCutting
                 x = (n1.Width - cx) / 2
                 y = (n1.Height - cy) / 2
 
-                Dim t1 As New _0_WPFLibrary.CutLayout09(cx, cy, prs.Count + 1, prs, x, y)
+                Dim t1 As New _0_WPFLibrary.S009(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(t1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
             Case "S010"
@@ -401,7 +401,7 @@ Partial Public Class frmCutting
                 x = (n1.Width - cx) / 2
                 y = (n1.Height - cy) / 2
 
-                Dim t1 As New _0_WPFLibrary.CutLayout10(cx, cy, prs.Count + 1, prs, x, y)
+                Dim t1 As New _0_WPFLibrary.S010(cx, cy, prs.Count + 1, prs, x, y)
                 Dim st1 As PassElement = New PassElement(t1, st, Ts, Is1, False, Nothing)
                 n1.PassElements.Add(st1)
         End Select

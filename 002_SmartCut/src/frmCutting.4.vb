@@ -237,61 +237,61 @@ Partial Public Class frmCutting
             Select Case strArray(10)
 
                 Case "S001"
-                    Dim pp As New CutLayout01(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S001(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
                 Case "S002"
-                    Dim pp As New CutLayout02(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S002(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
                 Case "S003"
-                    Dim pp As New CutLayout03(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S003(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
                 Case "S004"
-                    Dim pp As New CutLayout04(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S004(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
                 Case "S005"
 
                     ' The layout is built first at origin 0,0 only to read its offsets. It is then
                     ' rebuilt with the reduced size and the shifted position.
-                    Dim pp As New CutLayout05(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, 0, 0)
+                    Dim pp As New S005(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, 0, 0)
                     Xpass += pp.OffsetOriginPosition.Width
                     Ypass += pp.OffsetOriginPosition.Height
 
                     LargI -= pp.OffsetGlobalInternalSize.Width
                     AltI -= pp.OffsetGlobalInternalSize.Height
 
-                    Dim pp1 As New CutLayout05(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp1 As New S005(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
 
                     oPass = New PassElement(pp1, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
 
                 Case "S006"
 
-                    Dim pp As New CutLayout06(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, 0, 0)
+                    Dim pp As New S006(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, 0, 0)
                     Xpass += pp.OffsetOriginPosition.Width
                     Ypass += pp.OffsetOriginPosition.Height
 
                     LargI -= pp.OffsetGlobalInternalSize.Width
                     AltI -= pp.OffsetGlobalInternalSize.Height
 
-                    Dim pp1 As New CutLayout06(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp1 As New S006(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
 
                     oPass = New PassElement(pp1, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
                 Case "S007"
-                    Dim pp As New CutLayout07(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S007(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
                 Case "S008"
-                    Dim pp As New CutLayout08(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S008(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
                 Case "S009"
-                    Dim pp As New CutLayout09(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S009(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
                 Case "S010"
 
-                    Dim pp As New CutLayout10(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
+                    Dim pp As New S010(LargI, AltI, CInt(Val(strArray(8))), lstQuotaP, Xpass, Ypass)
                     oPass = New PassElement(pp, lstTools, lstTypeOfCut, lstToolSpeed, False, Nothing)
 
             End Select

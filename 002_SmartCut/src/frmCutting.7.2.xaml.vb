@@ -531,7 +531,7 @@ Partial Public Class frmCutting
     Private Sub cmdStart_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdStart.Click
         Dim Layer As Integer = -1
         'SmartCut 1.1.0.3
-        For iLayer As Integer = 1 To 9
+        For iLayer As Integer = 1 To 12
             If StazioneAttiva = VStudioClass.EnumClass.Stazioni.Left Then
                 If LayerGetObject("CBOLEN", iLayer, VStudioClass.EnumClass.Stazioni.Left).ischecked = True Then
                     Layer = 0

@@ -152,7 +152,7 @@ Partial Public Class frmCutting
             ' Any exception in these loads skips the remaining steps of this block, and the start
             ' goes on.
             Try
-                Processing = NewLavorazioneClass()
+                Lav = NewLavorazioneClass()
                 LayerSettingsToList()
                 ListaTools = Tools.LoadToolsFromFile(PathSettings & "\settings\tools.xml", False)
                 ParametriMacchina.LoadDetTool()
@@ -162,7 +162,7 @@ Partial Public Class frmCutting
                 ParametriMacchina.loadMatDet()
 
                 'aggiorna i parametri dei mdb (inizio, stop, inerzia, tempo inversione)allo start cut se caricamento automatico abilitato.
-                If Processing.CaricamentoAutomatico Then
+                If Lav.CaricamentoAutomatico Then
                     Dim m As Mat = Mat.LoadFromFile(PathSettings & "\settings\mats.xml", _MatCodeSX(0))
 
                     ' Each feeder correction from the material is clamped so that base value plus
@@ -221,7 +221,7 @@ Partial Public Class frmCutting
             Try
                 ' Pre-analysis fills WorkingConfigurations. The SX result is copied out before the
                 ' DX pass refills the same list.
-                Processing.PreanalisiLavorazione(LastHeadsConfig.clone, EnumClass.Stazioni.SX)
+                Lav.PreanalisiLavorazione(LastHeadsConfig.clone, EnumClass.Stazioni.SX)
 
                 WorkingConfigurationsSX.Clear()
                 WorkingConfigurationsSX.AddRange(WorkingConfigurations)
@@ -229,7 +229,7 @@ Partial Public Class frmCutting
                 ' The DX pass runs only when there are right passes. Otherwise
                 ' WorkingConfigurationsDX keeps its previous contents.
                 If ListaPassRight.Count > 0 Then
-                    Processing.PreanalisiLavorazione(LastHeadsConfig.clone, EnumClass.Stazioni.DX)
+                    Lav.PreanalisiLavorazione(LastHeadsConfig.clone, EnumClass.Stazioni.DX)
                     WorkingConfigurationsDX.Clear()
                     WorkingConfigurationsDX.AddRange(WorkingConfigurations)
                 End If
@@ -352,7 +352,7 @@ Partial Public Class frmCutting
                                 Next
                             End If
                         End If
-                        Processing.CreaFileISO(EnumClass.Stazioni.SX)
+                        Lav.CreaFileISO(EnumClass.Stazioni.SX)
                         ' The head setup saved before writing is restored, so the DX pass starts
                         ' from the same setup the SX pass did.
                         LastHeadsConfig = oldHeadCOnf.clone
@@ -382,7 +382,7 @@ Partial Public Class frmCutting
                                 Next
                             End If
                         End If
-                        Processing.CreaFileISO(EnumClass.Stazioni.DX)
+                        Lav.CreaFileISO(EnumClass.Stazioni.DX)
                         LastHeadsConfig = oldHeadCOnf.clone
                         lstMessaggiDX.Clear()
                         lstMessaggiDX.InsertRange(0, lstMessaggi)
@@ -569,7 +569,7 @@ Partial Public Class frmCutting
 
         cmdStartCut.IsEnabled = True
 
-        Processing.Cut()
+        Lav.Cut()
 
         Stopped = False
         DoEvents(Me.Dispatcher)

@@ -497,14 +497,14 @@ Public Class frmOpenPlt
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As Input.KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Input.Key.Enter Then
+        If e.Key = System.Windows.Input.Key.Enter Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If
     End Sub
 
     Private Sub lbxPreferites_KeyDown(sender As Object, e As Input.KeyEventArgs) Handles lbxPreferites.KeyDown
-        If e.Key = Input.Key.Enter Then
+        If e.Key = System.Windows.Input.Key.Enter Then
             FileToLoad = lbxPreferites.SelectedItem
             Me.Close()
         End If

@@ -158,7 +158,7 @@ Public Class frmPool
         Dim mCol As System.Windows.Media.Color = CType(grdListJob.Background, SolidColorBrush).Color
 
         dgv.BackgroundColor = System.Drawing.Color.FromArgb(mCol.A, mCol.R, mCol.G, mCol.B)
-        dgv.GridColor = Drawing.Color.DimGray
+        dgv.GridColor = System.Drawing.Color.DimGray
 
         dgv.ColumnHeadersVisible = True
         dgv.RowHeadersVisible = False
@@ -168,17 +168,17 @@ Public Class frmPool
         dgv.AllowUserToOrderColumns = False
         dgv.AllowUserToResizeRows = False
 
-        dgv.ColumnHeadersDefaultCellStyle.BackColor = Drawing.Color.DimGray
-        dgv.ColumnHeadersDefaultCellStyle.ForeColor = Drawing.Color.White
+        dgv.ColumnHeadersDefaultCellStyle.BackColor = System.Drawing.Color.DimGray
+        dgv.ColumnHeadersDefaultCellStyle.ForeColor = System.Drawing.Color.White
         dgv.ColumnHeadersBorderStyle = System.Windows.Forms.DataGridViewHeaderBorderStyle.None
 
         dgv.DefaultCellStyle.BackColor = System.Drawing.Color.FromArgb(255, 56, 54, 54)
-        dgv.DefaultCellStyle.ForeColor = Drawing.Color.White
+        dgv.DefaultCellStyle.ForeColor = System.Drawing.Color.White
         dgv.ColumnHeadersDefaultCellStyle.Font = New System.Drawing.Font("Segoe UI", 9, System.Drawing.FontStyle.Regular)
         dgv.DefaultCellStyle.Font = New System.Drawing.Font("Segoe UI", 9)
 
         dgv.DefaultCellStyle.SelectionForeColor = ColoreTema()
-        dgv.DefaultCellStyle.SelectionBackColor = Drawing.Color.FromArgb(255, 56, 54, 54)
+        dgv.DefaultCellStyle.SelectionBackColor = System.Drawing.Color.FromArgb(255, 56, 54, 54)
 
         dgv.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.FullRowSelect
 
@@ -529,9 +529,9 @@ Public Class frmPool
 
                                 Select Case RigaImport.Item("Template").ToString.ToUpper
                                     Case "S001"
-                                        Dim MyS000 As _0_WPFLibrary.CutLayout01
+                                        Dim MyS000 As _0_WPFLibrary.S001
 
-                                        MyS000 = New _0_WPFLibrary.CutLayout01(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS000 = New _0_WPFLibrary.S001(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -542,9 +542,9 @@ Public Class frmPool
                                         MyElem = New PassElement(MyS000, LayerLocal, LeadLocal, TermLocal, False, Nothing)
 
                                     Case "S002"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout02
+                                        Dim MyS001 As _0_WPFLibrary.S002
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout02(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S002(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -556,9 +556,9 @@ Public Class frmPool
 
 
                                     Case "S003"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout03
+                                        Dim MyS001 As _0_WPFLibrary.S003
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout03(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S003(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -568,9 +568,9 @@ Public Class frmPool
                                         TermLocal.Add(RigaImport.Item("Tool"))
                                         MyElem = New PassElement(MyS001, LayerLocal, LeadLocal, TermLocal, False, Nothing)
                                     Case "S004"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout04
+                                        Dim MyS001 As _0_WPFLibrary.S004
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout04(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S004(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -582,9 +582,9 @@ Public Class frmPool
 
 
                                     Case "S005"
-                                        Dim MyS005 As _0_WPFLibrary.CutLayout05
+                                        Dim MyS005 As _0_WPFLibrary.S005
 
-                                        MyS005 = New _0_WPFLibrary.CutLayout05(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS005 = New _0_WPFLibrary.S005(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -595,9 +595,9 @@ Public Class frmPool
                                         MyElem = New PassElement(MyS005, LayerLocal, LeadLocal, TermLocal, False, Nothing)
 
                                     Case "S006"
-                                        Dim MyS006 As _0_WPFLibrary.CutLayout06
+                                        Dim MyS006 As _0_WPFLibrary.S006
 
-                                        MyS006 = New _0_WPFLibrary.CutLayout06(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS006 = New _0_WPFLibrary.S006(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -608,9 +608,9 @@ Public Class frmPool
                                         MyElem = New PassElement(MyS006, LayerLocal, LeadLocal, TermLocal, False, Nothing)
 
                                     Case "S007"
-                                        Dim MyS007 As _0_WPFLibrary.CutLayout07
+                                        Dim MyS007 As _0_WPFLibrary.S007
 
-                                        MyS007 = New _0_WPFLibrary.CutLayout07(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS007 = New _0_WPFLibrary.S007(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -621,9 +621,9 @@ Public Class frmPool
                                         MyElem = New PassElement(MyS007, LayerLocal, LeadLocal, TermLocal, False, Nothing)
 
                                     Case "S008"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout08
+                                        Dim MyS001 As _0_WPFLibrary.S008
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout08(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S008(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -633,9 +633,9 @@ Public Class frmPool
                                         TermLocal.Add(RigaImport.Item("Tool"))
                                         MyElem = New PassElement(MyS001, LayerLocal, LeadLocal, TermLocal, False, Nothing)
                                     Case "S009"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout09
+                                        Dim MyS001 As _0_WPFLibrary.S009
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout09(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S009(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -645,9 +645,9 @@ Public Class frmPool
                                         TermLocal.Add(RigaImport.Item("Tool"))
                                         MyElem = New PassElement(MyS001, LayerLocal, LeadLocal, TermLocal, False, Nothing)
                                     Case "S010"
-                                        Dim MyS001 As _0_WPFLibrary.CutLayout10
+                                        Dim MyS001 As _0_WPFLibrary.S010
 
-                                        MyS001 = New _0_WPFLibrary.CutLayout10(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
+                                        MyS001 = New _0_WPFLibrary.S010(RigaImport.Item("Width"), RigaImport.Item("Height"), 1, New List(Of Double), RigaImport.Item("Left"), RigaImport.Item("Bottom"))
 
                                         Dim LeadLocal As New List(Of EnumClass.TypeOfCut)
                                         Dim LayerLocal As New List(Of Short)
@@ -1112,7 +1112,7 @@ Public Class frmPool
         PoolTable.AcceptChanges()
 
     End Sub
-    Private Function ColoreTema() As Drawing.Color
+    Private Function ColoreTema() As System.Drawing.Color
 
         Dim myColor As System.Windows.Media.Color
 
@@ -1130,7 +1130,7 @@ Public Class frmPool
                 myColor = Colors.White
         End Select
 
-        Return Drawing.Color.FromArgb(myColor.A, myColor.R, myColor.G, myColor.B)
+        Return System.Drawing.Color.FromArgb(myColor.A, myColor.R, myColor.G, myColor.B)
 
     End Function
 
@@ -1681,8 +1681,8 @@ Public Class frmPool
 
 
                     Dim GeoLocal As New List(Of PathGeometry)
-                    GeoLocal.Add(TrasformGeo.FromStringToGeo(TheSet.Tables(t).Rows(0).Item("Geometry"), fattoreConversione))
-                    Dim l000 As New GeometryHolder(GeoLocal)
+                    GeoLocal.Add(_0_WPFLibrary.TrasformGeo.FromStringToGeo(TheSet.Tables(t).Rows(0).Item("Geometry"), fattoreConversione))
+                    Dim l000 As New V000(GeoLocal)
 
                     Dim layerLocal As Integer = TheSet.Tables(t).Rows(0).Item("Layer")
                     Dim MyLayer0 As New List(Of Short)

@@ -59,8 +59,8 @@ Public Class frmSquadra
 
             Dim rectL As New System.Windows.Shapes.Rectangle
             rectL.Tag = "L"
-            rectL.Width = XVideo(XCartL, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-            rectL.Height = YVideoTop(YCartL, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+            rectL.Width = XVideo(XCartL, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+            rectL.Height = YVideoTop(YCartL, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
 
             rectL.Fill = New SolidColorBrush(Colors.Transparent)
             rectL.Stroke = New SolidColorBrush(Colors.Blue)
@@ -70,8 +70,8 @@ Public Class frmSquadra
             canvasPP.Children.Add(rectL)
             ' Machine Y grows upward, so the sheet's top on screen is the screen position of Y =
             ' YCartL. YVideoTop above is used only as a length for the height.
-            Controls.Canvas.SetTop(rectL, YVideo(YCartL, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
-            Controls.Canvas.SetLeft(rectL, XVideo(0, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+            Controls.Canvas.SetTop(rectL, YVideo(YCartL, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+            Controls.Canvas.SetLeft(rectL, XVideo(0, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
 
         End If
 
@@ -91,8 +91,8 @@ Public Class frmSquadra
 
             Dim rectR As New System.Windows.Shapes.Rectangle
             rectR.Tag = "R"
-            rectR.Width = XVideo(XCartR, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-            rectR.Height = YVideoTop(YCartR, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+            rectR.Width = XVideo(XCartR, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+            rectR.Height = YVideoTop(YCartR, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
 
             rectR.Fill = New SolidColorBrush(Colors.Transparent)
             rectR.Stroke = New SolidColorBrush(Colors.Blue)
@@ -100,10 +100,10 @@ Public Class frmSquadra
             rectR.IsHitTestVisible = False
 
             canvasPP.Children.Add(rectR)
-            Controls.Canvas.SetTop(rectR, YVideo(YCartR, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+            Controls.Canvas.SetTop(rectR, YVideo(YCartR, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
             ' The right sheet is placed so its right edge sits on X_ZeroPezzoDX. For example,
             ' X_ZeroPezzoDX 3000 and XCartR 1200 put its left edge at 1800.
-            Controls.Canvas.SetLeft(rectR, XVideo(VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+            Controls.Canvas.SetLeft(rectR, XVideo(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
         End If
 
 
@@ -187,16 +187,16 @@ Public Class frmSquadra
 
                 Pezzo.MyCanvas = myC
 
-                myC.Width = VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Width), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                myC.Height = VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                myC.Width = Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Width), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                myC.Height = Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
                 ' Z order is piece canvases at 1 and cut lines at 2. Every Rectangle is raised to
                 ' 1000 at the end, so outlines stay above the pieces.
                 Panel.SetZIndex(myC, 1)
                 canvasPP.Children.Add(myC)
-                Canvas.SetLeft(myC, VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+                Canvas.SetLeft(myC, Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
                 ' Origin is the piece's bottom-left corner in machine coordinates. Its screen top
                 ' is therefore the screen Y of Origin.Y minus the piece height in pixels.
-                Canvas.SetTop(myC, VStudioWDLL.Utility.YVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+                Canvas.SetTop(myC, Utility.YVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
 
                 AddHandler myC.MouseLeftButtonUp, AddressOf Me.CanvassinoClick
                 AddHandler myC.MouseEnter, AddressOf CanvassinoMouseEnter
@@ -231,8 +231,8 @@ Public Class frmSquadra
                 outlR.IsHitTestVisible = False
 
                 canvasPP.Children.Add(outlR)
-                Controls.Canvas.SetLeft(outlR, VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
-                Controls.Canvas.SetTop(outlR, VStudioWDLL.Utility.YVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+                Controls.Canvas.SetLeft(outlR, Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+                Controls.Canvas.SetTop(outlR, Utility.YVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
                 Panel.SetZIndex(outlR, 2)
 
             Next
@@ -266,12 +266,12 @@ Public Class frmSquadra
 
                 Pezzo.MyCanvas = myC
 
-                myC.Width = VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Width), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                myC.Height = VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                myC.Width = Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Width), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                myC.Height = Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
                 Panel.SetZIndex(myC, 1)
                 canvasPP.Children.Add(myC)
-                Canvas.SetLeft(myC, VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
-                Canvas.SetTop(myC, VStudioWDLL.Utility.YVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+                Canvas.SetLeft(myC, Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+                Canvas.SetTop(myC, Utility.YVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
 
 
                 AddHandler myC.MouseLeftButtonUp, AddressOf Me.CanvassinoClick
@@ -304,8 +304,8 @@ Public Class frmSquadra
                 outlR.IsHitTestVisible = False
 
                 canvasPP.Children.Add(outlR)
-                Controls.Canvas.SetLeft(outlR, VStudioWDLL.Utility.XVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
-                Controls.Canvas.SetTop(outlR, VStudioWDLL.Utility.YVideo(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - VStudioWDLL.Utility.YVideoTop(VStudioWDLL.Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
+                Controls.Canvas.SetLeft(outlR, Utility.XVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.X), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width)))
+                Controls.Canvas.SetTop(outlR, Utility.YVideo(Utility.ConvertUM(Pezzo.UM, Pezzo.Origin.Y), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)) - Utility.YVideoTop(Utility.ConvertUM(Pezzo.UM, Pezzo.Height), canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height)))
                 Panel.SetZIndex(outlR, 2)
             Next
         End If
@@ -490,10 +490,10 @@ Public Class frmSquadra
 
                             nuovaRiga.EndPoint = New Point(tmpTagliSquadraDX(0).StartPoint.X, ps.Origin.Y + offset)
                         Else
-                            nuovaRiga.EndPoint = New Point(VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
                         End If
                     Else
-                        nuovaRiga.EndPoint = New Point(VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
+                        nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
                     End If
 
                     tmpTagliSquadraDX.Add(nuovaRiga)
@@ -603,10 +603,10 @@ Public Class frmSquadra
                 Dim linea As New Line
                 linea.Tag = "TL"
 
-                linea.X1 = XVideo(Riga.StartPoint.X, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                linea.Y1 = YVideo(Riga.StartPoint.Y, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
-                linea.X2 = XVideo(Riga.EndPoint.X, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                linea.Y2 = YVideo(Riga.EndPoint.Y, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                linea.X1 = XVideo(Riga.StartPoint.X, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                linea.Y1 = YVideo(Riga.StartPoint.Y, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                linea.X2 = XVideo(Riga.EndPoint.X, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                linea.Y2 = YVideo(Riga.EndPoint.Y, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
 
                 linea.Fill = New SolidColorBrush(Colors.Transparent)
                 linea.Stroke = New SolidColorBrush(Hex2RGB("#89000000"))
@@ -634,10 +634,10 @@ Public Class frmSquadra
                 Dim linea As New Line
                 linea.Tag = "TR"
 
-                linea.X1 = XVideo(Riga.StartPoint.X, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                linea.Y1 = YVideo(Riga.StartPoint.Y, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
-                linea.X2 = XVideo(Riga.EndPoint.X, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
-                linea.Y2 = YVideo(Riga.EndPoint.Y, canvasPP, VStudioWDLL.Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                linea.X1 = XVideo(Riga.StartPoint.X, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                linea.Y1 = YVideo(Riga.StartPoint.Y, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
+                linea.X2 = XVideo(Riga.EndPoint.X, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Width))
+                linea.Y2 = YVideo(Riga.EndPoint.Y, canvasPP, Utility.ConvertUM("mm", Lavorazioneshared.Machine.Dimensione.Height))
 
                 linea.Fill = New SolidColorBrush(Colors.Transparent)
                 linea.Stroke = New SolidColorBrush(Hex2RGB("#89000000"))

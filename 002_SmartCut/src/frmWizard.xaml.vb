@@ -348,7 +348,7 @@ Public Class frmWizard
                 TypeListCounter.Add(EnumClass.TypeOfCut.Circular)
             Next
             Dim TypeList As New List(Of Short)
-            For I = 1 To updLayer.Text
+            For I = 1 To CInt(updLayer.Text)
                 TypeList.Add(I)
             Next
             Dim ToolListCounter As New List(Of String)
@@ -582,17 +582,17 @@ Public Class frmWizard
                     Dim NewCreated As Object
                     Select Case txtTemplate.Text
                         Case "S003"
-                            NewCreated = New CutLayout03(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S003(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                         Case "S004"
-                            NewCreated = New CutLayout04(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S004(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                         Case "S005"
-                            NewCreated = New CutLayout05(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S005(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                         Case "S006"
-                            NewCreated = New CutLayout06(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S006(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                         Case "S007"
-                            NewCreated = New CutLayout07(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S007(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                         Case "S011"
-                            NewCreated = New CutLayout11(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                            NewCreated = New S011(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     End Select
                     OffsetOrigine = New Size(NewCreated.OffsetOriginPosition.Width, NewCreated.OffsetOriginPosition.height)
                     SexSey = New Size(NewCreated.OffsetGlobalInternalSize.Width, NewCreated.OffsetGlobalInternalSize.height)
@@ -614,17 +614,17 @@ Public Class frmWizard
                 Dim NewCreated As Object
                 Select Case txtTemplate.Text
                     Case "S003"
-                        NewCreated = New CutLayout03(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S003(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S004"
-                        NewCreated = New CutLayout04(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S004(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S005"
-                        NewCreated = New CutLayout05(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S005(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S006"
-                        NewCreated = New CutLayout06(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S006(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S007"
-                        NewCreated = New CutLayout07(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S007(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S011"
-                        NewCreated = New CutLayout11(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S011(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                 End Select
                 OffsetOrigine = New Size(NewCreated.OffsetOriginPosition.Width, NewCreated.OffsetOriginPosition.height)
                 updMatH.Text = Format(CDbl(updTopB.Text) + updBottomB.Text + updOpeningH.Text + NewCreated.OffsetGlobalInternalSize.height, VSettings.FormatString)
@@ -644,17 +644,17 @@ Public Class frmWizard
                     Case "S003"
                         ' The opening is not known yet, so this first layout is built from the
                         ' space inside the borders only to learn the inset.
-                        NewCreated = New CutLayout03(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S003(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S004"
-                        NewCreated = New CutLayout04(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S004(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S005"
-                        NewCreated = New CutLayout05(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S005(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S006"
-                        NewCreated = New CutLayout06(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S006(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S007"
-                        NewCreated = New CutLayout07(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S007(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S011"
-                        NewCreated = New CutLayout11(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S011(updMatW.Text - updLeftB.Text - updRightB.Text, updMatH.Text - updTopB.Text - updBottomB.Text, updLayer.Text, RevealList, 0, 0)
                 End Select
                 updOpeningH.Text = updMatH.Text - updTopB.Text - updBottomB.Text - NewCreated.OffsetGlobalInternalSize.height
                 updOpeningW.Text = updMatW.Text - updLeftB.Text - updRightB.Text - NewCreated.OffsetGlobalInternalSize.width
@@ -662,17 +662,17 @@ Public Class frmWizard
                 ' DrawOnCanvas will draw.
                 Select Case txtTemplate.Text
                     Case "S003"
-                        NewCreated = New CutLayout03(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S003(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S004"
-                        NewCreated = New CutLayout04(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S004(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S005"
-                        NewCreated = New CutLayout05(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S005(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S006"
-                        NewCreated = New CutLayout06(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S006(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S007"
-                        NewCreated = New CutLayout07(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S007(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                     Case "S011"
-                        NewCreated = New CutLayout11(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
+                        NewCreated = New S011(updOpeningW.Text, updOpeningH.Text, updLayer.Text, RevealList, 0, 0)
                 End Select
                 OffsetOrigine = New Size(NewCreated.OffsetOriginPosition.Width, NewCreated.OffsetOriginPosition.height)
             End If
@@ -706,7 +706,7 @@ Public Class frmWizard
                 Next
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout01 As CutLayout01 = New CutLayout01(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout01 As S001 = New S001(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     ' The first character of the tool's TypesOfCut string is converted to the cut
@@ -714,14 +714,14 @@ Public Class frmWizard
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout01, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout01, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -734,20 +734,20 @@ Public Class frmWizard
                 Next
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout02 As CutLayout02 = New CutLayout02(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout02 As S002 = New S002(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout02, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout02, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -764,20 +764,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout03 As CutLayout03 = New CutLayout03(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout03 As S003 = New S003(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout03, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout03, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -792,20 +792,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout04 As CutLayout04 = New CutLayout04(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout04 As S004 = New S004(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout04, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout04, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -820,20 +820,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout05 As CutLayout05 = New CutLayout05(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout05 As S005 = New S005(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout05, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout05, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -848,20 +848,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout06 As CutLayout06 = New CutLayout06(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout06 As S006 = New S006(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout06, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout06, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -876,20 +876,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout07 As CutLayout07 = New CutLayout07(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout07 As S007 = New S007(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout07, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout07, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -902,20 +902,20 @@ Public Class frmWizard
                 Next
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout08 As CutLayout08 = New CutLayout08(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout08 As S008 = New S008(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout08, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout08, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -928,20 +928,20 @@ Public Class frmWizard
                 Next
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout09 As CutLayout09 = New CutLayout09(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout09 As S009 = New S009(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout09, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout09, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -954,20 +954,20 @@ Public Class frmWizard
                 Next
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout10 As CutLayout10 = New CutLayout10(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout10 As S010 = New S010(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout10, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout10, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -982,20 +982,20 @@ Public Class frmWizard
                 StartingPoint.Y = updBottomB.Text + OffsetOrigine.Height
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
-                Dim NewLayout11 As CutLayout11 = New CutLayout11(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
+                Dim NewLayout11 As S011 = New S011(MainWidth, MainHeight, RevealList.Count + 1, RevealList, XOrigin, YOrigin)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For I = 0 To updLayer.Text - 1
                     TypeList.Add(GetToolByCode(imgTool.ToolTip).TypesOfCut.Substring(0, 1))
                 Next
                 Dim LevelList As New List(Of Short)
-                For I = 1 To updLayer.Text
+                For I = 1 To CInt(updLayer.Text)
                     LevelList.Add(I)
                 Next
                 Dim ToolList As New List(Of String)
                 For I = 0 To updLayer.Text - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewLayout11, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewLayout11, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -1012,7 +1012,7 @@ Public Class frmWizard
                 Dim XOrigin As Double = StartingPoint.X
                 Dim YOrigin As Double = StartingPoint.Y
 
-                Dim NewHolder As GeometryHolder = pel.ObjTemplate
+                Dim NewHolder As V000 = pel.ObjTemplate
                 NewHolder.Redraw(MainWidth, MainHeight, XOrigin, YOrigin, Nothing)
                 Dim TypeList As New List(Of EnumClass.TypeOfCut)
                 For i = 0 To pel.Apertures.Count - 1
@@ -1027,7 +1027,7 @@ Public Class frmWizard
                 For I = 0 To pel.Apertures.Count - 1
                     ToolList.Add(imgTool.ToolTip)
                 Next
-                Dim NewPE As New PassElement(NewHolder, LevelList, TypeList, ToolList)
+                Dim NewPE As New PassElement(NewHolder, LevelList, TypeList, ToolList, False)
 
                 NewPE.Draw(canvasPP, updMatW.Text, updMatH.Text, True)
                 pel = NewPE
@@ -1250,7 +1250,7 @@ Public Class frmWizard
         tmpPathGeo = TrasformGeo.MoveToXY(tmpPathGeo, newX, newY)
         Dim LstPathGeoT As New List(Of PathGeometry)
         LstPathGeoT.Add(tmpPathGeo)
-        Dim ClipArtHolder As New GeometryHolder(LstPathGeoT)
+        Dim ClipArtHolder As New V000(LstPathGeoT)
         ClipArtHolder.Position = New Point(newX, newY)
         Dim Livello As Integer = 1
         Dim LevelList As New List(Of Short)
@@ -1266,7 +1266,7 @@ Public Class frmWizard
         updOpeningH.Text = Format(ClipArtHolder.Height, "0.000")
         updMatH.Text = CDbl(updTopB.Text) + updBottomB.Text + updOpeningH.Text + 2 * updReveal.Text * (updLayer.Text - 1)
         updMatW.Text = CDbl(updLeftB.Text) + updRightB.Text + updOpeningW.Text + 2 * updReveal.Text * (updLayer.Text - 1)
-        Dim CurrentPassElement = New PassElement(ClipArtHolder, LevelList, TypeList, ToolList)
+        Dim CurrentPassElement = New PassElement(ClipArtHolder, LevelList, TypeList, ToolList, False)
 
         pel = CurrentPassElement
     End Sub

@@ -110,4 +110,18 @@ Module FunzioniGrafiche
         ' Throws if the element is not an Image or its Source is not a DrawingImage.
         Return CType(CType(Uiel, Image).Source, DrawingImage).Drawing
     End Function
+    ''' <summary>
+    ''' Moves every geometry in originalIm by (x,y) - pMin; pMin is the group's MinXYGroup taken
+    ''' before the move (as 002 TrasformGeo.moveToXYGroup, video geometry only). The real-unit
+    ''' geometry is rebuilt by the caller (PosizionaUiEl).
+    ''' </summary>
+    Public Sub moveToXYGroup(ByRef originalIm As DrawingGroup, ByVal x As Double, ByVal y As Double, ByVal pMin As Point)
+        For Each child As Drawing In originalIm.Children
+            If TypeOf (child) Is DrawingGroup Then
+                moveToXYGroup(child, x, y, pMin)
+            Else
+                CType(child, GeometryDrawing).Geometry = TrasformGeo.AddValToPoint(CType(child, GeometryDrawing).Geometry, x - pMin.X, y - pMin.Y)
+            End If
+        Next
+    End Sub
 End Module

@@ -242,12 +242,12 @@ Partial Public Class MainWindow
 
                         Dim WaitTimerStart As Double
                         CamAttiva = False
-                        WaitTimerStart = Timer
+                        WaitTimerStart = DateAndTime.Timer
                         ' The camera application is polled for up to 8 seconds, with one
                         ' TESTCAMISSTARTED every 0.4 s, which is about 20 tries. The loop stops
                         ' early as soon as CamAttiva becomes True. An abort that clears
                         ' letturaInCorso ends the click during the wait.
-                        Do While Timer - WaitTimerStart < 8 And CamAttiva = False
+                        Do While DateAndTime.Timer - WaitTimerStart < 8 And CamAttiva = False
                             PipeMessageToServer("PipeServerCAM", "TESTCAMISSTARTED")
                             Delay(0.4)
                             If letturaInCorso = False Then Exit Sub
@@ -472,10 +472,10 @@ Partial Public Class MainWindow
 
             Dim WaitTimerStart As Double
             CamAttiva = False
-            WaitTimerStart = Timer
+            WaitTimerStart = DateAndTime.Timer
             ' In border-only mode the camera check runs after the optional mirroring. The wait has
             ' the same 8 s limit, with about 20 tries.
-            Do While Timer - WaitTimerStart < 8 And CamAttiva = False
+            Do While DateAndTime.Timer - WaitTimerStart < 8 And CamAttiva = False
                 PipeMessageToServer("PipeServerCAM", "TESTCAMISSTARTED")
                 Delay(0.4)
                 If letturaInCorso = False Then Exit Sub
@@ -566,10 +566,10 @@ Partial Public Class MainWindow
 
                     Dim WaitTimerStart As Double
                     CamAttiva = False
-                    WaitTimerStart = Timer
+                    WaitTimerStart = DateAndTime.Timer
                     ' The camera application is polled for up to 8 seconds, about 20 tries at 0.4
                     ' s. An abort during the wait ends the click.
-                    Do While Timer - WaitTimerStart < 8 And CamAttiva = False
+                    Do While DateAndTime.Timer - WaitTimerStart < 8 And CamAttiva = False
                         PipeMessageToServer("PipeServerCAM", "TESTCAMISSTARTED")
                         Delay(0.4)
                         If letturaInCorso = False Then Exit Sub

@@ -136,7 +136,7 @@ Partial Public Class MainWindow
         'Apre il form di carimento del file recente
 
         'Apre il Form e ottiene come variabile public il nome del file recente scelto nella modale ------------------
-        Dim frmRecenti As New j
+        Dim frmRecenti As New frmRecents
         frmRecenti.ShowDialog()
 
         ' Recent entries may end with a "/r" or "/n" marker that picks how the file opens. The

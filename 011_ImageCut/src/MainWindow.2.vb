@@ -18,7 +18,7 @@ Partial Public Class MainWindow
         ' between clicks apply to the next capture.
         Dim myparse As New OCBitmapParser(dimCrocino, TipoCrocino, RisoluzioneBMP, CRSettings.FastDetection, CRSettings.ReversedColor, sogliaNero, scartoNero, PixelTolleranzaRiconoscimentoQuadrato, PixelTolleranzaRiconoscimentoCerchio, AreaInquadrataMM, LavorazioneShared.VSettings.UM, LavorazioneShared.Machine.OffsetCamera)
 
-        Torretta(10)
+        Torretta(10, False)
 
         StopTempoPompaOFF()
 
@@ -61,7 +61,7 @@ Partial Public Class MainWindow
                 ' In the automatic cycle, the job comes from CaricaSVGCicloAuto and no QR code is
                 ' read.
                 If CicloAutoOn Then
-                    CaricaSVGCicloAuto()
+                    CaricaSVGCicloAuto(False)
                     Exit Sub
                 Else
                     cmdFound.IsEnabled = True

@@ -230,3 +230,12 @@ Partial Public Class MainWindow
         End If
     End Sub
 End Class
+
+Partial Public Class MainWindow
+    ''' <summary>
+    ''' A single drawing outside a group makes no group of four marks, so it starts no reading of
+    ''' its own: DisegnaMulti takes its position into listaPosTeoricheCrocini when it is a mark.
+    ''' </summary>
+    Private Sub IndividuaCrocino(ODGChild As GeometryDrawing, cf As Double)
+    End Sub
+End Class

@@ -53,13 +53,13 @@ Partial Public Class MainWindow
         Thread.Sleep(300)
         DoEvents(Me.Dispatcher)
 
-        Dim curProc As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess()
+        Dim curProc As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
 
         ' check already running process
-        If Diagnostics.Process.GetProcessesByName(curProc.ProcessName).Length > 1 Then
+        If System.Diagnostics.Process.GetProcessesByName(curProc.ProcessName).Length > 1 Then
 
             ' show already running process
-            For Each proc As Process In Diagnostics.Process.GetProcessesByName(curProc.ProcessName)
+            For Each proc As Process In System.Diagnostics.Process.GetProcessesByName(curProc.ProcessName)
                 ' Another instance is brought to the front and this process ends through End, so a
                 ' second copy never shows its window.
                 If proc.Id <> curProc.Id Then

@@ -259,9 +259,9 @@ Partial Public Class MainWindow
         MessageToWebCamApp(MLingua(57, "Analisi immagine QR code..."))
 
         Dim qr As New QRCodeEncoderDecoderLibrary.QRDecoder
-        Dim img As Drawing.Bitmap
+        Dim img As System.Drawing.Bitmap
 
-        img = New Drawing.Bitmap((My.Application.Info.DirectoryPath + "\cam\click.bmp").ToString.Replace("\", "\\"))
+        img = New System.Drawing.Bitmap((My.Application.Info.DirectoryPath + "\cam\click.bmp").ToString.Replace("\", "\\"))
         MsgBox(QRCodeEncoderDecoderLibrary.QRDecoder.QRCodeResult(qr.ImageDecoder(img)))
 
     End Sub

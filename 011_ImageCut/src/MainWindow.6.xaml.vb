@@ -32,7 +32,7 @@ Partial Public Class MainWindow
         Dim myG As DrawingGroup = DrGr(Uiel)
         ' The drawing is shifted before the loop below, so the containment test and the
         ' real-coordinate conversion see the new place.
-        TrasformGeo.moveToXYGroup(myG, spostX, spostY - BoundVideo(Uiel).Height, mpt)
+        FunzioniGrafiche.moveToXYGroup(myG, spostX, spostY - BoundVideo(Uiel).Height, mpt)
         Canvas.SetLeft(Uiel, spostX)
         ' spostY is the bottom edge, so the top is the bottom minus the drawn height.
         Canvas.SetTop(Uiel, spostY - BoundVideo(Uiel).Height)

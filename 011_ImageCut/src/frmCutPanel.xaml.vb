@@ -1337,7 +1337,7 @@ Class frmCutPanel
         SegnalaIncongruenzaAccessories()
     End Sub
     Private Sub Button4_Click(sender As Object, e As RoutedEventArgs) Handles Button4.Click
-        Dim myMatsDB As New frmMatDb
+        Dim myMatsDB As New MaterialSelectionWindow
 
         myMatsDB.ShowDialog()
 
@@ -1393,7 +1393,7 @@ Class frmCutPanel
     Private Sub cmdTastierino_Click(sender As Object, e As RoutedEventArgs) Handles cmdTastierino.Click
 
         If Machine.Connected Then
-            Dim myTastQ As New g
+            Dim myTastQ As New frmTastierino
             myTastQ.ShowDialog()
         End If
 

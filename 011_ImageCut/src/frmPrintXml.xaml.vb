@@ -200,7 +200,7 @@ Public Class frmPrintXml
                 cutList.Add(toc)
                 Dim toollist As New List(Of String)
                 toollist.Add(VStudioClass.Utility.ConvertiToolCode(ds.Tables(index).Rows(0).Item("ToolCode")))
-                Dim el As New PassElement(v000Obj, layerList, cutList, toollist)
+                Dim el As New PassElement(v000Obj, layerList, cutList, toollist, True)
 
                 Me.canvasPrev.InvalidateArrange()
                 Me.canvasPrev.InvalidateMeasure()

@@ -238,7 +238,7 @@ Module FunzioniGeneriche
 
     Public Sub AttendiFineIstruzioni()
 
-        If RisultatoConnessione <> Connessione.ErrorIp Then
+        If RisultatoConnessione <> 0 Then
 
             Try
                 DoEvents(frmI.Dispatcher)
@@ -251,13 +251,13 @@ Module FunzioniGeneriche
                 ' Polls until bit 17 (131072) of the returned word is set, or the connection
                 ' drops. first forces at least one poll even if the initial call already set the
                 ' bit.
-                While ((fault And 131072) = 0 Or first) And RisultatoConnessione <> Connessione.ErrorIp
+                While ((fault And 131072) = 0 Or first) And RisultatoConnessione <> 0
                     first = False
                     ' Mitsubishi controllers get the full G67 O1 query again with a 100 ms pause.
                     ' Other controllers get only a bare CR.
                     If mm.PLCBy = EnumClass.PLCBYCODE.MITSUBISHI Then
                         fault = CallTxCnc("G67 O1" & vbCr, s)
-                        Threading.Thread.Sleep(100)
+                        System.Threading.Thread.Sleep(100)
                     Else
                         fault = CallTxCnc(vbCr, s)
                     End If

@@ -11,7 +11,8 @@ namespace ISOVisual.Tests
     /// <summary>
     /// The ISO plot job: the file is read again and drawn by timer1_Tick, as "Load ISO" and "Replot" start it.
     /// </summary>
-    public class IsoPlotTests : IClassFixture<XvfbFixture>
+    [Collection("X display")]
+    public class IsoPlotTests
     {
         const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
 

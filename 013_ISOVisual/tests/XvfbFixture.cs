@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using Xunit;
 
 namespace ISOVisual.Tests
 {
@@ -24,5 +25,11 @@ namespace ISOVisual.Tests
         {
             if (xvfb != null && !xvfb.HasExited) xvfb.Kill();
         }
+    }
+
+    /// <summary>All form tests share one display and run one after another (one Windows Forms run-time per process).</summary>
+    [CollectionDefinition("X display")]
+    public class XDisplay : ICollectionFixture<XvfbFixture>
+    {
     }
 }

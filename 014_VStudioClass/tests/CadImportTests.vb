@@ -67,4 +67,20 @@ Public Class CadImportTests
             Assert.Single(c.Subs.Single().lstSegment)
         End Using
     End Sub
+    <Fact>
+    Public Sub SvgStylesBecomeAttributesAndNumbersAreSplit()
+        Using f As New Fixture
+            Dim p = f.PathOf("in.svg")
+            File.WriteAllText(p, "<svg xmlns=""http://www.w3.org/2000/svg""><style>.a{fill:red}</style>" &
+                "<path class=""a"" style=""stroke:blue;transform:rotate(45deg)"" d=""M1.5.5L2-3""/></svg>")
+            Dim outPath = SanitizeSVGClass.SanitizeSvg(p)
+            Dim el = XDocument.Load(outPath).Descendants().Single(Function(e) e.Name.LocalName = "path")
+            Assert.Equal("red", el.Attribute("fill").Value)
+            Assert.Equal("blue", el.Attribute("stroke").Value)
+            Assert.Equal("rotate(45)", el.Attribute("transform").Value)
+            Assert.Null(el.Attribute("style"))
+            Assert.Equal("M1.5 .5L2 -3", el.Attribute("d").Value)
+            Assert.Empty(XDocument.Load(outPath).Descendants().Where(Function(e) e.Name.LocalName = "style"))
+        End Using
+    End Sub
 End Class

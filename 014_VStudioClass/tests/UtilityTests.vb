@@ -50,15 +50,14 @@ Public Class CurveTests
     Public Sub FitFollowsTheSampledCurve()
         ' A half circle of radius 100, sampled every 3 degrees.
         Dim pts = Enumerable.Range(0, 61).Select(Function(i) New Point(100 * Math.Cos(i * 3 * Math.PI / 180), 100 * Math.Sin(i * 3 * Math.PI / 180))).ToList()
-        Dim fit As New BezierFitAdvanced
-        Dim curves = fit.FitBezierSegmentsAdvanced(pts, 1)
+        Dim curves = BezierFitAdvanced.FitBezierSegmentsAdvanced(pts, 1)
         Assert.True(curves.Count > 1)
         Assert.Equal(pts.First(), curves.First().ControlPoints.First())
         Assert.Equal(pts.Last(), curves.Last().ControlPoints.Last())
         For i = 1 To curves.Count - 1
             Assert.Equal(curves(i - 1).ControlPoints.Last(), curves(i).ControlPoints.First())
         Next
-        Dim poly = curves.SelectMany(Function(c) fit.BezierToPolyline(c, 20, 0)).ToList()
+        Dim poly = curves.SelectMany(Function(c) BezierFitAdvanced.BezierToPolyline(c, 20, 0)).ToList()
         Assert.True(poly.All(Function(q) Math.Abs(Math.Sqrt(q.X * q.X + q.Y * q.Y) - 100) < 3))
     End Sub
 

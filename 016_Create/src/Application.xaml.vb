@@ -19,7 +19,7 @@ Partial Public Class Application
             Thread.CurrentThread.CurrentUICulture = usCulture
             Try
                 VariabiliGlobali.frmM.InvalidateVisual()
-                DoEvents(My.Application.Dispatcher)
+                DoEvents(Me.Dispatcher)
                 Create.MainWindow.DoEvents(VariabiliGlobali.frmM.Dispatcher)
             Catch ex As Exception
 

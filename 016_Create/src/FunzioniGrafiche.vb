@@ -1,4 +1,6 @@
-' Copy of 011_ImageCut/src/FunzioniGrafiche.vb for EasyBox, plus Hex2RGB and EllipsPointAt (as in 002 Utility) and moveToXYGroup (as in 002 TrasformGeo).
+' Copy of 011_ImageCut/src/FunzioniGrafiche.vb (through 004_EasyBox's copy, which adds Hex2RGB, EllipsPointAt and moveToXYGroup),
+' plus for Create: ArcoPer3Punti and getPointAtAngle (as in 002 Utility), InscrivedRect (as in 023 FunzioniEsub),
+' ConvertiRotazionePositiva and FiguraNonChiusa (as in 023 Lavorazione/LavorazioneShared) and islinea.
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Controls
@@ -134,4 +136,121 @@ Module FunzioniGrafiche
             End If
         Next
     End Sub
+
+    ''' <summary>
+    ''' Circle through three points, with the centre in p0 and the radius in r.
+    ''' </summary>
+    Sub ArcoPer3Punti(a As Windows.Point, b As Windows.Point, c As Windows.Point, ByRef p0 As Windows.Point, ByRef r As Double)
+        Dim div As Double = 2 * (a.X - c.X) * (c.Y - b.Y) + 2 * (b.X - c.X) * (a.Y - c.Y)
+        Dim l1 As Double = a.X ^ 2 - c.X ^ 2 + a.Y ^ 2 - c.Y ^ 2
+        Dim l2 As Double = c.X ^ 2 - b.X ^ 2 + c.Y ^ 2 - b.Y ^ 2
+        Dim ly As Double = (l1 * (c.Y - b.Y) + l2 * (c.Y - a.Y))
+        Dim lx As Double = (l1 * (b.X - c.X) + l2 * (a.X - c.X))
+        Dim xc As Double = ly / div
+        Dim yc As Double = lx / div
+        Dim dx As Double = xc - a.X
+        Dim dy As Double = yc - a.Y
+        p0.X = xc
+        p0.Y = yc
+        r = Math.Sqrt(dx * dx + dy * dy)
+    End Sub
+
+    ''' <summary>
+    ''' The angle is in degrees, measured from +X towards +Y.
+    ''' </summary>
+    Public Function getPointAtAngle(ptCenter As Windows.Point, dblRadius As Double, dblAtAngle As Double) As Windows.Point
+        Dim dblX As Double, dblY As Double
+        dblX = ptCenter.X + dblRadius * Math.Cos((dblAtAngle) / 180 * Math.PI)
+        dblY = ptCenter.Y + dblRadius * Math.Sin((dblAtAngle) / 180 * Math.PI)
+        Return New Windows.Point(dblX, dblY)
+    End Function
+
+    ''' <summary>
+    ''' The rectangle of sides aw x ah rotated by angle (degrees) inscribed in a frame; ratio is the
+    ''' product of the image's and the frame's ratio.
+    ''' </summary>
+    Public Function InscrivedRect(ByVal aw As Double, ByVal ah As Double, ByVal angle As Double, Optional ByVal ratio As Double = 1) As Size
+        Dim tmpangle As Double = angle
+        If Math.Abs(angle) <= 90 Then
+            angle = (Math.Abs(angle)) / CostantiGlobali.RADIANTE
+        Else
+            angle = (180 - Math.Abs(angle)) / CostantiGlobali.RADIANTE
+        End If
+        Dim lato1, lato2 As Double
+        If Math.Abs(tmpangle) = 45 Then
+            lato1 = aw * (Math.Sqrt(2) / ratio)
+            lato2 = aw * Math.Sqrt(2) - lato1
+        Else
+            lato1 = Format((aw * Math.Cos(angle) - (ah) * Math.Sin(angle)) / (Math.Cos(angle) ^ 2 - (Math.Sin(angle) ^ 2)), VSettings.FormatString)
+            lato2 = Format(((ah) * Math.Cos(angle) - (aw) * Math.Sin(angle)) / (Math.Cos(angle) ^ 2 - (Math.Sin(angle) ^ 2)), VSettings.FormatString)
+        End If
+        Try
+            Return New Size(lato1, lato2)
+        Catch ex As Exception
+            Return New Size(1, 1)
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True for an open outline: a flat figure or one whose last point is not its start.
+    ''' </summary>
+    Public Function FiguraNonChiusa(ByVal f As PathFigure) As Boolean
+        Dim g As New PathGeometry
+        g.Figures.Add(f.Clone)
+        If g.Bounds.Width = 0 Or g.Bounds.Height = 0 Then
+            Return True
+        End If
+        If f.StartPoint = CType(f.Segments(f.Segments.Count - 1), LineSegment).Point Then
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Reverses a closed polyline figure whose signed area says it runs clockwise.
+    ''' </summary>
+    Public Sub ConvertiRotazionePositiva(ByRef opf As PathFigure)
+        Dim pg As New PathGeometry
+        pg.Figures.Add(opf.Clone)
+        Dim st As New ScaleTransform(100, 100)
+        Dim pfig As PathFigure = _0_WPFLibrary.TrasformGeo.TrasformPathGeometry(pg, st).Figures(0)
+        Dim bClock As Boolean = False
+        Dim dt As Int64 = 0
+        dt = (CType(pfig.Segments(0), LineSegment).Point.X - pfig.StartPoint.X) * (CType(pfig.Segments(0), LineSegment).Point.Y + pfig.StartPoint.Y)
+        For i = 1 To pfig.Segments.Count - 1
+            dt += (CType(pfig.Segments(i), LineSegment).Point.X - CType(pfig.Segments(i - 1), LineSegment).Point.X) * (CType(pfig.Segments(i), LineSegment).Point.Y + CType(pfig.Segments(i - 1), LineSegment).Point.Y)
+        Next
+        If dt >= 0 Then
+            bClock = False
+        Else
+            bClock = True
+        End If
+        If FiguraNonChiusa(opf) Then
+            bClock = False
+        End If
+        If bClock Then
+            Dim lp As New List(Of Windows.Point)
+            For i As Integer = opf.Segments.Count - 2 To 0 Step -1
+                lp.Add(New Windows.Point(CType(opf.Segments(i), LineSegment).Point.X, CType(opf.Segments(i), LineSegment).Point.Y))
+            Next
+            lp.Add(New Windows.Point(opf.StartPoint.X, opf.StartPoint.Y))
+            opf.StartPoint = New Windows.Point(CType(opf.Segments(opf.Segments.Count - 1), LineSegment).Point.X, CType(opf.Segments(opf.Segments.Count - 1), LineSegment).Point.Y)
+            opf.Segments.Clear()
+            For Each pnts As Windows.Point In lp
+                opf.Segments.Add(New LineSegment(pnts, True))
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' True when a free-drawn (V000) geometry is one straight line: one geometry, one figure, one
+    ''' line segment.
+    ''' </summary>
+    Public Function islinea(ByVal pathgeo As List(Of PathGeometry)) As Boolean
+        If pathgeo Is Nothing OrElse pathgeo.Count <> 1 Then Return False
+        If pathgeo(0).Figures.Count <> 1 Then Return False
+        If pathgeo(0).Figures(0).Segments.Count <> 1 Then Return False
+        Return TypeOf pathgeo(0).Figures(0).Segments(0) Is LineSegment
+    End Function
+
 End Module

@@ -12,7 +12,6 @@ Imports System.Windows.Shapes
 Imports System.Data.OleDb
 Imports VStudioClass
 Imports MyTextBox
-Imports Microsoft.SqlServer.Server
 Imports pco
 Imports System.Drawing.Imaging
 Imports System.Windows.Annotations

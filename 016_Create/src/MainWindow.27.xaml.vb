@@ -365,12 +365,12 @@ Partial Public Class MainWindow
             Dim Height As Double
 
 
-            Input(FileNum, Width)
+            FileSystem.Input(FileNum, Width)
             ' RigaLetta now holds the unit line and is never reassigned. "MILLIMETRI" means mm,
             ' and any other text means inch for every value below.
             Width = ConvertUM(IIf(RigaLetta = "MILLIMETRI", "mm", "inch"), Width)
 
-            Input(FileNum, Height)
+            FileSystem.Input(FileNum, Height)
             Height = ConvertUM(IIf(RigaLetta = "MILLIMETRI", "mm", "inch"), Height)
 
             MyPassP.Width = Width
@@ -399,7 +399,7 @@ Partial Public Class MainWindow
                 ' tipoUtensile keeps its earlier value, which starts at 0 and maps to the default
                 ' tool.
                 For tmp2 As Integer = 0 To PiecesNumber Step 1
-                    Input(FileNum, tmp)
+                    FileSystem.Input(FileNum, tmp)
 
                     Select Case tmp2
 
@@ -434,7 +434,7 @@ Partial Public Class MainWindow
                     Dim kk As Double
                     For n As Integer = 0 To 7
 
-                        Input(FileNum, kk)
+                        FileSystem.Input(FileNum, kk)
 
 
                         Select Case n

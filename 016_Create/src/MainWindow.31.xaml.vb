@@ -333,7 +333,7 @@ Partial Public Class MainWindow
                 ' returning Effect
                 If CType(selectedElement, Image).Tag <> "MISURINO" Then ApplyEffect(DrGr(selectedElement))
                 If selectedElement.BitmapEffect Is Nothing AndAlso CType(selectedElement, Image).Tag <> "MISURINO" Then
-                    selectedElement.BitmapEffect = _0_Start.FunzioniGrafiche.Bevel(0, 250, 0, 0)
+                    selectedElement.BitmapEffect = FunzioniGrafiche.Bevel(0, 250, 0, 0)
                 End If
             End If
             ' DragStarting calls cmdGroup_Click and sets this flag when more than one element is
@@ -414,7 +414,7 @@ Partial Public Class MainWindow
                 ' returning Effect
                 If CType(selectedElement, Image).Tag <> "MISURINO" Then ApplyEffect(DrGr(selectedElement))
                 If selectedElement.BitmapEffect Is Nothing AndAlso CType(selectedElement, Image).Tag <> "MISURINO" Then
-                    selectedElement.BitmapEffect = _0_Start.FunzioniGrafiche.Bevel(0, 250, 0, 0)
+                    selectedElement.BitmapEffect = FunzioniGrafiche.Bevel(0, 250, 0, 0)
                 End If
             End If
             If CreateGroupForMultipleSelect Then

@@ -335,7 +335,7 @@ Partial Public Class MainWindow
         ' The job is saved to AppPass.vds in the settings folder before the external program is
         ' started or activated.
         Salva(PathSettings & "\AppPass.vds")
-        Dim Processo As Diagnostics.Process
+        Dim Processo As System.Diagnostics.Process
         Try
             Dim processes As Process() = Process.GetProcesses()
             For Each p As Process In processes
@@ -348,7 +348,7 @@ Partial Public Class MainWindow
             ' starts a new instance.
             AppActivate(Processo.Id)
         Catch ex As Exception
-            Diagnostics.Process.Start(smartCUTpath)
+            System.Diagnostics.Process.Start(smartCUTpath)
         End Try
 
         DoEvents(Me.Dispatcher)

@@ -16,7 +16,6 @@ Imports System.Windows.Media.Effects
 Imports Create.drawing.drawingTools.DrawDimension.DrawLinearDimension
 Imports Create.drawing.drawingTools.DrawDimension.DrawAngularDimension
 Imports VStudioClass.EnumClass
-Imports System.Windows.Threading.DispatcherPriority
 Imports Create.LabelAdorner
 Imports Create.MyUtility_NS
 Imports VStudioClass

@@ -39,7 +39,7 @@ Partial Public Class MainWindow
         For Each d As Double In maxPass.ObjTemplate.distances
             distances.Add(d)
         Next
-        Dim dlg As New LayersMultiWindow
+        Dim dlg As New frmChangeLayer
         dlg.open(layers, distances, cutTypes)
         ' Counted before the delete. The end of the method reselects this many children from the
         ' end of the canvas, so it relies on the new images being the last children.

@@ -125,7 +125,7 @@ Partial Public Class MainWindow
 
         PowerTextBox.AutoEnter = VSettings.AutoEnter
         UserControl1.AutoEnter = VSettings.AutoEnter
-        ConvertFact = VSettings.ConvertFactor
+        F000.ConvertFact = VSettings.ConvertFactor
 
         'Carica le dimensioni standard delle lastre
         cboDefMatSize.Text = "Standard Sizes"

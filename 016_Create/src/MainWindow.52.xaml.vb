@@ -61,11 +61,11 @@ Partial Public Class MainWindow
                 InputString = LineInput(Filenum).Replace("""", "")  ' legge l'unità di misura 
             End If
 
-            Input(Filenum, Posxsh)  ' dimensioni del pannllo o del box 
+            FileSystem.Input(Filenum, Posxsh)  ' dimensioni del pannllo o del box 
             ' Units are exactly "MILLIMETRI" after quotes are removed; any other text, including
             ' other casing, is read as inches.
             Posxsh = ConvertUM(IIf(InputString = "MILLIMETRI", "mm", "inch"), Posxsh)
-            Input(Filenum, Posysh)
+            FileSystem.Input(Filenum, Posysh)
             Posysh = ConvertUM(IIf(InputString = "MILLIMETRI", "mm", "inch"), Posysh)
             MyPassP.Width = Posxsh
             MyPassP.Height = Posysh
@@ -81,7 +81,7 @@ Partial Public Class MainWindow
                 ' tool column 29 is only reached when num_colonne is at least 29. Otherwise
                 ' toolcode keeps its value from an earlier aperture, or 0 for the first.
                 For contatore = 0 To num_colonne
-                    Input(Filenum, Valore)
+                    FileSystem.Input(Filenum, Valore)
                     Select Case contatore
 
                         Case 2  ' inserisce la posizione x relativa 
@@ -105,7 +105,7 @@ Partial Public Class MainWindow
                 For contatore = 1 To dβ
                     ' Legge le coordinate di una apertura 
                     For contatore2 = 0 To 7
-                        Input(Filenum, ValoreCoord)
+                        FileSystem.Input(Filenum, ValoreCoord)
                         Select Case contatore2
                             Case 0  '  inserisce la posizione x relativa 
                                 PosX = ConvertUM(IIf(InputString = "MILLIMETRI", "mm", "inch"), ValoreCoord)

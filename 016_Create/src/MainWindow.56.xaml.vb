@@ -448,7 +448,7 @@ Partial Public Class MainWindow
         If IsKissCut(Colore.ToString) Then Return VStudioClass.EnumClass.TypeOfCut.KissCut
         If IsDrop(Colore.ToString) Then Return VStudioClass.EnumClass.TypeOfCut.Drop
 
-        Dim Dialog = New VStudioClass.frmPenColor
+        Dim Dialog = New frmPenColor
         Dialog.open(Colore.ToString)
         Return Dialog.TipoLavorazione
     End Function
@@ -459,7 +459,7 @@ Partial Public Class MainWindow
     Public Function GetToolDefaultPerTipoTaglio(ByVal tipoTaglio As VStudioClass.EnumClass.TypeOfCut) As String
         Dim ret As String = FunzioniGeneriche.ToolForTypeOfCut(tipoTaglio)
         If ret = "?" Then
-            Dim UI As New VStudioClass.SceltaTool
+            Dim UI As New SceltaTool
             UI.OldTool = FunzioniGeneriche.GetDefautlToolCode
             UI.TipoDiTaglio = tipoTaglio
             UI.ShowDialog()

@@ -412,7 +412,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub mnuItemVXMLImport_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemVXMLImport.Click
-        Dim openDlg As New openXMLFile
+        Dim openDlg As New frmImportXml
         openDlg.ShowDialog()
         If openDlg.FileToLoad <> "" Then
             If VariabiliGlobali.MyPassP.PassElements.Count > 0 Then
@@ -441,7 +441,7 @@ Partial Public Class MainWindow
             ' The extension is appended when the typed name lacks it, so the file still matches
             ' the import filter.
             If saveFile.FileName.ToUpper.EndsWith(".VXML") = False Then saveFile.FileName = saveFile.FileName & ".VXML"
-            Dim infoWindows As New infoForExport
+            Dim infoWindows As New frmXMLInfo
             infoWindows.Note = txtNotes.Text.ToString
             infoWindows.ShowDialog()
             txtNotes.Text = VariabiliGlobali.MyPassP.Notes

@@ -284,8 +284,8 @@ Partial Public Class MainWindow
         Dim LL As New List(Of PathGeometry)
         Dim tG1 As Double
 
-        Dim CutVT As VStudioTool = GetToolByCode(CutTool)
-        Dim CrVT As VStudioTool = GetToolByCode(CrTool)
+        Dim CutVT As VStudioClass.Tools = GetToolByCode(CutTool)
+        Dim CrVT As VStudioClass.Tools = GetToolByCode(CrTool)
 
         Dim G1 As PathGeometry
         Dim ROC As V000

@@ -41,7 +41,7 @@ Partial Public Class MainWindow
         Dim cuttypes As New List(Of EnumClass.TypeOfCut)
         Dim tools As New List(Of String)
         Dim CurrentLayer As Integer = GetMaxLayer()
-        Dim ent As DXFEntity
+        Dim ent As DXFEntitie
         '  Ridimensionamento pannello---------------------------------
         MyPassP.Width = ConvertUM(myNewDxf.Um, myNewDxf.Bounds.Width) + VSettings.LeftBorder + VSettings.RightBorder
         MyPassP.Height = ConvertUM(myNewDxf.Um, myNewDxf.Bounds.Height) + VSettings.TopBorder + VSettings.BottomBorder
@@ -59,7 +59,7 @@ Partial Public Class MainWindow
             ent = myNewDxf.Entities(i)
             ' An entity whose layer is not in the layer list is imported. Listed layers decide
             ' through ToImport.
-            Dim cl As DXFLayer = myNewDxf.Layers.Find(Function(o) o.LayerName = ent.Layer.LayerName)
+            Dim cl As DXFLayer = myNewDxf.Layers.Find(Function(o) o.LayerName = ent.Layer)
             Dim toimport As Boolean = True
             If Not cl Is Nothing Then toimport = cl.ToImport
             If toimport Then

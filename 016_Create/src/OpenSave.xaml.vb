@@ -464,7 +464,7 @@ Public Class OpenSave
 
                     End If
 
-                    objPass.Draw(canvasPrev, Val(DS.Tables("Passepartout").Rows(0).Item("width").ToString.Replace(",", ".")), Val(DS.Tables("Passepartout").Rows(0).Item("Height").ToString.Replace(",", ".")))
+                    objPass.Draw(canvasPrev, Val(DS.Tables("Passepartout").Rows(0).Item("width").ToString.Replace(",", ".")), Val(DS.Tables("Passepartout").Rows(0).Item("Height").ToString.Replace(",", ".")), VSettings.ShowPelLabel)
 
 
                     DoEvents(Me.Dispatcher)
@@ -824,7 +824,7 @@ Public Class OpenSave
     End Sub
 
     Private Sub txtFind_TextChanged(sender As Object, e As System.Windows.Controls.TextChangedEventArgs) Handles txtFind.TextChanged
-        Me.Dispatcher.BeginInvoke(New d(Sub()
+        Me.Dispatcher.BeginInvoke(New Action(Sub()
                                             lbxFiles.Items.Filter = Function(obj) DirectCast(obj, String).ToUpper.Contains(txtFind.Text.ToUpper)
                                             Try
                                                 lbxFiles.SelectedIndex = 0

@@ -28,4 +28,28 @@ Module VariabiliGlobali
 
     Public PosizionaQuadratino As Boolean
 
+    ' Create's own globals.
+    Public frmM As MainWindow
+    Public WireFrame As Boolean = False
+    Public ColoreCanvas As Brush
+    Public IgnoraTrasparenza As Boolean = False
+    Public TraspL1 As Double = 1
+    Public TraspL2 As Double = 1
+    Public TraspL3 As Double = 1
+    Public TraspL4 As Double = 1
+    Public TraspL5 As Double = 1
+    Public TraspL6 As Double = 1
+    Public TraspL7 As Double = 1
+    Public TraspL8 As Double = 1
+    Public TraspL9 As Double = 1
+    Public SettingCutIndex As Boolean = False
+    Public ActualCutindex As Integer = 1
+    Public SpecialitySoftMode As Boolean = False
+    Public tmrSpecialitySoft As New System.Windows.Threading.DispatcherTimer
+    Public statusFileName As String = ""
+    Public Fu2FileName As String = ""
+    Public FrameReadyOrder As String = ""
+    Public NonMassimizzare As Boolean = False
+    Public idProgRealView As Integer = 0
+
 End Module

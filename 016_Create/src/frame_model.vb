@@ -168,3 +168,28 @@ Public Class FrameElement
         End Get
     End Property
 End Class
+
+''' <summary>
+''' A moulding profile: its code, its face width in millimeters and the image tiled along each side.
+''' </summary>
+Public Class FrameProfile
+    Public Property Code As String
+    Public Property Width As Double
+    Public Property ProfileImage As BitmapSource
+
+    Public Sub New(code As String, width As Double, profileImage As BitmapSource)
+        Me.Code = code
+        Me.Width = width
+        Me.ProfileImage = profileImage
+    End Sub
+End Class
+
+''' <summary>
+''' The four sides of a frame.
+''' </summary>
+Public Enum FrameSide
+    Top
+    Right
+    Bottom
+    Left
+End Enum

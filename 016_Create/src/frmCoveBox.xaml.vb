@@ -54,7 +54,7 @@ Public Thickness As Double
         ' An empty code means nothing was chosen, so the previous tool and icon stay.
         If x.ChosenCode <> "" Then
             Me.OutToolCode = x.ChosenCode
-            imgOutTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode()) & ".ico", UriKind.Relative))
+            imgOutTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode) & ".ico", UriKind.Relative))
         End If
     End Sub
 
@@ -65,7 +65,7 @@ Public Thickness As Double
         x.ShowDialog()
         If x.ChosenCode <> "" Then
             JoinToolCode = x.ChosenCode
-            imgJoinTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode()) & ".ico", UriKind.Relative))
+            imgJoinTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode) & ".ico", UriKind.Relative))
         End If
     End Sub
 
@@ -98,7 +98,7 @@ Public Thickness As Double
 
         If x.ChosenCode <> "" Then
             Me.InToolCode = x.ChosenCode
-            imgInTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode()) & ".ico", UriKind.Relative))
+            imgInTool.Source = New Windows.Media.Imaging.BitmapImage(New Uri("/immagini/" & FunzioniGeneriche.GetToolIconName(x.ChosenCode) & ".ico", UriKind.Relative))
         End If
     End Sub
 

@@ -87,7 +87,7 @@ Partial Public Class frmExportPlt
         Dim int As Integer = 1
 
 
-        Dim Lista As List(Of String) = GetFilesRecursivePLT(basepath)
+        Dim Lista As List(Of String) = FileHelper.GetFilesRecursivePLT(basepath)
         Me.Cursor = Cursors.Wait
 
         Dim primochar As String = ""

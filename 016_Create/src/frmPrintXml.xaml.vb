@@ -221,7 +221,7 @@ Public Class frmPrintXml
                 canvasPrev.Width = canvasPrev.ActualWidth
                 CalcolaCanvasSize(W, H)
 
-                r.Draw(canvasPrev, W, H)
+                r.Draw(canvasPrev, W, H, VSettings.ShowPelLabel)
 
 
                 VariabiliGlobali.MyPassP.PassElements.Add(r)

@@ -68,7 +68,7 @@ Module Connection
             '0 - CUT (rubens 4) / 1 - ZERO (GOYA 3) / 3 - CERAM (cut riduttore) / 5 - CUT2 (rubens 6 - doppia testa)
             Select Case New VStudioClass.MachineModel(True).PLCModel
                 Case EnumClass.PLC.GOYA
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "GOYA"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     ' The driver receives the port number minus one, and for GOYA and BOTTICELLI
@@ -78,14 +78,14 @@ Module Connection
                     LavorazioneShared.Controllo = EnumClass.PLC.GOYA
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.CODE
                 Case EnumClass.PLC.BOTTICELLI
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "BOTTICELLI"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     LavorazioneShared.PlcRetVal = OpenCnc(1000 + COMList(0) - 1, 7, 2, 1)
                     LavorazioneShared.Controllo = EnumClass.PLC.BOTTICELLI
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.CODE
                 Case EnumClass.PLC.RUBENS
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "RUBENS"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     ' RUBENS is tried with type 5 first and falls back to type 4. The scan below
@@ -97,7 +97,7 @@ Module Connection
                     LavorazioneShared.Controllo = EnumClass.PLC.RUBENS
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.CODE
                 Case EnumClass.PLC.ROXY10
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "T1100"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     ' ISO controllers open through beldenoISOClass with type codes 100 to 103 and no
@@ -107,21 +107,21 @@ Module Connection
                     LavorazioneShared.Controllo = EnumClass.PLC.ROXY10
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.ISO
                 Case EnumClass.PLC.ROXY6
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "T1006"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     LavorazioneShared.PlcRetVal = beldenoISOClass.inOpenCnc(COMList(0) - 1, 101, 0, 1, My.Application.Info.DirectoryPath & "\", True)
                     LavorazioneShared.Controllo = EnumClass.PLC.ROXY6
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.ISO
                 Case EnumClass.PLC.EI400
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "EI400"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     LavorazioneShared.PlcRetVal = beldenoISOClass.inOpenCnc(COMList(0) - 1, 102, 0, 1, My.Application.Info.DirectoryPath & "\", True)
                     LavorazioneShared.Controllo = EnumClass.PLC.EI400
                     LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.ISO
                 Case EnumClass.PLC.EI800
-                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & (COMList(0) - 1).ToString
+                    VariabiliGlobali.frmI.lblConnection1.Content = "COM" & COMList(0).ToString
                     VariabiliGlobali.frmI.lblConnection2.Content = "EI800"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     LavorazioneShared.PlcRetVal = beldenoISOClass.inOpenCnc(COMList(0) - 1, 103, 0, 1, My.Application.Info.DirectoryPath & "\", True)

@@ -732,20 +732,20 @@ Module FunzioniVarie
             If Sicurezza.Dongle.Matricola = "99999999" And Sicurezza.VecchiaMatricola Then
                 Sicurezza.Dongle.Matricola = LeggiMatricola()
                 If Sicurezza.Dongle.Matricola <> "0" Then
-                    Sicurezza.Dongle.salva("aG_aM_pM")
+                    Sicurezza.Dongle.salva("<ADMIN_PASSWORD>")
                 Else
                     Sicurezza.Dongle.Matricola = "99999999"
-                    Sicurezza.Dongle.salva("aG_aM_pM")
+                    Sicurezza.Dongle.salva("<ADMIN_PASSWORD>")
                 End If
             End If
             ' The same replacement applies to this serial when not in old-serial mode.
             If Sicurezza.Dongle.Matricola = "77777777" And Not Sicurezza.VecchiaMatricola Then
                 Sicurezza.Dongle.Matricola = LeggiMatricola()
                 If Sicurezza.Dongle.Matricola <> "0" Then
-                    Sicurezza.Dongle.salva("aG_aM_pM")
+                    Sicurezza.Dongle.salva("<ADMIN_PASSWORD>")
                 Else
                     Sicurezza.Dongle.Matricola = "77777777"
-                    Sicurezza.Dongle.salva("aG_aM_pM")
+                    Sicurezza.Dongle.salva("<ADMIN_PASSWORD>")
                 End If
             End If
         End If
@@ -810,11 +810,11 @@ Module FunzioniVarie
         If Machine.Stations = 2 Then
             OutCommand("T12", False)
             OutCommand("T13", False)
-            If Machine.PLCBy = PLCBYCODE.PentaDS Then
+            If Machine.PLCBy = PLCBYCODE.TAB2012 Then
                 OutCommand("}", True)
             End If
         End If
-        If Machine.PLCBy = PLCBYCODE.PentaDS Then OutCommand("@202#0", False)
+        If Machine.PLCBy = PLCBYCODE.TAB2012 Then OutCommand("@202#0", False)
         ' Called last, after every command has been sent and all state cleared.
         StatoMacchina(1)
     End Sub

@@ -874,7 +874,7 @@ Public Class MainWindow
                     RecordGenericException("6) " & ex.Message & vbCrLf & ex.StackTrace)
                 End Try
 
-            Case "OA"
+            Case "OA."
                 Try
 
                     Dim Xposition As Integer = CInt(LetturaQuota("X") * 100)
@@ -1450,17 +1450,17 @@ Public Class MainWindow
 
                     SendToControlClient(vbCrLf & ">")
 
-                Case "ROXY"
+                Case "ROXY."
                     Roxy()
 
                     SendToControlClient("ROXY COMPLETATO " & TESTEEE)
 
-                Case "TEST"
+                Case "TEST."
                     TESTEEE = "TESTEEE"
                     SendToControlClient("TEST RICEVUTO")
 
 
-                Case "TEST2"
+                Case "TEST2."
                     SendToControlClient("TEST2 RICEVUTO")
 
                 Case Else
@@ -2089,9 +2089,9 @@ Public Class MainWindow
 
                 If Not IO.File.Exists(PathSettings & "\CicloAuto.FLG") Then
 
-                    Accelerazione()
+                    Accelerazione(VStudioClass.EnumClass.Accelerazioni.G0)
 
-                    SetVelocità()
+                    SetVelocità(VStudioClass.EnumClass.Velocità.G0)
 
                     GoToParkPosition()
 

@@ -55,7 +55,7 @@ Module Sicurezza
             ' Reached only when the check passed, so the stored moment never moves backwards.
             Dongle.DataUltimoAvvio = Now.Date
             Dongle.HHMMUltimoAvvio = Format(Now, "HH:mm")
-            Dongle.salva("SAVE_PASSWORD")
+            Dongle.salva("<ADMIN_PASSWORD>")
 
             Return True
 
@@ -374,3 +374,15 @@ Module Sicurezza
         End Try
     End Function
 End Module
+
+''' <summary>
+''' LicenzaOK results; MainWindow shows a key tooltip for each negative value and starts the TCP servers otherwise.
+''' </summary>
+Public Enum ErroreLicenza
+    Ok = 0
+    NessunaChiaveTrovata = -1
+    TipoLicenzaErrata = -2
+    MatricolaErrata = -3
+    Scadenza = -4
+    RimessaOrologio = -5
+End Enum

@@ -62,5 +62,16 @@ Module VariabiliGlobali
     ''' </summary>
     Public imgCuttinThVisibility As System.Windows.Visibility = Visibility.Hidden
 
+    'Stati ricevuti da LavorazioneShared.MachineStatusChanged (valori di EnumClass.MachineStatus)
+    Public Const vbDisconnected As Integer = EnumClass.MachineStatus.Disconnected
+    Public Const vbRunning As Integer = EnumClass.MachineStatus.Running
+    Public Const vbstop As Integer = EnumClass.MachineStatus.Stop_
+    Public Const vbPause As Integer = EnumClass.MachineStatus.Pausa
+    Public Const vbIdle As Integer = EnumClass.MachineStatus.Idle
+    Public Const vbEmergency As Integer = EnumClass.MachineStatus.Emergency
+    Public Const vbPauseF As Integer = EnumClass.MachineStatus.PausaDaBarriere
+    Public Const vbWaitforconfirm As Integer = EnumClass.MachineStatus.Waiting_for_confirm
+    Public Const vbJogging As Integer = EnumClass.MachineStatus.Jogging
+
 
 End Module

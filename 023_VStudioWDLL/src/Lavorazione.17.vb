@@ -99,8 +99,8 @@ Partial Public Class Lavorazione
                         End If
                         If LineeUscita.Count > 0 Then
                             Fucode = TestaPerEsterna()
-                            Fpos1 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
-                            Ppos1 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
+                            Fpos1 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
+                            Ppos1 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
                         End If
                     End If
                     If Fpos2 = -100 AndAlso isFixedTool(TestaPerEsterna) Then
@@ -111,8 +111,8 @@ Partial Public Class Lavorazione
                             LineeUscita = DeterminaTagliEsterniTipoK2(MaxNestingStazione(Stazioni.Stazione2), StazioneAttiva, OutMode1SelectedIndex, DistX1, DistY1, "P")
                         End If
                         If LineeUscita.Count > 0 Then
-                            Fpos2 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
-                            Ppos2 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
+                            Fpos2 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
+                            Ppos2 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
                         End If
                     End If
                 End If
@@ -237,12 +237,12 @@ Partial Public Class Lavorazione
 
                     If Fpos1 = -100 AndAlso Not isFixedTool(TestaPerEsterna) Then
                         Fucode = TestaPerEsterna()
-                        Fpos1 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
-                        Ppos1 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
+                        Fpos1 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
+                        Ppos1 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
                     End If
                     If Fpos2 = -100 AndAlso isFixedTool(TestaPerEsterna) Then
-                        Fpos2 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
-                        Ppos2 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.ESTERNA)
+                        Fpos2 = CalcolaPosizionePomello(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
+                        Ppos2 = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(layer), LayerFaceDown(layer), TypeOfCut.Normal)
                     End If
                 End If
                 If Fpos1 <> -100 And Fpos2 <> -100 And Ppos1 <> -100 And Ppos2 <> -100 Then Exit For

@@ -352,7 +352,7 @@ Partial Public Class Lavorazione
 
             RampsCorrectionPerc = RiduzioneVelocitàEsterna()
 
-            Velocita = VelocitàDaMateriale(MatCode(LayerToCut), TestaPerEsterna, TypeOfCut.ESTERNA, TipoTratto.Rettilineo, StepToCut)
+            Velocita = VelocitàDaMateriale(MatCode(LayerToCut), TestaPerEsterna, TypeOfCut.Normal, TipoTratto.Rettilineo, StepToCut)
 
             If Velocita = 0 Then
                 Velocita = GetToolByCode(TestaPerEsterna).SAFE_StraightLineSpeed

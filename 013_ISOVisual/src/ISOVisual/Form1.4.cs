@@ -604,7 +604,7 @@ namespace ISOVisual
         private void t1006ToolStripMenuItem_Click(object sender, EventArgs e)
         {
             string StringDebugDiagnostic = "C:\\Selnovel\\VStudio\\";
-            int iRet = beldenoISOClass.inOpenCncDebug((int)eIsoPorta.PT_AUTO, 100/*DSP 1006*/, 0, 0, StringDebugDiagnostic, false);
+            int iRet = beldenoISOClass.inOpenCncDebug((int)eIsoPorta.PT_AUTO, 100/*DSP 1110*/, 0, 0, StringDebugDiagnostic, false);
             label2.Text = iRet.ToString();
             if (iRet == 0)
                 connectToolStripMenuItem1.PerformClick();

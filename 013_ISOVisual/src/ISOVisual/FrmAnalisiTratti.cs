@@ -882,10 +882,10 @@ namespace ISOVisual
                     }
                 }
 
-                // The macro number is read from the file name after the last backslash.
-                // "\M123.mac" splits into "\", "123" and "mac", so the output becomes M2123.mac in
-                // the same folder. A name without a number after M makes int.Parse throw.
-                int numMacro = int.Parse(openFileDialog1.FileName.Substring(openFileDialog1.FileName.LastIndexOf("\\")).Split(new char[] { 'M', '.' })[1]) + 2000;
+                // The macro number is read from the file name. "M123.mac" splits into "", "123" and
+                // "mac", so the output becomes M2123.mac in the same folder. A name without a number
+                // after M makes int.Parse throw.
+                int numMacro = int.Parse(Path.GetFileName(openFileDialog1.FileName).Split(new char[] { 'M', '.' })[1]) + 2000;
                 FileInfo fInfo = new FileInfo(openFileDialog1.FileName);
                 File.WriteAllLines(fInfo.Directory?.ToString() + "\\M" + numMacro + ".mac", isoNewFile);
             }

@@ -708,6 +708,15 @@ Public Class EnumClass
         TaglioSfridoSource = 10262
         TaglioSource = 10263
         Tangenziale = 10264
+        BlackPen = 10265
+        Forbici = 10266
+        Markeris = 10267
+        Pressione = 10268
+        Spazzola = 10269
+        Velocita = 10270
+        Voltaggio = 10271
+        Rotella = 10272
+        Lama = 10273
         ' Other names the parts use for the members above (aliases).
         Bevel = BevelCut
         Cordonatura = Creasing
@@ -798,6 +807,7 @@ Public Class EnumClass
         CHAMFER = KissCut
         AGGRESSIVE_CUT = Drop
         Unknow1 = Unknown1
+        Goffrato = Debossing
     End Enum
     Public Enum TipoTratto
         Lineare

@@ -1,4 +1,4 @@
-Option Strict Off
+﻿Option Strict Off
 Option Explicit On
 
 Namespace My
@@ -19,6 +19,7 @@ Namespace My
         Private s_Windows As New ThreadSafeObjectProvider(Of MyWindows)
         Private s_Log As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
 
+#If _MyType <> "WindowsForms" Then
         ''' <summary>
         ''' Provides access to WPF application-object properties and methods.
         ''' </summary>
@@ -30,6 +31,7 @@ Namespace My
                 Return CType(Global.System.Windows.Application.Current, Application)
             End Get
         End Property
+#End If
 
         ''' <summary>
         ''' Provides access to WPF related computer information.

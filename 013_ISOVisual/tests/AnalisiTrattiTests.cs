@@ -1,0 +1,50 @@
+using System;
+using System.ComponentModel;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using Xunit;
+
+namespace ISOVisual.Tests
+{
+    /// <summary>Trace analysis: an ISO file opened in FrmAnalisiTratti is listed segment by segment.</summary>
+    [Collection("X display")]
+    public class AnalisiTrattiTests
+    {
+        const BindingFlags Any = BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public;
+
+        [Fact]
+        public void OpenedFileIsListedPerSegment()
+        {
+            string path = Path.Combine(Path.GetTempPath(), "isovisual_tratti_" + Guid.NewGuid().ToString("N") + ".iso");
+            File.WriteAllLines(path, new[] { "G00 X0 Y0", "G01 X10 Y0 F1000", "G01 X10 Y10", "G01 X0 Y10" });
+            try
+            {
+                using (FrmAnalisiTratti f = new FrmAnalisiTratti())
+                {
+                    OpenFileDialog dlg = (OpenFileDialog)typeof(FrmAnalisiTratti).GetField("openFileDialog2", Any).GetValue(f);
+                    dlg.FileName = path;
+                    typeof(FrmAnalisiTratti).GetMethod("openFileDialog2_FileOk", Any).Invoke(f, new object[] { dlg, new CancelEventArgs() });
+
+                    var t = f.tracciato;
+                    Assert.Equal(4, t.Count);
+                    Assert.Equal(0, t[0].type);
+                    // Three straight cuts of 10 at feed 1000, heading 0, 90 and 180 degrees.
+                    for (int i = 1; i < 4; i++)
+                    {
+                        Assert.Equal(1, t[i].type);
+                        Assert.Equal(10.0, t[i].lenght, 6);
+                        Assert.Equal(1000.0, t[i].feed);
+                        Assert.Equal((i - 1) * 90.0, t[i].angoloIni * 180.0 / Math.PI, 6);
+                    }
+                    ListBox list2 = (ListBox)typeof(FrmAnalisiTratti).GetField("listBox2", Any).GetValue(f);
+                    Assert.Equal(4, list2.Items.Count);
+                }
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+    }
+}
