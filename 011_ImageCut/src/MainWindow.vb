@@ -88,10 +88,6 @@ Partial Public Class MainWindow
     Private lstPosiozioneCrociniLetta As New List(Of System.Windows.Point)
     Public CrociniPosizioneRelativaAdAngoli As New List(Of Windows.Point)
 
-    Friend WithEvents dopNamePass As System.Windows.Controls.Primitives.StatusBarItem
-    Friend WithEvents lblMatWValue As System.Windows.Controls.Label
-    Friend WithEvents lblMatHValue As System.Windows.Controls.Label
-    Friend WithEvents dgrdLstLav As System.Windows.Controls.DataGrid
 
     Public Sub New()
         InitializeComponent()

@@ -288,4 +288,128 @@ Partial Public Class MainWindow
         ScatenaSelectionChangedComboBox = True
     End Sub
 
+    ''' <summary>
+    ''' Change layer for a selection of texts: frmChangeLayerTesto gives the layer and cut type of
+    ''' the inner and of the outer outline; each text keeps its tools where they fit the new cut.
+    ''' </summary>
+    Private Sub changeLayersMultiTesto()
+        Dim first As PassElement = SelectedPassElements(0)
+        Dim lInt As Integer = 0
+        Dim tInt As EnumClass.TypeOfCut = -1
+        If first.Apertures.Count = 2 Then
+            lInt = first.Apertures(0).Layer
+            tInt = first.Apertures(0).CutType
+        End If
+        Dim dlg As New frmChangeLayerTesto
+        dlg.apri(lInt, first.Apertures(first.Apertures.Count - 1).Layer, tInt, first.Apertures(first.Apertures.Count - 1).CutType)
+        If dlg.ok Then
+            CambiaLayerSelezione(Function(pe As PassElement)
+                                     Dim layers As New List(Of Short)
+                                     Dim cutTypes As New List(Of EnumClass.TypeOfCut)
+                                     If pe.Apertures.Count = 2 Then
+                                         layers.Add(CShort(dlg.layerInt))
+                                         cutTypes.Add(dlg.tipoLavorazioneInt)
+                                     End If
+                                     layers.Add(CShort(dlg.layerExt))
+                                     cutTypes.Add(dlg.tipoLavorazioneExt)
+                                     Return New Tuple(Of List(Of Short), List(Of EnumClass.TypeOfCut))(layers, cutTypes)
+                                 End Function)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Change layer for a selection of clip arts (free-drawn V000 elements): every outline of each
+    ''' element takes the layer and cut type chosen in frmChangeLayerClipArt.
+    ''' </summary>
+    Private Sub changeLayersMultiClipArt()
+        Dim first As PassElement = SelectedPassElements(0)
+        Dim dlg As New frmChangeLayerClipArt
+        dlg.apri(first.Apertures(0).Layer, first.Apertures(0).CutType)
+        If dlg.ok Then
+            CambiaLayerSelezione(Function(pe As PassElement)
+                                     Dim layers As New List(Of Short)
+                                     Dim cutTypes As New List(Of EnumClass.TypeOfCut)
+                                     For Each ap As Apertura In pe.Apertures
+                                         layers.Add(CShort(dlg.layer))
+                                         cutTypes.Add(dlg.tipoLavorazione)
+                                     Next
+                                     Return New Tuple(Of List(Of Short), List(Of EnumClass.TypeOfCut))(layers, cutTypes)
+                                 End Function)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds every selected element with the layers and cut types NewLayers gives for it, as
+    ''' changeLayersMulti does: one undo step, tools kept where they fit the new cut type, groups
+    ''' remade and the same number of elements selected again.
+    ''' </summary>
+    Private Sub CambiaLayerSelezione(ByVal NewLayers As Func(Of PassElement, Tuple(Of List(Of Short), List(Of EnumClass.TypeOfCut))))
+        addStepToUndoRedoList(True)
+        VariabiliGlobali.UNDO = False
+        ScatenaSelectionChangedComboBox = False
+        Dim selCount As Integer = VariabiliGlobali.selectedElements.Count
+        Dim oldPasses As New List(Of PassElement)(SelectedPassElements)
+        cmdElimina_Click(Me, Nothing)
+        VariabiliGlobali.UNDO = False
+        Dim newPasses As New List(Of PassElement)
+        For Each pe As PassElement In oldPasses
+            Dim lc = NewLayers(pe)
+            Dim tools As New List(Of String)
+            For j As Integer = 0 To lc.Item1.Count - 1
+                Dim tool As String = pe.Apertures(Math.Min(j, pe.Apertures.Count - 1)).UtensileCode
+                If Not FunzioniGeneriche.IsCorrectTypeOfCut(tool, lc.Item2(j)) Then
+                    Dim newTool As String = ToolForTypeOfCutMulti(lc.Item2(j))
+                    If newTool = "" Then
+                        MsgBox(Lingua.MLingua(74, "There is a type of cut that is not correct with a tool"), MsgBoxStyle.OkOnly)
+                    Else
+                        tool = newTool
+                    End If
+                End If
+                tools.Add(tool)
+            Next
+            pe.UpdateTemplateGeometry()
+            pe.ReBuild(pe.ObjTemplate, lc.Item1, lc.Item2, tools)
+            pe.UpdatePositionAndBounds()
+            pe.Draw(CanvasPP, VariabiliGlobali.MyPassP.Width, VariabiliGlobali.MyPassP.Height, VariabiliGlobali.VSettings.ShowPelLabel, True)
+            VariabiliGlobali.MyPassP.PassElements.Add(pe)
+            newPasses.Add(pe)
+        Next
+        FillGroupsToPaste(newPasses)
+        Dim images As New List(Of Image)
+        Try
+            For g As Integer = GroupsToPaste.Min() To GroupsToPaste.Max()
+                Dim drawings As New List(Of DrawingGroup)
+                For Each np As PassElement In newPasses
+                    If np.Groups.Contains(g) Then
+                        For Each el As UIElement In CanvasPP.Children
+                            If TypeOf el Is Image Then
+                                Dim drawing As DrawingGroup = CType(CType(el, Image).Source, DrawingImage).Drawing
+                                If UiElementContainsPassElement(np, drawing) AndAlso Not images.Contains(CType(el, Image)) Then
+                                    drawings.Add(drawing)
+                                    images.Add(CType(el, Image))
+                                End If
+                            End If
+                        Next
+                    End If
+                Next
+                drawings.Sort(Function(ui1 As DrawingGroup, ui2 As DrawingGroup) (ui1.Bounds.Width * ui1.Bounds.Height).CompareTo(ui2.Bounds.Width * ui2.Bounds.Height))
+                drawings.Reverse()
+                CreateGroup(drawings)
+                For Each img As Image In images
+                    If CanvasPP.Children.Contains(img) Then CanvasPP.Children.Remove(img)
+                Next
+                images.Clear()
+            Next
+        Catch ex As Exception
+        End Try
+        DeselectAll()
+        For j As Integer = 1 To selCount
+            SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - j), False)
+        Next
+        AutoSize(False)
+        AggiornaInterfaccia()
+        VariabiliGlobali.UNDO = True
+        ScatenaSelectionChangedComboBox = True
+    End Sub
+
 End Class

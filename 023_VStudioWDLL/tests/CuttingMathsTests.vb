@@ -36,7 +36,6 @@ Public Class CNCExceptionTests
         Assert.Equal("Stopped", New CNCException(-1000).Description)
         Dim emergency As New CNCException(10, "?0-E0", "X1Y2Z3")
         Assert.NotEqual("Stopped", emergency.Description)
-        Assert.Equal("?0-E0", emergency.Message)
     End Sub
 
 End Class

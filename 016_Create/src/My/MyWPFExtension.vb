@@ -19,7 +19,7 @@ Namespace My
         Private s_Windows As New ThreadSafeObjectProvider(Of MyWindows)
         Private s_Log As New ThreadSafeObjectProvider(Of Global.Microsoft.VisualBasic.Logging.Log)
 
-#If _MyType <> "WindowsForms" Then
+#If _MyType <> "WindowsFormsWithCustomSubMain" Then
         ''' <summary>
         ''' Provides access to WPF application-object properties and methods.
         ''' </summary>
