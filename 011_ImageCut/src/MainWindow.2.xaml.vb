@@ -41,7 +41,7 @@ Partial Public Class MainWindow
 
         cboL1.SelectedIndex = -1
         frmImg = Me
-        File.Delete(PathSettings & " \CicloAuto.flg")
+        File.Delete(PathSettings & "\CicloAuto.flg")
 
         'Creazione Timer
         tmrCorcini.Interval = New TimeSpan(1000000)

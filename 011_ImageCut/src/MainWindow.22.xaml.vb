@@ -38,7 +38,7 @@ Partial Public Class MainWindow
 #Region "Caricamento file SVG/DXF/CF2/XML/PDF/VXML..."
     ''' <summary>
     ''' Loads a design as the current job. DXF, CF2, VXML and in-library PDF are drawn directly and
-    ''' return early. Other formats become Import.SVG and then follow the SVG path: SVG to XAML,
+    ''' return early. Other formats become Import.svg and then follow the SVG path: SVG to XAML,
     ''' board size, cut groups, then ordering of the registration marks.
     ''' </summary>
     Private Sub OpenSVG(Rotated As Boolean, Optional NomeFile As String = "")
@@ -117,7 +117,7 @@ Partial Public Class MainWindow
                 ' Both are deleted first so the wait loop below cannot see a completion marker or
                 ' output left by an earlier import.
                 System.IO.File.Delete(My.Application.Info.DirectoryPath & "\semaforo.done")
-                System.IO.File.Delete(My.Application.Info.DirectoryPath & "\Import.SVG")
+                System.IO.File.Delete(My.Application.Info.DirectoryPath & "\Import.svg")
                 If sfn.ToUpper.EndsWith("DXF") = True Then
                     LoadDXF(sfn)
                     SetZindex()
@@ -183,7 +183,7 @@ Partial Public Class MainWindow
                     Cal2svg(sfn)
                 End If
                 ' Timer counts seconds, so the loop waits at most about 15 s for semaforo.done
-                ' while pumping the dispatcher. After the timeout it goes on and reads Import.SVG
+                ' while pumping the dispatcher. After the timeout it goes on and reads Import.svg
                 ' anyway.
                 Dim timeout As Long = Microsoft.VisualBasic.DateAndTime.Timer
                 While System.IO.File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done") = False And Microsoft.VisualBasic.DateAndTime.Timer - timeout < 15
@@ -191,7 +191,7 @@ Partial Public Class MainWindow
                 End While
                 ' From here sfn names the converted file, while sfile still holds the user's file
                 ' for the title and Info.
-                sfn = My.Application.Info.DirectoryPath & "\Import.SVG"
+                sfn = My.Application.Info.DirectoryPath & "\Import.svg"
             Catch ex As Exception
                 MsgBox(ex.Message)
                 Return

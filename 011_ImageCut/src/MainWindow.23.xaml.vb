@@ -167,7 +167,7 @@ Partial Public Class MainWindow
                 ' The marker and output files are removed first so that leftovers from an earlier
                 ' import cannot end the wait below.
                 IO.File.Delete(My.Application.Info.DirectoryPath & "\semaforo.done")
-                IO.File.Delete(My.Application.Info.DirectoryPath & "\Import.SVG")
+                IO.File.Delete(My.Application.Info.DirectoryPath & "\Import.svg")
 
                 Cal2svg(FDD.Path)
                 Dim tempo As Long = DateAndTime.Timer
@@ -176,12 +176,12 @@ Partial Public Class MainWindow
                 While Not IO.File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done") And DateAndTime.Timer - tempo < 15
                     DoEvents(Me.Dispatcher)
                 End While
-                filename = My.Application.Info.DirectoryPath & "\Import.SVG"
+                filename = My.Application.Info.DirectoryPath & "\Import.svg"
 
             End If
             If filename.ToUpper.EndsWith("PDF") Then
                 Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & filename & Chr(34)).WaitForExit()
-                filename = My.Application.Info.DirectoryPath & "\Import.SVG"
+                filename = My.Application.Info.DirectoryPath & "\Import.svg"
                 IO.File.WriteAllText(My.Application.Info.DirectoryPath & "\semaforo.done", "")
             End If
             Dim converter As New SharpVectors.Converters.FileSvgConverter(settings)

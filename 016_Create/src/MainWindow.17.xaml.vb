@@ -47,15 +47,14 @@ Partial Public Class MainWindow
             Dim borderGroups As Double
             Dim referenceBounds = DrGr(initElement).Bounds
             ' Horizontal centre of the reference, rounded to 3 decimals. For example, Left 10 and
-            ' Right 30 give 20. A pass starting at tf.Y 20.4 then qualifies, but 20.6 does not.
+            ' Right 30 give 20.
             borderGroups = Math.Round((referenceBounds.Left + referenceBounds.Right) / 2, 3)
             Dim listTurnElements As New List(Of UIElement)
             Dim listGroupTurnElements As New List(Of UIElement)
-            ' The first list holds elements with an unworked pass whose first point lies within
-            ' 0.5 of borderGroups. The second list uses the last point. Passes without points are
-            ' skipped before Ppoints(0) or Last is read. One element can land in both lists.
-            listTurnElements.InsertRange(0, selectedElements.Where(Function(t) GetListPassElementInUiElement(t).Any(Function(z) z.Ppoints.Count > 0 AndAlso Math.Abs(z.Ppoints(0).tf.Y - borderGroups) <= 0.5 AndAlso Not z.PassaLavorata)).ToList)
-            listGroupTurnElements.InsertRange(0, selectedElements.Where(Function(t) GetListPassElementInUiElement(t).Any(Function(z) z.Ppoints.Count > 0 AndAlso Math.Abs(z.Ppoints.Last.tf.Y - borderGroups) <= 0.5 AndAlso Not z.PassaLavorata)).ToList)
+            ' The first list holds the other elements whose centre lies right of borderGroups, the
+            ' second those whose centre lies left of it.
+            listTurnElements.InsertRange(0, selectedElements.Where(Function(t) t IsNot initElement AndAlso (DrGr(t).Bounds.Left + DrGr(t).Bounds.Right) / 2 >= borderGroups).ToList)
+            listGroupTurnElements.InsertRange(0, selectedElements.Where(Function(t) t IsNot initElement AndAlso (DrGr(t).Bounds.Left + DrGr(t).Bounds.Right) / 2 < borderGroups).ToList)
             ' Lefts are rounded to 3 decimals, so nearly equal positions compare as ties.
             ' List.Sort is not stable, so ties may come out in any order.
             listTurnElements.Sort(Function(ui1, ui2) As Integer
@@ -154,14 +153,14 @@ Partial Public Class MainWindow
         If y > 0 Then
             Dim borderGroups As Double
             Dim referenceBounds = DrGr(initElement).Bounds
-            ' Vertical centre of the reference, compared below with tf.X within the same 0.5
-            ' tolerance.
+            ' Vertical centre of the reference: the first list holds the other elements whose
+            ' centre lies above it on the canvas, the second those whose centre lies below it.
             borderGroups = Math.Round((referenceBounds.Top + referenceBounds.Bottom) / 2, 3)
 
             Dim listTurnElements As New List(Of UIElement)
             Dim listGroupTurnElements As New List(Of UIElement)
-            listTurnElements.InsertRange(0, selectedElements.Where(Function(t) GetListPassElementInUiElement(t).Any(Function(z) z.Ppoints.Count > 0 AndAlso Math.Abs(z.Ppoints(0).tf.X - borderGroups) <= 0.5 AndAlso Not z.PassaLavorata)).ToList)
-            listGroupTurnElements.InsertRange(0, selectedElements.Where(Function(t) GetListPassElementInUiElement(t).Any(Function(z) z.Ppoints.Count > 0 AndAlso Math.Abs(z.Ppoints.Last.tf.X - borderGroups) <= 0.5 AndAlso Not z.PassaLavorata)).ToList)
+            listTurnElements.InsertRange(0, selectedElements.Where(Function(t) t IsNot initElement AndAlso (DrGr(t).Bounds.Top + DrGr(t).Bounds.Bottom) / 2 < borderGroups).ToList)
+            listGroupTurnElements.InsertRange(0, selectedElements.Where(Function(t) t IsNot initElement AndAlso (DrGr(t).Bounds.Top + DrGr(t).Bounds.Bottom) / 2 >= borderGroups).ToList)
             ' Arguments are swapped, so this sorts by Top in descending order. The reverse below
             ' makes the second list ascending.
             listTurnElements.Sort(Function(ui1, ui2) As Integer

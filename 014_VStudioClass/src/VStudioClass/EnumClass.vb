@@ -28,7 +28,6 @@ Public Class EnumClass
         StandBy = 18
         [Stop] = 19
         Stop_ = 20
-        TaglioIntero = 21
         inAttesaStart = 22
         readyold = 23
         ' Other names the parts use for the members above (aliases).
@@ -53,6 +52,7 @@ Public Class EnumClass
         Waiting_for_confirm = InterventoOperatoreRichiesto
         barriere = PausaDaBarriere
         pronto = Pronta
+        TaglioIntero = InLavorazione
     End Enum
 
     Public Enum PerforatingCutStates
@@ -920,12 +920,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum TypeMsgLavorazione
-        PassCompleto
-        FinaleDiLavorazione
-        NoBlockingPanel_SolaScelta
-        NoBlockingPanel_UnicaScelta
-        mMontaTesta
-        mCutting
+        PassCompleto = 5
+        FinaleDiLavorazione = 6
+        NoBlockingPanel_SolaScelta = 2
+        NoBlockingPanel_UnicaScelta = 7
+        mMontaTesta = 3
+        mCutting = 8
     End Enum
 
 End Class
