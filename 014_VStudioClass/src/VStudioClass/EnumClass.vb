@@ -16,11 +16,8 @@ Public Class EnumClass
         Emergenza
         Jogging
         ' Members other parts use that have no match above (new values).
-        Allarme = 9
         Connected = 10
-        Fermo = 11
         IN_STAND_BY = 12
-        InAttesa = 13
         MANCA_FOTOCELLULA = 14
         Reset = 15
         Roxy = 16
@@ -53,6 +50,9 @@ Public Class EnumClass
         barriere = PausaDaBarriere
         pronto = Pronta
         TaglioIntero = InLavorazione
+        InAttesa = Pronta
+        Fermo = Spenta
+        Allarme = Emergenza
     End Enum
 
     Public Enum PerforatingCutStates
@@ -93,7 +93,6 @@ Public Class EnumClass
         AdminUser = 5
         AutoBkp = 6
         AzzeraImporta = 7
-        Mirror = 8
         ModeAdvanced = 9
         Restore = 10
         ' Other names the parts use for the members above (aliases).
@@ -103,6 +102,7 @@ Public Class EnumClass
         DISABLED = None
         LOCAL_USB = USBDongle
         NON_DEFINITO = None
+        Mirror = DEMO
     End Enum
 
     Public Enum LastMesageTypeSent
@@ -255,6 +255,7 @@ Public Class EnumClass
         Velocità_Rapido = G0
         Velocità_Roxy = Roxy
         Velocità_Taglio = G1
+        None = 1005
     End Enum
 
     ''' <summary>
@@ -289,11 +290,12 @@ Public Class EnumClass
         daQRCode
         daListaProgetti
         ' Members other parts use that have no match above (new values).
-        CicloContinuo = 2
-        DoYou = 3
-        Foglio = 4
-        Ignora = 5
-        MacchinaPadPassepartout = 6
+        Ignora = 2
+        MacchinaPadPassepartout = 3
+        ' Other names the parts use for the members above (aliases).
+        DoYou = daQRCode
+        Foglio = daQRCode
+        CicloContinuo = daListaProgetti
     End Enum
 
     ''' <summary>
@@ -333,7 +335,6 @@ Public Class EnumClass
         PentaDS = 25
         Pilz = 26
         Rear2 = 27
-        Rubens = 28
         S7 = 29
         SCAT = 30
         SIEX = 31
@@ -352,6 +353,7 @@ Public Class EnumClass
         PLC = SEH
         NOCNCAPI = BELDENO
         ISO = BELDENO
+        Rubens = SEH
     End Enum
 
     ''' <summary>
@@ -366,17 +368,13 @@ Public Class EnumClass
         NESSUNA = -100
         ' Members other parts use that have no match above (new values).
         BiPassX = 3
-        CD = 4
-        Elite = 5
         Generica = 6
         Mannerino = 7
         SingolaStazione = 8
         SmartCut = 9
         Sopra = 10
         Taglio = 11
-        ss2 = 12
         ' Other names the parts use for the members above (aliases).
-        AB = ENTRAMBE
         AMBEDUE = ENTRAMBE
         BTSX = SINISTRA
         Both = ENTRAMBE
@@ -392,7 +390,6 @@ Public Class EnumClass
         STAZIONE_DX = DESTRA
         STAZIONE_SX = SINISTRA
         SX = SINISTRA
-        Senza = NESSUNA
         Sinistro = SINISTRA
         Station_1 = SINISTRA
         Station_2 = DESTRA
@@ -407,6 +404,11 @@ Public Class EnumClass
         nessuno = NESSUNA
         ssRight = DESTRA
         station1 = SINISTRA
+        AB = SINISTRA
+        CD = DESTRA
+        ss2 = DESTRA
+        Elite = SINISTRA
+        Senza = ENTRAMBE
     End Enum
 
 
@@ -708,15 +710,6 @@ Public Class EnumClass
         TaglioSfridoSource = 10262
         TaglioSource = 10263
         Tangenziale = 10264
-        BlackPen = 10265
-        Forbici = 10266
-        Markeris = 10267
-        Pressione = 10268
-        Spazzola = 10269
-        Velocita = 10270
-        Voltaggio = 10271
-        Rotella = 10272
-        Lama = 10273
         ' Other names the parts use for the members above (aliases).
         Bevel = BevelCut
         Cordonatura = Creasing
@@ -807,7 +800,16 @@ Public Class EnumClass
         CHAMFER = KissCut
         AGGRESSIVE_CUT = Drop
         Unknow1 = Unknown1
-        Goffrato = Debossing
+        BlackPen = Unknown
+        Forbici = Cut
+        Goffrato = Slope
+        Markeris = Smooth
+        Pressione = Pause
+        Spazzola = SetOut
+        Velocita = MoveMentroZ
+        Voltaggio = Engrave
+        Rotella = Ink2
+        Lama = Ink
     End Enum
     Public Enum TipoTratto
         Lineare
@@ -828,6 +830,7 @@ Public Class EnumClass
         Normale = Lineare
         Radiale = Misto
         Rettilineo = Lineare
+        normal = Lineare
     End Enum
 
 

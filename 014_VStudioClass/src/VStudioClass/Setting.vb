@@ -61,6 +61,7 @@ Public Class Setting
     Public VXMLDefaultPAth As String
     Public VXMLDeletedDefaultPath As String
     Public SmartCutMaximized As Boolean
+    Public LetturaBordi As Boolean
     Public MaxTransparency As Double
     Public RectStartPoint As Integer
     Public APMode As Boolean
@@ -515,6 +516,7 @@ Public Class Setting
         VXMLDeletedDefaultPath = CStr(ds.Tables("Settings").Rows(0).Item("VXMLDeletedDefaultPath"))
         VXMLDefaultPAth = CStr(ds.Tables("Settings").Rows(0).Item("VXMLDefaultPAth"))
         SmartCutMaximized = CBool(ds.Tables("Settings").Rows(0).Item("SmartCutMaximized"))
+        LetturaBordi = CBool(ds.Tables("Settings").Rows(0).Item("LetturaBordi"))
         MaxTransparency = Val(ds.Tables("Settings").Rows(0).Item("MaxTransparency"))
         RectStartPoint = CInt(ds.Tables("Settings").Rows(0).Item("RectStartPoint"))
         APMode = CBool(ds.Tables("Settings").Rows(0).Item("APMode"))
@@ -642,6 +644,7 @@ Public Class Setting
         ds.Tables("Settings").Rows(0).Item("VXMLDeletedDefaultPath") = VXMLDeletedDefaultPath
         ds.Tables("Settings").Rows(0).Item("VXMLDefaultPAth") = VXMLDefaultPAth
         ds.Tables("Settings").Rows(0).Item("SmartCutMaximized") = SmartCutMaximized
+        ds.Tables("Settings").Rows(0).Item("LetturaBordi") = LetturaBordi
         ds.Tables("Settings").Rows(0).Item("MaxTransparency") = Str(MaxTransparency)
         ds.Tables("Settings").Rows(0).Item("RectStartPoint") = RectStartPoint
         ds.Tables("Settings").Rows(0).Item("APMode") = APMode
@@ -1013,6 +1016,21 @@ Public Class Setting
             If Not tempFlag Then
                 changeMade = True
                 el.SetElementValue("SmartCutMaximized", False)
+            Else
+                tempFlag = False
+            End If
+        Next
+        'adding  LetturaBordi
+        For Each el As XElement In xdoc.Descendants("Settings")
+            Dim tempFlag As Boolean = False
+            For Each x As XElement In el.Elements
+                If x.Name.ToString = "LetturaBordi" Then
+                    tempFlag = True
+                End If
+            Next
+            If Not tempFlag Then
+                changeMade = True
+                el.SetElementValue("LetturaBordi", False)
             Else
                 tempFlag = False
             End If
