@@ -62,9 +62,9 @@ Partial Public Class MainWindow
 
 
     Private Sub mnuItemabout_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuItemabout.Click
-        ' GetVersionInfo raises FileNotFoundException when EasyBox.exe is missing from the
+        ' GetVersionInfo raises FileNotFoundException when ImageCut.exe is missing from the
         ' application folder.
-        MsgBox("Easy Box V." + FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\EasyBox.exe").FileVersion)
+        MsgBox("Image Cut V." + FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\ImageCut.exe").FileVersion)
     End Sub
 
 

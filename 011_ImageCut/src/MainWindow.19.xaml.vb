@@ -55,8 +55,11 @@ Partial Public Class MainWindow
         Else
             MyFile.InitialDirectory = CRSettings.SVGDefaultPath
         End If
-        MyFile.ShowDialog()
-        ' The dialog result is ignored, so an empty name is what marks a cancel.
+        ' The VXML browser (preview, search, archive, print) chooses the file; an empty name is what
+        ' marks a cancel.
+        Dim browser As New frmImportXml
+        browser.ShowDialog()
+        If browser.FileToLoad <> "" Then MyFile.FileName = browser.FileToLoad
         If MyFile.FileName <> "" And MyFile.FileName.ToUpper.EndsWith(".VXML") Then
             ' The current job is cleared only when it holds elements.
             If MyPassP.PassElements.Count > 0 Then mnuItemNew_Click(Me, Nothing)
@@ -83,6 +86,7 @@ Partial Public Class MainWindow
             ' For example, "job" is saved as "job.VXML".
             If Not save.FileName.ToUpper.EndsWith(".VXML") Then save.FileName &= ".VXML"
             Dim sa = New k()
+            sa.ShowDialog()
             XMLExport(save.FileName, sa.dt)
         End If
     End Sub

@@ -250,6 +250,77 @@ Partial Public Class MainWindow
    End Sub
 
 
+   ''' <summary>
+   ''' Left press on the board. With the line or square tool armed (cmdLine / cmdSquare) the click
+   ''' places that element. On bare canvas it starts the selection box that CanvasPP_MouseMove
+   ''' draws and CanvasPP_MouseLeftButtonUp applies; a plain click there clears the selection
+   ''' (Control keeps it). On an element it selects it as the right-click does.
+   ''' </summary>
+   Private Sub CanvasPP_MouseLeftButtonDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles CanvasPP.MouseLeftButtonDown
+      If PosizionaLinea Or PosizionaQuadratino Then
+         PosizionaElementoAlClick(e.GetPosition(CanvasPP))
+         e.Handled = True
+         Exit Sub
+      End If
+      If TypeOf e.Source Is Canvas Then
+         ClickatoNelVuoto = True
+         startpoint = e.GetPosition(CanvasPP)
+         DisegnatoRettangolo = False
+         If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
+      Else
+         If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
+         CanvasPP_MouseRightButtondown(sender, e)
+         If SelectedPassElements.Count = 1 And mnuItemStartingPoint.IsChecked Then AdornSelectePel()
+      End If
+   End Sub
+
+   ''' <summary>
+   ''' Leaving the board with the button still down ends the selection box there, as releasing it
+   ''' would.
+   ''' </summary>
+   Private Sub CanvasPP_MouseLeave(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles CanvasPP.MouseLeave
+      If Not CanvasPP.IsMouseCaptured And e.LeftButton = MouseButtonState.Pressed Then
+         CanvasPP_MouseLeftButtonUp(Me, Nothing)
+      End If
+   End Sub
+
+   ''' <summary>
+   ''' Places the element the armed tool asks for at the clicked point: cmdLine a cut line across
+   ''' the whole board at that height (one line per press of the button), cmdSquare a closed 10 mm
+   ''' test square centred on it (the square tool stays armed until the button turns it off).
+   ''' Both are Normal Cut with its default tool, on a new layer, with an undo step.
+   ''' </summary>
+   Private Sub PosizionaElementoAlClick(ByVal pVideo As Point)
+      addStepToUndoRedoList(True)
+      UNDO = False
+      Dim cx As Double = FunzioniGrafiche.XReal(pVideo.X, CanvasPP, MyPassP.Width)
+      Dim cy As Double = FunzioniGrafiche.YReal(pVideo.Y, CanvasPP, MyPassP.Height)
+      Dim fig As New PathFigure
+      If PosizionaLinea Then
+         PosizionaLinea = False
+         CanvasPP.Cursor = Cursors.Arrow
+         fig.StartPoint = New Point(0, cy)
+         fig.Segments.Add(New LineSegment(New Point(MyPassP.Width, cy), True))
+      Else
+         Dim lato As Double = FunzioniGeneriche.ConvertUM("mm", 10)
+         fig.IsClosed = True
+         fig.StartPoint = New Point(cx - lato / 2, cy - lato / 2)
+         fig.Segments.Add(New LineSegment(New Point(cx + lato / 2, cy - lato / 2), True))
+         fig.Segments.Add(New LineSegment(New Point(cx + lato / 2, cy + lato / 2), True))
+         fig.Segments.Add(New LineSegment(New Point(cx - lato / 2, cy + lato / 2), True))
+         fig.Segments.Add(New LineSegment(New Point(cx - lato / 2, cy - lato / 2), True))
+      End If
+      Dim pg As New PathGeometry
+      pg.Figures.Add(fig)
+      Dim pelem As New PassElement(New V000(New List(Of PathGeometry) From {pg}), New List(Of Short) From {CShort(FunzioniGeneriche.GetMaxLayer() + 1)}, New List(Of EnumClass.TypeOfCut) From {EnumClass.TypeOfCut.NormalCut}, New List(Of String) From {FunzioniGeneriche.GetToolDefaultPerTipoTaglio(EnumClass.TypeOfCut.NormalCut)}, True, Nothing)
+      pelem.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, True)
+      MyPassP.PassElements.Add(pelem)
+      UNDO = True
+      AggiornacboSelectCutType()
+      AggiornaInterfaccia()
+      AggiornaStatusBar()
+   End Sub
+
    Private Sub CanvasPP_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles CanvasPP.MouseMove
 
       ' Draws the selection box only while the left button is down, the canvas has no mouse

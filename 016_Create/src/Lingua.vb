@@ -1,4 +1,4 @@
-' Copy of 012_Trace/src/Lingua.vb for EasyBox: same API, reading EasyBox's langEasyBox*.csv and HelpEasyBox.csv.
+' Copy of 004_EasyBox's Lingua.vb (itself 012_Trace's): same API, reading Create's langCreate*.csv and HelpCreate.csv.
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
@@ -326,7 +326,7 @@ Module Lingua
             If VariabiliGlobali.VSettings.Language IsNot Nothing Then
                 If path = "" Then
 
-                    path = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\langEasyBox.csv"
+                    path = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\langCreate.csv"
                 End If
                 ' Columns are created once, so a reload does not add duplicate columns.
                 If tabLingua.Columns.Count = 0 Then
@@ -373,7 +373,7 @@ Module Lingua
 
                 If path = "" Then
 
-                    path = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\langEasyBoxMess.csv"
+                    path = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\langCreateMess.csv"
                 End If
                 If tabLinguaMessaggi.Columns.Count = 0 Then
                     tabLinguaMessaggi.Columns.Add("Text")
@@ -427,7 +427,7 @@ Module Lingua
         Return "language missing-----" & originalText
     End Function
     ''' <summary>
-    ''' Opens the PDF manual at the page mapped to id. The mapping file HelpEasyBox.csv holds lines
+    ''' Opens the PDF manual at the page mapped to id. The mapping file HelpCreate.csv holds lines
     ''' of ID;Pag and is read only once, while the table is empty.
     ''' </summary>
     Sub OpenHelp(ByVal id As Long)
@@ -438,7 +438,7 @@ Module Lingua
 
                 If VariabiliGlobali.VSettings.Language IsNot Nothing Then
 
-                    Dim path As String = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\HelpEasyBox.csv"
+                    Dim path As String = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\HelpCreate.csv"
 
                     If tabLinguaHelp.Columns.Count = 0 Then
                         tabLinguaHelp.Columns.Add("ID")

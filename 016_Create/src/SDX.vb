@@ -1,3 +1,4 @@
+' Copy of 004_EasyBox/src/SDX.vb (011's SDX.vb): the SDX USB key's driver calls; SDX_Find reports no key where the driver is missing.
 Module SDX
     Public Const HID_MODE As Short = -1 'Each USB HID port
 
@@ -34,7 +35,18 @@ Module SDX
     Public Const SDXERR_VERIFY As Integer = -1609564127
     Public Const SDXERR_UNKNOWN_ERROR As Integer = -1609498625
 
-	Public Declare Function SDX_Find Lib "SDX.dll" () As Integer
+	Private Declare Function SDX_FindDll Lib "SDX.dll" Alias "SDX_Find" () As Integer
+	''' <summary>
+	''' Number of SDX keys attached. Where the key's driver (SDX.dll) is not installed no key can be
+	''' attached, so the search finds none (0) and the caller reports that no key was found.
+	''' </summary>
+	Public Function SDX_Find() As Integer
+		Try
+			Return SDX_FindDll()
+		Catch ex As DllNotFoundException
+			Return 0
+		End Try
+	End Function
 	Public Declare Function SDX_Open Lib "SDX.dll" (mode As Integer, uid As Integer, ByRef hid As Integer) As Integer
 	Public Declare Sub SDX_Close Lib "SDX.dll" (handle As Integer)
 	Public Declare Function SDX_Read Lib "SDX.dll" (handle As Integer, block_index As Short, buffer512 As String) As Integer

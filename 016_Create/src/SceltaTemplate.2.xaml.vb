@@ -13,6 +13,21 @@ Partial Public Class SceltaTemplate
 
         ' Add any initialization after the InitializeComponent() call.
     End Sub
+    ''' <summary>
+    ''' Colours the slots after the theme. Opened for a corner (SoloCorner) only the CORNERS page is
+    ''' offered; opened for a favourite slot (NoPatterns) the corner files page is left out.
+    ''' </summary>
+    Private Sub F000_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+        settacolore()
+        CaricaTema()
+        If SoloCorner Then
+            For Each ti As TabItem In TabControl1.Items
+                If ti IsNot TabItemCorne Then ti.Visibility = Visibility.Collapsed
+            Next
+            TabControl1.SelectedItem = TabItemCorne
+        End If
+        If NoPatterns Then TabItemCornerFMD.Visibility = Visibility.Collapsed
+    End Sub
     Dim lstFileCornerFMD As New List(Of System.IO.FileInfo)
     Public Shared Sub DoEvents(ByVal dispatch As Dispatcher)
         ' Invoke blocks until this empty action runs at Background priority, so queued

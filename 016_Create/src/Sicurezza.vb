@@ -1,3 +1,4 @@
+' Copy of 004_EasyBox/src/Sicurezza.vb (Decode/Encode of the dongle's data; Dongle).
 Imports System.Text
 Imports System.Security.Cryptography
 

@@ -1,4 +1,4 @@
-' Copy of 002_SmartCut/src/SvgPathTools.vb for EasyBox (callers name it SVG): invertiY reads the board height from MyPassP.
+' Copy of 002_SmartCut/src/SvgPathTools.vb (through 004_EasyBox's copy; callers name it SVG): invertiY reads the board height from MyPassP.
 Imports System.Windows.Media
 Imports System.Windows
 Imports System.Math

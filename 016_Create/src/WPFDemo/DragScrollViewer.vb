@@ -1,3 +1,4 @@
+' Copy of 004_EasyBox/src/WPFDemo/DragScrollViewer.vb: the main window's ScrollView.
 Imports System.Windows
 Imports System.Windows.Media
 Imports System.Windows.Controls
