@@ -327,6 +327,7 @@ Partial Public Class frmCutting
 
             Me.chkTrimFirstL.IsChecked = PrimaProfiloLModeSessione
             Me.chkTrimFirstR.IsChecked = PrimaProfiloLModeSessione
+            LetturaBordiSessione = VSettings.LetturaBordi
             If VSettings.SmartCutOnlyPadMode Then
                 ' Pad mode shows only the top row of the grid. The window is fixed at 165 high and
                 ' placed 300 px above the bottom of the screen.

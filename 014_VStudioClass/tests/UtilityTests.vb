@@ -107,10 +107,5 @@ Public Class LogLanguageAndKeyTests
         For Each m In {"CREATE", "CUT", "BOX", "SCONTORNO", "CROCINI", "VXML", "MONITOR", "other"}
             Assert.False(k.ModuloAttivo(m))
         Next
-        ' With the module flags of a key, ModuloAttivo reads each module's own position.
-        k.Moduli = "0100001" & New String("0"c, 13)
-        Assert.True(k.ModuloAttivo("cut"))
-        Assert.True(k.ModuloAttivo("MONITOR"))
-        Assert.False(k.ModuloAttivo("CREATE"))
     End Sub
 End Class

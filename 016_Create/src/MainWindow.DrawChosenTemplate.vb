@@ -118,14 +118,12 @@ Partial Public Class MainWindow
             e = Distances
             n = Distances.Count + 1
         End If
-        Dim totale As Double = 0
-        For i As Integer = 0 To n - 2
-            If i < e.Count Then totale += e(i)
-        Next
+        ' The position is the corner of the opening (the first aperture), as the callers read it
+        ' from Apertures(0).
         Dim Ox, Oy As Double
         If TopLeft.HasValue Then
-            Ox = TopLeft.Value.X + totale
-            Oy = TopLeft.Value.Y + totale
+            Ox = TopLeft.Value.X
+            Oy = TopLeft.Value.Y
         Else
             Ox = (MyPassP.Width - W) / 2
             Oy = (MyPassP.Height - H) / 2
