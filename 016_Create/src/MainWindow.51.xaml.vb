@@ -56,18 +56,18 @@ Partial Public Class MainWindow
         End Try
     End Sub
     ''' <summary>
-    ''' The process ends as soon as the status text contains "32" or "8" anywhere in it. A failed
-    ''' read is retried once and then ignored until the next tick.
+    ''' The process ends as soon as the status file reads STATUS=32 or STATUS=8. A failed read is
+    ''' retried once and then ignored until the next tick.
     ''' </summary>
     Private Sub timerSpecialityRead(ByVal sender As Object, ByVal e As EventArgs)
         Try
             'Se il programma finisce torna alla stampatrice
-            If File.ReadAllText(statusFileName).Contains("32") Or File.ReadAllText(statusFileName).Contains("8") Then
+            If StatoSpeciality() = 32 Or StatoSpeciality() = 8 Then
                 End
             End If
         Catch ex As Exception
             Try
-                If File.ReadAllText(statusFileName).Contains("32") Or File.ReadAllText(statusFileName).Contains("8") Then
+                If StatoSpeciality() = 32 Or StatoSpeciality() = 8 Then
                     End
                 End If
 
@@ -76,6 +76,14 @@ Partial Public Class MainWindow
             End Try
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The number after "=" in the status file ("STATUS=8" gives 8).
+    ''' </summary>
+    Private Function StatoSpeciality() As Double
+        Dim stato As String = File.ReadAllText(statusFileName)
+        Return Val(stato.Substring(stato.IndexOf("=") + 1))
+    End Function
 
     Private Sub cmdRetPos_Click(sender As Object, e As RoutedEventArgs) Handles cmdRetPos.Click
         If VSettings.Pos.ToUpper = "SPECIALITYSOFT" Then

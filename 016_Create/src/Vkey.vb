@@ -139,6 +139,7 @@ Public Class Vkey
             NoKeyFound = True
             Exit Sub
         End If
+        SDX.SDX_Close(myHandle)
 
         ' The first three characters hold a decimal length. The payload starts at index 3 and is
         ' that number minus 42 characters long, so a header of "100" yields 58 characters. A
@@ -165,7 +166,7 @@ Public Class Vkey
 
             Exit Sub
         ElseIf err = 0 Then
-            MsgBox(Lingua.MLingua(84, "Dongle non trovata)"))
+            MsgBox(Lingua.MLingua(84, "Dongle non trovata"))
             NoKeyFound = True
 
             Exit Sub
@@ -191,6 +192,7 @@ Public Class Vkey
             Exit Sub
         End If
 
+        SDX.SDX_Close(myHandle)
         sApp = Buffer.Substring(3, CInt(Left(Buffer, 3)) - 42)
         r = Sicurezza.Decode(sApp)
         ' Dates are stored as MM/dd/yyyy, the same format salva writes. Characters 6-9 are the

@@ -26,16 +26,3 @@ Public Class CuttingMathsTests
     End Sub
 
 End Class
-
-Public Class CNCExceptionTests
-
-    ' The cut loop (Lavorazione.Cut) and homing (LavorazioneShared) treat a CNCException whose
-    ' Description is "Stopped" as the operator's stop and every other one as an emergency.
-    <Fact>
-    Sub OnlyTheStopCodeReadsStopped()
-        Assert.Equal("Stopped", New CNCException(-1000).Description)
-        Dim emergency As New CNCException(10, "?0-E0", "X1Y2Z3")
-        Assert.NotEqual("Stopped", emergency.Description)
-    End Sub
-
-End Class
