@@ -367,6 +367,8 @@ Partial Public Class MainWindow
             ClickatoNelVuoto = True
             startpoint = e.GetPosition(CanvasPP)
             DisegnatoRettangolo = False
+            ' Control on bare canvas keeps the selection: the rubber band adds to it.
+            If Keyboard.Modifiers = ModifierKeys.Control Then Exit Sub
         End If
         If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
         CanvasPP_MouseRightButtondown(sender, e)

@@ -103,9 +103,10 @@ Partial Public Class MainWindow
             Tools = New List(Of String)
             For i As Integer = 1 To 9
                 If CType(LayerGetObject("CHKL", i), CheckBox).IsChecked Then
-                    Dim tip As String = "" & LayerGetObject("IMGL", i).ToolTip
-                    If tip.Contains(" - ") Then tip = tip.Substring(0, tip.IndexOf(" - "))
-                    Tools.Add(IIf(tip.Trim = "", GetDefautlToolCode(), tip.Trim))
+                    ' The tooltip reads "code - description" (tool chosen) or "code description"
+                    ' (selection shown): the code is its first word.
+                    Dim tip As String = ("" & LayerGetObject("IMGL", i).ToolTip).Trim.Split(" "c)(0)
+                    Tools.Add(IIf(tip = "", GetDefautlToolCode(), tip))
                 End If
             Next
         End If
@@ -206,7 +207,8 @@ Partial Public Class MainWindow
             Case "X021"
                 obj = New X021(W, H, n, e, mm(14), mm(2), Ox, Oy)
             Case "X022"
-                obj = New X022(W, H, n, e, mm(5), mm(6), Ox, Oy)
+                ' X022 is drawn around its centre.
+                obj = New X022(W, H, n, e, mm(5), mm(6), Ox + W / 2, Oy + H / 2)
             Case "X023"
                 obj = New X023(W, H, n, e, mm(20), mm(5), ((W + 20) - 40) / 2, Ox, Oy)
             Case "X024"
@@ -254,7 +256,7 @@ Partial Public Class MainWindow
             Case "M018"
                 obj = New M018(W, H, n, e, mm(15), mm(10), mm(3), mm(3), mm(10), mm(25), mm(10), mm(25), Ox, Oy)
             Case "M019"
-                obj = New M019(W, H, n, e, mm(3), mm(3), mm(10), mm(5), mm(10), mm(15), mm(13), mm(13))
+                obj = New M019(W, H, n, e, mm(3), mm(3), mm(10), mm(5), mm(10), mm(15), Ox, Oy)
             Case "M020"
                 obj = New M020(W, H, n, e, ((W + 20) - 20) / 2, mm(8), mm(4), Ox, Oy)
             Case "M021"

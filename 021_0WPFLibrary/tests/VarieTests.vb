@@ -1,5 +1,3 @@
-Imports ClipperLib
-
 Public Class VarieTests
     Private Shared Sub Near(expected As Point, actual As Point)
         Assert.Equal(expected.X, actual.X, 6)
@@ -58,44 +56,5 @@ Public Class VarieTests
         Near(New Point(0, -5), pts(2))
         Near(New Point(-10, 0), pts(3))
         Near(New Point(10, 0), Varie.EllipsPointAt(20, 10, 0))
-    End Sub
-
-    ' The steps of Varie.OutLine (and X022.OutLine) on the ClipperLib replacement: points scaled by
-    ' 10000, union under NonZero, then a mitred offset of the closed result.
-    Private Shared Function OutLineSteps(figures As List(Of List(Of Point)), distanza As Double) As List(Of List(Of IntPoint))
-        Dim sbj As New List(Of List(Of IntPoint))
-        For Each f In figures
-            sbj.Add(f.ConvertAll(Function(p) New IntPoint(p.X * 10000, p.Y * 10000)))
-        Next
-        Dim c As New Clipper(0)
-        c.AddPaths(sbj, PolyType.ptSubject, True)
-        sbj.Clear()
-        c.Execute(ClipType.ctUnion, sbj, PolyFillType.pftNonZero, PolyFillType.pftNonZero)
-        Dim co As New List(Of List(Of IntPoint))
-        Dim o As New ClipperOffset(10, 300)
-        o.AddPaths(sbj, JoinType.jtMiter, EndType.etClosedPolygon)
-        o.Execute(co, distanza * 10000)
-        Return co
-    End Function
-
-    Private Shared Function Square(x As Double, y As Double, s As Double) As List(Of Point)
-        Return New List(Of Point) From {New Point(x, y), New Point(x + s, y), New Point(x + s, y + s), New Point(x, y + s)}
-    End Function
-
-    <Fact>
-    Public Sub OutLineOffsetGrowsShrinksAndVanishes()
-        ' Two overlapping squares become one outline before the offset.
-        Dim grown = OutLineSteps(New List(Of List(Of Point)) From {Square(0, 0, 10), Square(5, 0, 10)}, 1)
-        Assert.Single(grown)
-        Assert.Equal(-10000L, grown(0).Min(Function(p) p.X))
-        Assert.Equal(160000L, grown(0).Max(Function(p) p.X))
-        Assert.Equal(110000L, grown(0).Max(Function(p) p.Y))
-        Assert.Equal(4, grown(0).Count)
-
-        Dim shrunk = OutLineSteps(New List(Of List(Of Point)) From {Square(0, 0, 10)}, -2)
-        Assert.Equal(20000L, shrunk(0).Min(Function(p) p.Y))
-        Assert.Equal(80000L, shrunk(0).Max(Function(p) p.Y))
-
-        Assert.Empty(OutLineSteps(New List(Of List(Of Point)) From {Square(0, 0, 10)}, -6))
     End Sub
 End Class

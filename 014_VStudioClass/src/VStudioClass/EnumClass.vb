@@ -368,11 +368,8 @@ Public Class EnumClass
         NESSUNA = -100
         ' Members other parts use that have no match above (new values).
         BiPassX = 3
-        Generica = 6
         Mannerino = 7
-        SingolaStazione = 8
         SmartCut = 9
-        Sopra = 10
         Taglio = 11
         ' Other names the parts use for the members above (aliases).
         AMBEDUE = ENTRAMBE
@@ -409,6 +406,9 @@ Public Class EnumClass
         ss2 = DESTRA
         Elite = SINISTRA
         Senza = ENTRAMBE
+        SingolaStazione = SINISTRA
+        Sopra = SINISTRA
+        Generica = NESSUNA
     End Enum
 
 
