@@ -2244,9 +2244,9 @@ ErrHandler:
     Public Sub SharedLuceTelecamera(accesa As Boolean)
         If Not Machine.Connected OrElse Machine.LUCE_TELECAMERA = -100 Then Exit Sub
         If accesa Then
-            LavorazioneShared.OutCommand("G67 P" & Machine.LUCE_TELECAMERA.ToString, False)
-        Else
             LavorazioneShared.OutCommand("G68 P" & Machine.LUCE_TELECAMERA.ToString, False)
+        Else
+            LavorazioneShared.OutCommand("G67 P" & Machine.LUCE_TELECAMERA.ToString, False)
         End If
     End Sub
 
@@ -2270,12 +2270,13 @@ ErrHandler:
 #End Region
 
     ''' <summary>
-    ''' Outside-cut output modes in the item order of cboOutMode/cboOutMode1 (T, L, M, R, B = 0-4):
-    ''' L cuts open lines across the sheet, M mixes closed and open paths.
+    ''' Outside-cut output modes by item index of cboOutMode/cboOutMode1 (Around, Linear, L Mode,
+    ''' L Mode Top, Bevelled = 0-4): the two L modes, the only ones whose profile-first pass
+    ''' (PrimaProfiloLMode) Lavorazione cuts.
     ''' </summary>
     Public Enum ModOutput
-        MOOpenPath = 1
-        MOCloseOpenPath = 2
+        MOOpenPath = 2
+        MOCloseOpenPath = 3
     End Enum
 
 End Module

@@ -19,10 +19,6 @@ Imports OC_Library
 Partial Public Class frmCutting
     Inherits System.Windows.Window
 
-    ''' <summary>
-    ''' Writes today's date as unpadded day/month/year text, e.g. "5/3/" followed by the four-digit
-    ''' year. Any write failure is ignored, so an older file stays as it was.
-    ''' </summary>
 
 
     Private Sub aaaa(ByVal te As TestEvent, ByVal i As Boolean) Handles abcde.Evento

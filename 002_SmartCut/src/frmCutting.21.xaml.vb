@@ -558,6 +558,10 @@ Partial Public Class frmCutting
 
         End Try
     End Sub
+    ''' <summary>
+    ''' Writes today's date as unpadded day/month/year text, e.g. "5/3/" followed by the four-digit
+    ''' year. Any write failure is ignored, so an older file stays as it was.
+    ''' </summary>
     Private Sub BackupStatFinished()
         Try
             ' The date is written as day/month/year with no leading zeros.

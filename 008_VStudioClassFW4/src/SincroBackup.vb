@@ -519,6 +519,11 @@ Public Class SincroBackup
         ftpRequest.Credentials = New NetworkCredential(USER, PASS)
         ftpRequest.Method = WebRequestMethods.Ftp.Rename
         ftpRequest.RenameTo = "RENAMED_" & Now.Day & "-" & Now.Month & "-" & Now.Year & "-" & Now.Hour & "-" & Now.Minute & "-" & Now.Second & "_" & SerialNumber & ".gz"
+        ' Sends the rename; with no backup on the server there is nothing to rename, as on USB and LAN.
+        Try
+            ftpRequest.GetResponse().Close()
+        Catch ex As WebException
+        End Try
         GC.Collect()
     End Sub
 

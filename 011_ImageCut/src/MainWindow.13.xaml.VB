@@ -213,7 +213,7 @@ Partial Public Class MainWindow
             MsgBox(SharedLingua.MLingua(6, "Dongle not found. DEMO LICENSE CAN'T SAVE"), MsgBoxStyle.Exclamation)
             Exit Sub
         ElseIf Dongle.Moduli.ElementAt(3) = "0" Then
-            MsgBox(SharedLingua.MLingua(13, "Licenza non valida per easy box"), MsgBoxStyle.Exclamation)
+            MsgBox(SharedLingua.MLingua(13, "Licenza non valida per image cut"), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
         Dim dlg2 As New Microsoft.Win32.SaveFileDialog
@@ -235,7 +235,7 @@ Partial Public Class MainWindow
             MsgBox(SharedLingua.MLingua(6, "Dongle not found. DEMO LICENSE CAN'T SAVE"), MsgBoxStyle.Exclamation)
             Exit Sub
         ElseIf Dongle.Moduli.ElementAt(3) = "0" Then
-            MsgBox(SharedLingua.MLingua(13, "Licenza non valida per easy box"), MsgBoxStyle.Exclamation)
+            MsgBox(SharedLingua.MLingua(13, "Licenza non valida per image cut"), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
         If MyPassP.Path = "" Then

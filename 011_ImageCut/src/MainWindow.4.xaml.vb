@@ -81,7 +81,7 @@ Partial Public Class MainWindow
             If Dongle.NoKeyFound Then
                 MsgBox(VStudioClass.SharedLingua.MLingua(6, "Dongle not found. DEMO LICENSE CAN'T SAVE"), MsgBoxStyle.Exclamation)
             ElseIf Dongle.Moduli.ElementAt(3) = "0" Then
-                MsgBox(VStudioClass.SharedLingua.MLingua(13, "Licenza non valida per easy box"), MsgBoxStyle.Exclamation)
+                MsgBox(VStudioClass.SharedLingua.MLingua(13, "Licenza non valida per image cut"), MsgBoxStyle.Exclamation)
             ElseIf DirectCast(MyPassP, Passepartout).Path = "" Then
                 Dim mysaveFile As New Microsoft.Win32.SaveFileDialog
                 mysaveFile.InitialDirectory = VSettings.DefaultPasspartoutPath

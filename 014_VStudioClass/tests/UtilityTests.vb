@@ -65,6 +65,8 @@ Public Class CurveTests
     Public Sub BezierAndSplineControlPoints()
         Dim b As New Bezier(New List(Of Point) From {New Point(0, 0), New Point(0, 10), New Point(10, 10), New Point(10, 0)})
         Assert.Equal(New Point(5, 7.5), b.Evaluate(0.5))
+        ' The ends are the end control points, at full precision.
+        Assert.Equal(New Point(10.1, 0.1), New Bezier(New List(Of Point) From {New Point(0, 0), New Point(10.1, 0.1)}).Evaluate(1))
         Dim first() As Point = Nothing, second() As Point = Nothing
         tallalin.BezierSpline.GetCurveControlPoints({New Point(0, 0), New Point(30, 0), New Point(60, 0)}, first, second)
         Assert.Equal(2, first.Length)

@@ -28,7 +28,7 @@ Public Class Bezier
             x += blend * ControlPoints(i).X
             y += blend * ControlPoints(i).Y
         Next
-        Return New Point(CSng(x), CSng(y))
+        Return New Point(x, y)
     End Function
 
     ' Funzione di base di Bernstein
