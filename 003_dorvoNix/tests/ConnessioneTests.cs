@@ -142,6 +142,18 @@ namespace dorvoNix.Tests
                     Assert.Equal("MONITOR;5;0;0;0;0;3;0;0", scambio("MONITOR"));
                     beldenoISOClass.inp[0] = 0;
                     beldenoISOClass.outp[1] = 0;
+                    // ISOVisual's input click: pin and wanted state as "True"/"False"
+                    ushort pin = 0;
+                    bool stato = false;
+                    beldenoISOClass.SetInputMask = (h, n, nc) => { pin = n; stato = nc; return true; };
+                    Assert.Equal("SETINP;$", scambio("SETINP;0;5;True"));
+                    Assert.Equal(5, pin);
+                    Assert.True(stato);
+                    // ISOVisual's coil form poll: four numbers, as it parses them
+                    string[] coil = scambio("COILDATA;0;0").Split(';');
+                    Assert.Equal("COILDATA", coil[0]);
+                    Assert.Equal(0f, float.Parse(coil[1]));
+                    Assert.Equal(0, int.Parse(coil[2]) + int.Parse(coil[3]) + int.Parse(coil[4]));
                     // unknown request: its tag comes back alone
                     Assert.Equal("NIENTE;", scambio("NIENTE"));
                 }
@@ -150,6 +162,7 @@ namespace dorvoNix.Tests
             {
                 server.DisconnectTCP();
                 beldenoISOClass.ConnectionCompleted = false;
+                beldenoISOClass.SetInputMask = null;
             }
         }
 

@@ -83,6 +83,8 @@ Public Class RegolazioneCamera
             Case TipoRegolazione.Controluce : Proprieta = 8
             Case TipoRegolazione.Esposizione : Proprieta = PROPRIETA_ESPOSIZIONE
         End Select
+        ' Without Windows there is no COM (Mono ends the process when a COM class is created): not available.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Sub
         Try
             Dim dev As ICreateDevEnum = DirectCast(Activator.CreateInstance(Type.GetTypeFromCLSID(CLSID_SystemDeviceEnum)), ICreateDevEnum)
             Dim enumCatDev As IEnumMoniker = Nothing

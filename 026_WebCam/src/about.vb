@@ -4,9 +4,9 @@ Imports System.IO.Path
 
 Public Class about
     Private Sub about_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Reads the file version of Webcam.exe in the application folder, not this assembly's
+        ' Reads the file version of webcam.exe in the application folder, not this assembly's
         ' version, so the label follows that executable.
-        Me.lblVersion.Text = "Version: " & Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\Webcam.exe").FileVersion
+        Me.lblVersion.Text = "Version: " & Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\webcam.exe").FileVersion
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click

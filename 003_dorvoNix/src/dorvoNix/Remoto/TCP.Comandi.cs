@@ -33,6 +33,13 @@ namespace Remoto
             return sb.ToString();
         }
 
+        private static unsafe float ZeroSonda()
+        {
+            float f = 0;
+            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, &f);
+            return f;
+        }
+
         /// <summary>Four bytes of 32 bits read one by one (bit n-1 for line n).</summary>
         private static string Maschera(Func<ushort, bool> bit)
         {
@@ -84,6 +91,13 @@ namespace Remoto
                             case "RESET":
                                 ISOtraslate.SinkReset();
                                 return "TXCNC;$;0";
+                            case "LEN_TRATTI":
+                                // ISOVisual's lookahead on/off buttons (1/0); GETLIVE reports the result
+                                beldenoISOClass.SetLookahead(p2 == "1");
+                                return "TXCNC;$;0";
+                            case "GETPROBEZERO":
+                                // ISOVisual shows what follows "TXCNC;$;": the probe's zero measure
+                                return "TXCNC;$;" + Num(Scheda ? ZeroSonda() : 0);
                             case "STOP":
                                 ISOtraslate.StopCicloCarico(true);
                                 return "TXCNC;$;0";
@@ -132,10 +146,10 @@ namespace Remoto
                     case "WORK":
                         return "WORK;" + (Scheda && beldenoISOClass.IsWork() != 0).ToString() + "$";
                     case "SETINP":
-                        beldenoISOClass.SetMask(int.Parse(p2), (p.Length > 3 ? p[3] : "0") == "1");
+                        beldenoISOClass.SetMask(int.Parse(p2), bool.Parse(p[3]));
                         return "SETINP;$";
                     case "SETINPZERO":
-                        beldenoISOClass.SetMaskZero(int.Parse(p2), (p.Length > 3 ? p[3] : "0") == "1");
+                        beldenoISOClass.SetMaskZero(int.Parse(p2), bool.Parse(p[3]));
                         return "SETINPZERO;$";
                     case "OFFSETAXIS":
                         beldenoISOClass.SetOffsetAxis(short.Parse(p1), float.Parse(p2.Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut)));
@@ -146,6 +160,16 @@ namespace Remoto
                     case "UPDATE":
                         beldenoISOClass.UpdateFirmwareT1006(true);
                         return "UPDATE;$";
+                    case "COILDATA":
+                        // p1: a coil command (99 start, 98 stop, ...) or 0 for a plain poll; the reply
+                        // carries position and output of the coil axis (B, as SetCoilTab names it),
+                        // the ADC reading and the coil probe value, parsed by ISOVisual as numbers
+                        if (p1 != "0" && Scheda)
+                            beldenoISOClass.SetCommandCoil(ushort.Parse(p1));
+                        return "COILDATA;" + beldenoISOClass.InfoAxis[beldenoISOClass.ASSEB].pos.ToString("0.000") + ";"
+                            + ((int)beldenoISOClass.InfoAxis[beldenoISOClass.ASSEB].outp).ToString() + ";"
+                            + (Scheda && beldenoISOClass.GetAdc != null ? beldenoISOClass.GetAdc(beldenoISOClass.h1, 0) : 0).ToString() + ";"
+                            + (Scheda ? beldenoISOClass.GetTastaturaCoil() : 0).ToString();
                     case "COILDATACONFIG":
                         beldenoISOClass.SetCoilConfig(int.Parse(p1), int.Parse(p2));
                         return "COILDATACONFIG;$";
