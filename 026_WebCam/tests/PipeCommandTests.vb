@@ -15,9 +15,14 @@ Public Class PipeCommandTests
 
     Public Sub New()
         File.Delete(Path.Combine(Cartella, "click.bmp"))
+        ' A last profile is loaded at start through the camera settings (no DirectShow here: not available).
+        Directory.CreateDirectory(Path.Combine(Cartella, "profile"))
+        Call New WebCam.ParameterSet().SaveParametersSet(Path.Combine(Cartella, "profile", "_last_profile.camprofile"))
         ' A display of its own: Xvfb prints the number it took.
         Schermo = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1280x1024x24") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim Numero As String = Schermo.StandardOutput.ReadLine()
+        Dim Riga = Schermo.StandardOutput.ReadLineAsync()
+        If Not Riga.Wait(20000) Then Schermo.Kill() : Schermo.WaitForExit(5000) : Throw New TimeoutException("Xvfb gave no display")
+        Dim Numero As String = Riga.Result
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Cartella, "webcam.exe") & """") With {.WorkingDirectory = Cartella, .UseShellExecute = False}
         psi.EnvironmentVariables("DISPLAY") = ":" & Numero
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -26,9 +31,9 @@ Public Class PipeCommandTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Programma.HasExited Then Programma.Kill()
-        Programma.WaitForExit()
+        Programma.WaitForExit(10000)
         Schermo.Kill()
-        Schermo.WaitForExit()
+        Schermo.WaitForExit(10000)
     End Sub
 
     ' Sends one command to PipeServerCAM and returns what the program then writes to the pipe named rispostaA.

@@ -33,13 +33,6 @@ namespace Remoto
             return sb.ToString();
         }
 
-        private static unsafe float ZeroSonda()
-        {
-            float f = 0;
-            beldenoISOClass.GetProbeZero(beldenoISOClass.h1, &f);
-            return f;
-        }
-
         /// <summary>Four bytes of 32 bits read one by one (bit n-1 for line n).</summary>
         private static string Maschera(Func<ushort, bool> bit)
         {
@@ -82,7 +75,9 @@ namespace Remoto
                                 beldenoISOClass.DataFormExp();
                                 return "TXCNC;$;0";
                             case "LOGFILE":
-                                beldenoISOClass.SetDebug(int.Parse(p2));
+                                // ISOVisual's LOG button: the report files are closed and reopened,
+                                // so what was written so far is on disk
+                                beldenoISOClass.LogFileClose();
                                 return "TXCNC;$;0";
                             case "REC_GIOCO":
                                 beldenoISOClass.SetGioco(float.Parse(p2.Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut)),
@@ -97,7 +92,7 @@ namespace Remoto
                                 return "TXCNC;$;0";
                             case "GETPROBEZERO":
                                 // ISOVisual shows what follows "TXCNC;$;": the probe's zero measure
-                                return "TXCNC;$;" + Num(Scheda ? ZeroSonda() : 0);
+                                return "TXCNC;$;" + Num(Scheda ? beldenoISOClass.MyGetProbeZero() : 0);
                             case "STOP":
                                 ISOtraslate.StopCicloCarico(true);
                                 return "TXCNC;$;0";

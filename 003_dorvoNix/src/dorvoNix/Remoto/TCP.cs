@@ -91,6 +91,7 @@ namespace Remoto
             catch { }
             lock (clients) clients.Remove(c);
             try { c.Close(); } catch { }
+            dorvoNix.beldenoISOClass.TCP_Close();
         }
 
         /// <summary>A TcpClient whose Connect gives up (throws) after the given milliseconds.</summary>
