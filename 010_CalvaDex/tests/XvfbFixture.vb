@@ -10,10 +10,12 @@ Public Class XvfbFixture
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
         xvfb = Process.Start(psi)
-        Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim())
+        Dim riga = xvfb.StandardOutput.ReadLineAsync()
+        If Not riga.Wait(20000) Then Dispose() : Throw New TimeoutException("Xvfb gave no display")
+        Environment.SetEnvironmentVariable("DISPLAY", ":" & riga.Result.Trim())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then xvfb.Kill()
+        If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then xvfb.Kill() : xvfb.WaitForExit(10000)
     End Sub
 End Class

@@ -21,13 +21,26 @@ Public Class ConversionTests
     End Function
 
     Private Shared Sub RunPdf2Svg(pdf As String)
-        Dim psi As New ProcessStartInfo("xvfb-run", "-a mono """ & Path.Combine(ExeDir, "PDF2SVG.exe") & """ """ & pdf & """")
-        psi.UseShellExecute = False
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p = Process.Start(psi)
-            Assert.True(p.WaitForExit(120000), "PDF2SVG did not end")
+        ' A display of its own (Xvfb prints the number it took); both processes are ended here.
+        Using xvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Try
+                Dim riga = xvfb.StandardOutput.ReadLineAsync()
+                Assert.True(riga.Wait(20000), "Xvfb gave no display")
+                Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(ExeDir, "PDF2SVG.exe") & """ """ & pdf & """")
+                psi.UseShellExecute = False
+                psi.EnvironmentVariables("MONO_IOMAP") = "all"
+                psi.EnvironmentVariables("DISPLAY") = ":" & riga.Result.Trim()
+                Using p = Process.Start(psi)
+                    Dim finito As Boolean = p.WaitForExit(120000)
+                    If Not finito Then p.Kill() : p.WaitForExit(10000)
+                    Assert.True(finito, "PDF2SVG did not end")
+                End Using
+            Finally
+                xvfb.Kill()
+                xvfb.WaitForExit(10000)
+                File.Delete(pdf)
+            End Try
         End Using
-        File.Delete(pdf)
     End Sub
 
     <Fact>
