@@ -1,4 +1,5 @@
-' Copy of 002_SmartCut/src/SvgPathTools.vb for EasyBox (callers name it SVG): invertiY reads the board height from MyPassP.
+' Copy of 002_SmartCut/src/SvgPathTools.vb for EasyBox, also built into ImageCut and Create (callers name it SVG):
+' invertiY reads the board height from each program's MyPassP.
 Imports System.Windows.Media
 Imports System.Windows
 Imports System.Math
