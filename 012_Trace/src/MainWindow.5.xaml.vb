@@ -268,10 +268,11 @@ Partial Public Class MainWindow
         Prj.PageWidth = PageSize.Width : Prj.PageHeight = PageSize.Height
         Prj.WriteXML(pt)
         CurrentProjectPath = pt
-        ' Once saved elsewhere, the autosave copy is no longer needed. File.Delete does nothing if
-        ' it is missing.
+        ' Once saved elsewhere, the autosave copy is no longer needed and the project is no longer
+        ' changed. File.Delete does nothing if it is missing.
         If pt <> My.Application.Info.DirectoryPath & "\AutoSaved.ptp" Then
             File.Delete(My.Application.Info.DirectoryPath & "\AutoSaved.ptp")
+            PrjChanged = False
         End If
 
 
