@@ -52,7 +52,7 @@ Public Class SceltaToolDet
                     Dim th As New Image
                     th.Width = 16
                     th.Height = 16
-                    th.Source = New BitmapImage(New Uri("/immagini/" & tl.Icon & ".ico", UriKind.Relative))
+                    th.Source = New BitmapImage(New Uri("/Images/" & tl.Icon & ".ico", UriKind.Relative))
                     sp.Children.Add(th)
                     Dim ltool As New TextBlock
                     ltool.Text = "    " & tl.ToolCode & " - " & tl.ToolDescription
