@@ -18,9 +18,10 @@ Partial Public Class MainWindow
 
 
     Private Sub CanvasPP_MouseRightButtondown(sender As Object, e As MouseButtonEventArgs) Handles ScrollView.MouseRightButtonDown
-        ' With two or more elements selected, the click does not change the selection, so a
-        ' right-click keeps a multi-selection intact; only the context menu step runs.
-        If selectedElements.Count < 2 Then
+        ' With two or more elements selected, a right-click does not change the selection, so it
+        ' keeps a multi-selection intact; only the context menu step runs. The left click
+        ' (CanvasPP_MouseLeftButtonDown) always goes on, so Control+click adds or removes.
+        If selectedElements.Count < 2 Or e.ChangedButton = MouseButton.Left Then
             GestitoMouseDownd = True
             Try
 
@@ -34,14 +35,17 @@ Partial Public Class MainWindow
 
                         ' A false result from the hit test on the drawing means the click fell on
                         ' an empty part of the image's bounds, so it is treated like a click on
-                        ' bare canvas and clears the selection. The cast chain expects an Image
-                        ' whose source is a DrawingImage built on a DrawingGroup; any other source
-                        ' throws into the outer Try and ends the handler with nothing changed.
+                        ' bare canvas and clears the selection. A right-click returns here; a left
+                        ' click (with or without Control) clears it all and goes on to the redraw.
+                        ' The cast chain expects an Image whose source is a DrawingImage built on a
+                        ' DrawingGroup; any other source throws into the outer Try and ends the
+                        ' handler with nothing changed.
                         If Not TrasformGeo.EnumDrawingGroup(DirectCast(DirectCast(DirectCast(e.Source, Image).Source, DrawingImage).Drawing, DrawingGroup), e.GetPosition(CanvasPP)) Then
                             ScrollView.StopScroll = False
                             selectedElements.Clear()
                             selected = False
-                            Return
+                            If e.ChangedButton = MouseButton.Right Then Return
+                            DeselectAll()
                         Else
                             If Not (selectedElements.Contains(DirectCast(e.Source, UIElement))) Then
                                 ScrollView.StopScroll = True
