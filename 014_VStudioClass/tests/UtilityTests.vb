@@ -90,6 +90,21 @@ Public Class LogLanguageAndKeyTests
     End Sub
 
     <Fact>
+    Public Sub UsageLogReadsUAndVAsTheDriverWritesThem()
+        Using f As New Fixture
+            dorvoNix.beldenoISOClass.inOpenCnc(0, 1000, 0, 0, f.Dir & Path.DirectorySeparatorChar)
+            dorvoNix.beldenoISOClass.statisticheList.Clear()
+            dorvoNix.beldenoISOClass.statistiche.workU = 111
+            dorvoNix.beldenoISOClass.statistiche.workV = 222
+            dorvoNix.beldenoISOClass.SaveListStat(f.PathOf("StatisticRecord.csv"))
+            Dim header = File.ReadAllLines(f.PathOf("StatisticRecord.csv"))(0).Split(","c)
+            Assert.Equal({"WorkU", "WorkV"}, {header(9), header(10)})
+            Dim u = UsageCounter.LoadFromFile(f.PathOf("StatisticRecord.csv"))(0)
+            Assert.Equal({111L, 222L}, {u.UG0Space, u.VG0Space})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MessagesComeFromTheLanguageFile()
         Fixture.AppSettings()
         Dim dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "lang", "English")

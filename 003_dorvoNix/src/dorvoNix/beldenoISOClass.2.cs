@@ -1253,8 +1253,8 @@ namespace dorvoNix
                     "WorkY," +
                     "WorkZ," +
                     "WorkW," +
-                    "WorkV," +
                     "WorkU," +
+                    "WorkV," +
                     "WorkC," +
                     "Out1," +
                     "Out2," +
@@ -1350,8 +1350,8 @@ namespace dorvoNix
                     "WorkY," +
                     "WorkZ," +
                     "WorkW," +
-                    "WorkV," +
                     "WorkU," +
+                    "WorkV," +
                     "WorkC," +
                     "Out1," +
                     "Out2," +

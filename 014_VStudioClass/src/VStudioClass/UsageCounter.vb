@@ -490,8 +490,8 @@ Public Class UsageCounter
             UC.YG0Space = CLng(segs(6))
             UC.ZG0Space = CLng(segs(7))
             UC.WG0Space = CLng(segs(8))
-            UC.VG0Space = CLng(segs(9))
-            UC.UG0Space = CLng(segs(10))
+            UC.UG0Space = CLng(segs(9))
+            UC.VG0Space = CLng(segs(10))
             UC.CG0Space = CLng(segs(11))
             ' The valve counters are positional. YVk is read from column 11+k, so YV1 is column 12
             ' and YV32 is column 43. Each line needs at least 44 fields, and any fields after that
