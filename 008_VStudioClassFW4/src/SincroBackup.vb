@@ -178,7 +178,11 @@ Public Class SincroBackup
                                     Exit For
                                 End If
                             Next
-                            If Found = False Then Return 1006
+                            If Found = False Then
+                                Call Decompress(PathSettings & "\Settings\PreviousSettings.gz")
+                                File.Delete(PathSettings & "\Settings\PreviousSettings.gz")
+                                Return 1006
+                            End If
                         End If
                     Catch ex As Exception
                         IO.File.Delete(PathSettings & "\Settings\" & SerialNumber & ".gz")
@@ -294,6 +298,10 @@ Public Class SincroBackup
                             File.Copy(PathMirroring & "\" & SerialNumber & ".gz", PathFile)
                             Call Decompress(PathFile)
                             File.Delete(PathSettings & "\Settings\" & SerialNumber & ".gz")
+                        Else
+                            Call Decompress(PathSettings & "\Settings\PreviousSettings.gz")
+                            File.Delete(PathSettings & "\Settings\PreviousSettings.gz")
+                            Return 1006
                         End If
                     Catch ex As Exception
                         IO.File.Delete(PathSettings & "\Settings\" & SerialNumber & ".gz")
@@ -627,13 +635,20 @@ Public Class SincroBackup
         End If
 
         Try
-            IO.File.Delete(PathSettings & "\statistic_" & SerialNumber & ".gz")
+            If Mode <> BackupMode.Restore Then IO.File.Delete(PathSettings & "\statistic_" & SerialNumber & ".gz")
 
         Catch ex As Exception
             Return 1002
         End Try
 
         Select Case Mode
+            Case BackupMode.Restore
+                If File.Exists(PathFile) Then
+                    Call DecompressStatistiche(PathFile)
+                Else
+                    Return 1006
+                End If
+
             Case BackupMode.LOCAL_USB
                 Dim resultUSB As Boolean = False
                 For Each Drv As IO.DriveInfo In My.Computer.FileSystem.Drives
@@ -733,7 +748,7 @@ Public Class SincroBackup
         End If
 
         Dim MyDir As New IO.DirectoryInfo(MySettings.DataRecordingPath)
-        If Not MyDir Is Nothing Then
+        If MyDir.Exists Then
             For Each Filez As IO.FileInfo In MyDir.GetFiles
                 If Not Filez.Extension = ".gz" Then
                     Dim source As String = Filez.FullName

@@ -93,6 +93,31 @@ Public Class SincroBackupTests
     End Sub
 
     <Fact>
+    Public Sub RestoreWithNoStandardFolderForTheSerialPutsTheSettingsBack()
+        Dim root = NuovaCartella(Path.Combine("{root}", "lan"))
+        Directory.CreateDirectory(Path.Combine(root, "lan"))
+        Directory.CreateDirectory(Path.Combine(root, "standard", "99"))
+        Try
+            Assert.Equal(1006, SincroBackup.RestoreBackup(BackupMode.LAN, "4202001", root))
+            Assert.Equal("<Tools>before</Tools>", File.ReadAllText(Path.Combine(root, "settings", "tools.xml")))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RestoreHardWithNoBackupOnTheLanPutsTheSettingsBack()
+        Dim root = NuovaCartella(Path.Combine("{root}", "lan"))
+        Directory.CreateDirectory(Path.Combine(root, "lan"))
+        Try
+            Assert.Equal(1006, SincroBackup.RestoreBackupHard(BackupMode.LAN, "4202001", root, Path.Combine(root, "lan")))
+            Assert.Equal("<Tools>before</Tools>", File.ReadAllText(Path.Combine(root, "settings", "tools.xml")))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub StatisticsGoToLanAndComeBack()
         Dim root = NuovaCartella(Path.Combine("{root}", "lan"))
         Directory.CreateDirectory(Path.Combine(root, "lan"))
@@ -112,6 +137,40 @@ Public Class SincroBackupTests
             Assert.Equal("READY", File.ReadAllText(Path.Combine(root, "datarecording", "MachineStatus.Dat")))
             ' A serial with no statistics on the LAN path.
             Assert.Equal(1006, SincroBackup.RestoreBackupStatistiche(BackupMode.LAN, "4202002", root))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+    ' The modes 002, 011 and 020 back up with (AdminUser, AutoBkp, AzzeraImporta, ModeAdvanced) leave the archive
+    ' beside the settings; 006 restores it with Restore.
+    <Fact>
+    Public Sub StatisticsBackedUpByTheCallersComeBackWithRestore()
+        Dim root = NuovaCartella(Path.Combine("{root}", "lan"))
+        File.WriteAllText(Path.Combine(root, "storicocicli.xml"), "<Cicli>10</Cicli>")
+        File.WriteAllText(Path.Combine(root, "datarecording", "MachineStatus.Dat"), "READY")
+        Try
+            Assert.Equal(-1, SincroBackup.CreateBackupStatistiche(BackupMode.AutoBkp, "4202001", root))
+            File.WriteAllText(Path.Combine(root, "storicocicli.xml"), "<Cicli>0</Cicli>")
+            File.Delete(Path.Combine(root, "datarecording", "MachineStatus.Dat"))
+
+            Assert.Equal(-1, SincroBackup.RestoreBackupStatistiche(BackupMode.Restore, "4202001", root, ""))
+            Assert.Equal("<Cicli>10</Cicli>", File.ReadAllText(Path.Combine(root, "storicocicli.xml")))
+            Assert.Equal("READY", File.ReadAllText(Path.Combine(root, "datarecording", "MachineStatus.Dat")))
+        Finally
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StatisticsWithNoDataRecordingFolderStillMakeTheArchive()
+        Dim root = NuovaCartella(Path.Combine("{root}", "lan"))
+        Directory.CreateDirectory(Path.Combine(root, "lan"))
+        Directory.Delete(Path.Combine(root, "datarecording"))
+        File.WriteAllText(Path.Combine(root, "storicocicli.xml"), "<Cicli>10</Cicli>")
+        Try
+            Assert.Equal(-1, SincroBackup.CreateBackupStatistiche(BackupMode.LAN, "4202001", root))
+            Assert.True(File.Exists(Path.Combine(root, "lan", "statistic_4202001.gz")))
         Finally
             Directory.Delete(root, True)
         End Try
