@@ -30,8 +30,33 @@ Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     Private Sub DisegnaRettanglo(OX As Double, OY As Double)
+        Dim RC As New Rectangle
+
+        ' OX, OY are the crop mark's corner less its 1 mm margin, so the frame is the mark plus
+        ' 1 mm on each side.
+        Dim Lato As Double = dimCrocino + ConvertUM("mm", 2)
+        RC.Width = XVideo(Lato, CanvasPP, MyPassP.Width)
+        RC.Height = YVideoTop(Lato, CanvasPP, MyPassP.Height)
+        ' RimuoviRettangoli finds the frames by this tag.
+        RC.Tag = "REMOVE-1"
+        RC.Stroke = New SolidColorBrush(Colors.Red)
+        RC.StrokeThickness = 2
+        CanvasPP.Children.Add(RC)
+        Canvas.SetLeft(RC, XVideo(OX, CanvasPP, MyPassP.Width))
+        Canvas.SetTop(RC, YVideo(OY, CanvasPP, MyPassP.Height) - RC.Height)
     End Sub
     Private Sub RimuoviRettangoli()
+        Dim LI As New List(Of Rectangle)
+        For Each Rec In CanvasPP.Children
+            If TypeOf (Rec) Is Rectangle Then
+                If Rec.tag = "REMOVE-1" Then
+                    LI.Add(Rec)
+                End If
+            End If
+        Next
+        For Each Li1 In LI
+            CanvasPP.Children.Remove(Li1)
+        Next
     End Sub
     Private Sub EvidenziaArea(Lett As Lettura)
         Dim RC As New Rectangle

@@ -266,7 +266,22 @@ Partial Public Class MainWindow
          ClickatoNelVuoto = True
          startpoint = e.GetPosition(CanvasPP)
          DisegnatoRettangolo = False
-         If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
+         If Not Keyboard.Modifiers = ModifierKeys.Control Then
+            DeselectAll()
+            ' Every shape goes back to its coloured drawing, as the right-click does with no selection.
+            For Each ui As UIElement In CanvasPP.Children
+               If TypeOf ui Is Controls.Image Then
+                  For Each FP As PassElement In CType(MyPassP, Passepartout).PassElements
+                     If UiElementContainsPassElement(FP, FunzioniGrafiche.DrGr(ui)) Then
+                        FP.redrawWithColor(CanvasPP, CType(MyPassP, Passepartout).Width, CType(MyPassP, Passepartout).Height)
+                        CType(FunzioniGrafiche.DrGr(ui).Children(FunzioniGrafiche.DrGr(ui).Children.Count - 1), DrawingGroup).Children(0) = FP.Apertures(0).GeoDrawVideo
+                        Exit For
+                     End If
+                  Next
+               End If
+            Next
+            AggiornaInterfaccia()
+         End If
       Else
          If Not Keyboard.Modifiers = ModifierKeys.Control Then DeselectAll()
          CanvasPP_MouseRightButtondown(sender, e)
