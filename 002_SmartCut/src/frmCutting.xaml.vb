@@ -41,5 +41,6 @@ Partial Public Class frmCutting
 
     Public Sub New()
         InitializeComponent()
+        frmC = Me
     End Sub
 End Class
