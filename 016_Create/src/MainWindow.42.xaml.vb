@@ -390,7 +390,14 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub cboL1_DropDownOpened(sender As Object, e As System.EventArgs) Handles cboL1.DropDownOpened, cboL9.DropDownOpened, cboL8.DropDownOpened, cboL7.DropDownOpened, cboL6.DropDownOpened, cboL5.DropDownOpened, cboL4.DropDownOpened, cboL3.DropDownOpened, cboL2.DropDownOpened
-
+        ' A template that cannot be cut is not offered the first two cut types (normal and reverse cut).
+        If SelectedPassElements(0).ObjTemplate.cuttable = False Then
+            CType(CType(sender, ComboBox).Items(0), ComboBoxItem).IsEnabled = False
+            CType(CType(sender, ComboBox).Items(1), ComboBoxItem).IsEnabled = False
+        Else
+            CType(CType(sender, ComboBox).Items(0), ComboBoxItem).IsEnabled = True
+            CType(CType(sender, ComboBox).Items(1), ComboBoxItem).IsEnabled = True
+        End If
     End Sub
 
 End Class

@@ -36,11 +36,6 @@ Partial Public Class MainWindow
     ''' Renaming a field means renaming every Handles clause and reference that uses it.
     ''' </summary>
     ''' <summary>
-    ''' Exit is a reserved word, so this field must be written in brackets, as [Exit], everywhere it
-    ''' is used, including in a Handles clause.
-    ''' </summary>
-    Friend WithEvents [Exit] As System.Windows.Controls.MenuItem
-    ''' <summary>
     ''' The fields from here to cmdPrecisionSelection are ToggleButtons, not Buttons. Their state is
     ''' read from IsChecked, which is a Nullable(Of Boolean).
     ''' </summary>
