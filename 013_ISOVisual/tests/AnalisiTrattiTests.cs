@@ -46,5 +46,34 @@ namespace ISOVisual.Tests
                 File.Delete(path);
             }
         }
+
+        [Fact]
+        public void ArcLengthIsRadiusTimesSweep()
+        {
+            string path = Path.Combine(Path.GetTempPath(), "isovisual_archi_" + Guid.NewGuid().ToString("N") + ".iso");
+            // Clockwise from (0,0) to (50,50) about (0,50): a 270° arc of R50; then a semicircle of R50.
+            File.WriteAllLines(path, new[] { "G00 X0 Y0", "G02 X50 Y50 R50 F1000", "G02 X150 Y50 R50" });
+            try
+            {
+                using (FrmAnalisiTratti f = new FrmAnalisiTratti())
+                {
+                    OpenFileDialog dlg = (OpenFileDialog)typeof(FrmAnalisiTratti).GetField("openFileDialog2", Any).GetValue(f);
+                    dlg.FileName = path;
+                    typeof(FrmAnalisiTratti).GetMethod("openFileDialog2_FileOk", Any).Invoke(f, new object[] { dlg, new CancelEventArgs() });
+
+                    var t = f.tracciato;
+                    Assert.Equal(3, t.Count);
+                    Assert.Equal(2, t[1].type);
+                    // The centre is found to 0.01, hence the tolerance.
+                    Assert.Equal(235.62, t[1].lenght, 0.01);
+                    Assert.Equal(2, t[2].type);
+                    Assert.Equal(157.08, t[2].lenght, 0.01);
+                }
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
     }
 }

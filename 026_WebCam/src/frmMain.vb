@@ -351,9 +351,9 @@ Public Class frmMain
             While Me.Width > orgW
                 Me.Width = Me.Width - 200
             End While
+            Me.GroupBox1.Visible = False
             Me.AutoSize = True
             Me.cmdAdvanced.Text = "Show Advanced"
-            Me.GroupBox1.Visible = False
             Me.cmdAdvanced.Image = My.Resources.eye_inv_icon_32
         End If
     End Sub

@@ -305,9 +305,9 @@ Public Class frmMainR
             While Me.Width > orgW
                 Me.Width = Me.Width - 200
             End While
+            GroupBox1.Visible = False
             AutoSize = True
             cmdAdvanced.Text = "Show Advanced"
-            GroupBox1.Visible = False
             cmdAdvanced.Image = My.Resources.eye_inv_icon_32
         End If
 

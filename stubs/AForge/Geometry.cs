@@ -67,8 +67,9 @@ namespace AForge.Math.Geometry
 
         /// <summary>
         /// Convex polygon test: the corners are the convex hull of the points, thinned so that every
-        /// dropped hull point lies within the distortion limit of the outline; the points must then
-        /// fit the outline. Corners come in order around the polygon.
+        /// dropped hull point lies within the distortion limit of the outline, and to at most four
+        /// (as AForge, which finds a quadrilateral's corners); the points must then fit the outline.
+        /// Corners come in order around the polygon.
         /// </summary>
         public bool IsConvexPolygon(List<IntPoint> edgePoints, out List<IntPoint> corners)
         {
@@ -92,11 +93,12 @@ namespace AForge.Math.Geometry
             Simplify(hull, 0, far, limit, keep);
             Simplify(hull, far, hull.Count, limit, keep);
             for (int i = 0; i < hull.Count; i++) if (keep[i]) corners.Add(hull[i]);
-            // the split point itself may lie on a side: drop corners that sit on the line of their neighbours
+            // the split point itself may lie on a side: drop corners that sit on the line of their neighbours,
+            // and the flattest corner while more than four remain
             while (corners.Count > 3)
             {
                 int flat = -1;
-                double flatDist = limit;
+                double flatDist = corners.Count > 4 ? double.MaxValue : limit;
                 for (int i = 0; i < corners.Count; i++)
                 {
                     double d = DistanceToSegment(corners[i], corners[(i + corners.Count - 1) % corners.Count], corners[(i + 1) % corners.Count]);

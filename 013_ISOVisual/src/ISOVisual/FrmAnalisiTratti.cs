@@ -44,12 +44,12 @@ namespace ISOVisual
             return Math.Sqrt((y2 - y1) * (y2 - y1) + (x2 - x1) * (x2 - x1));
         }
         /// <summary>
-        /// Used as the arc length from the radius and the swept angle in radians. The radius sign
+        /// The arc length from the radius and the swept angle in radians. The radius sign
         /// is dropped.
         /// </summary>
         public static double distArc(double rag, double deltaAngolo)
         {
-            return Math.Abs(rag) * Math.Sin(deltaAngolo);
+            return Math.Abs(rag) * deltaAngolo;
         }
         /// <summary>
         /// Returns the arc centre scaled by 10000 and truncated to int, so callers divide by 10000.
