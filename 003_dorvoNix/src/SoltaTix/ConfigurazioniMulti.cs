@@ -242,7 +242,7 @@ namespace SoltaTix
 
             var s = new XmlSerializer(typeof(GlobalConfig));
             // The using blocks close the reader and file even when Deserialize throws.
-            using (var fs = new FileStream(path, FileMode.Open))
+            using (var fs = new FileStream(path, FileMode.Open, FileAccess.Read))
             using (var reader = XmlReader.Create(fs, new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null }))
             {
                 return (GlobalConfig)s.Deserialize(reader);
