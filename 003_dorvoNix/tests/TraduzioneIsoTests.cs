@@ -170,5 +170,92 @@ namespace dorvoNix.Tests
             Assert.Equal(ISOtraslate.Lookahead.RESULT.GETLINE, la.Add("M11", 2));
             Assert.Equal(new[] { "G01 X1 Y1", "M11" }, la.GetLine());
         }
+
+        // ListRemove sending to the controller (not to the ISO file), with the blade offset
+        // OffsetT 1: SetIso keeps every payload and refuses those that start with rifiuta.
+        static bool ListRemoveAlControllo(string riga, System.Collections.Generic.List<string> inviati, string rifiuta = "-")
+        {
+            string dir = Comune.Cartella();
+            beldenoISOClass.Init(dir);
+            System.IO.Directory.CreateDirectory(beldenoISOClass.REPORTDIR);
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.inISO = false;
+            beldenoISOClass.emergency = false;
+            beldenoISOClass.lastISO = string.Empty;
+            beldenoISOClass.lastAccSet = 0;
+            beldenoISOClass.XYacc = 500;
+            beldenoISOClass.fUte45 = 0;
+            beldenoISOClass.OffsetL = 0;
+            beldenoISOClass.OffsetT = 1;
+            ISOtraslate.fAccXY = 0;
+            ISOtraslate.lastAcc[beldenoISOClass.ASSEX] = 0;
+            ISOtraslate.Xini = ISOtraslate.Yini = ISOtraslate.XCorreFine = ISOtraslate.YCorreFine = 0;
+            beldenoISOClass.SetIso = (h, l, n) => { inviati.Add(l); return !l.StartsWith(rifiuta); };
+            beldenoISOClass.GetLastErrorCode = h => 7;
+            ISOtraslate.ListCmd.Clear();
+            ISOtraslate.ListCmd.Add(riga);
+            try
+            {
+                return ISOtraslate.ListRemove();
+            }
+            finally
+            {
+                beldenoISOClass.OffsetT = 0;
+                beldenoISOClass.SetIso = null;
+                beldenoISOClass.GetLastErrorCode = null;
+            }
+        }
+
+        [Fact]
+        public void ListRemove_Offset_G600InviatoAlControlloPrimaDelRiposizionamento()
+        {
+            var inviati = new System.Collections.Generic.List<string>();
+            // A at or above m_G1Limit asks for the machine acceleration XYacc
+            Assert.True(ListRemoveAlControllo("G01 X10 Y0 F100 A200", inviati));
+            Assert.Equal(3, inviati.Count);
+            Assert.StartsWith("G600 X500", inviati[0]);
+            Assert.StartsWith("G00X", inviati[1]);
+            Assert.StartsWith("G01X10", inviati[2]);
+        }
+
+        [Theory]
+        [InlineData("G01 X10 Y0 F100", "G00")]
+        [InlineData("G01 X10 Y0 F100 A200", "G600")]
+        public void ListRemove_Offset_RiposizionamentoOG600Rifiutato_TaglioNonInviato(string riga, string rifiutata)
+        {
+            var inviati = new System.Collections.Generic.List<string>();
+            Assert.False(ListRemoveAlControllo(riga, inviati, rifiutata));
+            Assert.DoesNotContain(inviati, l => l.Contains("G01"));
+            Assert.Empty(ISOtraslate.ListCmd);
+            Assert.Equal(7, beldenoISOClass.fErrorVal1);
+        }
+
+        [Fact]
+        public void ListRemove_ArcoStretto_SostaEG615InviatiEConRaggioCorretto()
+        {
+            // an Italian system (decimal comma) reading an ISO program with decimal points
+            CultureInfo prima = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new CultureInfo("it-IT");
+            beldenoISOClass.fTangenzialitaOn = true;
+            beldenoISOClass.Livello = 2;
+            beldenoISOClass.ZeroVelNorm = 0.25f;
+            beldenoISOClass.m_RaggioMin = 3;
+            beldenoISOClass.m_FeedRed = beldenoISOClass.m_AccRed = 1;
+            try
+            {
+                var inviati = new System.Collections.Generic.List<string>();
+                // radius 2, below m_RaggioMin 3: dwell, slow G615, the arc (R grown by OffsetT), G615 back
+                Assert.True(ListRemoveAlControllo("G02 X2 Y2 R2 F100", inviati));
+                string nl = Environment.NewLine;
+                Assert.StartsWith("G04 F5" + nl + "G615 F1000" + nl + "G02X", inviati[inviati.Count - 1]);
+                Assert.EndsWith("R3.000F100.000" + nl + "G615 F250" + nl, inviati[inviati.Count - 1]);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = prima;
+                beldenoISOClass.fTangenzialitaOn = false;
+            }
+        }
     }
 }

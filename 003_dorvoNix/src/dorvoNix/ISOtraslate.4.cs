@@ -14,7 +14,7 @@ public partial class ISOtraslate
                 /// </summary>
                 public static bool ListRemove() //rimuove riga della lista e la invia al guardian
                 {                        
-                        bool Ok;
+                        bool Ok = true;
                         short i = 0;
                         int msgLen = 0;
 
@@ -409,12 +409,15 @@ public partial class ISOtraslate
             if (!(beldenoISOClass.fUte45 != 1 && beldenoISOClass.OffsetL == 0) ||
                     (beldenoISOClass.OffsetT != 0))
                 {
-                    // Inside compensation the pending G600 is always appended to fileisodst,
-                    // whatever the output mode, and msg is cleared. The final send below then
-                    // carries no G600.
+                    // Inside compensation the pending G600 is appended to fileisodst in file
+                    // mode, or sent to the controller otherwise, and msg is cleared. The final
+                    // send below then carries no G600.
                     if (msg != string.Empty)
                         {
-                        fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg);
+                        if (beldenoISOClass.inISO && beldenoISOClass.isoFile)
+                            fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg);
+                        else
+                            Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg, msg.Length);
                         beldenoISOClass.ReportCmd("**tmp** " + msg + " * ****", true);
                         msg=string.Empty;
                         }
@@ -547,7 +550,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2,true);
                                 }
@@ -577,7 +580,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2, true);
                                 }
@@ -624,7 +627,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2, true);
                                 }
@@ -639,7 +642,7 @@ public partial class ISOtraslate
                             // For G02 the radius grows by OffsetT. For example, R-10 with OffsetT
                             // 2 becomes R-12.
                             if (ip_ConvRigaASCII_NUM(out feed, ListCmd[0], "F") == 1)
-                                ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000") + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
+                                ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             else
                                 ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             }
@@ -659,7 +662,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2, true);
                                 }
@@ -669,7 +672,7 @@ public partial class ISOtraslate
 
                             float raggioDeterm = Math.Abs(raggioini) / (raggioini);
                             if (ip_ConvRigaASCII_NUM(out feed, ListCmd[0], "F") == 1)
-                                ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000") + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
+                                ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             else
                                 ListCmd[0] = "G02X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) + beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             }
@@ -699,7 +702,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2, true);
                                 }
@@ -713,7 +716,7 @@ public partial class ISOtraslate
                             // For G03 the radius shrinks by OffsetT. For example, R10 with OffsetT
                             // 2 becomes R8.
                             if (ip_ConvRigaASCII_NUM(out feed, ListCmd[0], "F") == 1)
-                                ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000") + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
+                                ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             else
                                 ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             }
@@ -733,7 +736,7 @@ public partial class ISOtraslate
                                     fileisodst.Add("N" + beldenoISOClass.lineNum++ + msg2);
                                     }
                                 else
-                                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
+                                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg2, msg2.Length);
                                 beldenoISOClass.ReportCmd("**tmp corre** " + msg2 + " * ****", true);
                                 beldenoISOClass.ReportOut(msg2, true);
                                 }
@@ -744,7 +747,7 @@ public partial class ISOtraslate
 
                             float raggioDeterm = Math.Abs(raggioini) / (raggioini);
                             if (ip_ConvRigaASCII_NUM(out feed, ListCmd[0], "F") == 1)
-                                ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000") + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
+                                ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "F" + feed.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             else
                                 ListCmd[0] = "G03X" + XCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreFine.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "R" + (raggioDeterm * (Math.Abs(raggioini) - beldenoISOClass.OffsetT)).ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
                             }
@@ -799,7 +802,7 @@ public partial class ISOtraslate
                     Ok = true;
                     }
                 else
-                    Ok = beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg + ListCmd[0], msg.Length + ListCmd[0].Length);
+                    Ok = Ok && beldenoISOClass.SetIso.Invoke(beldenoISOClass.h1, msg + msg3 + msg4 + ListCmd[0] + msg5, msg.Length + msg3.Length + msg4.Length + ListCmd[0].Length + msg5.Length);
                     // Reporting failures are swallowed so they never affect the send result.
                     // outDataRep stays empty in controller mode.
                     try
