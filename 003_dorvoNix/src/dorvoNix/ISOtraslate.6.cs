@@ -1702,9 +1702,9 @@ namespace dorvoNix
                             break;
                     }
                     
-                    // This is the same fM108 timer that runs in the fSistema block. When both
-                    // fSistema and fFresa are set, fM108 is stepped in both places, so it advances
-                    // two counts per cycle.
+                    // This is the same fM108 timer that runs in the fSistema block. When fSistema
+                    // is set that block already steps it, so it is stepped here only otherwise.
+                    if (!beldenoISOClass.fSistema)
                     if (beldenoISOClass.fM108 == 1)
                     {
                         beldenoISOClass.fM108 = 2;
