@@ -171,7 +171,7 @@ namespace dorvoNix
                 {
                     // Com is shifted by one before ForceCom, so an incoming 0 selects port 1. A
                     // negative value skips forcing a port.
-                    Com += 1;
+                    if (i == 0) Com += 1;
                     ListCmd.Clear();
                     ReportCmd("OpenCNC...Inizio", true);
                     try
