@@ -489,20 +489,18 @@ namespace dorvoNix
                     ASSEC = 4; ASSEV = 5; ASSEU = 6;
                 }
 
-                // The VMax and KP values are parsed without swapping the decimal separator, unlike
-                // the Q and Acc values.
-                Vmax[ASSEX]     = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax"));
-                Vmax[ASSEY]     = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax"));
-                Vmax[ASSEZ]     = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax"));
-                Vmax[ASSEW]     = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax"));
+                Vmax[ASSEX]     = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEY]     = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEZ]     = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEW]     = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax").Replace(nDecIn, nDecOut));
                 // Always true, because board was set to this type above. The extra axes are then
                 // read from the ini section matching their index plus one. For example, ASSEV=4
                 // reads "PARAM A5".
                 if (board == TBoardType.BOARDTYPE_T1100_6_EXT_IP)
                 {
-                    Vmax[ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEV+1).ToString(), "VMax"));
-                    Vmax[ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEU+1).ToString(), "VMax"));
-                    Vmax[ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEC+1).ToString(), "VMax"));
+                    Vmax[ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEV+1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEU+1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" +  (ASSEC+1).ToString(), "VMax").Replace(nDecIn, nDecOut));
                 }
                 Qzero[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1"   , "QZero").Replace(nDecIn, nDecOut));
                 Qzero[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2"   , "QZero").Replace(nDecIn, nDecOut));
@@ -519,8 +517,8 @@ namespace dorvoNix
                 Qmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Qmax").Replace(nDecIn, nDecOut));
                 Qmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "Qmax").Replace(nDecIn, nDecOut));
 
-                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP"));
-                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP"));
+                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP").Replace(nDecIn, nDecOut));
+                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP").Replace(nDecIn, nDecOut));
 
                 // Loops from ASSEX up to and including ASSEC. With Fresa, ASSEC is 6, so seven
                 // axes are covered; otherwise only five are.
