@@ -155,8 +155,8 @@ namespace dorvoNix
             if (File.Exists(path2)) File.Delete(path2);
         }
         /// <summary>
-        /// This mirrors DataSend for the expansion board. The working copies are written to cfgFile
-        /// and parFile, the same paths used for the main board.
+        /// This mirrors DataSend for the expansion board. The working copies are written to the
+        /// A1004 files in the application folder, apart from the main board's files.
         /// </summary>
         public static void DataSendExp(String path)
         {
@@ -165,8 +165,8 @@ namespace dorvoNix
             String path2 = path + "\\A1004.DAT";
             LoadSetupFile(h_exp, path1);
             LoadParamFile(h_exp, path2);
-            SaveSetupFile(h_exp, cfgFile);
-            SaveParamFile(h_exp, parFile);
+            SaveSetupFile(h_exp, APPLICATIONDIR + "\\A1004.CFG");
+            SaveParamFile(h_exp, APPLICATIONDIR + "\\A1004.DAT");
             SetSetup(h_exp);
             SetParam(h_exp);
             return;
@@ -212,9 +212,8 @@ namespace dorvoNix
         }
         public static void SetMaskZero(Int32 num, Boolean st)
         {
-            // The st argument is not used here. The axis-0 mask bit is toggled from its current
-            // state and st only appears in the log.
-            SetInputAxeMask(h1, (ushort)num, 0, !GetInputAxeMask(h1, (ushort)num, 0));
+            // The axis-0 mask bit is set to the requested state st.
+            SetInputAxeMask(h1, (ushort)num, 0, st);
             ReportCmd("SET MASK ZERO:" + num.ToString() + "/" + st.ToString(), true);
         }
         /// <summary>
@@ -225,7 +224,7 @@ namespace dorvoNix
         public static unsafe void SetGioco(float giocoX, float giocoY)
         {
             SetWork(h1, false);
-            if (Livello < 18)
+            if (Livello <= 18)
             {
                 SetAxisOffset(h1, (short)ASSEX, giocoX);
                 SetAxisOffset(h1, (short)ASSEY, giocoY);
