@@ -829,9 +829,11 @@ namespace dorvoNix
                                         pos3 *= 10f;
                                         Int16 pos4 = (short)pos3;
                                         pos4 = ReverseBytes(pos4);
+                                        int pos5 = 0;
+                                        *(Int16*)&pos5 = pos4;
                                         // On the T1110 the address is 11000 plus the code, for
                                         // example 11209 for code 209.
-                                        if (SetDataUser(h1, &pos4, 11000 + (int)val, 4)) Risposta = "$";
+                                        if (SetDataUser(h1, &pos5, 11000 + (int)val, 4)) Risposta = "$";
                                     }
                                     else if (board == TBoardType.BOARDTYPE_T1100_6_EXT_IP)
                                     {
@@ -843,7 +845,8 @@ namespace dorvoNix
                                         if (!float.TryParse(Comando.Substring(eq + 1).Replace(nDecIn, nDecOut), out pos3)) pos3 = 0;
                                         pos3 *= 10f;
                                         Int16 pos4 = (short)pos3;
-                                        if (SetDataUser(h1, &pos4, ppp, 4)) Risposta = "$";
+                                        int pos5 = pos4;
+                                        if (SetDataUser(h1, &pos5, ppp, 4)) Risposta = "$";
                                     }
                                 }
                             }
@@ -2602,7 +2605,7 @@ namespace dorvoNix
                         changeKvel = false;
                         Comando = "";
                         Risposta = "$";
-                        ret = false;
+                        ret = true;
                         Comando = "G630F" + KVelG2G3Norm.ToString("0").Replace(nDecOut, nDecIn);
                         break;
                     case 46:
@@ -3058,7 +3061,7 @@ namespace dorvoNix
                         // A missing angle defaults to 30. An angle above 20 uses the normal G1
                         // threshold, above 8 the box threshold, and anything smaller falls back to
                         // 30 with the normal threshold.
-                        if (!float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out angle)) angle = 30;
+                        if (splitted.Length < 2 || !float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out angle)) angle = 30;
                         Risposta = "$";
                         if (angle > 20)
                         {
@@ -3125,7 +3128,7 @@ namespace dorvoNix
                         break;
                     case 95:
                         splitted = Comando.Split(',');
-                        if (!float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out angle)) angle = 0;
+                        if (splitted.Length < 2 || !float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out angle)) angle = 0;
                         Risposta = "$";
                         // The biarc angle changes only above m_AngoloMin.
                         if (angle > m_AngoloMin)
@@ -3135,8 +3138,8 @@ namespace dorvoNix
                         break;
                     case 201:
                         splitted = Comando.Split(',');
-                        if (!float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out OffsetT)) OffsetT = 0;
-                        if (!float.TryParse(splitted[2].Replace(nDecIn, nDecOut), out OffsetL)) OffsetL = 0;
+                        if (splitted.Length < 2 || !float.TryParse(splitted[1].Replace(nDecIn, nDecOut), out OffsetT)) OffsetT = 0;
+                        if (splitted.Length < 3 || !float.TryParse(splitted[2].Replace(nDecIn, nDecOut), out OffsetL)) OffsetL = 0;
                         Risposta = "$";
                         // The dynamic L offset is queued only from level 18 and within the limit.
                         // It is always acknowledged.
@@ -3154,7 +3157,7 @@ namespace dorvoNix
                         else
                         {
                             splitted = Comando.Split(',');
-                            if (!Double.TryParse(splitted[1].Replace(nDecIn, nDecOut), out lastVelRot)) lastVelRot = 0;
+                            if (splitted.Length < 2 || !Double.TryParse(splitted[1].Replace(nDecIn, nDecOut), out lastVelRot)) lastVelRot = 0;
                             if (inISO)
                             {
                                 if (lastVelRot > 0)
