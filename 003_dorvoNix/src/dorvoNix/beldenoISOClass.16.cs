@@ -164,8 +164,7 @@ namespace dorvoNix
                     fG01 = GetWork(h1);
                     // If the line carries an F, the C move uses lastVel instead of the axis
                     // maximum, even on a G0 line.
-                    if (ip_ConvRigaASCII_NUM(out temp, Comando, "F") == 1) g = 1;
-                    if (g == 0)
+                    if (g == 0 && ip_ConvRigaASCII_NUM(out temp, Comando, "F") != 1)
                     {
                         // Only these two board types move C; on other boards the value is stored
                         // in posC but no axis moves.
@@ -239,8 +238,7 @@ namespace dorvoNix
                     fG01 = GetWork(h1);
                     // Same rule as for C: an F on the line makes the B move run at lastVel instead
                     // of Vmax[ASSEB].
-                    if (ip_ConvRigaASCII_NUM(out temp, Comando, "F") == 1) g = 1;
-                    if (g == 0)
+                    if (g == 0 && ip_ConvRigaASCII_NUM(out temp, Comando, "F") != 1)
                     {
                         StartA(h1, ASSEB, (float)posB, (float)Vmax[ASSEB], 0, 0, 0);
                     }
@@ -940,10 +938,11 @@ namespace dorvoNix
                 }
                 if (cnt_d > 0)
                 {
-                    // The text must hold a comma; without one, Split gives a single element and
-                    // the [1] index throws IndexOutOfRangeException.
-                    float.TryParse(str1.ToString().Split(',')[0].Replace(nDecIn, nDecOut), out var1);
-                    float.TryParse(str1.ToString().Split(',')[1].Replace(nDecIn, nDecOut), out var2);
+                    // Without a comma, Split gives a single element and only var1 is read; var2
+                    // stays 0.
+                    string[] parts = str1.ToString().Split(',');
+                    float.TryParse(parts[0].Replace(nDecIn, nDecOut), out var1);
+                    if (parts.Length > 1) float.TryParse(parts[1].Replace(nDecIn, nDecOut), out var2);
                     retval = 1;
                 }
                 else
