@@ -97,7 +97,7 @@ namespace dorvoNix
                     return 15;
                 // Ignoro Infrarosso pressione attivata
                 case 36:
-                    return 1;
+                    return 16;
                 // CZ   Zero asse Z
                 case 25:
                     return 6;
