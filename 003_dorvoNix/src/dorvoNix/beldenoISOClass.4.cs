@@ -280,20 +280,20 @@ namespace dorvoNix
                 // gives the format "F3".
                 PRECISION = UInt16.Parse(pINI_CONFIG.ReadKey("GENERALI", "Decimals"));
 
-                Vmax[ASSEX] = Double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax"));
-                Vmax[ASSEY] = Double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax"));
-                Vmax[ASSEZ] = Double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax"));
-                Vmax[ASSEW] = Double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax"));
+                Vmax[ASSEX] = Double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEY] = Double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEZ] = Double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEW] = Double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax").Replace(nDecIn, nDecOut));
 
 
                 if (board == TBoardType.BOARDTYPE_T1100_6_EXT_IP)
                 {
                     // The section number is the axis index plus 1, matching the "PARAM A1".."A4"
                     // naming used for X, Y, Z and W.
-                    Vmax[ASSEV] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax"));
-                    Vmax[ASSEU] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax"));
-                    Vmax[ASSEC] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax"));
-                    Vmax[ASSEB] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEB + 1).ToString(), "VMax"));
+                    Vmax[ASSEV] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[ASSEU] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[ASSEC] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[ASSEB] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEB + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
                 }
 
                 // The decimal separator in the file is replaced before parsing, so values read
@@ -313,10 +313,10 @@ namespace dorvoNix
                 Qmax[ASSEZ] = Double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Qmax").Replace(nDecIn, nDecOut));
                 Qmax[ASSEW] = Double.Parse(pINI_PARAM.ReadKey("PARAM A4", "Qmax").Replace(nDecIn, nDecOut));
 
-                // The KP and VMax values are parsed without swapping the separator, so they must
-                // already be written in the form the current culture expects.
-                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP"));
-                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP"));
+                // The KP and VMax values are parsed with the same separator swap as the values
+                // above.
+                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP").Replace(nDecIn, nDecOut));
+                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP").Replace(nDecIn, nDecOut));
 
                 OvrAdcMin[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMin0").Replace(nDecIn, nDecOut));
                 OvrAdcMax[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMax0").Replace(nDecIn, nDecOut));
@@ -328,7 +328,7 @@ namespace dorvoNix
                 for (int i = (int)ASSEX; i < ((int)ASSEC > (int)ASSEB ? (int)ASSEC : (int)ASSEB) + 1; i++)
                 {
                     Enc_imp[i] = UInt32.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Encoder"));
-                    Enc_mm[i] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Sviluppo"));
+                    Enc_mm[i] = Double.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Sviluppo").Replace(nDecIn, nDecOut));
                 }
 
                 // Starts the interpolator at zero speed before the accelerations are loaded.
@@ -344,7 +344,7 @@ namespace dorvoNix
                 InterIso.BIARC_SetAccel(Double.Parse(pINI_PARAM.ReadKey("PARAM A2", "Acc").Replace(nDecIn, nDecOut)), 1);
                 InterIso.BIARC_SetAccel(Double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Acc").Replace(nDecIn, nDecOut)), 2);
 
-                InterIso.BIARC_SetAngle(Double.Parse(pINI_PARAM.ReadKey("GENERALI", "AngoloTangMax")));
+                InterIso.BIARC_SetAngle(Double.Parse(pINI_PARAM.ReadKey("GENERALI", "AngoloTangMax").Replace(nDecIn, nDecOut)));
 
                 // Format string for showing positions, for example "F3".
                 fDEC = "F" + PRECISION.ToString("0");
