@@ -653,7 +653,7 @@ namespace dorvoNix
 
                 if (Com > -1)
                 {
-                    Com = Com + 1;
+                    if (CHA == 0) Com = Com + 1;
                     ListCmd.Clear();
                     ReportCmd("OpenCNC...Inizio", true);
 
