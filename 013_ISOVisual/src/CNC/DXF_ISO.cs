@@ -1104,17 +1104,17 @@ namespace CNC
 
                 // Walks back from the nearest start to the first element of its chain: an element
                 // with linked == false ends a chain, so the chain begins just after it, or at 0.
-                while ((pos -= 1) > 0)
+                while ((pos -= 1) >= 0)
                 {
                     if (objectlistsort[pos].linked == false) break;
                 }
 
-                if (pos <= 0)
+                if (pos < 0)
                     min_x = 0;
                 else
                     min_x = pos + 1;
 
-                pos = min_x;
+                pos = min_x - 1;
 
                 while ((objectlistsort[pos += 1].linked == true)) ;
                 max_x = pos;
@@ -1156,7 +1156,7 @@ namespace CNC
                         // When nothing else is left, the first chain itself becomes the one to cut
                         // in the main loop and next_line = -1 stops it being written a second time
                         // at the end.
-                        if (min_x == -1)
+                        if (min_x == -1 && i == objectlistsort.Count - 1)
                         {
                             min_x = next_line;
                             next_line = -1;
@@ -1443,7 +1443,7 @@ namespace CNC
                         DXFTool.Add(com2);
                     }
                 }
-            } while (com1 != "21");
+            } while (com1 != "21" && com1 != "0");
 
             return index;
         }
@@ -1482,19 +1482,19 @@ namespace CNC
                 }
                 if (com1 == "10")
                 {
-                    x = Convert.ToDouble(com2);
+                    x = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "20")
                 {
-                    y = Convert.ToDouble(com2);
+                    y = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "11")
                 {
-                    x1 = Convert.ToDouble(com2);
+                    x1 = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "21")
                 {
-                    y1 = Convert.ToDouble(com2);
+                    y1 = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
             } while (com1 != "21");
 
@@ -1574,11 +1574,11 @@ namespace CNC
                 if (com1 == "10")
                 {
                     c1 = 0; // c = 0 for lines
-                    x = Convert.ToDouble(com2);                    
+                    x = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);                    
                 }
                 if (com1 == "20")
                 {
-                    y = Convert.ToDouble(com2);
+                    y = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
 
                     // Peeks at the next pair for a bulge (42); only when it is there is the read
                     // position moved past it.
@@ -1587,7 +1587,7 @@ namespace CNC
 
                     if (com1 == "42")
                     {
-                        c1 = Convert.ToDouble(com2);
+                        c1 = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                         pmm1.Add(new mypoint(x, y, c1));
                         num_of_points = num_of_points + 1;
                         index = index2;
@@ -1720,9 +1720,9 @@ namespace CNC
                     newent.centro.xx = 0;
                     newent.centro.yy = 0;
                     newent.raggio = 0;
-                    // The closing line gets heading 0 instead of the real direction.
-                    newent.ai = 0;
-                    newent.af = 0;
+                    // The closing line's heading, in degrees.
+                    newent.ai = Math.Atan2(pp2.yy - pp1.yy, pp2.xx - pp1.xx) * 180 / Math.PI;
+                    newent.af = newent.ai;
                     newent.rev = 0;
                     newent.linked = false;
                     if (!newent.fine.inToll(newent.ini, 0.1))
@@ -1821,15 +1821,15 @@ namespace CNC
                 }
                 if (com1 == "10")
                 {
-                    cx = Convert.ToDouble(com2);
+                    cx = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "20")
                 {
-                    cy = Convert.ToDouble(com2);
+                    cy = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "40")
                 {
-                    radius = Convert.ToDouble(com2);
+                    radius = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
             } while (com1 != "40");
 
@@ -1908,20 +1908,20 @@ namespace CNC
                 }
                 if (com1 == "10")
                 {
-                    cx = Convert.ToDouble(com2);
+                    cx = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
 		        if (com1 == "20")
                 {
-                    cy = Convert.ToDouble(com2);
+                    cy = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "40")
                 {
-                    radius = Convert.ToDouble(com2);
+                    radius = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 }
                 if (com1 == "50")
-                    sa = Convert.ToDouble(com2);
+                    sa = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
                 if (com1 == "51")
-                    ea = Convert.ToDouble(com2);
+                    ea = Convert.ToDouble(com2, System.Globalization.CultureInfo.InvariantCulture);
             } while (com1 != "51");
 
             double xmf, dy2;
