@@ -124,8 +124,8 @@ namespace ISOVisual
             dorvoNix.beldenoISOClass.TBoardType type;
             // The record must hold at least six semicolon-separated integer fields: board type,
             // process, code and three parameters. Fewer fields throw IndexOutOfRangeException, and
-            // a non-numeric field throws FormatException; neither is caught here, so the Decode
-            // click fails.
+            // a non-numeric field throws FormatException; the Decode click handler catches them
+            // and shows a message.
             int t = int.Parse(err[0]);
             int proc = int.Parse(err[1]);
             int code = int.Parse(err[2]);
@@ -323,8 +323,15 @@ namespace ISOVisual
             // errore di tipo asssembly
             if (mode == 1)
             {
-                // One record always adds exactly one line, even when the text is empty.
-                listBox1.Items.Add(ParseError(textBox1.Text));
+                // A well-formed record adds exactly one line; a malformed one shows a message instead.
+                try
+                {
+                    listBox1.Items.Add(ParseError(textBox1.Text));
+                }
+                catch (Exception ex)
+                {
+                    MessageBox.Show(ex.Message);
+                }
             }
         }
     }
