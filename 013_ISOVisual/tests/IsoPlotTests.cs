@@ -91,6 +91,30 @@ namespace ISOVisual.Tests
         }
 
         [Fact]
+        public void WordBeforeACommentIsKept()
+        {
+            using (Form1 f = new Form1())
+            {
+                Chart chart = Plot(f, "G00 X0 Y0", "G01 X10 Y5 (taglio)");
+                DataPoint end = chart.Series[1].Points.Last();
+                Assert.Equal(new[] { 10.0, 5.0 }, new[] { end.XValue, end.YValues[0] });
+            }
+        }
+
+        [Fact]
+        public void CodesStartingWith1To3AreNoMoves()
+        {
+            using (Form1 f = new Form1())
+            {
+                // G28 (home return) and G17 (plane) draw nothing; G1 followed by a U word still cuts.
+                Chart chart = Plot(f, "G00 X0 Y0", "G28 X5 Y5", "G17 X7 Y7", "G1 U2 X10 Y0");
+                var trace = chart.Series[1].Points.ToList();
+                Assert.Equal(new[] { 0.0, 10.0 }, trace.Select(p => p.XValue));
+                Assert.Equal(new[] { 0.0, 0.0 }, trace.Select(p => p.YValues[0]));
+            }
+        }
+
+        [Fact]
         public void XZPlanePlotsXAgainstZ()
         {
             using (Form1 f = new Form1())
@@ -103,6 +127,18 @@ namespace ISOVisual.Tests
                 Assert.Equal(2, trace.Count);
                 Assert.Equal(10.0, trace[1].XValue);
                 Assert.Equal(-3.0, trace[1].YValues[0]);
+            }
+        }
+
+        [Fact]
+        public void XZPointMarksUseZ()
+        {
+            using (Form1 f = new Form1())
+            {
+                ((CheckBox)Field(f, "chkPoint")).Checked = true;
+                Call(f, "xZToolStripMenuItem_Click");
+                Chart chart = Plot(f, "G00 X0 Y50 Z0", "G01 X10 Y60 Z-3");
+                Assert.Equal(-3.0, chart.Series[0].Points.Single().YValues[0]);
             }
         }
     }

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Windows.Forms.DataVisualization.Charting;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
 using System.Net.Sockets;
@@ -257,7 +258,7 @@ namespace ISOVisual
             sr = File.ReadAllLines(ISOpath);
             long ni = 0;
 
-            while (ni < sr.Length)
+            while (ni < sr.Length && !IsDisposed)
             {
 
                 listBox1.SelectedIndex = (Int32)ni;
@@ -279,13 +280,14 @@ namespace ISOVisual
                     indexS = sr[ni].IndexOfAny(Limit, bigIndex);
                     if (indexS == -1)
                     {
-                        words[index++] = sr[ni].Substring(bigIndex2);
+                        if (bigIndex2 < sr[ni].Length) words[index++] = sr[ni].Substring(bigIndex2);
                         break;
                     }
 
 
                     if (sr[ni][indexS] == Limit[10])
                     {
+                        if (bigIndex > 0 && indexS > bigIndex2) words[index++] = sr[ni].Substring(bigIndex2, indexS - bigIndex2);
                         indexS = sr[ni].IndexOfAny(LimitC, indexS + 1);
                         if (indexS == -1)
                         {
@@ -301,8 +303,8 @@ namespace ISOVisual
                     }
                 }
 
-                // Blank lines, and lines whose last word came out empty, are skipped without
-                // touching the motion state.
+                // Blank lines and comment-only lines give no word and are skipped without touching
+                // the motion state.
                 if (index == 0 || words[index - 1].Length == 0)
                 { ni++; continue; }
 
@@ -312,9 +314,10 @@ namespace ISOVisual
                 {
                     try
                     {
-                        // The order of these tests matters because Contains matches substrings.
-                        // "G100" must come before "G1", and each two-digit form shares a branch
-                        // with its one-digit form.
+                        // G1, G2 and G3 must not be followed by another digit, so G17, G20 or G28
+                        // are no moves. The order of the other tests matters because Contains
+                        // matches substrings: "G04" must come before "G0", and each two-digit form
+                        // shares a branch with its one-digit form.
                         if (words[i2].Contains("G100"))
                         {
                             GC = false;
@@ -322,21 +325,21 @@ namespace ISOVisual
                             G03 = false;
                             G01 = false;
                         }
-                        else if (words[i2].Contains("G01") || words[i2].Contains("G1"))
+                        else if (Regex.IsMatch(words[i2], "G0?1(?![0-9])"))
                         {
                             GC = false;
                             G02 = false;
                             G03 = false;
                             G01 = true;
                         }
-                        else if (words[i2].Contains("G02") || words[i2].Contains("G2"))
+                        else if (Regex.IsMatch(words[i2], "G0?2(?![0-9])"))
                         {
                             GC = false;
                             G02 = true;
                             G03 = false;
                             G01 = false;
                         }
-                        else if (words[i2].Contains("G03") || words[i2].Contains("G3"))
+                        else if (Regex.IsMatch(words[i2], "G0?3(?![0-9])"))
                         {
                             GC = false;
                             G02 = false;
@@ -439,7 +442,7 @@ namespace ISOVisual
                     }
                     else if (piano == 1)
                     {
-                        if (chkPoint.Checked) chart1.Series[0].Points.AddXY(newX, newY);
+                        if (chkPoint.Checked) chart1.Series[0].Points.AddXY(newX, newZ);
                         chart1.Series[qualeISO].Points.AddXY(newX, newZ);
                     }
                     lastX = newX;
@@ -491,7 +494,7 @@ namespace ISOVisual
                 // this method is waiting.
                 if (chkStep.Checked)
                 {
-                    while (!run)
+                    while (!run && !IsDisposed)
                     {
                         System.Threading.Thread.Sleep(1);
                         System.Windows.Forms.Application.DoEvents();
@@ -567,7 +570,7 @@ namespace ISOVisual
             // Replies are used only when the first field echoes "ASSI". Field 1 is plotted
             // horizontally. Field 6 is used as the vertical value in the XY plane and field 11 in
             // the XZ plane.
-            if (words[0] == "ASSI")
+            if (words[0] == "ASSI" && bigIndex2 > (piano == 1 ? 11 : 6))
             {
                 if (piano == 0)
                 {
