@@ -182,10 +182,10 @@ namespace ISOVisual
 
                             // The single strip line on each axis marks the current position;
                             // earlier strips are cleared so just one marker is kept. This parse
-                            // does not apply the decimal separator swap.
+                            // applies the decimal separator swap as well.
                             StripLine stripX = new StripLine();
                             stripX.Interval = 0;
-                            stripX.IntervalOffset = float.Parse(fields[1]);
+                            stripX.IntervalOffset = float.Parse(fields[1].Replace(nDecIn, nDecOut));
                             stripX.StripWidth = 1;
                             stripX.BackColor = Color.Blue;
                             chart1.ChartAreas[0].AxisX.StripLines.Clear();
@@ -193,7 +193,7 @@ namespace ISOVisual
 
                             StripLine stripY = new StripLine();
                             stripY.Interval = 0;
-                            stripY.IntervalOffset = float.Parse(fields[6]);
+                            stripY.IntervalOffset = float.Parse(fields[6].Replace(nDecIn, nDecOut));
                             stripY.StripWidth = 1;
                             stripY.BackColor = Color.Blue;
                             chart1.ChartAreas[0].AxisY.StripLines.Clear();
@@ -203,7 +203,7 @@ namespace ISOVisual
                         // Extra axes
                         reply = Exchange("ASSIEXP");
                         // ASSIEXP uses the same five-field blocks for V, U, C, B; its speed block
-                        // starts at field 16 and it is taken as present from 16 fields up.
+                        // starts at field 21 and it is taken as present from 21 fields up.
                         fields = reply.Split(';');
                         if (fields[0] == "ASSIEXP")
                         {
@@ -219,7 +219,7 @@ namespace ISOVisual
                                     // B has no computed speed in this branch and keeps its
                                     // previous text. The factor here is 30, not 60 as for the main
                                     // axes.
-                                    if (fields.Length < 16)
+                                    if (fields.Length < 21)
                                     {
                                         JollyV.Text = (30.0 * Enc_mm[4] * float.Parse(fields[2].Replace(nDecIn, nDecOut)) / Enc_imp[4]).ToString("0.00");
                                         JollyU.Text = (30.0 * Enc_mm[5] * float.Parse(fields[7].Replace(nDecIn, nDecOut)) / Enc_imp[5]).ToString("0.00");
@@ -227,10 +227,10 @@ namespace ISOVisual
                                     }
                                     else
                                     {
-                                        JollyV.Text = fields[16].Replace(nDecIn, nDecOut);
-                                        JollyU.Text = fields[17].Replace(nDecIn, nDecOut);
-                                        JollyC.Text = fields[18].Replace(nDecIn, nDecOut);
-                                        JollyB.Text = fields[19].Replace(nDecIn, nDecOut);
+                                        JollyV.Text = fields[21].Replace(nDecIn, nDecOut);
+                                        JollyU.Text = fields[22].Replace(nDecIn, nDecOut);
+                                        JollyC.Text = fields[23].Replace(nDecIn, nDecOut);
+                                        JollyB.Text = fields[24].Replace(nDecIn, nDecOut);
                                     }
                                     break;
                                 case 2:
