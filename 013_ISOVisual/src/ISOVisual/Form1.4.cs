@@ -25,9 +25,17 @@ namespace ISOVisual
             if (!connect)
             {
                 client = new TcpClient();
-                // Connect blocks the UI thread and throws if nothing is listening, leaving connect
-                // false.
-                client.Connect("127.0.0.1", 6000);
+                // Connect blocks the UI thread; if nothing is listening the client is closed and
+                // connect stays false.
+                try
+                {
+                    client.Connect("127.0.0.1", 6000);
+                }
+                catch (SocketException)
+                {
+                    client.Close();
+                    return;
+                }
                 clientStream = client.GetStream();
                 para1 = "0";
                 para2 = "0";
@@ -152,9 +160,9 @@ namespace ISOVisual
                             if (i > 0)
                             {
                                 TimeSpan dT = t -old;
-                                // Milliseconds is only the millisecond part of the interval, 0 to
-                                // 999, so a 1.2 s gap gives dt = 0.2 rather than 1.2.
-                                dt = dT.Milliseconds / 1000.0;
+                                // TotalMilliseconds covers the whole interval, so a 1.2 s gap
+                                // gives dt = 1.2.
+                                dt = dT.TotalMilliseconds / 1000.0;
 
                                 // Intervals under 5 ms are skipped without moving old, so they add
                                 // into the next interval instead of producing a spike from a tiny
@@ -205,7 +213,7 @@ namespace ISOVisual
                                         // In step mode playback sleeps half the logged interval
                                         // per point and pumps the UI so the scope is drawn while
                                         // loading.
-                                        Thread.Sleep(dT.Milliseconds / 2);
+                                        Thread.Sleep((int)dT.TotalMilliseconds / 2);
                                         Application.DoEvents();
                                     }
 
@@ -871,11 +879,11 @@ namespace ISOVisual
                 for (long index = 0; index < lines.Length; index++)
                 {
                     sstr = lines[index].Split(';');
-                    float x1 = float.Parse(sstr[0]);
-                    float y1 = float.Parse(sstr[1]);
-
                     try
                     {
+                        float x1 = float.Parse(sstr[0]);
+                        float y1 = float.Parse(sstr[1]);
+
                         chart1.Series[6].Points.AddXY(float.Parse(sstr[0]), float.Parse(sstr[1]));
                         Application.DoEvents();
                     }
