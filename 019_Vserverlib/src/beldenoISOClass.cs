@@ -1309,7 +1309,7 @@ namespace V_serverlib
                 SetAxisInt(h1, "XYZW");
 
                 fStartUp = true;
-                if (File.Exists(APPLICATIONDIR + @"OVRHW.TXT"))
+                if (File.Exists(APPLICATIONDIR + @"\OVRHW.TXT"))
                 {
                     SetOptions(2);
                 }
@@ -2428,7 +2428,8 @@ namespace V_serverlib
                             char[] dataChar = new char[20];
                             int g = Comando.IndexOfAny("=".ToCharArray());
                             g++;
-                            fixed (char* p2 = Comando.Substring(g).ToCharArray())
+                            Comando.CopyTo(g, dataChar, 0, Math.Min(20, Comando.Length - g));
+                            fixed (char* p2 = dataChar)
                             {
                                 // Q300 stores up to 40 bytes of text at 0x1130, the area read back
                                 // as "Dati" at connection.
@@ -2455,7 +2456,8 @@ namespace V_serverlib
                                 // example Q211=2 stores 20 at 11211.
                                 Val *= 10;
                                 Val = ReverseBytes(Val);
-                                if (!SetDataUser(h1, &Val, 11000 + (int)fV, 4))
+                                Int32 ValBuf = 0; *(Int16*)&ValBuf = Val;
+                                if (!SetDataUser(h1, &ValBuf, 11000 + (int)fV, 4))
                                 {
                                     return fColloquio;
                                 }
@@ -2860,7 +2862,7 @@ namespace V_serverlib
                             }
 
                             // Accelerazione
-                            if (TmpArr[2].Length > 0)
+                            if (TmpArr.Length > 2 && TmpArr[2].Length > 0)
                             {
                                 if (!float.TryParse(TmpArr[2], out fV)) fV = 0;
                                 val = FloatToLong(h1, fV);
@@ -3035,7 +3037,7 @@ namespace V_serverlib
                     }
                     else if (fTesta == 1)
                     {
-                        StartA(h1, ASSEW, (float)posW, (float)(lastVel * 1000.0), 0, 0, 0);
+                        StartA(h1, ASSEW, (float)posZ, (float)(lastVel * 1000.0), 0, 0, 0);
                     }                    
                 }
                 // A Z or W move does not count as an XY point for blending.
@@ -4225,7 +4227,7 @@ namespace V_serverlib
                         }
                         else
                         {
-                            ListCmd[0] = "G02X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + (rag + OffsetT).ToString("0.000") + Environment.NewLine;
+                            ListCmd[0] = "G02X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + ((Math.Abs(rag) / rag) * (Math.Abs(rag) + OffsetT)).ToString("0.000") + Environment.NewLine;
                         }
                     }
 
@@ -4262,7 +4264,7 @@ namespace V_serverlib
                         }
                         else
                         {
-                            ListCmd[0] = "G03X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + (rag + OffsetT).ToString("0.000") + Environment.NewLine;
+                            ListCmd[0] = "G03X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + ((Math.Abs(rag) / rag) * (Math.Abs(rag) + OffsetT)).ToString("0.000") + Environment.NewLine;
                         }
                     }
                     // The uncorrected end point and direction become the start of the next
