@@ -641,8 +641,8 @@ namespace SybeTo
         /// <summary>
         /// Tries inDLL_11 first, then inDLL_12. The first folder that talks decides the result.
         /// Success on inDLL_11 (i == 0) returns 1, which SearchCNC reads as "board in boot".
-        /// Success on inDLL_12 returns 0. -2 means neither answered, and 1 is also returned when no
-        /// handler could be created.
+        /// Success on inDLL_12 returns 0. -2 means neither answered or no handler could be
+        /// created.
         /// </summary>
         public static int inOpenCncEI400(int Com)
         {
@@ -668,7 +668,9 @@ namespace SybeTo
                 if (AddComHandler(TBoardType.BOARDTYPE_EI0400_EXT_IP, "T1006_PUM", out h1) == false)
                 {
                     int code = GetLastErrorCode(h1);
-                    return 1;
+                    unLoadDLL(module);
+                    unLoadDLL(module1);
+                    continue;
                 }
 
                 SetStats(h1);
@@ -723,7 +725,9 @@ namespace SybeTo
 
                 if (AddComHandler(TBoardType.BOARDTYPE_EI0800_EXT_IP, "T1006_PUM", out h1) == false)
                 {
-                    return 1;
+                    unLoadDLL(module);
+                    unLoadDLL(module1);
+                    continue;
                 }
 
                 SetStats(h1);
@@ -1059,8 +1063,10 @@ namespace SybeTo
             buff[27] = u.b1;
             sp.Write(buff, 0, len);
             Thread.Sleep(2000);
-            while (sp.BytesToRead == 0)
+            int tStart = Environment.TickCount;
+            while (sp.BytesToRead == 0 && (Environment.TickCount - tStart < 10000))
             {
+                Thread.Sleep(1);
             }
             byte[] buffr = new byte[2000];
             int i = sp.Read(buffr, 0, sp.BytesToRead);
