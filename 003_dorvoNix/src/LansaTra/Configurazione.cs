@@ -125,7 +125,7 @@ namespace LansaTra
 
                 if (File.Exists(path))
                 {
-                    FileStream myFileStream = File.Open(path, FileMode.Open);
+                    FileStream myFileStream = File.Open(path, FileMode.Open, FileAccess.Read);
                     // DTDs are prohibited and no resolver is set, so no external entity is ever
                     // fetched while reading.
                     XmlReader reader = XmlReader.Create(myFileStream, new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null });
@@ -223,7 +223,7 @@ namespace LansaTra
 
             if (File.Exists(path))
             {
-                FileStream myFileStream = File.Open(path, FileMode.Open);
+                FileStream myFileStream = File.Open(path, FileMode.Open, FileAccess.Read);
                 XmlReader reader = XmlReader.Create(myFileStream, new XmlReaderSettings { DtdProcessing = DtdProcessing.Prohibit, XmlResolver = null });
                 rCfg = (Correzioni)mySerializer.Deserialize(reader);    //Ver. 3.0.0
                 myFileStream.Close();
