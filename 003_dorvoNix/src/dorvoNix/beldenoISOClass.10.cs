@@ -599,18 +599,16 @@ namespace dorvoNix
                     Enc_mm[i] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Sviluppo").Replace(nDecIn, nDecOut));
                 }
 
-                // These VMax values are parsed without the separator swap, unlike the position
-                // keys below.
-                Vmax[(int)ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax"));
-                Vmax[(int)ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax"));
-                Vmax[(int)ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax"));
-                Vmax[(int)ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax"));
+                Vmax[(int)ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[(int)ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[(int)ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax").Replace(nDecIn, nDecOut));
+                Vmax[(int)ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax").Replace(nDecIn, nDecOut));
 
                 if (board == TBoardType.BOARDTYPE_T1100_6_EXT_IP)
                 {
-                    Vmax[(int)ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax"));
-                    Vmax[(int)ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax"));
-                    Vmax[(int)ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax"));
+                    Vmax[(int)ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[(int)ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                    Vmax[(int)ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
                 }
 
                 Qzero[(int)ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "QZero").Replace(nDecIn, nDecOut));
@@ -628,8 +626,8 @@ namespace dorvoNix
                 Qmax[(int)ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Qmax").Replace(nDecIn, nDecOut));
                 Qmax[(int)ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "Qmax").Replace(nDecIn, nDecOut));
 
-                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP"));
-                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP"));
+                Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP").Replace(nDecIn, nDecOut));
+                Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP").Replace(nDecIn, nDecOut));
 
                 OvrAdcMin[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMin0"));
                 OvrAdcMax[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMax0"));

@@ -342,16 +342,16 @@ namespace dorvoNix
                 Enc_mm[i] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Sviluppo").Replace(nDecIn, nDecOut));
             }
 
-            Vmax[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax"));
-            Vmax[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax"));
-            Vmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax"));
-            Vmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax"));
+            Vmax[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax").Replace(nDecIn, nDecOut));
             // The extra axes get their top speed only on this board type.
             if (board == TBoardType.BOARDTYPE_T1100_6_EXT_IP)
             {
-                Vmax[ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax"));
-                Vmax[ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax"));
-                Vmax[ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax"));
+                Vmax[ASSEV] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEV + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEU] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEU + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
+                Vmax[ASSEC] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (ASSEC + 1).ToString(), "VMax").Replace(nDecIn, nDecOut));
             }
 
             Qzero[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "QZero").Replace(nDecIn, nDecOut));
@@ -369,8 +369,8 @@ namespace dorvoNix
             Qmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Qmax").Replace(nDecIn, nDecOut));
             Qmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "Qmax").Replace(nDecIn, nDecOut));
 
-            Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP"));
-            Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP"));
+            Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP").Replace(nDecIn, nDecOut));
+            Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP").Replace(nDecIn, nDecOut));
 
             OvrAdcMin[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMin0"));
             OvrAdcMax[0] = UInt16.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMax0"));

@@ -97,12 +97,10 @@ namespace dorvoNix
                 Enc_imp[i] = uint.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Encoder"));
                 Enc_mm[i] = double.Parse(pINI_PARAM.ReadKey("PARAM A" + (i + 1).ToString(), "Sviluppo").Replace(nDecIn, nDecOut));
             }
-            // Unlike the Qzero, Qmin and Qmax reads below, these values skip the separator
-            // Replace. They parse with the current culture as written.
-            Vmax[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax"));
-            Vmax[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax"));
-            Vmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax"));
-            Vmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax"));
+            Vmax[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "VMax").Replace(nDecIn, nDecOut));
+            Vmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "VMax").Replace(nDecIn, nDecOut));
             Qzero[ASSEX] = double.Parse(pINI_PARAM.ReadKey("PARAM A1", "QZero").Replace(nDecIn, nDecOut));
             Qzero[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "QZero").Replace(nDecIn, nDecOut));
             Qzero[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "QZero").Replace(nDecIn, nDecOut));
@@ -115,9 +113,8 @@ namespace dorvoNix
             Qmax[ASSEY] = double.Parse(pINI_PARAM.ReadKey("PARAM A2", "Qmax").Replace(nDecIn, nDecOut));
             Qmax[ASSEZ] = double.Parse(pINI_PARAM.ReadKey("PARAM A3", "Qmax").Replace(nDecIn, nDecOut));
             Qmax[ASSEW] = double.Parse(pINI_PARAM.ReadKey("PARAM A4", "Qmax").Replace(nDecIn, nDecOut));
-            // KP is also read without the separator Replace.
-            Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP"));
-            Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP"));
+            Kpx = float.Parse(pINI_PARAM.ReadKey("PARAM A1", "KP").Replace(nDecIn, nDecOut));
+            Kpy = float.Parse(pINI_PARAM.ReadKey("PARAM A2", "KP").Replace(nDecIn, nDecOut));
 
             OvrAdcMin[0] = ushort.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMin0"));
             OvrAdcMax[0] = ushort.Parse(pINI_PARAM.ReadKey("GENERALI", "OvrAdcMax0"));
