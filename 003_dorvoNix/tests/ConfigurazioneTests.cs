@@ -81,5 +81,37 @@ namespace dorvoNix.Tests
             Assert.Equal(25.0, beldenoISOClass.m_Angolo);
             Assert.True(File.Exists(beldenoISOClass.configuraFileXML));
         }
+
+        [Fact]
+        public void DataSendExp_NonScriveSuiFileDellaSchedaPrincipale()
+        {
+            string dir = Comune.Cartella();
+            beldenoISOClass.Init(dir);
+            System.Collections.Generic.List<string> scritti = new System.Collections.Generic.List<string>();
+            beldenoISOClass.h_exp = (System.IntPtr)1;
+            beldenoISOClass.LoadSetupFile = (h, f) => true;
+            beldenoISOClass.LoadParamFile = (h, f) => true;
+            beldenoISOClass.SaveSetupFile = (h, f) => { scritti.Add(f); return true; };
+            beldenoISOClass.SaveParamFile = (h, f) => { scritti.Add(f); return true; };
+            beldenoISOClass.SetSetup = h => true;
+            beldenoISOClass.SetParam = h => true;
+            try
+            {
+                beldenoISOClass.DataSendExp(dir);
+                Assert.Equal(2, scritti.Count);
+                Assert.DoesNotContain(beldenoISOClass.cfgFile, scritti);
+                Assert.DoesNotContain(beldenoISOClass.parFile, scritti);
+            }
+            finally
+            {
+                beldenoISOClass.h_exp = System.IntPtr.Zero;
+                beldenoISOClass.LoadSetupFile = null;
+                beldenoISOClass.LoadParamFile = null;
+                beldenoISOClass.SaveSetupFile = null;
+                beldenoISOClass.SaveParamFile = null;
+                beldenoISOClass.SetSetup = null;
+                beldenoISOClass.SetParam = null;
+            }
+        }
     }
 }

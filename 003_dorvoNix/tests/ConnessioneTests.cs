@@ -229,5 +229,46 @@ namespace dorvoNix.Tests
             libera.Stop();
             Assert.ThrowsAny<Exception>(() => new Remoto.TCP.TcpClientWithTimeout("127.0.0.1", porta, 200).Connect());
         }
+
+        [Fact]
+        public void SetMaskZero_StatoChiesto_ImpostatoNonInvertito()
+        {
+            // ISOVisual's zero click sends the wanted state: the same state twice leaves it set
+            bool maschera = false;
+            beldenoISOClass.GetInputAxeMask = (h, a, i) => maschera;
+            beldenoISOClass.SetInputAxeMask = (h, a, i, nc) => { maschera = nc; return true; };
+            try
+            {
+                beldenoISOClass.SetMaskZero(2, true);
+                beldenoISOClass.SetMaskZero(2, true);
+                Assert.True(maschera);
+            }
+            finally
+            {
+                beldenoISOClass.GetInputAxeMask = null;
+                beldenoISOClass.SetInputAxeMask = null;
+            }
+        }
+
+        [Fact]
+        public void SetGioco_Livello18_OffsetDegliAssi()
+        {
+            // REC_GIOCO: up to level 18 the backlash goes to the axis offsets
+            System.Collections.Generic.List<float> offset = new System.Collections.Generic.List<float>();
+            beldenoISOClass.Livello = 18;
+            beldenoISOClass.SetWork = (h, on) => true;
+            beldenoISOClass.SetAxisOffset = (h, i, o) => { offset.Add(o); return 0; };
+            try
+            {
+                beldenoISOClass.SetGioco(0.1f, 0.2f);
+                Assert.Equal(new[] { 0.1f, 0.2f }, offset);
+            }
+            finally
+            {
+                beldenoISOClass.Livello = 0;
+                beldenoISOClass.SetWork = null;
+                beldenoISOClass.SetAxisOffset = null;
+            }
+        }
     }
 }

@@ -257,5 +257,42 @@ namespace dorvoNix.Tests
                 beldenoISOClass.fTangenzialitaOn = false;
             }
         }
+
+        // The driver's own parser (beldenoISOClass.ParseCmd), as inTxCnc calls it
+
+        [Fact]
+        public void ParseCmdDriver_M45_AccodaIlFattoreArchiNormale()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            beldenoISOClass.KVelG2G3Norm = 1000;
+            string c = "M45", r;
+            Assert.True(beldenoISOClass.ParseCmd(ref c, out r));
+            Assert.Equal("G630F1000", c);
+        }
+
+        [Fact]
+        public void ParseCmdDriver_201SoloOffsetT_OffsetLAZero()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.Livello = 0;
+            beldenoISOClass.OffsetL = 3;
+            string c = "@201,1.5", r;
+            Assert.False(beldenoISOClass.ParseCmd(ref c, out r));
+            Assert.Equal("$", r);
+            Assert.Equal(1.5f, beldenoISOClass.OffsetT);
+            Assert.Equal(0f, beldenoISOClass.OffsetL);
+            beldenoISOClass.OffsetT = 0;
+        }
+
+        [Fact]
+        public void ConvRigaNum2_SenzaVirgola_SecondoValoreZero()
+        {
+            float a, b;
+            Assert.Equal(1, beldenoISOClass.ip_ConvRigaASCII_NUM2(out a, out b, "@51 X5", "X"));
+            Assert.Equal(5f, a);
+            Assert.Equal(0f, b);
+        }
     }
 }
