@@ -258,6 +258,40 @@ namespace dorvoNix.Tests
             }
         }
 
+        [Fact]
+        public void ListRemoveDriver_Offset_RiposizionamentoRifiutato_TaglioNonInviato()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            System.IO.Directory.CreateDirectory(beldenoISOClass.REPORTDIR);
+            beldenoISOClass.inISO = false;
+            beldenoISOClass.lastISO = string.Empty;
+            beldenoISOClass.fUte45 = 0;
+            beldenoISOClass.OffsetL = 0;
+            beldenoISOClass.OffsetT = 1;
+            beldenoISOClass.Xini = beldenoISOClass.Yini = beldenoISOClass.XCorreFine = beldenoISOClass.YCorreFine = 0;
+            // the board refuses the first line (the G00 to the corrected start) and takes the rest
+            var inviati = new System.Collections.Generic.List<string>();
+            beldenoISOClass.GetIsoLoading = h => false;
+            beldenoISOClass.GetACalibrationRunning = (h, a) => false;
+            beldenoISOClass.IsoBufferFree = h => 1000;
+            beldenoISOClass.SetIso = (h, l, n) => { inviati.Add(l); return inviati.Count > 1; };
+            beldenoISOClass.ListCmd.Clear();
+            beldenoISOClass.ListCmd.Add("G01 X10 Y0 F100");
+            try
+            {
+                Assert.False(beldenoISOClass.ListRemove());
+                Assert.DoesNotContain(inviati, l => l.Contains("G01"));
+            }
+            finally
+            {
+                beldenoISOClass.OffsetT = 0;
+                beldenoISOClass.GetIsoLoading = null;
+                beldenoISOClass.GetACalibrationRunning = null;
+                beldenoISOClass.IsoBufferFree = null;
+                beldenoISOClass.SetIso = null;
+            }
+        }
+
         // The driver's own parser (beldenoISOClass.ParseCmd), as inTxCnc calls it
 
         [Fact]

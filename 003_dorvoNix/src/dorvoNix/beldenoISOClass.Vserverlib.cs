@@ -88,7 +88,7 @@ namespace dorvoNix
         {
             // Sends at most the first queued command to the board, rewritten for speed,
             // acceleration and blade offset. Returns false only when the board refuses the line.
-            bool Esito;
+            bool Esito = true;
             int i = 0;
             string strVar = string.Empty;
             bool fGrande = false;
@@ -322,6 +322,9 @@ namespace dorvoNix
                 // cambio offset in tempo reale
                 if ((fUte45 == 1) || (OffsetL != 0) || (OffsetT != 0))
                 {
+                    // strVar carries the repositioning G00 below; the pending G600 or dwell is
+                    // kept aside and goes in front of the command again.
+                    string strPre = strVar;
                     if (ListCmd[0].Contains("G00"))
                     {
                         if (1 == ip_ConvRigaASCII_NUM(out Xfine, ListCmd[0], "X"))
@@ -366,7 +369,7 @@ namespace dorvoNix
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -409,7 +412,7 @@ namespace dorvoNix
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -426,7 +429,7 @@ namespace dorvoNix
                         }
                         else
                         {
-                            ListCmd[0] = "G02X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + (rag + OffsetT).ToString("0.000") + Environment.NewLine;
+                            ListCmd[0] = "G02X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + ((Math.Abs(rag) / rag) * (Math.Abs(rag) + OffsetT)).ToString("0.000") + Environment.NewLine;
                         }
                     }
 
@@ -448,7 +451,7 @@ namespace dorvoNix
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -463,7 +466,7 @@ namespace dorvoNix
                         }
                         else
                         {
-                            ListCmd[0] = "G03X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + (rag + OffsetT).ToString("0.000") + Environment.NewLine;
+                            ListCmd[0] = "G03X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "R" + ((Math.Abs(rag) / rag) * (Math.Abs(rag) + OffsetT)).ToString("0.000") + Environment.NewLine;
                         }
                     }
                     // The uncorrected end point and direction become the start of the next
@@ -473,13 +476,14 @@ namespace dorvoNix
                     Zini = Zfine;
                     XCorreIni = XCorreFine;
                     YCorreIni = YCorreFine;
+                    strVar = strPre;
                 }
                 // In ISO-file mode the lines are collected in fileisodst instead of going to the
                 // board, and count as sent.
                 if (inISO && isoFile) { fileisodst.Add(strVar + ListCmd[0]); Esito = true; }
                 else
                 {
-                    Esito = SetIso(h1, strVar + ListCmd[0], strVar.Length + ListCmd[0].Length);
+                    Esito = Esito && SetIso(h1, strVar + ListCmd[0], strVar.Length + ListCmd[0].Length);
                 }
                 if ((fReportMask & DEF_REPORT_OUT) > 0)
                 {
