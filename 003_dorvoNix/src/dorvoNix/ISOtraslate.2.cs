@@ -1282,11 +1282,10 @@ namespace dorvoNix
                         int tmpValuePercentHex;
 
                         string[] tmpValue94 = new String[5];
-                        // These lines are comma separated, and field 1 must exist or an index
-                        // error follows.
+                        // These lines are comma separated. A missing field 1 defaults to 30.
                         tmpValue94 = Comando.Split(',');
 
-                        if (!float.TryParse(tmpValue94[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out tmpValuePercent))
+                        if (tmpValue94.Length < 2 || !float.TryParse(tmpValue94[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out tmpValuePercent))
                             tmpValuePercent = 30f;
 
                         tmpValuePercentHex = beldenoISOClass.FloatToLong(beldenoISOClass.h1, tmpValuePercent);
@@ -1329,7 +1328,7 @@ namespace dorvoNix
                         tmpValue95 = Comando.Split(',');
 
 
-                        if (!float.TryParse(tmpValue95[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out tmpValueAlpha))
+                        if (tmpValue95.Length < 2 || !float.TryParse(tmpValue95[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out tmpValueAlpha))
                             tmpValueAlpha = 0f;
                         Risposta = "$";
                         // The angle is passed on only above m_AngoloMin, and nothing is sent to
@@ -1342,12 +1341,12 @@ namespace dorvoNix
                         string[] tmpValue201 = new String[5];
                         tmpValue201 = Comando.Split(',');
 
-                        // Fields 1 and 2 are stored as OffsetT and OffsetL, with 0 on a parse
-                        // failure. Only OffsetL is sent, and only above level 17 and below the
+                        // Fields 1 and 2 are stored as OffsetT and OffsetL, with 0 when missing
+                        // or unparsable. Only OffsetL is sent, and only above level 17 and below the
                         // dynamic limit in magnitude.
-                        if (!float.TryParse(tmpValue201[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out beldenoISOClass.OffsetT))
+                        if (tmpValue201.Length < 2 || !float.TryParse(tmpValue201[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out beldenoISOClass.OffsetT))
                             beldenoISOClass.OffsetT = 0f;
-                        if (!float.TryParse(tmpValue201[2].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out beldenoISOClass.OffsetL))
+                        if (tmpValue201.Length < 3 || !float.TryParse(tmpValue201[2].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out beldenoISOClass.OffsetL))
                             beldenoISOClass.OffsetL = 0f;
                         
                         if (beldenoISOClass.inISO)
@@ -1368,7 +1367,7 @@ namespace dorvoNix
                         string[] tmpValue202 = new String[5];
                         tmpValue202 = Comando.Split(',');
 
-                        if (!double.TryParse(tmpValue202[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out lastVelRot))
+                        if (tmpValue202.Length < 2 || !double.TryParse(tmpValue202[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out lastVelRot))
                             lastVelRot = 0d;
 
                         if (beldenoISOClass.inISO)
