@@ -2830,7 +2830,7 @@ namespace V_serverlib
 
                             // Fields are separated by commas: angle first, then an optional
                             // acceleration.
-                            if (!float.TryParse(TmpArr[1], out fV)) fV = 0;
+                            if (TmpArr.Length < 2 || !float.TryParse(TmpArr[1], out fV)) fV = 0;
                             int val;
                             val = FloatToLong(h1, fV);
                             val = ReverseBytes(val);
@@ -2881,7 +2881,7 @@ namespace V_serverlib
                             String[] TmpArr = new String[5];
                             TmpArr = Comando.Split(',');
 
-                            if (!float.TryParse(TmpArr[1], out fV)) fV = 0;
+                            if (TmpArr.Length < 2 || !float.TryParse(TmpArr[1], out fV)) fV = 0;
                             Risposta = "$";
 
                             // The biarc angle changes only when above the configured minimum.
@@ -2899,8 +2899,8 @@ namespace V_serverlib
                             tmp = Comando.Split(',');
                             // The first field is the transverse offset and the second the
                             // longitudinal one.
-                            if (!float.TryParse(tmp[1], out OffsetT)) OffsetT = 0;
-                            if (!float.TryParse(tmp[2], out OffsetL)) OffsetL = 0;
+                            if (tmp.Length < 2 || !float.TryParse(tmp[1], out OffsetT)) OffsetT = 0;
+                            if (tmp.Length < 3 || !float.TryParse(tmp[2], out OffsetL)) OffsetL = 0;
 
                             Risposta = "$";
                             break;
@@ -3177,8 +3177,9 @@ namespace V_serverlib
                 }
                 if (lg > 0)
                 {
-                    float.TryParse(Convert.ToString(sb).Split(',')[0], out var1);
-                    float.TryParse(Convert.ToString(sb).Split(',')[1], out var2);
+                    String[] parts = Convert.ToString(sb).Split(',');
+                    float.TryParse(parts[0], out var1);
+                    if (parts.Length > 1) float.TryParse(parts[1], out var2);
                     ret = 1;
                 }
                 else
@@ -3889,7 +3890,7 @@ namespace V_serverlib
         {
             // Sends at most the first queued command to the board, rewritten for speed,
             // acceleration and blade offset. Returns false only when the board refuses the line.
-            bool Esito;
+            bool Esito = true;
             int i = 0;
             string strVar = string.Empty;
             bool fGrande = false;
@@ -4123,6 +4124,9 @@ namespace V_serverlib
                 // cambio offset in tempo reale
                 if ((fUte45 == 1) || (OffsetL != 0) || (OffsetT != 0))
                 {
+                    // strVar carries the repositioning G00 below; the pending G600 or dwell is
+                    // kept aside and goes in front of the command again.
+                    string strPre = strVar;
                     if (ListCmd[0].Contains("G00"))
                     {
                         if (1 == ip_ConvRigaASCII_NUM(out Xfine, ListCmd[0], "X"))
@@ -4167,7 +4171,7 @@ namespace V_serverlib
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -4210,7 +4214,7 @@ namespace V_serverlib
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -4249,7 +4253,7 @@ namespace V_serverlib
                             if (inISO && isoFile) fileisodst.Add(strVar);
                             else
                             {
-                                Esito = SetIso(h1, strVar, strVar.Length);
+                                Esito = Esito && SetIso(h1, strVar, strVar.Length);
                             }
                             if ((fReportMask & DEF_REPORT_OUT) > 0)
                             {
@@ -4274,13 +4278,14 @@ namespace V_serverlib
                     Zini = Zfine;
                     XCorreIni = XCorreFine;
                     YCorreIni = YCorreFine;
+                    strVar = strPre;
                 }
                 // In ISO-file mode the lines are collected in fileisodst instead of going to the
                 // board, and count as sent.
                 if (inISO && isoFile) { fileisodst.Add(strVar + ListCmd[0]); Esito = true; }
                 else
                 {
-                    Esito = SetIso(h1, strVar + ListCmd[0], strVar.Length + ListCmd[0].Length);
+                    Esito = Esito && SetIso(h1, strVar + ListCmd[0], strVar.Length + ListCmd[0].Length);
                 }
                 if ((fReportMask & DEF_REPORT_OUT) > 0)
                 {
