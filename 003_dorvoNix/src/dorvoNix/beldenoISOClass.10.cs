@@ -669,7 +669,7 @@ namespace dorvoNix
                 SetTimeTastatura(configurazioneBeldeno.Tastatore.TempoImpegnoMicro);
 
                 // If the file OVRHW.TXT exists, option 2 is used, otherwise option 1.
-                if (System.IO.File.Exists(APPLICATIONDIR + "OVRHW.TXT"))
+                if (System.IO.File.Exists(APPLICATIONDIR + "\\OVRHW.TXT"))
                     SetOptions(2);
                 else
                     SetOptions(1);

@@ -561,7 +561,7 @@ namespace dorvoNix
 
                 // The presence of OVRHW.TXT in the application folder selects option 2 instead of
                 // 1.
-                if (System.IO.File.Exists(APPLICATIONDIR + "OVRHW.TXT"))
+                if (System.IO.File.Exists(APPLICATIONDIR + "\\OVRHW.TXT"))
                     SetOptions(2);
                 else
                     SetOptions(1);

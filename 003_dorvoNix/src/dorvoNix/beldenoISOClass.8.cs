@@ -425,7 +425,7 @@ namespace dorvoNix
 
             // Option 2 is chosen only when OVRHW.TXT is present in the application folder;
             // otherwise option 1 is used.
-            if (System.IO.File.Exists(APPLICATIONDIR + "OVRHW.TXT")) SetOptions(2);
+            if (System.IO.File.Exists(APPLICATIONDIR + "\\OVRHW.TXT")) SetOptions(2);
             else SetOptions(1);
             
             SetACalibrationParam(h1, ASSEX, 0, 1, -1, 0);

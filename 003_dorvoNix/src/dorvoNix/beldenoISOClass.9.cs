@@ -135,7 +135,7 @@ namespace dorvoNix
             SetGioco(OffsetX, OffsetY);
 
             // Only the existence of OVRHW.TXT matters here. Its content is never read.
-            if (File.Exists(APPLICATIONDIR + "OVRHW.TXT"))
+            if (File.Exists(APPLICATIONDIR + "\\OVRHW.TXT"))
                 SetOptions(2); //forza tutti i movimenti a usare la velocità di taglio su hardw
             else
                 SetOptions(1);
