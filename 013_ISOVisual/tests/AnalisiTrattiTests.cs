@@ -48,6 +48,32 @@ namespace ISOVisual.Tests
         }
 
         [Fact]
+        public void CommentsAndNonMotionCodesAddNoSegment()
+        {
+            string path = Path.Combine(Path.GetTempPath(), "isovisual_commenti_" + Guid.NewGuid().ToString("N") + ".iso");
+            // The cut ends in a comment; G28 (home return) is no arc.
+            File.WriteAllLines(path, new[] { "G00 X0 Y0", "G01 X10 Y0 F1000 (taglio)", "G28 X0 Y0" });
+            try
+            {
+                using (FrmAnalisiTratti f = new FrmAnalisiTratti())
+                {
+                    OpenFileDialog dlg = (OpenFileDialog)typeof(FrmAnalisiTratti).GetField("openFileDialog2", Any).GetValue(f);
+                    dlg.FileName = path;
+                    typeof(FrmAnalisiTratti).GetMethod("openFileDialog2_FileOk", Any).Invoke(f, new object[] { dlg, new CancelEventArgs() });
+
+                    var t = f.tracciato;
+                    Assert.Equal(2, t.Count);
+                    Assert.Equal(1, t[1].type);
+                    Assert.Equal(10.0, t[1].lenght, 6);
+                }
+            }
+            finally
+            {
+                File.Delete(path);
+            }
+        }
+
+        [Fact]
         public void ArcLengthIsRadiusTimesSweep()
         {
             string path = Path.Combine(Path.GetTempPath(), "isovisual_archi_" + Guid.NewGuid().ToString("N") + ".iso");

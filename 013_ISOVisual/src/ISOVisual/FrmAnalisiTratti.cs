@@ -6,6 +6,7 @@ using System.Data;
 using System.Drawing;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
 namespace ISOVisual
@@ -225,14 +226,15 @@ namespace ISOVisual
                     pos = num[count].IndexOfAny(stopchar, start);
                     if (pos == -1)
                     {
-                        stringhe[nElement++] = num[count].Substring(end);
+                        if (end < num[count].Length) stringhe[nElement++] = num[count].Substring(end);
                         break;
                     }
 
-                    // A comment is skipped as a whole, and end moves past ')'. If ')' is missing,
-                    // the rest of the line is dropped.
+                    // The word before a comment is kept, the comment is skipped as a whole, and end
+                    // moves past ')'. If ')' is missing, the rest of the line is dropped.
                     if (num[count][pos] == stopchar[10])
                     {
+                        if (start > 0 && pos > end) stringhe[nElement++] = num[count].Substring(end, pos - end);
                         //salta la parentisi con word G
                         pos = num[count].IndexOfAny(stopchar2, pos + 1);
                         if (pos == -1)
@@ -253,7 +255,7 @@ namespace ISOVisual
                         }
                     }
                 }
-                // Blank lines and lines whose last word is empty produce no segment.
+                // Blank lines and comment-only lines give no word and produce no segment.
                 if (nElement == 0 || stringhe[nElement - 1].Length == 0)
                 {
                     //nessuna word nel num[count]
@@ -269,9 +271,9 @@ namespace ISOVisual
                     {
                         try
                         {
-                            // The order of the tests matters. "G100" also contains "G1", and "G01"
-                            // also contains "G0", so the more specific codes must be checked
-                            // first.
+                            // G1, G2 and G3 must not be followed by another digit, so G17, G20 or
+                            // G28 are no moves. "G01" also contains "G0", so the more specific
+                            // codes must be checked first.
                             if (stringhe[nword].Contains("G100"))
                             {
                                 rapid = false;
@@ -279,21 +281,21 @@ namespace ISOVisual
                                 arco = false;
                                 linea = false;
                             }
-                            else if (stringhe[nword].Contains("G01") || stringhe[nword].Contains("G1"))
+                            else if (Regex.IsMatch(stringhe[nword], "G0?1(?![0-9])"))
                             {
                                 rapid = false;
                                 sarco = false;
                                 arco = false;
                                 linea = true;
                             }
-                            else if (stringhe[nword].Contains("G02") || stringhe[nword].Contains("G2"))
+                            else if (Regex.IsMatch(stringhe[nword], "G0?2(?![0-9])"))
                             {
                                 rapid = false;
                                 sarco = true;
                                 arco = false;
                                 linea = false;
                             }
-                            else if (stringhe[nword].Contains("G03") || stringhe[nword].Contains("G3"))
+                            else if (Regex.IsMatch(stringhe[nword], "G0?3(?![0-9])"))
                             {
                                 rapid = false;
                                 sarco = false;
@@ -576,6 +578,7 @@ namespace ISOVisual
 
                 if (str[pos] == stopchar[10])
                 {
+                    if (start > 0 && pos > end) stringhe[nElement++] = str.Substring(end, pos - end);
                     //salta la parentisi con word G
                     pos = str.IndexOfAny(stopchar2, pos + 1);
                     if (pos == -1)
@@ -614,21 +617,21 @@ namespace ISOVisual
                         arco = false;
                         linea = false;
                     }
-                    else if (stringhe[nword].Contains("G01") || stringhe[nword].Contains("G1"))
+                    else if (Regex.IsMatch(stringhe[nword], "G0?1(?![0-9])"))
                     {
                         rapid = false;
                         sarco = false;
                         arco = false;
                         linea = true;
                     }
-                    else if (stringhe[nword].Contains("G02") || stringhe[nword].Contains("G2"))
+                    else if (Regex.IsMatch(stringhe[nword], "G0?2(?![0-9])"))
                     {
                         rapid = false;
                         sarco = true;
                         arco = false;
                         linea = false;
                     }
-                    else if (stringhe[nword].Contains("G03") || stringhe[nword].Contains("G3"))
+                    else if (Regex.IsMatch(stringhe[nword], "G0?3(?![0-9])"))
                     {
                         rapid = false;
                         sarco = false;
