@@ -46,8 +46,7 @@ namespace dorvoNix
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out taglioXpos, beldenoISOClass.fisosrc[i], "X");
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out taglioYpos, beldenoISOClass.fisosrc[i], "Y");
                 }
-                else if (beldenoISOClass.fisosrc[i].Contains("G1") ||
-                    beldenoISOClass.fisosrc[i].Contains("G01"))
+                else if (System.Text.RegularExpressions.Regex.IsMatch(beldenoISOClass.fisosrc[i], "G0?1(?![0-9])"))
                 {
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out xn, beldenoISOClass.fisosrc[i], "X");
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out yn, beldenoISOClass.fisosrc[i], "Y");
@@ -130,8 +129,7 @@ namespace dorvoNix
                         break;
                     }
                 }
-                else if (beldenoISOClass.fisosrc[i].Contains("G1") ||
-                    beldenoISOClass.fisosrc[i].Contains("G01"))
+                else if (System.Text.RegularExpressions.Regex.IsMatch(beldenoISOClass.fisosrc[i], "G0?1(?![0-9])"))
                 {
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out xn, beldenoISOClass.fisosrc[i], "X");
                     beldenoISOClass.ip_ConvRigaASCII_NUM(out yn, beldenoISOClass.fisosrc[i], "Y");
