@@ -873,8 +873,7 @@ namespace ISOVisual
 
                 int count = 0;
 
-                string[] lines = new string[4500000];
-                lines = System.IO.File.ReadAllLines(openFileDialog1.FileName);
+                string[] lines = System.IO.File.ReadAllLines(openFileDialog1.FileName);
                 string[] sstr = new string[10];
                 for (long index = 0; index < lines.Length; index++)
                 {
@@ -884,7 +883,7 @@ namespace ISOVisual
                         float x1 = float.Parse(sstr[0]);
                         float y1 = float.Parse(sstr[1]);
 
-                        chart1.Series[6].Points.AddXY(float.Parse(sstr[0]), float.Parse(sstr[1]));
+                        chart1.Series[6].Points.AddXY(x1, y1);
                         Application.DoEvents();
                     }
                     catch { }
