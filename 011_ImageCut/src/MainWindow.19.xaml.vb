@@ -85,7 +85,7 @@ Partial Public Class MainWindow
         If save.ShowDialog().Value Then
             ' For example, "job" is saved as "job.VXML".
             If Not save.FileName.ToUpper.EndsWith(".VXML") Then save.FileName &= ".VXML"
-            Dim sa = New k()
+            Dim sa = New frmXMLInfo()
             sa.ShowDialog()
             XMLExport(save.FileName, sa.dt)
         End If

@@ -1,6 +1,6 @@
 Imports System.Windows
 
-Public Class k
+Public Class frmXMLInfo
 
     ''' <summary>
     ''' Stays Nothing unless OK is pressed, so callers must check it before reading the single row.
