@@ -81,18 +81,18 @@ Partial Public Class MainWindow
       For Each dT As DataTable In ds.Tables
          If dT.TableName.Contains("PassElement") = True Then
             Dim newPassElement As New PassElement
-            newPassElement.OriginalTopSize = ParseXaml(dT.Rows(0)("OriginalTopSize"))
-            newPassElement.OriginalBottomSize = ParseXaml(dT.Rows(0)("OriginalBottomSize"))
-            newPassElement.OriginalPosition = ParseXaml(dT.Rows(0)("OriginalPosition"))
+            newPassElement.OriginalTopSize = CaricaESalva.ParseXaml(dT.Rows(0)("OriginalTopSize"))
+            newPassElement.OriginalBottomSize = CaricaESalva.ParseXaml(dT.Rows(0)("OriginalBottomSize"))
+            newPassElement.OriginalPosition = CaricaESalva.ParseXaml(dT.Rows(0)("OriginalPosition"))
             newPassElement.TemplateCode = dT.Rows(0)("TemplateCode")
-            newPassElement.Position = ParseXaml(dT.Rows(0)("Position"))
+            newPassElement.Position = CaricaESalva.ParseXaml(dT.Rows(0)("Position"))
             newPassElement.Acceleration = dT.Rows(0)("Acceleration")
             newPassElement.Speed = dT.Rows(0)("Speed")
 
             newPassElement.LiftBlade = dT.Rows(0)("LiftBlade")
             newPassElement.MyType = dT.Rows(0)("MyType")
-            newPassElement.TopBoundsreal = ParseXaml(dT.Rows(0)("TopBoundsReal"))
-            newPassElement.BottomBoundsreal = ParseXaml(dT.Rows(0)("BottomBoundsReal"))
+            newPassElement.TopBoundsreal = CaricaESalva.ParseXaml(dT.Rows(0)("TopBoundsReal"))
+            newPassElement.BottomBoundsreal = CaricaESalva.ParseXaml(dT.Rows(0)("BottomBoundsReal"))
             newPassElement.RotationAngle = Val(dT.Rows(0)("RotationAngle").ToString.Replace(",", "."))
             Try
                newPassElement.CutIndex = dT.Rows(0)("CutIndex")
@@ -132,8 +132,8 @@ Partial Public Class MainWindow
                Dim newApr As New Apertura
                Dim aprTable As DataTable = ds.Tables(ap)
 
-               newApr.GeoDraw = ParseXaml(aprTable.Rows(0)("GeoDraw"))
-               newApr.GeoDrawVideo = ParseXaml(aprTable.Rows(0)("GeoDrawVideo"))
+               newApr.GeoDraw = CaricaESalva.ParseXaml(aprTable.Rows(0)("GeoDraw"))
+               newApr.GeoDrawVideo = CaricaESalva.ParseXaml(aprTable.Rows(0)("GeoDrawVideo"))
                CType(newApr.GeoDraw, System.Windows.Media.GeometryDrawing).Geometry = ToLineSegment(CType(newApr.GeoDraw, System.Windows.Media.GeometryDrawing).Geometry)
                CType(newApr.GeoDrawVideo, System.Windows.Media.GeometryDrawing).Geometry = ToLineSegment(CType(newApr.GeoDrawVideo, System.Windows.Media.GeometryDrawing).Geometry)
                newApr.Layer = aprTable.Rows(0)("Layer")
@@ -218,27 +218,6 @@ Partial Public Class MainWindow
       End Try
 
    End Sub
-   ''' <summary>
-   ''' Walks every XAML node before parsing. Only value types, Freezables and x:Null are allowed,
-   ''' and unresolved types are rejected. Anything else throws before XamlReader.Parse creates
-   ''' objects. Callers in carica do not catch this, so a rejected file stops the load.
-   ''' </summary>
-   Private Shared Function ParseXaml(ByVal xaml As String) As Object
-      Using sr As New StringReader(xaml)
-         Using xr As New System.Xaml.XamlXmlReader(sr, XamlReader.GetWpfSchemaContext())
-            While xr.Read()
-               If xr.NodeType = System.Xaml.XamlNodeType.StartObject Then
-                  Dim t As Type = Nothing
-                  If xr.Type IsNot Nothing Then t = xr.Type.UnderlyingType
-                  If t Is Nothing OrElse Not (t.IsValueType OrElse GetType(Freezable).IsAssignableFrom(t) OrElse t Is GetType(NullExtension)) Then
-                     Throw New XamlParseException("Unsupported element type in design data.")
-                  End If
-               End If
-            End While
-         End Using
-      End Using
-      Return XamlReader.Parse(xaml)
-   End Function
    ''' <summary>
    ''' Invoke waits until the empty handler runs at Background priority. By then, queued work of
    ''' higher priority, such as layout and rendering, has already run.

@@ -17,7 +17,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -35,7 +35,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -54,7 +54,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -73,7 +73,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -92,7 +92,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -111,7 +111,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -130,7 +130,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -149,7 +149,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -168,7 +168,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -187,7 +187,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -206,7 +206,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -225,7 +225,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -244,7 +244,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.LargeVG = CBool(dtt.Rows(0)("LargeVG"))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -261,7 +261,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
                 Catch ex As Exception
@@ -294,7 +294,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -312,7 +312,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -331,7 +331,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -349,7 +349,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -365,7 +365,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -381,7 +381,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -399,7 +399,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -417,7 +417,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -436,7 +436,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -452,7 +452,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -470,7 +470,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -488,7 +488,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -504,7 +504,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 Try
@@ -521,7 +521,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -542,7 +542,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -564,7 +564,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -586,7 +586,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -607,7 +607,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -628,7 +628,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -649,7 +649,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -670,7 +670,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -691,7 +691,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 Try
@@ -708,7 +708,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -726,7 +726,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -746,7 +746,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -769,7 +769,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
@@ -790,7 +790,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
@@ -806,7 +806,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -824,7 +824,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -842,7 +842,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -860,7 +860,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -879,7 +879,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -900,7 +900,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -923,7 +923,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -945,7 +945,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
 
@@ -963,7 +963,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
 
@@ -981,7 +981,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1003,7 +1003,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1025,7 +1025,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1045,7 +1045,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1064,7 +1064,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1083,7 +1083,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1104,7 +1104,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1125,7 +1125,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1146,7 +1146,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1169,7 +1169,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1190,7 +1190,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1208,7 +1208,7 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
@@ -1232,11 +1232,11 @@ Partial Public Module CaricaESalva
                 Pel.ObjTemplate = OT
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
-                OT.OriginalCornerPath = TrasformGeo.ToLineSegment(XamlReader.Parse(CStr(dtt.Rows(0)("OriginalCornerPath"))))
-                OT.ActualCornerPath = TrasformGeo.ToLineSegment(XamlReader.Parse(CStr(dtt.Rows(0)("ActualCornerPath"))))
+                OT.OriginalCornerPath = TrasformGeo.ToLineSegment(ParseXaml(CStr(dtt.Rows(0)("OriginalCornerPath"))))
+                OT.ActualCornerPath = TrasformGeo.ToLineSegment(ParseXaml(CStr(dtt.Rows(0)("ActualCornerPath"))))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
                 Catch ex As Exception
@@ -1252,7 +1252,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.DimensioneFont = dtt.Rows(0)("DimensioneFont")
                 If OT.DimensioneFont > 60 Then
                     OT.DimensioneFont = 60
@@ -1279,7 +1279,7 @@ Partial Public Module CaricaESalva
 
                 OT.Width = Val(dtt.Rows(0)("width").ToString.Replace(",", "."))
                 OT.Height = Val(dtt.Rows(0)("height").ToString.Replace(",", "."))
-                OT.Position = XamlReader.Parse(CType(dtt.Rows(0)("position"), String))
+                OT.Position = ParseXaml(CType(dtt.Rows(0)("position"), String))
                 OT.InitialHeight = Val(dtt.Rows(0)("InitialHeight").ToString.Replace(",", "."))
                 OT.InitialWidth = Val(dtt.Rows(0)("InitialWidth").ToString.Replace(",", "."))
                 Try
@@ -1295,5 +1295,27 @@ Partial Public Module CaricaESalva
                 OT.PathGeo = listaPAthGeo
         End Select
     End Sub
+
+    ''' <summary>
+    ''' Walks every XAML node before parsing. Only value types, Freezables and x:Null are allowed,
+    ''' and unresolved types are rejected. Anything else throws before XamlReader.Parse creates
+    ''' objects. A caller that does not catch this stops its load on a rejected file.
+    ''' </summary>
+    Public Function ParseXaml(ByVal xaml As String) As Object
+        Using sr As New System.IO.StringReader(xaml)
+            Using xr As New System.Xaml.XamlXmlReader(sr, XamlReader.GetWpfSchemaContext())
+                While xr.Read()
+                    If xr.NodeType = System.Xaml.XamlNodeType.StartObject Then
+                        Dim t As Type = Nothing
+                        If xr.Type IsNot Nothing Then t = xr.Type.UnderlyingType
+                        If t Is Nothing OrElse Not (t.IsValueType OrElse GetType(Freezable).IsAssignableFrom(t) OrElse t Is GetType(NullExtension)) Then
+                            Throw New XamlParseException("Unsupported element type in design data.")
+                        End If
+                    End If
+                End While
+            End Using
+        End Using
+        Return XamlReader.Parse(xaml)
+    End Function
 
 End Module
