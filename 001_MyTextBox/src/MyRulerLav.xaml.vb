@@ -135,10 +135,12 @@ Partial Public Class MyRulerLav
             Case "T", "B"
                 CType(MyCanvas.Children(0), Line).X1 = pos
                 CType(MyCanvas.Children(0), Line).X2 = pos
+                CType(MyCanvas.Children(0), Line).Stroke = New SolidColorBrush(Colors.Red)
 
             Case "L", "R"
                 CType(MyCanvas.Children(0), Line).Y1 = pos
                 CType(MyCanvas.Children(0), Line).Y2 = pos
+                CType(MyCanvas.Children(0), Line).Stroke = New SolidColorBrush(Colors.Red)
         End Select
 
 
