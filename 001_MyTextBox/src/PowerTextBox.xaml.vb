@@ -231,7 +231,7 @@ Public Class PowerTextBox
                 ' If UM is Nothing, ToUpper throws and the Catch skips all fraction handling. The
                 ' leading-zero fix above has already been applied by then.
                 If UM.ToUpper = "INCH" And isNumericContent Then
-                    If TextBox1.Text.Contains(" ") And TextBox1.Text.Contains("/") Then
+                    If TextBox1.Text.Contains(" ") And TextBox1.Text.IndexOf("/") > TextBox1.Text.IndexOf(" ") Then
                         ' This uses only the first space and the first slash. "1 3/4" gives a =
                         ' "1", num = "3" and den = "4", so the result is Format(1.75, FormatSt).
                         ' If num or den is not numeric, d stays 0.
@@ -239,8 +239,6 @@ Public Class PowerTextBox
                         Dim a As String = TextBox1.Text.Substring(0, index)
                         Dim restOfString As String = TextBox1.Text.Substring(index + 1)
                         Dim indexSlash As Integer = restOfString.IndexOf("/")
-                        ' If the slash comes before the space, indexSlash is -1 and Substring
-                        ' throws, so the text is left unchanged.
                         Dim num As String = restOfString.Substring(0, indexSlash)
                         Dim den As String = restOfString.Substring(indexSlash + 1)
                         Dim d As Double
@@ -287,13 +285,13 @@ Public Class PowerTextBox
         End Try
     End Sub
     ''' <summary>
-    ''' This Me.IsTabStop belongs to the UserControl, not to TextBox1. Swallowing the first click
+    ''' This tabStopInternal reads TextBox1, not the UserControl. Swallowing the first click
     ''' keeps the GotFocus SelectAll from being undone by caret placement.
     ''' </summary>
     Private Sub TextBox1_PreviewMouseLeftButtonDown(ByVal sender As Object, _
                                             ByVal e As System.Windows.Input.MouseButtonEventArgs) _
                         Handles TextBox1.PreviewMouseLeftButtonDown
-        If Me.IsTabStop Then
+        If tabStopInternal Then
             Dim clickedControl As TextBox = DirectCast(sender, TextBox)
             If clickedControl IsNot Nothing Then
                 If Not clickedControl.IsKeyboardFocusWithin Then
@@ -373,21 +371,21 @@ Public Class PowerTextBox
                     End If
                     
                 End If
+            End If
 
-                If TextBox1.Text.Contains("/") And Not TextBox1.Text.Contains(" ") Then
-                    Dim S As String = TextBox1.Text
-                    Dim index As Integer = S.IndexOf("/")
-                    Dim num As String = S.Substring(0, index)
-                    Dim den As String = S.Substring(index + 1)
-                    Dim d As Double
+            If TextBox1.Text.Contains("/") And Not TextBox1.Text.Contains(" ") And isNumericContent Then
+                Dim S As String = TextBox1.Text
+                Dim index As Integer = S.IndexOf("/")
+                Dim num As String = S.Substring(0, index)
+                Dim den As String = S.Substring(index + 1)
+                Dim d As Double
 
-                    If IsNumeric(den) And IsNumeric(num) Then
-                        d = num / den
-                    End If
-
-                    TextBox1.Text = Format(d, FormatSt)
-
+                If IsNumeric(den) And IsNumeric(num) Then
+                    d = num / den
                 End If
+
+                TextBox1.Text = Format(d, FormatSt)
+
             End If
 
         Catch ex As Exception
