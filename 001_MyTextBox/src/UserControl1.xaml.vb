@@ -360,7 +360,7 @@ Public Class UserControl1
                 ' Example: "2 3/4" gives 2 + 0.75 = 2.75, formatted with FormatSt. Non-numeric
                 ' parts leave d at 0.
                 If UM.ToUpper = "INCH" And IsNumericContent Then
-                    If TextBox1.Text.Contains(" ") And TextBox1.Text.Contains("/") Then
+                    If TextBox1.Text.Contains(" ") And TextBox1.Text.IndexOf("/") > TextBox1.Text.IndexOf(" ") Then
                         Dim index As Integer = TextBox1.Text.IndexOf(" ")
                         Dim wholeNum As String = TextBox1.Text.Substring(0, index)
 
@@ -706,7 +706,7 @@ Public Class UserControl1
                 ' When UM is Nothing the Catch swallows the exception, leaving the text with only
                 ' the separator fix.
                 If UM.ToUpper = "INCH" And IsNumericContent Then
-                    If TextBox1.Text.Contains(" ") And TextBox1.Text.Contains("/") Then
+                    If TextBox1.Text.Contains(" ") And TextBox1.Text.IndexOf("/") > TextBox1.Text.IndexOf(" ") Then
                         Dim index As Integer = TextBox1.Text.IndexOf(" ")
                         Dim wholeNum As String = TextBox1.Text.Substring(0, index)
 
