@@ -446,7 +446,7 @@ Public Class KeypadWindow
             Else
                 ' M39 selects head 2 before the output bit is read.
                 CallTxCnc("M39" & Chr(13), New System.Text.StringBuilder(200))
-                If Uscita(Machine.TESTA_BASSA_1) Then
+                If Uscita(Machine.TESTA_BASSA_2) Then
                     CallTxCnc("G67 P" & Machine.ABBASSA_TESTA_2.ToString & Chr(13), New System.Text.StringBuilder(200))
                 Else
                     CallTxCnc("G68 P" & Machine.ABBASSA_TESTA_2.ToString & Chr(13), New System.Text.StringBuilder(200))
@@ -465,9 +465,9 @@ Public Class KeypadWindow
                 End If
             Else
                 CallTxCnc("M39" & Chr(13), New System.Text.StringBuilder(200))
-                If Uscita(Machine.LAMA_BASSA_1) Then
+                If Uscita(Machine.LAMA_BASSA_2) Then
                     CallTxCnc("G67 P" & Machine.ABBASSA_LAMA_2.ToString & Chr(13), New System.Text.StringBuilder(200))
-                ElseIf Uscita(Machine.TESTA_BASSA_1) Then
+                ElseIf Uscita(Machine.TESTA_BASSA_2) Then
 
                     CallTxCnc("G68 P" & Machine.ABBASSA_LAMA_2.ToString & Chr(13), New System.Text.StringBuilder(200))
                 End If
