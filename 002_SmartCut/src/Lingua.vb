@@ -62,7 +62,7 @@ Module Lingua
 
                     ' A tooltip is translated only when the control already has a non-empty one. A
                     ' table row alone does not add a tooltip to a control that has none.
-                    If myChild.tooltip <> "" AndAlso (CType(myChild, System.Windows.Controls.Button).ToolTip <> "^" And CType(myChild, System.Windows.Controls.Button).ToolTip <> "˅") Then
+                    If myChild.tooltip <> "" AndAlso (CType(myChild, System.Windows.Controls.Button).ToolTip <> "˄" And CType(myChild, System.Windows.Controls.Button).ToolTip <> "˅") Then
                         For Each rigaLingua As DataRow In tabLingua.Rows
                             If rigaLingua("form") = frm And rigaLingua("nome") = myChild.name And rigaLingua("proprieta") = "Tooltip" Then
                                 myChild.tooltip = rigaLingua("testo")
@@ -298,16 +298,17 @@ Module Lingua
             Dim ff = FreeFile()
             FileOpen(ff, path, OpenMode.Input)
             Do While Not EOF(ff)
-                ' Every line, blank ones included, must have at least five fields, or app(1) to
-                ' app(4) go out of range. Fields after the fifth are ignored, and a translated
-                ' text cannot contain a semicolon.
+                ' Lines with fewer than five fields, blank ones included, are skipped. Fields
+                ' after the fifth are ignored, and a translated text cannot contain a semicolon.
                 Dim app = Split(LineInput(ff), ";")
-                tabLingua.Rows.Add()
-                tabLingua.Rows(tabLingua.Rows.Count - 1).Item("testo") = app(0)
-                tabLingua.Rows(tabLingua.Rows.Count - 1).Item("form") = app(1)
-                tabLingua.Rows(tabLingua.Rows.Count - 1).Item("tipo") = app(2)
-                tabLingua.Rows(tabLingua.Rows.Count - 1).Item("nome") = app(3)
-                tabLingua.Rows(tabLingua.Rows.Count - 1).Item("proprieta") = app(4)
+                If app.Length >= 5 Then
+                    tabLingua.Rows.Add()
+                    tabLingua.Rows(tabLingua.Rows.Count - 1).Item("testo") = app(0)
+                    tabLingua.Rows(tabLingua.Rows.Count - 1).Item("form") = app(1)
+                    tabLingua.Rows(tabLingua.Rows.Count - 1).Item("tipo") = app(2)
+                    tabLingua.Rows(tabLingua.Rows.Count - 1).Item("nome") = app(3)
+                    tabLingua.Rows(tabLingua.Rows.Count - 1).Item("proprieta") = app(4)
+                End If
             Loop
             FileClose(ff)
         End If
@@ -331,11 +332,13 @@ Module Lingua
                 Dim ff = FreeFile()
                 FileOpen(ff, path, OpenMode.Input)
                 Do While Not EOF(ff)
-                    ' Lines are ID;Pag, and each line needs at least two fields.
+                    ' Lines are ID;Pag; a line with fewer fields is skipped.
                     Dim app = Split(LineInput(ff), ";")
-                    tabLinguaHelp.Rows.Add()
-                    tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("ID") = app(0)
-                    tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("Pag") = app(1)
+                    If app.Length > 1 Then
+                        tabLinguaHelp.Rows.Add()
+                        tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("ID") = app(0)
+                        tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("Pag") = app(1)
+                    End If
                 Loop
                 FileClose(ff)
             End If
@@ -352,6 +355,7 @@ Module Lingua
             End If
         Next
 
+        If VSettings Is Nothing Then Exit Sub
         Dim myhelp As String = PathSettings & "\lang\" & VSettings.Language & "\Help.pdf"
         ' The /A argument is quoted because of the "&" between open parameters. For example, a
         ' page of 34 gives /A "page=34&pagemode=bookmarks" followed by the quoted path of
