@@ -19,8 +19,8 @@ Partial Public Class frmCutting
     ''' CNCException from either step lands in the Catch.
     ''' </summary>
     Private Sub cmdCambioTesta_PreviewMouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles cmdCambioTesta.PreviewMouseLeftButtonUp, cmdCambioTesta2.PreviewMouseLeftButtonUp
-        LavorazioneShared.AzzeramentoAssi()
         Try
+            LavorazioneShared.AzzeramentoAssi()
             LavorazioneShared.PosizionaPerCambioTesta()
 
             If (LavorazioneShared.Machine.HeadsNumber = 2 And Not LavorazioneShared.Machine.RoxyZIndipendenteTesta2) Then
@@ -40,6 +40,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = exs.Description
             lblErr2.Content = exs.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             ' The window is re-enabled so the operator can work the screen after the error is
             ' shown.
             Me.IsEnabled = True
