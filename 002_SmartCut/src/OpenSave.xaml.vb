@@ -117,16 +117,20 @@ Class OpenSave
         End Try
 
         Dim f As FileInfo
-        Dim di As DirectoryInfo = New DirectoryInfo(txtFilesPath.Text)
+        Try
+            Dim di As DirectoryInfo = New DirectoryInfo(txtFilesPath.Text)
 
-        Dim afi() As FileInfo = di.GetFiles()
+            Dim afi() As FileInfo = di.GetFiles()
 
-        lbxFiles.Items.Clear()
+            lbxFiles.Items.Clear()
 
 
-        For Each f In afi
-            If f.Extension.ToUpper = ".VDS" Then lbxFiles.Items.Add(f.Name)
-        Next
+            For Each f In afi
+                If f.Extension.ToUpper = ".VDS" Then lbxFiles.Items.Add(f.Name)
+            Next
+        Catch ex As Exception
+
+        End Try
 
         Try
             Dim ds As New DataSet
@@ -228,11 +232,11 @@ Class OpenSave
             End Try
         Next
         threadList.Clear()
+        _SelectedFile = txtFilesPath.Text + "\" & lbxFiles.SelectedItem
         Dim newThread As New Thread(AddressOf DoCarica)
         threadList.Add(newThread)
         newThread.Start()
         DoEvents(Me.Dispatcher)
-        _SelectedFile = txtFilesPath.Text + "\" & lbxFiles.SelectedItem
     End Sub
 
     Private Sub DoCarica()
@@ -273,11 +277,11 @@ Class OpenSave
             End Try
         Next
         threadList.Clear()
+        _SelectedFile = lbxPreferites.SelectedItem
         Dim newThread As New Thread(AddressOf DoCarica)
         threadList.Add(newThread)
         newThread.Start()
         DoEvents(Me.Dispatcher)
-        _SelectedFile = lbxPreferites.SelectedItem
 
     End Sub
 
@@ -600,6 +604,7 @@ Class OpenSave
     Dim ParsePath() As String
     Dim i As Integer = 0
     Private Sub ExpandTree()
+        i = 0
         ParsePath = txtFilesPath.Text.Split("\")
         For Each nodo As TreeViewItem In TreeView1.Items
             If nodo.Header.ToString.ToUpper = ParsePath(0).ToUpper + "\" Then
@@ -613,7 +618,7 @@ Class OpenSave
     End Sub
     Private Sub Ricorsiva(ByVal nodo As TreeViewItem)
         For Each nd As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count AndAlso nd.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
+            If i < ParsePath.Count AndAlso nd.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
 
                 i += 1
                 nd.IsExpanded = True
@@ -698,6 +703,7 @@ Class OpenSave
     End Sub
 
     Private Sub mnuEdit_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles mnuEdit.Click
+        If lbxFiles.SelectedItem Is Nothing Then Return
         Dim frm As New frmRenameFile
         frm.FileName = lbxFiles.SelectedItem.ToString.Substring(0, lbxFiles.SelectedItem.ToString.Length - 4)
         frm.ShowDialog()
