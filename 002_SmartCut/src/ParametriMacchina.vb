@@ -187,8 +187,8 @@ Public Module ParametriMacchina
     End Function
 
     Public Sub ScriviE0(Row As Integer, Column As Integer, Valore As Double)
-        ' The value is written with the current culture's number format.
-        LavorazioneShared.OutCommand("E0[" & Row & "][" & Column & "]" & "=" & Valore, False)
+        ' The value is written with the invariant number format.
+        LavorazioneShared.OutCommand("E0[" & Row & "][" & Column & "]" & "=" & Valore.ToString(System.Globalization.CultureInfo.InvariantCulture), False)
     End Sub
 
     Public Sub LeggiParametriMacchina()
