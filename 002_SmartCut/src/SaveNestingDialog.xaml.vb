@@ -17,6 +17,9 @@ Public Class SaveNestingDialog
             dirName = txtName.Text
             Me.Close()
         Else
+            Dim mopDir As String = System.IO.Path.GetFullPath(PathSettings & "\mop").TrimEnd("\"c)
+            Dim target As String = System.IO.Path.GetFullPath(PathSettings & "\mop\" & txtName.Text).TrimEnd("\"c)
+            If Not String.Equals(System.IO.Path.GetDirectoryName(target), mopDir, StringComparison.OrdinalIgnoreCase) Then Exit Sub
             ' On Yes the existing folder and all its contents are deleted before the name is
             ' returned; on No the dialog stays open.
             If MsgBox(MLingua(44, "This name is already use. Want to overwrite?"), MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
