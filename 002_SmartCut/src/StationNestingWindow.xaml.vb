@@ -43,6 +43,8 @@ Partial Public Class StationNestingWindow
                         IO.File.Delete(PathSettings & "\DimNesting\XFaceDown.txt")
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
+                        stations = stations.Substring(0, stations.Length - 1)
+                        Exit Sub
                     End Try
                 End If
                 If rdbRight.IsChecked = True Then 'Destra
@@ -60,10 +62,12 @@ Partial Public Class StationNestingWindow
                         IO.File.Delete(PathSettings & "\DimNesting\XFaceDown.txt")
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical)
+                        stations = stations.Substring(0, stations.Length - 1)
+                        Exit Sub
                     End Try
                 End If
-                ' Removed only after both station blocks have run, and outside their Try, so it is
-                ' deleted even if a copy above failed.
+                ' Removed only after both station blocks have run, and outside their Try; a failed
+                ' copy above leaves the window open and the pending layout in place.
                 IO.File.Delete(PathSettings & "\DimNesting\XNest.txt")
                 Me.Close()
             End If
