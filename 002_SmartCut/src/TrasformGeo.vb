@@ -135,7 +135,7 @@ Public Class TrasformGeo
                     ' Arc radii are rescaled only for a ScaleTransform. Under any other transform
                     ' the arc keeps its original size.
                     If TypeOf gt Is ScaleTransform Then
-                        size = gt.Transform(size)
+                        size = New Point(size.X * CType(gt, ScaleTransform).ScaleX, size.Y * CType(gt, ScaleTransform).ScaleY)
                     End If
                     arc.Size = New Size(size.X, size.Y)
                     arc.SweepDirection = CType(s, ArcSegment).SweepDirection
@@ -277,13 +277,13 @@ Public Class TrasformGeo
                 Dim r As Rect
                 If withPen Then
                     r = child.Bounds
-                    If r.TopLeft.X < pMin.X Then
+                    If r.TopLeft.X + LavorazioneShared.PEN_SIZE / 2 < pMin.X Then
                         ' Stroked bounds reach half a pen width past the geometry, so half of
                         ' PEN_SIZE is added back. If PEN_SIZE is 2 and a child's stroked bounds
                         ' start at X 9, pMin.X becomes 10.
                         pMin.X = r.TopLeft.X + LavorazioneShared.PEN_SIZE / 2
                     End If
-                    If r.TopLeft.Y < pMin.Y Then
+                    If r.TopLeft.Y + LavorazioneShared.PEN_SIZE / 2 < pMin.Y Then
                         pMin.Y = r.TopLeft.Y + LavorazioneShared.PEN_SIZE / 2
                     End If
                 Else
@@ -315,10 +315,10 @@ Public Class TrasformGeo
                 Dim r As Rect
                 If withPen Then 'with line thickness
                     r = child.Bounds
-                    If r.BottomRight.X > pMax.X Then
+                    If r.BottomRight.X - LavorazioneShared.PEN_SIZE / 2 > pMax.X Then
                         pMax.X = r.BottomRight.X - LavorazioneShared.PEN_SIZE / 2
                     End If
-                    If r.BottomRight.Y > pMax.Y Then
+                    If r.BottomRight.Y - LavorazioneShared.PEN_SIZE / 2 > pMax.Y Then
                         pMax.Y = r.BottomRight.Y - LavorazioneShared.PEN_SIZE / 2
                     End If
                 Else
@@ -388,6 +388,7 @@ Public Class TrasformGeo
                 If TypeOf s Is LineSegment Or TypeOf s Is ArcSegment Then
                     ' segment has x,y
                     s.Point = New Point(s.point.x, s.Point.Y + (2 * (ny - s.Point.Y)))
+                    If TypeOf s Is ArcSegment Then CType(s, ArcSegment).SweepDirection = If(CType(s, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
 
                 If TypeOf s Is BezierSegment Then
@@ -505,6 +506,7 @@ Public Class TrasformGeo
                     ' segment has x,y
 
                     s.Point = New Point(s.point.x, s.Point.Y + (2 * (ny - s.Point.Y)))
+                    If TypeOf s Is ArcSegment Then CType(s, ArcSegment).SweepDirection = If(CType(s, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
 
                 If TypeOf s Is BezierSegment Then
@@ -534,6 +536,7 @@ Public Class TrasformGeo
                     ' segment has x,y
 
                     s.Point = New Point(s.Point.x + (2 * (ny - s.Point.x)), s.point.y)
+                    If TypeOf s Is ArcSegment Then CType(s, ArcSegment).SweepDirection = If(CType(s, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
 
                 If TypeOf s Is BezierSegment Then
@@ -593,6 +596,7 @@ Public Class TrasformGeo
                     arc.SweepDirection = CType(s, ArcSegment).SweepDirection
                     arc.IsLargeArc = CType(s, ArcSegment).IsLargeArc
                     arc.RotationAngle = CType(s, ArcSegment).RotationAngle
+                    If TypeOf gt Is RotateTransform Then arc.RotationAngle += CType(gt, RotateTransform).Angle
                     s_Col.Add(arc)
                 End If
 
