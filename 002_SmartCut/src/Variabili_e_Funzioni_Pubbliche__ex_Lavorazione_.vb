@@ -242,7 +242,7 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
                                 If LavorazioneShared.PlcRetVal <> 0 And Not Esc Then
                                     LavorazioneShared.Controllo = VStudioClass.EnumClass.PLC.Beldeno1100
                                     LavorazioneShared.ControlloBy = VStudioClass.EnumClass.PLCBYCODE.DorvoNix
-                                    frmC.lblConnect2.Content = "COM" & k - 1 & " T1110"
+                                    frmC.lblConnect2.Content = "COM" & k - 1 & " T1100"
                                     DoEvents(frmC.Dispatcher)
                                     LavorazioneShared.PlcRetVal = dorvoNix.beldenoISOClass.inOpenCnc(k - 1, 100, 0, 1, My.Application.Info.DirectoryPath & "\")
                                     If Keyboard.IsKeyDown(Key.Escape) Then Esc = True
@@ -999,12 +999,13 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
     ''' DELAY
     ''' </summary>
     Public Sub Delay(ByVal sec As Double)
-        ' Busy-waits for sec seconds while pumping the dispatcher, so the UI keeps painting.
-        ' Fractions work because Timer counts seconds with a fractional part. The CPU stays busy
-        ' for the whole wait.
-        Dim tempo As Double = Timer
-        Do While Timer - tempo < sec
+        ' Waits for sec seconds while pumping the dispatcher, so the UI keeps painting.
+        ' Fractions work because the elapsed time is measured in seconds with a fractional part.
+        ' A short sleep between pumps keeps the CPU from spinning.
+        Dim tempo As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        Do While tempo.Elapsed.TotalSeconds < sec
             DoEvents(frmC.Dispatcher)
+            System.Threading.Thread.Sleep(1)
         Loop
     End Sub
 
