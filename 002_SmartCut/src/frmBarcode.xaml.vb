@@ -65,8 +65,9 @@ Partial Public Class frmBarCode
     Private Sub cmdImport_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdImport.Click
         Dim openFile As New Forms.OpenFileDialog
         openFile.InitialDirectory = LavorazioneShared.VSettings.DefaultPasspartoutPath
-        openFile.ShowDialog()
-        txtBarCode.Text = openFile.FileName
+        If openFile.ShowDialog() = Forms.DialogResult.OK Then
+            txtBarCode.Text = openFile.FileName
+        End If
 
 
     End Sub
