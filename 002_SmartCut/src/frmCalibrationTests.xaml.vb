@@ -100,7 +100,7 @@ Partial Public Class frmCalibrationTests
         End If
 
         'controllo con correttezza rispetto all'utensile scelto e non traddatrice sbagliata
-        If cboHolder.SelectedIndex = -1 Or Not Machine.Tool_Head(cboHolder.SelectedIndex).Contains(ToolCodeBase(imgTool.ToolTip.ToString)) Then
+        If cboHolder.SelectedIndex = -1 OrElse Not Machine.Tool_Head(cboHolder.SelectedIndex).Contains(ToolCodeBase(imgTool.ToolTip.ToString)) Then
             ' cboHolder item order must match Machine.Tool_Head indexing.
             lblHolder.Foreground = New SolidColorBrush(Colors.OrangeRed)
             lblHolder.FontWeight = FontWeights.DemiBold
