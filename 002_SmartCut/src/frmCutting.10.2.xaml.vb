@@ -169,7 +169,7 @@ Partial Class frmCutting
                 ' The right mat is placed from the right zero inwards. Origin X = right zero minus
                 ' mat width minus offset. With everything in mm, zero 1000, width 500 and offset
                 ' 20 give origin 480, so the right edge sits at 980.
-                WPass.Origin = New System.Windows.Point(ConvertUM("mm", WmatR) - WPass.Width - updDistX1.Text, updDistY1.Text)
+                WPass.Origin = New System.Windows.Point(WmatR / ConvertUM(WPass.UM, LavorazioneShared.VSettings.ConvertFactor) - WPass.Width - updDistX1.Text, updDistY1.Text)
                 System.Windows.Controls.Canvas.SetLeft(myChild, XVideo(ConvertUM(WPass.UM, WPass.Origin.X), canvasPP, ConvertUM("mm", LavorazioneShared.Machine.Dimensione.Width)))
                 System.Windows.Controls.Canvas.SetTop(myChild, YVideo(ConvertUM(WPass.UM, WPass.Origin.Y), canvasPP, ConvertUM("mm", LavorazioneShared.Machine.Dimensione.Height)) _
                 - YVideoTop(ConvertUM(WPass.UM, WPass.Height), canvasPP, ConvertUM("mm", LavorazioneShared.Machine.Dimensione.Height)))
