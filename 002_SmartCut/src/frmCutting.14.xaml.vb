@@ -14,9 +14,9 @@ Partial Public Class frmCutting
     Inherits System.Windows.Window
 
     Private Sub canvasPP_MouseRightButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles canvasPP.MouseRightButtonDown
-        ' While LavorazioneON is True the menu is not rebuilt. Whatever menu an earlier
-        ' right-click assigned stays on the canvas.
-        If VStudioWDLL.LavorazioneShared.LavorazioneON = True Then Exit Sub
+        ' While LavorazioneON is True the menu is not rebuilt, and any menu an earlier
+        ' right-click assigned is removed from the canvas.
+        If VStudioWDLL.LavorazioneShared.LavorazioneON = True Then canvasPP.ContextMenu = Nothing : Exit Sub
         Dim cm As ContextMenu
         cm = New ContextMenu
         Dim mi As MenuItem
@@ -135,11 +135,20 @@ Partial Public Class frmCutting
         If VStudioWDLL.LavorazioneShared.VSettings.CutExternal = True Then cbxOutsideCut1.IsChecked = True
         cbxRifiloR.IsChecked = True
         cbxRifiloR.Visibility = Windows.Visibility.Collapsed
-        ' The right-side files are deleted without a Try, so an IO exception here leaves this
-        ' method after the screen has already been reset.
-        If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt")
-        If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt")
-        IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\ActualWPassR.vds")
+        ' Each right-side delete has its own Try, as on the left side, so a failure on one file
+        ' does not stop the other deletes.
+        Try
+            If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt")
+        Catch ex As Exception
+        End Try
+        Try
+            If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt")
+        Catch ex As Exception
+        End Try
+        Try
+            IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\ActualWPassR.vds")
+        Catch ex As Exception
+        End Try
     End Sub
     ''' <summary>
     ''' Overload for resets that may keep the outside settings. With DisattivaEsterna False, the
@@ -244,9 +253,18 @@ Partial Public Class frmCutting
             cbxRifiloR.Visibility = Windows.Visibility.Collapsed
         End If
 
-        If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt")
-        If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt")
-        IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\ActualWPassR.vds")
+        Try
+            If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt")
+        Catch ex As Exception
+        End Try
+        Try
+            If IO.File.Exists(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt") Then IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\DimNesting\RNest.txt")
+        Catch ex As Exception
+        End Try
+        Try
+            IO.File.Delete(VStudioWDLL.LavorazioneShared.PathSettings & "\ActualWPassR.vds")
+        Catch ex As Exception
+        End Try
     End Sub
     Private Sub ButtonDia_Click(sender As Object, e As RoutedEventArgs) Handles ButtonDia.Click
         VStudioWDLL.LavorazioneShared.SaveLog(False)
