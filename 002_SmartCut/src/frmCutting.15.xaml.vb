@@ -36,9 +36,17 @@ Partial Public Class frmCutting
 
         ResetResume()
         FileOpen(NumFile, Path, OpenMode.Input)
+        Dim FineFile As Boolean = False
 
-        While Not EOF(NumFile)
-            Linea = LineInput(NumFile)
+        Try
+        While Not FineFile
+            ' After the last line, one more pass with an empty line stores the open figure.
+            If EOF(NumFile) Then
+                Linea = ""
+                FineFile = True
+            Else
+                Linea = LineInput(NumFile)
+            End If
             Linea = Linea.Trim
             '-------------------------------------------------------------
             If Linea.StartsWith("SP") Then
@@ -113,7 +121,9 @@ Partial Public Class frmCutting
                 End If
             End If
         End While
-        FileClose(NumFile)
+        Finally
+            FileClose(NumFile)
+        End Try
 
         For x1 As Integer = 0 To PathFD_All.Count - 1
             Dim geo As New PathGeometry
@@ -291,6 +301,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = ex.Description
             lblErr2.Content = ex.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Machine_Status_Emergency)
             Directory.CreateDirectory(VSettings.DataRecordingPath)
@@ -310,6 +321,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = ex.Description
             lblErr2.Content = ex.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Machine_Status_Emergency)
             Directory.CreateDirectory(VSettings.DataRecordingPath)
@@ -329,6 +341,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = ex.Description
             lblErr2.Content = ex.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Machine_Status_Emergency)
             Directory.CreateDirectory(VSettings.DataRecordingPath)
