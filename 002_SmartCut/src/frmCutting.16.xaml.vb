@@ -103,9 +103,9 @@ Partial Public Class frmCutting
                 'resta empty string
             End Try
             Dim PassElementLoc As New VStudioWDLL.PassElement(GeometryHolderLoc, LayerListLoc, TypeOfCutListLoc, ToolListLoc, False, Nothing)
-            Dim cutIndexLoc As Integer = CInt(myDataSet.Tables(m).Rows(0)("CutIndex"))
+            Dim cutIndexLoc As Object = myDataSet.Tables(m).Rows(0)("CutIndex")
             If IsNumeric(cutIndexLoc) Then
-                PassElementLoc.CutIndex = cutIndexLoc
+                PassElementLoc.CutIndex = CInt(cutIndexLoc)
             Else
                 PassElementLoc.CutIndex = 0
             End If
