@@ -108,6 +108,11 @@ Partial Public Class frmCutting
                 tempwpass.isBox = CType(ds.Tables("Passepartout").Rows(0).Item("isBox"), Boolean)
             Catch ex As Exception
             End Try
+            tempwpass.isFloat = LavorazioneShared.MyPassP.isFloat
+            For Each mat As FloatMat In LavorazioneShared.MyPassP.Floats
+                tempwpass.Floats.Add(mat)
+            Next
+            tempwpass.FaceDownCut = LavorazioneShared.MyPassP.FaceDownCut
 
             If path.ToLower.EndsWith("apppass.vds") = False And path.ToLower.EndsWith("apppass1.vds") = False And path.ToLower.EndsWith("apppasssvg.vds") = False And path.ToLower.EndsWith("apppassvxml.vds") = False Then
                 tempwpass.Info = path
@@ -233,7 +238,7 @@ Partial Public Class frmCutting
                     LayerGetObject("CBOLREV", ml, EnumClass.Stazioni.Destra).ischecked = False
                 Next
 
-                tempwpass.Origin = New Point(Utility.ConvertUM("mm", LavorazioneShared.Machine.X_ZeroPezzoDX) - tempwpass.Width, 0)
+                tempwpass.Origin = New Point(LavorazioneShared.Machine.X_ZeroPezzoDX / Utility.ConvertUM(tempwpass.UM, LavorazioneShared.VSettings.ConvertFactor) - tempwpass.Width, 0)
                 LavorazioneShared.ListaPassRight.Add(tempwpass)
 
 
