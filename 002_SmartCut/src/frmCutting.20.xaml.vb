@@ -41,6 +41,7 @@ Partial Public Class frmCutting
             Dim XAMLName As String = XAMLUtility.GetXamlNameFromNameScope(SvgDrawing, ODGChild, _possiblenames)
             Dim pathGeo As PathGeometry = New PathGeometry
             Dim _str As String = ODGChild.Geometry.GetType.Name
+            colore = Nothing
             Select Case _str
                 Case "RectangleGeometry"
                     Dim currentRect As RectangleGeometry = ODGChild.Geometry
@@ -49,8 +50,7 @@ Partial Public Class frmCutting
                     'converto il colore del pen del rettangolo in tipodicorte
                     Try
                         ' If the pen is missing or is not a SolidColorBrush, the error is
-                        ' swallowed and colore keeps its current value. colore is a field that is
-                        ' reset only after a shape that produced figures.
+                        ' swallowed and colore stays Nothing, as it is reset before every shape.
                         colore = CType(CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color, System.Windows.Media.Color)
                     Catch ex As Exception
                     End Try
