@@ -383,11 +383,13 @@ Partial Public Class frmCutting
             Dim VxmlToLoad As String()
             VxmlToLoad = IO.Directory.GetFiles(LavorazioneShared.VSettings.HotFolder, "*.VXML")
             If VxmlToLoad.Length < 1 Then
+                File.Delete(LavorazioneShared.VSettings.HotFolder & "\Done.flg")
                 MsgBox(SharedLingua.MLingua(56, "File not found"), MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
             Dim Filetoload As String = VxmlToLoad(0)
             If Not File.Exists(Filetoload) Then
+                File.Delete(LavorazioneShared.VSettings.HotFolder & "\Done.flg")
                 MsgBox(SharedLingua.MLingua(56, "File not found"), MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
@@ -461,6 +463,7 @@ Partial Public Class frmCutting
     ''' instance can be created.
     ''' </summary>
     Private Sub ProcessMessage(pipeserverloc As NamedPipeServerStream)
+        Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_.MessaggioRicevuto = ""
         Try
             Dim ss As New StreamReadWriteToString(pipeserverloc)
             ss.WriteString("SelnoVel")
