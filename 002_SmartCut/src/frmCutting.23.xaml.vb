@@ -197,6 +197,7 @@ Partial Public Class frmCutting
         SetActiveMessageGrid(TabItemError)
         lblErr1.Content = myex.Description
         lblErr2.Content = myex.Message
+        lblErr2.Visibility = Windows.Visibility.Visible
         ' The window is enabled again so the operator can act after the error, even if the job had
         ' disabled it through EnableMainForm.
         Me.IsEnabled = True
@@ -210,7 +211,7 @@ Partial Public Class frmCutting
         lblErr1.Content = myex.Message & " " & Mid(myex.StackTrace, myex.StackTrace.LastIndexOf("\") + 2)
         lblErr1.FontSize = 12
         ' Generic errors use one line at a smaller font and hide lblErr2. GestisciEccezioneCNC
-        ' does not set these back.
+        ' shows lblErr2 again but does not set the font size back.
         lblErr2.Visibility = Windows.Visibility.Hidden
         Me.IsEnabled = True
     End Sub
