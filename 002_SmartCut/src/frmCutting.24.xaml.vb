@@ -228,8 +228,8 @@ Partial Public Class frmCutting
     End Sub
     Private Sub cmdResume_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdResume.Click
         LavorazioneShared.AzzeramentoAssi()
-        ' Any failure while reloading tools, materials or machine data is ignored, and the resume
-        ' still continues with whatever was loaded.
+        ' Any failure while reloading tools, materials or machine data is shown to the operator,
+        ' and the resume does not continue.
         Try
             ListaTools = Tools.LoadToolsFromFile(PathSettings & "\settings\tools.xml", False)
             ParametriMacchina.LoadDetTool()
@@ -244,6 +244,8 @@ Partial Public Class frmCutting
             SetFixedToolAccessory()
 
         Catch ex As Exception
+            MsgBox(ex.Message)
+            Exit Sub
         End Try
 
         VacuumNeeded = LavorazioneShared.VacuumRichiesto()
