@@ -102,11 +102,16 @@ Partial Public Class frmCutting
             Try
                 ' Kills every process whose name contains SMARTCUT in any case, which can include
                 ' this one, so it runs last; errors are ignored.
+                Dim cur As Process = Process.GetCurrentProcess()
                 For Each p As Process In Process.GetProcesses
-                    If p.ProcessName.ToString.ToUpper.Contains("SMARTCUT") Then
-                        p.Kill()
+                    If p.Id <> cur.Id AndAlso p.ProcessName.ToString.ToUpper.Contains("SMARTCUT") Then
+                        Try
+                            p.Kill()
+                        Catch exKill As Exception
+                        End Try
                     End If
                 Next
+                If cur.ProcessName.ToString.ToUpper.Contains("SMARTCUT") Then cur.Kill()
 
             Catch ex As Exception
 
