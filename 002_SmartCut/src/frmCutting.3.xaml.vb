@@ -129,6 +129,7 @@ Partial Public Class frmCutting
             If VSettings.ImportDaBarQRCodeParlante Then
 
                 Me.cmdReader.Visibility = Visibility.Visible
+                Me.txtQR.Visibility = Visibility.Visible
                 txtQR.Focus()
                 Keyboard.Focus(txtQR)
                 DoEvents(Me.Dispatcher)
@@ -192,7 +193,7 @@ Partial Public Class frmCutting
                         Case "VDS"
                             'This file should be already present in common path
                             If IO.File.Exists(VSettings.PosCommonPath & "\" & splitter(0) & ".VDS") Then
-                                IO.File.Copy(VSettings.PosCommonPath & "\" & splitter(0) & ".VDS", PathSettings & "\AppPass.vds")
+                                IO.File.Copy(VSettings.PosCommonPath & "\" & splitter(0) & ".VDS", PathSettings & "\AppPass.vds", True)
                             End If
 
                         Case Else
