@@ -642,7 +642,7 @@ Partial Public Class frmCutting
 
             If Machine.Caricatore = False Then
                 cmdVuoto.Visibility = Windows.Visibility.Hidden
-                File.Delete(LavorazioneShared.PathSettings & " \CicloAuto.flg")
+                File.Delete(LavorazioneShared.PathSettings & "\CicloAuto.flg")
             End If
 
             If VSettings.HotFolder.Trim <> "" Then
