@@ -42,6 +42,7 @@ Partial Public Class frmCutting
             If Not IsValidQRcode(txtQR.Text.Replace(vbLf, "").Replace(vbCr, "")) Then
 
                 MsgBox("Invalid Format: " & txtQR.Text)
+                txtQR.Text = ""
                 Exit Sub
 
             End If
@@ -56,6 +57,7 @@ Partial Public Class frmCutting
             If strArray.Length > 8 AndAlso Val(strArray(8)) > Short.MaxValue Then
 
                 MsgBox("Invalid Format: " & txtQR.Text)
+                txtQR.Text = ""
                 Exit Sub
 
             End If
