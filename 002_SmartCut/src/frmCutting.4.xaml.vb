@@ -83,15 +83,21 @@ Partial Public Class frmCutting
         StatoMacchina(EnumClass.MachineStatus.SPENTA)
 
         Try
-            ' Any exception ends the loop, and the remaining matches keep running.
+            ' An exception on one process skips it, and the loop goes on to the remaining matches.
+            ' This process is killed last.
+            Dim cur As Process = Process.GetCurrentProcess()
             For Each p As Process In Process.GetProcesses
-                If p.ProcessName.ToString.ToUpper().Contains("SMARTCUT") Then
-                    p.Kill()
+                Try
+                    If p.Id <> cur.Id AndAlso p.ProcessName.ToString.ToUpper().Contains("SMARTCUT") Then
+                        p.Kill()
 
-                End If
+                    End If
+                Catch ex As Exception
+                End Try
 
 
             Next
+            If cur.ProcessName.ToString.ToUpper().Contains("SMARTCUT") Then cur.Kill()
         Catch ex As Exception
 
         End Try
