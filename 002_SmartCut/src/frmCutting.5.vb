@@ -104,6 +104,7 @@ Partial Public Class frmCutting
         ' Otherwise the start button takes focus and the text box is hidden.
         If VSettings.ImportDaBarQRCodeParlante Then
             cmdReader.Visibility = Windows.Visibility.Visible
+            txtQR.Visibility = Windows.Visibility.Visible
 
             txtQR.Focus()
             Keyboard.Focus(txtQR)
@@ -479,8 +480,8 @@ Partial Public Class frmCutting
                         canvasPP.Children.Remove(del)
                     Next
 
-                    ' When both stations are chosen, the same MyPassP object goes into both
-                    ' lists, and its MyCanvas ends up as myC1.
+                    ' When both stations are chosen, the right station gets its own pass
+                    ' loaded again from the same plot.
                     ListaPassLeft.Add(MyPassP)
                     myC.Background = New SolidColorBrush(Media.Colors.Transparent)
                     MyPassP.MyCanvas = myC
@@ -564,6 +565,17 @@ Partial Public Class frmCutting
                         canvasPP.Children.Remove(del)
                     Next
 
+                    If st.Contains("L") Then
+                        Dim passL = MyPassP
+                        MyPassP = CaricaPassFromPLT(My.Application.Info.DirectoryPath & "\m3boxapp.plt")
+                        MyPassP.Info = passL.Info
+                        MyPassP.UM = passL.UM
+                        MyPassP.Notes = passL.Notes
+                        MyPassP.Path = passL.Path
+                        MyPassP.isBox = passL.isBox
+                        MyPassP.Width = passL.Width
+                        MyPassP.Height = passL.Height
+                    End If
                     ListaPassRight.Add(MyPassP)
 
                     myC1.Background = New SolidColorBrush(Media.Colors.Transparent)
