@@ -28,7 +28,7 @@ Partial Public Class frmCutting
 
         ' When CicloAuto.FLG exists, the remembered tool and positions are kept across the stop.
         ' -100 is the same marker the BILAMA check below treats as not set.
-        If VSettings.MessaggiRidotti = False And File.Exists(PathSettings & "\CicloAuto.FLG") = False Then
+        If (VSettings Is Nothing OrElse VSettings.MessaggiRidotti = False) And File.Exists(PathSettings & "\CicloAuto.FLG") = False Then
             Machine.lastTool = ""
             Machine.lastBladePosition1 = -100
             Machine.lastBladePosition2 = -100
@@ -179,7 +179,7 @@ Partial Public Class frmCutting
         Button7.IsEnabled = True
         cmdLifeSaver.IsEnabled = True
         cmdPool.IsEnabled = True
-        If VSettings.ImportDaBarQRCodeParlante Then
+        If VSettings IsNot Nothing AndAlso VSettings.ImportDaBarQRCodeParlante Then
             cmdReader.Visibility = Visibility.Visible
             txtQR.Focus()
         Else
@@ -230,7 +230,7 @@ Partial Public Class frmCutting
         cmdSettings.IsEnabled = True
 
         ' The hot-folder timer restarts only when a non-blank folder is configured.
-        If VSettings.HotFolder.Trim <> "" Then
+        If VSettings IsNot Nothing AndAlso VSettings.HotFolder.Trim <> "" Then
             tmrHotFolder.Start()
         End If
 
@@ -239,7 +239,7 @@ Partial Public Class frmCutting
 
         ' With button clamps and bar clamps off, every ellipse on canvasPP is repainted in the
         ' theme colour.
-        If Machine.TipoBloccaggi.ToUpper = "BOTTONI" And BarClampsON = False Then
+        If VSettings IsNot Nothing AndAlso Machine.TipoBloccaggi.ToUpper = "BOTTONI" And BarClampsON = False Then
             Dim Etendicolore = ""
             Select Case VSettings.ColorTheme.ToUpper
                 Case "RED"
