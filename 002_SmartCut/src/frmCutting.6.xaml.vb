@@ -271,6 +271,7 @@ Partial Public Class frmCutting
         If IO.File.Exists(VSettings.HotFolder & "\Done.flg") Then
             Dim VXMLToLoad() As String = IO.Directory.GetFiles(VSettings.HotFolder, "*.VXML")
             If VXMLToLoad.Length < 1 OrElse Not IO.File.Exists(VXMLToLoad(0)) Then
+                IO.File.Delete(VSettings.HotFolder & "\Done.flg")
                 MsgBox(MLingua(56, "File not found"), MsgBoxStyle.Exclamation)
                 Exit Sub
             End If
@@ -322,6 +323,7 @@ Partial Public Class frmCutting
 
     Private Sub ProcessMessage(pipeserverloc As NamedPipeServerStream)
         ' Set up objects to read and write to the pipe (and read the contents)
+        MessaggioRicevuto = ""
         Try
             Dim ios As New VStudioClass.StreamReadWriteToString(pipeserverloc)
             ios.WriteString("SelnoVel")
