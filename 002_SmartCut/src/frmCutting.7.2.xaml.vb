@@ -297,6 +297,7 @@ Partial Public Class frmCutting
             ' below stay as they were.
             lblErr1.Content = ex.Description
             lblErr2.Content = ex.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Exit Sub
         End Try
         'End SmartCut 1.0.13
@@ -320,6 +321,7 @@ Partial Public Class frmCutting
         Catch ex As CNCException
             lblErr1.Content = ex.Description
             lblErr2.Content = ex.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Exit Sub
         End Try
 
@@ -431,7 +433,7 @@ Partial Public Class frmCutting
         'End SmartCut 1.6.6.4
         cmdLifeSaver.IsEnabled = True
         cmdPool.IsEnabled = True
-        lblErr2.Visibility = False ' Visibility.Visible
+        lblErr2.Visibility = System.Windows.Visibility.Hidden ' Visibility.Visible
 
         Try
             ' Each check has its own Try, so a failing lookup leaves only that button's visibility
