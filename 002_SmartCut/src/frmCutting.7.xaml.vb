@@ -208,6 +208,7 @@ Partial Class frmCutting
             Next
             ' Memorizza l'offset fisso e restituisce la riga inalterata
             OffsetFisso = New Point(fixX, fixY)
+            PosizioneNota = False
             Return Riga
         End If
 
@@ -430,6 +431,7 @@ Partial Class frmCutting
         SetActiveMessageGrid(TabItemError)
         lblErr1.Content = myex.Description
         lblErr2.Content = myex.Message
+        lblErr2.Visibility = Windows.Visibility.Visible
         Me.IsEnabled = True
 
     End Sub
