@@ -17,8 +17,8 @@ Partial Public Class frmCutting
         distAssX = 100000
         distAssY1 = 0
         distAssX1 = 0
-        ' Only Sinistra takes this branch. Every other value, including the Entrambe passed by the
-        ' bar clamp toggle, computes only the right station.
+        ' Only Sinistra takes this branch. Every other value, including Entrambe, computes only the
+        ' right station.
         If staz = EnumClass.Stazioni.Sinistra Then
 
             ' The work list is rebuilt from the station's pass list even when the outer cut is
@@ -171,8 +171,8 @@ Partial Public Class frmCutting
         ' The axes are reset before the settings are reloaded and before the cut is resumed.
         LavorazioneShared.AzzeramentoAssi()
         Try
-            ' A failure at any load step skips the remaining steps without an error, and the
-            ' resume then continues with whatever settings were already in place.
+            ' A failure at any load step skips the remaining steps, reports the error and does
+            ' not resume the cut.
             LavorazioneShared.ListaTools = Tools.LoadToolsFromFile(LavorazioneShared.PathSettings + "\settings\tools.xml", False)
             ParametriMacchina.LoadDetTool()
             LavorazioneShared.ListaToolsCorrections = ToolCorrections.LoadFromFile(LavorazioneShared.PathSettings + "\settings\toolcorrections.xml")
@@ -183,6 +183,8 @@ Partial Public Class frmCutting
             If LavorazioneShared.SysInfo.Inizialized Then LavorazioneShared.SysInfo.WriteXML(LavorazioneShared.PathSettings + "\settings\SystemInfo.xml")
             LavorazioneShared.SetFixedToolAccessory()
         Catch ex As Exception
+            MsgBox(ex.Message)
+            Return
         End Try
         ' The run flags are set before Lav.Cut starts, so the cut begins as a resumed, not
         ' stopped, job with vacuum recomputed and probing not yet done.
@@ -230,7 +232,8 @@ Partial Public Class frmCutting
         ' changes the usable area.
         CalcolaCanvasSize()
         ImpostaTipoTaglioEsterno()
-        ImpostaDistanzeEsterna(EnumClass.Stazioni.Entrambe)
+        ImpostaDistanzeEsterna(EnumClass.Stazioni.Sinistra)
+        ImpostaDistanzeEsterna(EnumClass.Stazioni.Destra)
         RedrawAllPass(EnumClass.Stazioni.Entrambe)
     End Sub
 
