@@ -169,6 +169,7 @@ Partial Public Class frmCutting
                                 DownToolList.Add(LavorazioneShared.GetToolByCode(gravureTools.UtensileCode))
                             End If
                             If gravureTools.Layer = layer And gravureTools.CutType = TypeOfCut.Gravura Then FaceUpStar = True
+                            If gravureTools.Layer = layer And gravureTools.CutType = TypeOfCut.GravuraBorso Then FaceDownStar = True
                             If gravureTools.Layer = layer And currentWPassepartout.FaceDownCut Then FaceDownStop = True
                             If gravureTools.Layer = layer AndAlso LavorazioneShared.GetToolByCode(gravureTools.UtensileCode).DefaultSideCut = "FD" Then FaceUpStop = True
                         Next
@@ -191,6 +192,7 @@ Partial Public Class frmCutting
                     If Not currentTool.TopSideCut And currentTool.ReverseCut Then ParteInferiore = True
                 Next
                 If FaceUpStar Then Incisioni = True
+                If FaceDownStar Then ParteInferiore = True
 
                 If LayerPresentsRight.Contains(layer) Then
                     If File.Exists(LavorazioneShared.PathSettings & "\DimNesting\RFaceDown.txt") Then
@@ -230,6 +232,7 @@ Partial Public Class frmCutting
                 FaceUpStar = False
                 FaceUpStop = False
                 FaceDownStop = False
+                FaceDownStar = False
             Next
         End If
         ' The checkbox states are stored first. The stacked check comes after because it reads the
