@@ -121,6 +121,7 @@ Partial Public Class frmCutting
                 ' difference, earlier or later, logs the firmware version and starts one
                 ' background backup.
                 If New Date(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day) <> dtlast Then
+                    Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath)
                     IO.File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", DateTime.Now.ToShortDateString & " " & LeggiVersFWEstesa() & ControlChars.CrLf)
                     Dim bkpWork As New System.ComponentModel.BackgroundWorker
                     AddHandler bkpWork.DoWork, AddressOf BackupStat
@@ -149,8 +150,8 @@ Partial Public Class frmCutting
             frmC.lblSheetsC.Content = 0
 
 
-            ' Any exception in these loads skips the remaining steps of this block, and the start
-            ' goes on.
+            ' Any exception in these loads is passed on to the outer handler, which stops the
+            ' start.
             Try
                 Lav = NewLavorazioneClass()
                 LayerSettingsToList()
@@ -204,7 +205,7 @@ Partial Public Class frmCutting
                 SetFixedToolAccessory()
 
             Catch ex As Exception
-
+                Throw
             End Try
 
             VacuumNeeded = VacuumRichiesto()
@@ -238,6 +239,7 @@ Partial Public Class frmCutting
                 SetActiveMessageGrid(TabItemError)
                 frmC.lblErr1.Content = ex.Description
                 frmC.lblErr2.Content = ex.Message
+                frmC.lblErr2.Visibility = Windows.Visibility.Visible
                 frmC.IsEnabled = True
                 StatoMacchina(EnumClass.MachineStatus.Emergenza)
                 ' The folder is created first because File.AppendAllText creates a missing file
@@ -391,7 +393,7 @@ Partial Public Class frmCutting
 
                 Catch ex As Exception
                     ' On a write error the streams are closed and WriteFileIso is cleared. The
-                    ' error is shown, but the handler does not return, so the start continues.
+                    ' error is shown and passed on to the outer handler, which stops the start.
                     Try
                         wfs.Close()
                         fs.Close()
@@ -401,6 +403,7 @@ Partial Public Class frmCutting
 
                     WriteFileIso = False
                     MsgBox(ex.Message & ControlChars.CrLf & ex.StackTrace)
+                    Throw
 
 
                 End Try
@@ -502,6 +505,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             frmC.lblErr1.Content = ex.Description
             frmC.lblErr2.Content = ex.Message
+            frmC.lblErr2.Visibility = Windows.Visibility.Visible
             frmC.IsEnabled = True
             StatoMacchina(EnumClass.MachineStatus.Emergenza)
             Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath)
@@ -536,6 +540,9 @@ Partial Public Class frmCutting
             frmC.lblErr1.FontSize = 12
             frmC.lblErr2.Visibility = Windows.Visibility.Hidden
             frmC.IsEnabled = True
+            If File.Exists(PathSettings & "\CicloAuto.FLG") Then
+                PipeMessageToServer("EMERGENZA")
+            End If
             tabcontrolLayer.IsEnabled = True
             grpCuttingProperty.IsEnabled = True
             cmdOpen.IsEnabled = True
