@@ -139,8 +139,7 @@ Partial Public Class frmCutting
                 ' Only the date part is compared, so the backup runs at most once per calendar
                 ' day, and only if the stored date gets updated.
                 If Not New DateTime(Now.Year, Now.Month, Now.Day) = lastDate Then
-                    ' This append does not create the folder first. If the folder is missing,
-                    ' it throws and the backup is skipped through the empty catch.
+                    Directory.CreateDirectory(LavorazioneShared.VSettings.DataRecordingPath)
                     File.AppendAllText(LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & LeggiVersFWEstesa() & vbCrLf)
                     Dim b As New BackgroundWorker
                     ' BackupStat runs on a worker thread, so the cut start does not wait for
@@ -173,8 +172,8 @@ Partial Public Class frmCutting
                 ' pre-analysis, uses this new instance.
                 Lav = NewLavorazioneClass()
                 LayerSettingsToList()
-                ' Any failure from here to SetFixedToolAccessory is swallowed. The start then
-                ' continues with whatever loaded before the failure.
+                ' Any failure from here to SetFixedToolAccessory is rethrown to the outer
+                ' handler, which re-enables the controls and exits.
                 LavorazioneShared.ListaTools = Tools.LoadToolsFromFile(LavorazioneShared.PathSettings & "\settings\tools.xml", False)
                 LoadDetTool()
                 LavorazioneShared.ListaToolsCorrections = ToolCorrections.LoadFromFile(LavorazioneShared.PathSettings & "\settings\toolcorrections.xml")
@@ -207,7 +206,7 @@ Partial Public Class frmCutting
                 If SysInfo.Inizialized Then SysInfo.WriteXML(LavorazioneShared.PathSettings & "\settings\SystemInfo.xml")
                 SetFixedToolAccessory()
             Catch ex As Exception
-
+                Throw
             End Try
 
             LavorazioneShared.VacuumNeeded = VacuumRichiesto()
@@ -245,6 +244,7 @@ Partial Public Class frmCutting
                 SetActiveMessageGrid(Me.TabItemError)
                 frmC.lblErr1.Content = ce.Description
                 frmC.lblErr2.Content = ce.Message
+                frmC.lblErr2.Visibility = Visibility.Visible
                 frmC.IsEnabled = True
                 LavorazioneShared.StatoMacchina(MachineStatus.StandBy)
                 ' The log folder is created first, because AppendAllText throws when the
@@ -374,7 +374,7 @@ Partial Public Class frmCutting
                 Catch exx As Exception
                     ' The file streams are closed in their own Try so that a close failure is
                     ' reported without hiding the generation error. WriteFileIso is then
-                    ' cleared, but the start still carries on.
+                    ' cleared and the error is rethrown, so the start stops.
                     Try
                         LavorazioneShared.wfs.Close()
                         LavorazioneShared.fs.Close()
@@ -383,6 +383,7 @@ Partial Public Class frmCutting
                     End Try
                     LavorazioneShared.WriteFileIso = False
                     MsgBox(exx.Message & vbCrLf & exx.StackTrace)
+                    Throw
                 End Try
                 lblBar.Content = "."
                 imgMoltTempi.Visibility = Visibility.Hidden
@@ -462,6 +463,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(Me.TabItemError)
             frmC.lblErr1.Content = CNCEX.Description
             frmC.lblErr2.Content = CNCEX.Message
+            frmC.lblErr2.Visibility = Visibility.Visible
             frmC.IsEnabled = True
             LavorazioneShared.StatoMacchina(MachineStatus.StandBy)
             System.IO.Directory.CreateDirectory(LavorazioneShared.VSettings.DataRecordingPath)
@@ -498,6 +500,7 @@ Partial Public Class frmCutting
             frmC.lblErr1.FontSize = 12
             frmC.lblErr2.Visibility = Visibility.Hidden
             frmC.IsEnabled = True
+            If System.IO.File.Exists(LavorazioneShared.PathSettings & "\CicloAuto.FLG") Then MessaggioAImageCut("EMERGENZA")
 
             tabcontrolLayer.IsEnabled = True
             grpCuttingProperty.IsEnabled = True
