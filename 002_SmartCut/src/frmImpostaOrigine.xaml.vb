@@ -32,6 +32,10 @@ Public Class OriginSetupWindow
 
     End Sub
 
+    Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        tmrFrecce.Stop()
+    End Sub
+
     Private Sub cmdLeft_MouseDown(sender As Object, e As MouseButtonEventArgs) Handles cmdLeft.PreviewMouseLeftButtonDown
         If Machine.Connected Then
 
