@@ -45,7 +45,7 @@ Partial Public Class frmCutting
     Private Sub cmdMDB1_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdMDB1_2.Click, cmdMDB2_2.Click, cmdMDB3_2.Click, cmdMDB4_2.Click, cmdMDB5_2.Click, cmdMDB6_2.Click, cmdMDB7_2.Click, cmdMDB8_2.Click, cmdMDB9_2.Click, cmdMDB10_2.Click, cmdMDB11_2.Click, cmdMDB12_2.Click
         Dim MatDB As String
         If System.Diagnostics.Debugger.IsAttached Then
-            MatDB = "C:\Progetti\Selnovel Deisgner Suite\MatDB\bin\Debug\MatDB.exe"
+            MatDB = "C:\PROGETTI\DOTNET\WPF\Selnovel Designer Suite\MatDB\bin\Debug\MatDB.exe"
         Else
             MatDB = My.Application.Info.DirectoryPath & "\MatDB.exe"
         End If
@@ -93,6 +93,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(Me.TabItemError)
             Me.lblErr1.Content = ex.Description
             Me.lblErr2.Content = ex.Message
+            Me.lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             LavorazioneShared.StatoMacchina(EnumClass.MachineStatus.Allarme)
             ' Creating an existing directory does nothing, so the log append below always has a
@@ -235,6 +236,10 @@ Partial Public Class frmCutting
                     If CType(Item, Rectangle).Tag = "CLAMP" Then
                         CanvasRectList.Add(Item)
                     End If
+                ElseIf TypeOf (Item) Is Ellipse AndAlso TypeOf CType(Item, Ellipse).Tag Is Integer Then
+                    CanvasRectList.Add(Item)
+                ElseIf TypeOf (Item) Is Image AndAlso TypeOf CType(Item, Image).Tag Is String AndAlso CStr(CType(Item, Image).Tag).StartsWith("N") AndAlso IsNumeric(CStr(CType(Item, Image).Tag).Substring(1)) Then
+                    CanvasRectList.Add(Item)
                 End If
             Next
             For Each Rect As UIElement In CanvasRectList
@@ -283,6 +288,8 @@ Partial Public Class frmCutting
                     If IsNumeric(CType(Item, Ellipse).Tag.ToString) Then
                         EllipseList.Add(Item)
                     End If
+                ElseIf TypeOf (Item) Is Rectangle AndAlso "CLAMP".Equals(CType(Item, Rectangle).Tag) Then
+                    EllipseList.Add(Item)
                 End If
             Next
             For Each Rect As UIElement In EllipseList
