@@ -63,7 +63,9 @@ Public Class MaterialSelectionWindow
                 ' Cleared so Ok stays blocked until a parameter row of the new material is
                 ' selected.
                 DetMatSel = Nothing
-                LoadDetail()
+                If MatSel IsNot Nothing Then
+                    LoadDetail()
+                End If
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -91,27 +93,27 @@ Public Class MaterialSelectionWindow
     ''' </summary>
     Private Sub Filter()
         LoadMat()
-        ' Each filled field rebuilds x from the whole list rather than from the previous x, so
-        ' only the last filled one (code, brand, description, thickness) decides the result.
-        Dim x As Object = From mats In ListaMats
+        ' Each filled field narrows the previous x, so all filled fields (code, brand,
+        ' description, thickness) apply together.
+        Dim x As IEnumerable(Of Mat) = From mats In ListaMats
         If txtMatCode.Text <> "" Then
-            x = From mats In ListaMats
+            x = From mats In x
                 Where mats.MatCode.ToUpper.Contains(txtMatCode.Text.ToUpper)
                 Select mats
         End If
         If txtBrand.Text <> "" Then
-            x = From mats In ListaMats
+            x = From mats In x
                 Where mats.Brand.ToUpper.Contains(txtBrand.Text.ToUpper)
                 Select mats
         End If
         If txtDescription.Text <> "" Then
-            x = From mats In ListaMats
+            x = From mats In x
                 Where mats.Description.ToUpper.Contains(txtDescription.Text.ToUpper)
                 Select mats
         End If
         ' Non-numeric thickness text is ignored; a numeric value must equal Thickness exactly.
         If IsNumeric(updThickness.Text) Then
-            x = From mats In ListaMats
+            x = From mats In x
                 Where mats.Thickness = CDbl(updThickness.Text)
                 Select mats
         End If
