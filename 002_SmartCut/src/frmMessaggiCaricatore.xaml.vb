@@ -65,6 +65,7 @@ Public Class frmMessaggiCaricatore
         VStudioWDLL.LavorazioneShared.MsgMonitor(Mess, True)
         ' Only emergencies are logged: one line per call, with date and time, to Emergency.log in
         ' DataRecordingPath.
+        IO.Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath)
         IO.File.AppendAllText(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & Mess & vbCrLf)
         cmdReset.Visibility = Windows.Visibility.Visible
         cmdProsegui.Visibility = Windows.Visibility.Hidden
@@ -98,6 +99,5 @@ Public Class frmMessaggiCaricatore
 
     Private Sub cmdToRight2_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdToRight2.Click
         frmC.cmdToRight_PreviewMouseLeftButtonUp(Me, Nothing)
-        frmC.cmdToLeft_PreviewMouseLeftButtonUp(Me, Nothing)
     End Sub
 End Class
