@@ -167,7 +167,7 @@ Public Class NestingWindow
                 CanvasPP.Height = WP * mH / mW
                 If CanvasPP.Height >= Hp Then
                     CanvasPP.Height = Hp
-                    CanvasPP.Width = (Hp * WP) / Hp
+                    CanvasPP.Width = Hp * mW / mH
                 End If
             End If
             If mW < mH Then
@@ -175,7 +175,7 @@ Public Class NestingWindow
                 CanvasPP.Width = Hp * mW / mH
                 If CanvasPP.Width >= WP Then
                     CanvasPP.Width = WP
-                    CanvasPP.Height = (WP * Hp) / WP
+                    CanvasPP.Height = WP * mH / mW
                 End If
             End If
             If mW = mH Then
@@ -847,7 +847,7 @@ Public Class NestingWindow
                             listaPasNesting(listaPasNesting.Count - 1).Rotate = True
                             listaPasNesting(listaPasNesting.Count - 1).RotationAngle = CDbl(Rig("Rotation"))
                         End If
-                        listaPasNesting(listaPasNesting.Count - 1).ID = CStr(Rig("FileName"))
+                        listaPasNesting(listaPasNesting.Count - 1).ID = IO.Path.GetFileName(CStr(Rig("FullPath")))
                         listaPasNesting(listaPasNesting.Count - 1).CodNesting = CInt(Rig("CodNesting"))
                         listaPasNesting(listaPasNesting.Count - 1).Origin = New Point(CDbl(Rig("offsetX")), CDbl(Rig("offsetY")))
                     Next
@@ -1020,6 +1020,7 @@ Public Class NestingWindow
         If MsgBox(SharedLingua.MLingua(42, "Sure to delete ") & lstPass.SelectedItem & " ?", vbQuestion + vbYesNo) = vbYes Then
             File.Delete(PathNesting & "\" & lstPass.SelectedItem)
             RiempiListBoxPas()
+            If lstPass.Items.Count > 0 Then lstPass.SelectedIndex = 0
         End If
     End Sub
 
@@ -1109,12 +1110,14 @@ Public Class NestingWindow
             Dim O1 As Integer = InStrRev(O.FileToLoad, "\")
             Dim name As String = O.FileToLoad.ToString.Substring(O1).ToUpper.Replace(".VDS", "")
             Dim pathLocal As String = PathNesting & "\" & name
-            If Not File.Exists(pathLocal & ".VDS") Then pathLocal = pathLocal.Replace("_", "-")
+            If Not File.Exists(pathLocal & ".VDS") Then pathLocal = PathNesting & "\" & name.Replace("_", "-")
             Do While File.Exists(pathLocal & ".VDS")
-                If Not pathLocal.Contains("_") Then
-                    pathLocal &= "_1"
+                Dim iu As Integer = InStrRev(pathLocal, "_")
+                Dim n As Integer
+                If iu > InStrRev(pathLocal, "\") AndAlso Integer.TryParse(pathLocal.Substring(iu), n) Then
+                    pathLocal = pathLocal.Substring(0, iu) & (n + 1)
                 Else
-                    pathLocal = pathLocal.Substring(0, InStr(pathLocal, "_")) & CInt(pathLocal.Substring(InStrRev(pathLocal, "_"))) + 1
+                    pathLocal &= "_1"
                 End If
             Loop
             pathLocal &= ".VDS"
@@ -1140,12 +1143,14 @@ Public Class NestingWindow
             Dim O1 As Integer = InStrRev(File, "\")
             Dim name As String = File.ToString.Substring(O1).ToUpper.Replace(".VDS", "")
             Dim pathLocal As String = PathNesting & "\" & name
-            If Not IO.File.Exists(pathLocal & ".VDS") Then pathLocal = pathLocal.Replace("_", "-")
+            If Not IO.File.Exists(pathLocal & ".VDS") Then pathLocal = PathNesting & "\" & name.Replace("_", "-")
             Do While IO.File.Exists(pathLocal & ".VDS")
-                If Not pathLocal.Contains("_") Then
-                    pathLocal &= "_1"
+                Dim iu As Integer = InStrRev(pathLocal, "_")
+                Dim n As Integer
+                If iu > InStrRev(pathLocal, "\") AndAlso Integer.TryParse(pathLocal.Substring(iu), n) Then
+                    pathLocal = pathLocal.Substring(0, iu) & (n + 1)
                 Else
-                    pathLocal = pathLocal.Substring(0, InStr(pathLocal, "_")) & CInt(pathLocal.Substring(InStrRev(pathLocal, "_"))) + 1
+                    pathLocal &= "_1"
                 End If
             Loop
             pathLocal &= ".VDS"
