@@ -101,6 +101,8 @@ Public Class frmOrdineTaglio
                         'trovato un elemento Canvas marcato con L -> è uno dei passe partout a sinistra -> devo cancellarlo e poi ridisegnarlo
                         listaTarget.Add(elemento)
                     End If
+                ElseIf TypeOf (elemento) Is Rectangle AndAlso "L".Equals(CType(elemento, Rectangle).Tag) Then
+                    listaTarget.Add(elemento)
                 End If
             Next
 
@@ -200,6 +202,8 @@ Public Class frmOrdineTaglio
                         'trovato un elemento Canvas marcato con R -> è uno dei pp a destra
                         listaTarget.Add(elemento)
                     End If
+                ElseIf TypeOf (elemento) Is Rectangle AndAlso "R".Equals(CType(elemento, Rectangle).Tag) Then
+                    listaTarget.Add(elemento)
                 End If
             Next
 
@@ -243,7 +247,7 @@ Public Class frmOrdineTaglio
 
                 'ridisegno il bordo di colore gradiente per id8icare che questo elemento può essere selezionato
                 Dim bCanvass As New Rectangle
-                bCanvass.Tag = "L"
+                bCanvass.Tag = "R"
                 bCanvass.Width = cCanvass.Width + 1
                 bCanvass.Height = cCanvass.Height + 1
                 bCanvass.Fill = New SolidColorBrush(Colors.Transparent)
