@@ -1,14 +1,19 @@
 Imports ZenviTroClass
 Public Class frmPenColor
 Dim Color As String
+Dim Confermato As Boolean
 Public TipoLavorazione As EnumClass.TypeOfCut
 
 
 ''' <summary>
-''' Runs on every close, including Cancel, so the list index alone decides the result. Item order
+''' Runs on every close; only a close through OK applies the list index. Item order
 ''' must match the XAML list.
 ''' </summary>
 Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+    If Not Confermato Then
+        TipoLavorazione = -1
+        Exit Sub
+    End If
     Select Case lstTipoLav.SelectedIndex
         ' The plain cut item records the type but appends to no pen file.
         Case 0
@@ -63,6 +68,7 @@ End Sub
 Public Sub open(ByVal colore As String)
     Rectangle1.Fill = New SolidColorBrush(Utility.Hex2RGB(colore))
     Color = colore
+    Confermato = False
     lblColor.Content = "(" & colore.Replace("#", "") & ")"
     ' Preset to the first item, so OK without a choice means plain cut.
     lstTipoLav.SelectedIndex = 0
@@ -71,6 +77,7 @@ Public Sub open(ByVal colore As String)
 End Sub
 
 Private Sub cmdOk_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
+    Confermato = True
     Me.Close()
 End Sub
 
