@@ -1229,6 +1229,7 @@ Public Class frmPool
         ' SelectionChanged can fire while the window is still being built, before the grid is set
         ' up. atLoad blocks that.
         If atLoad Then Exit Sub
+        If dgv.Columns.Count = 0 Then Exit Sub
 
         dgv.EndEdit()
         dgv.Refresh()
@@ -1417,6 +1418,7 @@ Public Class frmPool
     End Function
 
     Private Sub txtJobFilter_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles txtJobFilter.TextChanged
+        If dgv.Columns.Count = 0 Then Exit Sub
 
         If txtJobFilter.Text = "" Then
 
@@ -1526,7 +1528,7 @@ Public Class frmPool
                     Dim Colonne() As String = Split(righe(r), ";")
                     ' A line is imported only when its file exists and its second field is a
                     ' number, which becomes the quantity. Other lines are skipped silently.
-                    If IO.File.Exists(Colonne(0)) And IsNumeric(Colonne(1)) Then
+                    If Colonne.Length > 1 AndAlso IO.File.Exists(Colonne(0)) AndAlso IsNumeric(Colonne(1)) Then
                         XMLImport(Colonne(0), CInt(Colonne(1)))
                     End If
                 End If
@@ -1741,7 +1743,7 @@ Public Class frmPool
                 NewRow.Item("VDSName") = VStudioClass.Utility.FileNameValido(JobName) & "-" & i.ToString & ".VDS"
                 NewRow.Item("Width") = L00.Width
                 NewRow.Item("Height") = L00.Height
-                NewRow.Item("UM") = GetUM(TheSet.Tables(0).Rows(0).Item("UM"))
+                NewRow.Item("UM") = VSettings.UM
                 NewRow.Item("MatCode") = MatCode
                 NewRow.Item("Qty") = Quantità
                 NewRow.Item("Done") = 0
@@ -1770,7 +1772,7 @@ Public Class frmPool
                 NewRow.Item("VDSName") = VStudioClass.Utility.FileNameValido(JobName) & "-" & i.ToString & ".VDS"
                 NewRow.Item("Width") = L00.Width
                 NewRow.Item("Height") = L00.Height
-                NewRow.Item("UM") = GetUM(TheSet.Tables(0).Rows(0).Item("UM"))
+                NewRow.Item("UM") = VSettings.UM
                 NewRow.Item("MatCode") = MatCode
                 NewRow.Item("Qty") = Quantità
                 NewRow.Item("Done") = 0
@@ -1915,14 +1917,14 @@ Public Class frmPool
             ' field 6 fills Tool and the one from field 7 fills CutType. For example, with wid 200
             ' and an offset of 3 after layer 1, layer 2 gets width 206 and each of its borders 3
             ' less than layer 1's.
-            riga = JObName & ";" & ListaMat(curlayer) & ";" & curlayer + 1 & ";" & wid + 2 * wdcor & ";" &
-                   Hei + 2 * wdcor & ";" & Ph - wdcor & ";" & Pw - wdcor & ";" & mBy - wdcor & ";" & mBx - wdcor & ";" & Colonne(10) & ";" & ListaPassepi(curlayer) & ";" &
+            riga = JObName & ";" & ListaMat(curlayer) & ";" & curlayer + 1 & ";" & Str(wid + 2 * wdcor) & ";" &
+                   Str(Hei + 2 * wdcor) & ";" & Str(Ph - wdcor) & ";" & Str(Pw - wdcor) & ";" & Str(mBy - wdcor) & ";" & Str(mBx - wdcor) & ";" & Colonne(10) & ";" & ListaPassepi(curlayer) & ";" &
                    ListGap(curlayer) & ";" & VSettings.UM & ";" & copie
             IO.File.AppendAllText(PathSettings & "\Pool\ImportTemp.csv", riga & Environment.NewLine)
             Try
                 ' ListaEip is padded only to pil-1 entries, so the last layer reads past its end
                 ' and the Try swallows it. No later layer needs that offset anyway.
-                wdcor += ListaEip(curlayer)
+                wdcor += Val(ListaEip(curlayer))
             Catch ex As Exception
 
             End Try
