@@ -12,9 +12,9 @@ Public Class frmProtection
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmdOK.Click
+        If Not IsNumeric(updSlipHeight.Text) Then Exit Sub
         Dim doc As System.Xml.Linq.XDocument = System.Xml.Linq.XDocument.Load(LavorazioneShared.PathSettings & "\settings\settings.xml")
-        ' Every Settings element needs a ProtectionThickness child. CDbl throws on non-numeric
-        ' text before the file is written.
+        ' Every Settings element needs a ProtectionThickness child.
         For Each item As Object In doc.Descendants("Settings")
             item.Element("ProtectionThickness").SetValue(Str(CDbl(updSlipHeight.Text)))
         Next
