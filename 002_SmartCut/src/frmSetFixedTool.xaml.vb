@@ -42,11 +42,19 @@ Public Class frmSetFixedTool
                 updBlade.Text = -1000
                 updBlade.Visibility = Windows.Visibility.Hidden
                 imgBlade.Visibility = Windows.Visibility.Hidden
+            Else
+                If updBlade.Text = "-1000" Then updBlade.Text = 0
+                updBlade.Visibility = Windows.Visibility.Visible
+                imgBlade.Visibility = Windows.Visibility.Visible
             End If
             If GetToolByCode(ToolCodeBase(f.ChosenCode)).IgnoreHeadDepthMessage Or Machine.PomelloRegolazione = EnumClass.TipoPomello.no_pomello Then
                 updHead.Text = -1000
                 updHead.Visibility = Windows.Visibility.Hidden
                 imgHead.Visibility = Windows.Visibility.Hidden
+            ElseIf Not Machine.PomelloneMotorizzato Then
+                If updHead.Text = "-1000" Then updHead.Text = 0
+                updHead.Visibility = Windows.Visibility.Visible
+                imgHead.Visibility = Windows.Visibility.Visible
             End If
 
 
@@ -60,8 +68,8 @@ Public Class frmSetFixedTool
             If IsNumeric(updBlade.Text) And IsNumeric(updHead.Text) Then
                 'Imposto l'HeadConfig
                 HeadConfig.ToolCode = ToolCodeBase(ToolC)
-                HeadConfig.ToolColor = Hex2RGB(GetToolByCode(ToolC).ToolColor)
-                HeadConfig.ToolDescription = GetToolByCode(ToolC).ToolDescription
+                HeadConfig.ToolColor = Hex2RGB(GetToolByCode(ToolCodeBase(ToolC)).ToolColor)
+                HeadConfig.ToolDescription = GetToolByCode(ToolCodeBase(ToolC)).ToolDescription
                 HeadConfig.AccessoryToolCode = GetAccessoryCodeByToolCode(ToolC)
                 HeadConfig.FullToolCode = ToolC
                 HeadConfig.HeadKnobPosition = CDbl(updHead.Text)
@@ -138,11 +146,19 @@ Public Class frmSetFixedTool
                 updBlade.Text = -1000
                 updBlade.Visibility = Windows.Visibility.Hidden
                 imgBlade.Visibility = Windows.Visibility.Hidden
+            Else
+                If updBlade.Text = "-1000" Then updBlade.Text = 0
+                updBlade.Visibility = Windows.Visibility.Visible
+                imgBlade.Visibility = Windows.Visibility.Visible
             End If
             If GetToolByCode(ToolCodeBase(ToolC)).IgnoreHeadDepthMessage Or Machine.PomelloRegolazione = EnumClass.TipoPomello.no_pomello Then
                 updHead.Text = -1000
                 updHead.Visibility = Windows.Visibility.Hidden
                 imgHead.Visibility = Windows.Visibility.Hidden
+            ElseIf Not Machine.PomelloneMotorizzato Then
+                If updHead.Text = "-1000" Then updHead.Text = 0
+                updHead.Visibility = Windows.Visibility.Visible
+                imgHead.Visibility = Windows.Visibility.Visible
             End If
 
         End If
