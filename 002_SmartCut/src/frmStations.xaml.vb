@@ -28,7 +28,7 @@ Partial Public Class frmStations
                     If IO.File.Exists(PathSettings & "\DimNesting\XFaceDown.txt") Then
                         IO.File.Copy(PathSettings & "\DimNesting\XFaceDown.txt", PathSettings & "\DimNesting\LFaceDown.txt")
                     End If
-                    IO.File.Delete(PathSettings & "\DimNesting\XFaceDown.txt")
+                    If Not cbxRight.IsChecked.GetValueOrDefault() Then IO.File.Delete(PathSettings & "\DimNesting\XFaceDown.txt")
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.Critical)
                 End Try
