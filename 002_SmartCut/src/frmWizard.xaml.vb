@@ -107,7 +107,7 @@ Public Class frmWizard
         Next
         ' With no default entry, the first entry is used. This needs at least one entry in the
         ' file.
-        If updMatW.Text = "" Then
+        If Val(updMatW.Text) = 0 Then
             updMatW.Text = DefaultMatSizes(0).SizeX
             updMatH.Text = DefaultMatSizes(0).SizeY
         End If
@@ -121,7 +121,7 @@ Public Class frmWizard
                 updOpeningH.Text = DefOpenSize.SizeY
             End If
         Next
-        If updOpeningW.Text = "" Then
+        If Val(updOpeningW.Text) = 0 Then
             updOpeningW.Text = DefaultOpeningSizes(0).SizeX
             updOpeningH.Text = DefaultOpeningSizes(0).SizeY
         End If
@@ -497,12 +497,14 @@ Public Class frmWizard
         End If
     End Sub
     Private Sub cboDefOpenSizes_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboDefOpenSizes.SelectionChanged
+        If CType(sender, ComboBox).SelectedIndex < 0 Then Exit Sub
         ' SelectedIndex matches the list index because the items were added in list order.
         updOpeningW.Text = DefaultOpeningSizes.Item(CType(sender, ComboBox).SelectedIndex).SizeX
         updOpeningH.Text = DefaultOpeningSizes.Item(CType(sender, ComboBox).SelectedIndex).SizeY
         update()
     End Sub
     Private Sub cboDefMatSize_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboDefMatSize.SelectionChanged
+        If CType(sender, ComboBox).SelectedIndex < 0 Then Exit Sub
         updMatW.Text = DefaultMatSizes.Item(CType(sender, ComboBox).SelectedIndex).SizeX
         updMatH.Text = DefaultMatSizes.Item(CType(sender, ComboBox).SelectedIndex).SizeY
         update()
@@ -1167,6 +1169,7 @@ Public Class frmWizard
         Dim LineID As Integer
         Dim LstIDAperture As New List(Of Integer)
         FileOpen(NFile, Path, OpenMode.Input)
+        Try
         While Not (EOF(NFile))
             RigaLetta = LineInput(NFile).Trim
             If RigaLetta.StartsWith("SP") Then
@@ -1240,8 +1243,9 @@ Public Class frmWizard
                 End If
             End If
         End While
-
-        FileClose(NFile)
+        Finally
+            FileClose(NFile)
+        End Try
         tmpPathGeo = New PathGeometry
         tmpPathGeo.Figures = LstPath
         ' Centres the clip art on the mat size held in the fields at load time.
