@@ -52,7 +52,7 @@ Module FunzioniGeneriche
     ''' </summary>
     Public Function GeEnumtCode(ByVal name As String) As Integer
         Select Case name
-            Case "normalCut", "Normal Cut"
+            Case "NormalCut", "normalCut", "Normal Cut"
                 Return 0
             Case "ReverseCut", "Reverse Cut"
                 Return 1
