@@ -19,6 +19,8 @@ Imports System.Windows.Markup
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
+    Private UltimoImportOk As Boolean
+
     Private Sub mnuSetCutIndex_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuSetCutIndex.Click
         DeselectAll()
         For Each uiel As UIElement In CanvasPP.Children
@@ -279,6 +281,7 @@ Partial Public Class MainWindow
         addTo10Recent(path)
     End Sub
     Private Sub XMLImport(ByVal FileToLoad As String)
+        UltimoImportOk = False
         RegistraLastLoaded(FileToLoad)
         UNDO = False
         addStepToUndoRedoList(True)
@@ -304,18 +307,22 @@ Partial Public Class MainWindow
 
             If Not Utility.LayerValido(ds.Tables(i).Rows(0)("Layer")) Then
                 MsgBox(Lingua.MLingua(17, "Layer non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If Not Utility.LavorazioneValida(ds.Tables(i).Rows(0)("TypeOfCut")) Then
                 MsgBox(Lingua.MLingua(18, "Tipo lavorazione non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If Not Utility.ToolValido(ds.Tables(i).Rows(0)("ToolCode"), ListaTool) Then
                 MsgBox(Lingua.MLingua(19, "Untesile non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If Not Utility.ToolELavCongrui(ds.Tables(i).Rows(0)("ToolCode"), ds.Tables(i).Rows(0)("TypeOfCut"), ListaTool) Then
                 MsgBox(Lingua.MLingua(20, "Tool e lavorazione non congrui"))
+                UNDO = True
                 Exit Sub
             End If
         Next
@@ -402,7 +409,12 @@ Partial Public Class MainWindow
             End Try
             Dim pelem As New PassElement(v, lstLayers, lsttypeOfCut, lstToolcode)
             Dim lel As String
-            lel = ds.Tables(i).Rows(0)("CutIndex")
+            lel = ""
+            Try
+                lel = ds.Tables(i).Rows(0)("CutIndex").ToString
+            Catch ex As Exception
+
+            End Try
             ' A missing or non-numeric CutIndex becomes 0, which leaves the element out of the
             ' cut-order list.
             If IsNumeric(lel) Then
@@ -428,6 +440,7 @@ Partial Public Class MainWindow
         UNDO = True
         SetZindex()
         addTo10Recent(FileToLoad)
+        UltimoImportOk = True
     End Sub
     Private Sub mnuItemVXMLImport_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuItemVXMLImport.Click
         Dim ofd As New Forms.OpenFileDialog
@@ -442,7 +455,7 @@ Partial Public Class MainWindow
 
             ' "Auto delete" moves the imported file into the configured folder. If a file with
             ' that name is already there, the file stays where it is and a message is shown.
-            If VSettings.VXMLAutoDeleteFile And VSettings.VXMLDeletedDefaultPath <> "" Then
+            If UltimoImportOk And VSettings.VXMLAutoDeleteFile And VSettings.VXMLDeletedDefaultPath <> "" Then
                 If Not File.Exists(VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(ofd.FileName)) Then
                     File.Move(ofd.FileName, VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(ofd.FileName))
                 Else
@@ -558,7 +571,7 @@ Partial Public Class MainWindow
 
                 XMLImport(df.fileName)
 
-                If VSettings.VXMLAutoDeleteFile And VSettings.VXMLDeletedDefaultPath <> "" Then
+                If UltimoImportOk And VSettings.VXMLAutoDeleteFile And VSettings.VXMLDeletedDefaultPath <> "" Then
                     If Not File.Exists(VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(df.fileName)) Then
                         File.Move(df.fileName, VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(df.fileName))
                     Else
