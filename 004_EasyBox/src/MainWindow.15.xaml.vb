@@ -317,7 +317,7 @@ Partial Public Class MainWindow
                 ' dopo aver pre-processato il disegno controlliamo che non sia una geometria a 0 pts o cosa
                 ' esempio tipico geometria di inizio - fine ciclo (senza enti; utile ai riscontri prog.)
                 '-------------------------------------------------------------
-                If myPathlg.Segments.Count > 1 Or Distanza(myPathlg.StartPoint, CType(myPathlg.Segments(0), System.Windows.Media.LineSegment).Point) > ConvertUM("mm", 0.01) Then
+                If myPathlg.Segments.Count > 1 OrElse (myPathlg.Segments.Count > 0 AndAlso Distanza(myPathlg.StartPoint, CType(myPathlg.Segments(0), System.Windows.Media.LineSegment).Point) > ConvertUM("mm", 0.01)) Then
                     tmpPG = New System.Windows.Media.PathGeometry
                     tmpPG.Figures.Add(myPathlg)
                     TmpPE = New List(Of System.Windows.Media.PathGeometry)
