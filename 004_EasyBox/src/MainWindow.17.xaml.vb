@@ -122,6 +122,8 @@ Partial Public Class MainWindow
                 ' here so the text can be compared with CuttingGroup.
                 If group.StartsWith("Cutting Group # ") Then
                     group = group.Replace("Cutting Group # ", "")
+                ElseIf group = "Main" Then
+                    group = ""
                 End If
                 For Each pel As PassElement In MyPassP.PassElements
                     ' Only the first aperture's group decides membership.
@@ -138,6 +140,7 @@ Partial Public Class MainWindow
                     Next
                     AggiornaInterfaccia()
                     AggiornaStatusBar()
+                    sender.selectedindex = -1
                     Return
                 End If
                 For Each uiEl As UIElement In CanvasPP.Children
@@ -147,7 +150,7 @@ Partial Public Class MainWindow
                                 If pel.isSelected Then
                                     selectedElements.Add(uiEl)
                                     pel.Recolor(True)
-                                Else : pel.Recolor(True)
+                                Else : pel.Recolor(False)
                                 End If
                                 ' Each image is matched to at most one element.
                                 Exit For
@@ -338,6 +341,9 @@ Partial Public Class MainWindow
                         Next
                     Next
                 Else
+                    If i > 0 AndAlso dist > Lineare AndAlso Not Point.Equals(DPoints(DPoints.Count - 1), DirectCast(pfOrg.Segments(i - 1), LineSegment).Point) Then
+                        DPoints.Add(DirectCast(pfOrg.Segments(i - 1), LineSegment).Point)
+                    End If
                     If i = pfOrg.Segments.Count - 1 Then
                         DPoints.Add(DirectCast(pfOrg.Segments(i), LineSegment).Point)
                     End If
