@@ -73,7 +73,7 @@ Partial Public Class MainWindow
                                     Else
                                         For ii As Integer = 0 To listaSegment.Count - 2
                                             If AngoloNettoBetween(listaSegment(ii), listaSegment(ii + 1), 35, 0) Then
-                                                Dim arange = listaPT.GetRange(0, ii + 2)
+                                                Dim arange = listaPT.GetRange(1, ii + 1)
                                                 listaPT.RemoveRange(0, ii + 1)
                                                 listaPT.AddRange(arange)
 
@@ -137,7 +137,7 @@ Partial Public Class MainWindow
                                                 ' piece starts where the previous one ended. This
                                                 ' avoids duplicate points at the joins.
                                                 If mynewpoints.Count > 0 Then
-                                                    mynewpoints.Remove(mynewpoints.Last)
+                                                    mynewpoints.RemoveAt(mynewpoints.Count - 1)
                                                 End If
                                                 mynewpoints.AddRange(mylist)
                                             Next
@@ -145,7 +145,7 @@ Partial Public Class MainWindow
                                             ' The copied run starts at llist(ig-1), which the
                                             ' previous run has already added.
                                             If mynewpoints.Count > 0 Then
-                                                mynewpoints.Remove(mynewpoints.Last)
+                                                mynewpoints.RemoveAt(mynewpoints.Count - 1)
                                             End If
                                             For jj = llist(ig - 1) To llist(ig)
                                                 mynewpoints.Add(listaPT(jj))
@@ -167,6 +167,8 @@ Partial Public Class MainWindow
                                 Next
 
                                 lfigure.Add(NewFigure)
+                            Else
+                                lfigure.Add(mylff)
                             End If
                         Next
                         If lfigure.Count > 0 Then
