@@ -204,19 +204,19 @@ Partial Public Class MainWindow
 
                 Dim pel As New PassElement
 
-                pel.OriginalTopSize = XamlReader.Parse(table.Rows(0).Item("OriginalTopSize"))
-                pel.OriginalBottomSize = XamlReader.Parse(table.Rows(0).Item("OriginalBottomSize"))
-                pel.OriginalPosition = XamlReader.Parse(table.Rows(0).Item("OriginalPosition"))
+                pel.OriginalTopSize = CaricaESalva.ParseXaml(table.Rows(0).Item("OriginalTopSize"))
+                pel.OriginalBottomSize = CaricaESalva.ParseXaml(table.Rows(0).Item("OriginalBottomSize"))
+                pel.OriginalPosition = CaricaESalva.ParseXaml(table.Rows(0).Item("OriginalPosition"))
 
                 pel.TemplateCode = table.Rows(0).Item("TemplateCode")
-                pel.Position = XamlReader.Parse(table.Rows(0).Item("Position"))
+                pel.Position = CaricaESalva.ParseXaml(table.Rows(0).Item("Position"))
 
                 pel.Acceleration = table.Rows(0).Item("Acceleration")
                 pel.Speed = table.Rows(0).Item("Speed")
                 pel.LiftBlade = table.Rows(0).Item("LiftBlade")
                 pel.MyType = table.Rows(0).Item("MyType")
-                pel.TopBoundsreal = XamlReader.Parse(table.Rows(0).Item("TopBoundsReal"))
-                pel.bottomBoundsreal = XamlReader.Parse(table.Rows(0).Item("BottomBoundsReal"))
+                pel.TopBoundsreal = CaricaESalva.ParseXaml(table.Rows(0).Item("TopBoundsReal"))
+                pel.bottomBoundsreal = CaricaESalva.ParseXaml(table.Rows(0).Item("BottomBoundsReal"))
 
                 pel.RotationAngle = Val(table.Rows(0).Item("RotationAngle").ToString.Replace(",", "."))
                 Try
@@ -260,8 +260,8 @@ Partial Public Class MainWindow
 
                     Dim linqtable As DataTable = myDataSet.Tables.Item(a)
 
-                    ap.GeoDraw = XamlReader.Parse(linqtable.Rows(0).Item("GeoDraw"))
-                    ap.GeoDrawVideo = XamlReader.Parse(linqtable.Rows(0).Item("GeoDrawVideo"))
+                    ap.GeoDraw = CaricaESalva.ParseXaml(linqtable.Rows(0).Item("GeoDraw"))
+                    ap.GeoDrawVideo = CaricaESalva.ParseXaml(linqtable.Rows(0).Item("GeoDrawVideo"))
                     ap.GeoDraw.Geometry = TrasformGeo.ToLineSegment(ap.GeoDraw.Geometry)
                     ap.GeoDrawVideo.Geometry = TrasformGeo.ToLineSegment(ap.GeoDrawVideo.Geometry)
 
