@@ -385,8 +385,8 @@ Partial Public Class MainWindow
 
             ' The first default entry wins. If there is none, or the file cannot be loaded,
             ' Item(0) or Load throws, and the catch keeps the sizes set above.
-            lblMatWValue.Content = defaultList.Item(0).SizeX
-            lblMatHValue.Content = defaultList.Item(0).SizeY
+            lblMatWValue.Content = FunzioniGeneriche.ConvertUM(defaultList.Item(0).UnitOfMeasure, defaultList.Item(0).SizeX)
+            lblMatHValue.Content = FunzioniGeneriche.ConvertUM(defaultList.Item(0).UnitOfMeasure, defaultList.Item(0).SizeY)
 
 
         Catch ex As Exception
