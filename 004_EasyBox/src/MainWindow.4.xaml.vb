@@ -356,7 +356,7 @@ Partial Public Class MainWindow
 
             ' The mapping dialog is shown only if no unselected element shares that code.
             ' Otherwise the remaining elements would keep an unmapped code.
-            If MostraAssociazione AndAlso MyPassP IsNot Nothing Then
+            If MostraAssociazione AndAlso MyPassP IsNot Nothing AndAlso SelectedPassElements.Count > 0 Then
                 For Each elm In MyPassP.PassElements
                     If elm.Apertures(0).CutType = SelectedPassElements(0).Apertures(0).CutType And Not SelectedPassElements.Contains(elm) Then
                         MostraAssociazione = False
