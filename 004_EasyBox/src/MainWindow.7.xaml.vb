@@ -200,7 +200,10 @@ Partial Public Class MainWindow
         Dim sdt As New SceltaTool
         sdt.OldTool = LayerGetObject("IMGL", Right(sender.name, 1)).tooltip
         sdt.TipoDiTaglio = LayerGetObject("CBOL", Right(sender.name, 1)).text
-        If sdt.TipoDiTaglio = "" Then Exit Sub
+        If sdt.TipoDiTaglio = "" Then
+            UNDO = True
+            Exit Sub
+        End If
 
         sdt.ShowDialog()
         If sdt.ChosenCode <> "" Then
