@@ -179,8 +179,9 @@ Partial Public Class MainWindow
 
         FileOpen(freeF, Path, OpenMode.Input)
 
-        Do While Not EOF(freeF)
-            stringaClipArt = LineInput(freeF).Trim
+        Try
+        Do While Not EOF(freeF) Or newLine
+            stringaClipArt = If(EOF(freeF), "", LineInput(freeF).Trim)
 
             If stringaClipArt.StartsWith("SP") Then
                 If Mid(stringaClipArt, 3).Replace(";", "") = "0" Then
@@ -219,9 +220,11 @@ Partial Public Class MainWindow
                 x = InStr(stringaClipArt, " ")
                 ' Expects "PU<x> <y>;". For "PU100 200;" the space is at 6, X reads "100 " and Y
                 ' reads "200", dropping the last character. Val stops at the first non-numeric
-                ' character. A line with no space makes the length negative and Mid throws.
-                Xt = CSng(Val(Mid(stringaClipArt, 3, x - 2)))
-                Yt = CSng(Val(Mid(stringaClipArt, x + 1, stringaClipArt.Length - x - 1)))
+                ' character. A bare PU with no space keeps the last coordinates, so the pen stays put.
+                If x > 0 Then
+                    Xt = CSng(Val(Mid(stringaClipArt, 3, x - 2)))
+                    Yt = CSng(Val(Mid(stringaClipArt, x + 1, stringaClipArt.Length - x - 1)))
+                End If
 
                 ' Converts plotter units to millimetres. With RatioPLTUI at 0, 1000 units make one
                 ' inch, so Xt = 4000 gives 4000 * 25.4 / 1000 = 101.6 mm before ConvertUM.
@@ -269,7 +272,12 @@ Partial Public Class MainWindow
             End If
         Loop
 
-        FileClose(freeF)
+        Catch
+            Mouse.OverrideCursor = Cursors.Arrow
+            Throw
+        Finally
+            FileClose(freeF)
+        End Try
 
         ' Shifts the drawing so its lowest PD point lands on the borders. For example, minX 10,
         ' maxX 110 and both side borders 20 give DeltaX 10 and a width of 110 + 20 + 10 = 140.
@@ -463,8 +471,8 @@ Partial Public Class MainWindow
     Private Function EliminaPuntiIntermediLineeOrtogonali(ByVal myPathFigure As PathFigure) As PathFigure
 
         ' Every segment is cast to LineSegment, so the figure must hold only line segments. An
-        ' empty figure would fail at the final index.
-        If myPathFigure.Segments.Count = 1 Then
+        ' empty figure is returned as it is.
+        If myPathFigure.Segments.Count <= 1 Then
             Return myPathFigure
         End If
 
