@@ -84,7 +84,11 @@ Partial Public Class MainWindow
                 Passe.PassElements.Add(PE)
             End With
         Next
-        ListForUndoRedo.Add(Passe)
+        If ListForUndoRedo.Count = MaxUndoRedo Then
+            ListForUndoRedo(MaxUndoRedo - 1) = Passe
+        Else
+            ListForUndoRedo.Add(Passe)
+        End If
 
     End Sub
     Private Sub CalcolaCanvasSize()
@@ -341,7 +345,7 @@ Partial Public Class MainWindow
     Private Sub AggiornaInterfaccia()
         Try
             ' The flag stays False while the controls are filled from code. If an exception
-            ' occurs, the empty Catch skips the reset at the end and the flag remains False.
+            ' occurs, the Catch sets the flag back to True.
             ScatenaSelectionChangedComboBox = False
             Dim num As Integer = selectedElements.Count
             If num = 0 Then
@@ -476,7 +480,7 @@ Partial Public Class MainWindow
             ScatenaSelectionChangedComboBox = True
             DoEvents(Dispatcher)
         Catch ex As Exception
-
+            ScatenaSelectionChangedComboBox = True
         End Try
 
     End Sub
