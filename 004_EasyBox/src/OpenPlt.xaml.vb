@@ -57,6 +57,7 @@ Public Class OpenPlt
             End Try
 
 
+            Try
             Dim di As New IO.DirectoryInfo(txtFilesPath.Text)
             Dim aryFi As IO.FileInfo() = di.GetFiles()
             Dim fi As IO.FileInfo
@@ -69,6 +70,9 @@ Public Class OpenPlt
                     lbxFiles.Items.Add(fi.Name)
                 End If
             Next fi
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
 
 
             If Debugger.IsAttached Then
@@ -299,6 +303,7 @@ Public Class OpenPlt
             Dim SPCodeList As New List(Of Integer)
 
             FileOpen(FileNumber, Path, OpenMode.Input)
+            Try
 
             Do While Not EOF(FileNumber)
 
@@ -325,12 +330,14 @@ Public Class OpenPlt
                     ' Expects x and y separated by one space, with one trailing character. For
                     ' "PU1000 2000;", the space is at 7, x is Mid(3,5) and y is Mid(8,4).
                     delimitatore = InStr(DxfLine, " ", CompareMethod.Binary)
+                    If delimitatore > 0 Then
                     xpos = Val(Mid(DxfLine, 3, delimitatore - 2))
                     ypos = Val(Mid(DxfLine, delimitatore + 1, DxfLine.Length - delimitatore - 1))
 
                     ' With RatioPLTUI = 0, 1000 plotter units become 25.4 before ConvertUM.
                     xpos_mm = ConvertUM("mm", xpos * 25.4 / (1000 + VSettings.RatioPLTUI))
                     ypos_mm = ConvertUM("mm", ypos * 25.4 / (1000 + VSettings.RatioPLTUI))
+                    End If
 
                     startpointX = xpos_mm
                     startpointY = ypos_mm
@@ -373,7 +380,14 @@ Public Class OpenPlt
                 End If
 
             Loop
-            FileClose(FileNumber)
+                If DxfFigure Then
+                    pf.Segments = psc
+                    pfc.Add(pf)
+                    SPCodeList.Add(SPCode)
+                End If
+            Finally
+                FileClose(FileNumber)
+            End Try
 
 
             Dim GeoTot As New PathGeometry
@@ -510,12 +524,16 @@ Public Class OpenPlt
             driverTable.Rows(i)("path") = element
             i = i + 1
         Next
-        driverTable.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Try
+            driverTable.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
 
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As Input.KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Input.Key.Enter Then
+        If e.Key = Input.Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text + "\" & lbxFiles.SelectedItem
             Close()
         End If
@@ -554,7 +572,7 @@ Public Class OpenPlt
     Private Sub Ricorsiva(nodo As TreeViewItem)
         For Each figlio As TreeViewItem In nodo.Items
 
-            If i <= ParsePath.Count AndAlso figlio.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
+            If i < ParsePath.Count AndAlso figlio.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
                 i += 1
                 figlio.IsExpanded = True
 
