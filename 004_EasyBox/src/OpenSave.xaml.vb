@@ -61,14 +61,18 @@ Public Class OpenSave
 
             End Try
 
-            Dim dir As New DirectoryInfo(txtFilesPath.Text)
-            Dim files As FileInfo() = dir.GetFiles()
-            lbxFiles.Items.Clear()
-            For Each FileI In files
-                If FileI.Extension.ToUpper() = ".VDS" Then
-                    lbxFiles.Items.Add(FileI.Name)
-                End If
-            Next
+            Try
+                Dim dir As New DirectoryInfo(txtFilesPath.Text)
+                Dim files As FileInfo() = dir.GetFiles()
+                lbxFiles.Items.Clear()
+                For Each FileI In files
+                    If FileI.Extension.ToUpper() = ".VDS" Then
+                        lbxFiles.Items.Add(FileI.Name)
+                    End If
+                Next
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
 
             If Debugger.IsAttached Then
                 VariabiliGlobali.PathSettings = Directory.GetParent(Directory.GetParent(Directory.GetParent(My.Application.Info.DirectoryPath).FullName).FullName).FullName
@@ -97,7 +101,7 @@ Public Class OpenSave
 
 
         Catch ex As Exception ' ControlloErrore
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -244,6 +248,7 @@ Public Class OpenSave
 
 
         If System.IO.File.Exists(path) Then
+          Try
 
             Dim iDS_In As New DataSet
             iDS_In.ReadXmlSchema(path)
@@ -263,19 +268,19 @@ Public Class OpenSave
 
                     Dim iNewElem As New PassElement
                     With iNewElem
-                        .OriginalTopSize = XamlReader.Parse(iDT_Pass.Rows(0).Item("OriginalTopSize"))
-                        .OriginalBottomSize = XamlReader.Parse(iDT_Pass.Rows(0).Item("OriginalBottomSize"))
-                        .OriginalPosition = XamlReader.Parse(iDT_Pass.Rows(0).Item("OriginalPosition"))
+                        .OriginalTopSize = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("OriginalTopSize"))
+                        .OriginalBottomSize = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("OriginalBottomSize"))
+                        .OriginalPosition = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("OriginalPosition"))
 
                         .TemplateCode = iDT_Pass.Rows(0).Item("TemplateCode")
-                        .Position = XamlReader.Parse(iDT_Pass.Rows(0).Item("Position"))
+                        .Position = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("Position"))
                         .Acceleration = iDT_Pass.Rows(0).Item("Acceleration")
                         .Speed = iDT_Pass.Rows(0).Item("Speed")
                         .LiftBlade = iDT_Pass.Rows(0).Item("LiftBlade")
                         .MyType = iDT_Pass.Rows(0).Item("MyType")
 
-                        .TopBoundsreal = XamlReader.Parse(iDT_Pass.Rows(0).Item("TopBoundsReal"))
-                        .bottomBoundsreal = XamlReader.Parse(iDT_Pass.Rows(0).Item("BottomBoundsReal"))
+                        .TopBoundsreal = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("TopBoundsReal"))
+                        .bottomBoundsreal = CaricaESalva.ParseXaml(iDT_Pass.Rows(0).Item("BottomBoundsReal"))
 
                         Try
                             .Groups = Split(iDT_Pass.Rows(0).Item("Groups"), ";").ToList.ConvertAll(Of Integer)(Function(i As String) CInt(i))
@@ -299,8 +304,8 @@ Public Class OpenSave
 
                             Dim newAp As New Apertura
                             Dim iDT_TmpAp As DataTable = iDS_In.Tables(cn)
-                            newAp.GeoDraw = XamlReader.Parse(iDT_TmpAp.Rows(0).Item("GeoDraw"))
-                            newAp.GeoDrawVideo = XamlReader.Parse(iDT_TmpAp.Rows(0).Item("GeoDrawVideo"))
+                            newAp.GeoDraw = CaricaESalva.ParseXaml(iDT_TmpAp.Rows(0).Item("GeoDraw"))
+                            newAp.GeoDrawVideo = CaricaESalva.ParseXaml(iDT_TmpAp.Rows(0).Item("GeoDrawVideo"))
 
                             newAp.GeoDraw.Geometry = TrasformGeo.ToLineSegment(newAp.GeoDraw.Geometry)
                             newAp.GeoDrawVideo.Geometry = TrasformGeo.ToLineSegment(newAp.GeoDrawVideo.Geometry)
@@ -364,6 +369,9 @@ Public Class OpenSave
 
             SetZindex()
 
+          Catch ex As Exception
+            MsgBox(ex.Message)
+          End Try
         End If
     End Sub
 
@@ -482,13 +490,17 @@ Public Class OpenSave
         Next
 
 
-        dt.WriteXml(VariabiliGlobali.PathSettings & "\preferites.xml")
+        Try
+            dt.WriteXml(VariabiliGlobali.PathSettings & "\preferites.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles lbxFiles.KeyDown
 
 
-        If e.Key = System.Windows.Input.Key.Return Then
+        If e.Key = System.Windows.Input.Key.Return AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
 
@@ -558,6 +570,7 @@ Public Class OpenSave
     Dim i As Integer = 0
     Private Sub ExpandTree()
 
+        i = 0
         ParsePath = txtFilesPath.Text.Split(New Char() {"\"c})
 
         For Each it As TreeViewItem In Me.TreeView1.Items
@@ -575,7 +588,7 @@ Public Class OpenSave
 
     Private Sub Ricorsiva(nodo As TreeViewItem)
         For Each it As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count AndAlso it.Header.ToString().ToUpper = ParsePath(i).ToUpper Then
+            If i < ParsePath.Count AndAlso it.Header.ToString().ToUpper = ParsePath(i).ToUpper Then
                 i += 1
                 it.IsExpanded = True
                 If i = ParsePath.Count Then
@@ -657,15 +670,21 @@ Public Class OpenSave
     End Sub
 
     Private Sub mnuDelete_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuDelete.Click
+        If lbxFiles.SelectedItem Is Nothing Then Exit Sub
         If MsgBox(MLingua(14, "Sicuri di voleri eliminare il file selezioanto dal PC?"), MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes Then
-            IO.File.Delete(txtFilesPath.Text & "\" & lbxFiles.SelectedItem)
-            lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
-            lbxFiles.SelectedIndex = -1
+            Try
+                IO.File.Delete(txtFilesPath.Text & "\" & lbxFiles.SelectedItem)
+                lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
+                lbxFiles.SelectedIndex = -1
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
         End If
 
     End Sub
 
     Private Sub mnuEdit_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuEdit.Click
+        If lbxFiles.SelectedItem Is Nothing Then Exit Sub
         Dim iNewCopy As New frmRenameFile
         iNewCopy.FileName = lbxFiles.SelectedItem.ToString.Substring(0, lbxFiles.SelectedItem.ToString.Length - 4)
         iNewCopy.ShowDialog()
