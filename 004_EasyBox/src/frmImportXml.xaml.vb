@@ -241,12 +241,11 @@ Partial Public Class ImportXmlWindow
 
         ' The worker only hands carica back to the dispatcher; aborting it cancels a load that has
         ' not yet been queued.
+        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
         Dim th2 As New System.Threading.Thread(AddressOf DoCarica)
         threadList.Add(th2)
         th2.Start()
         DoEvents(Me.Dispatcher) '  Will process outstanding messages in the queue
-
-        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
     End Sub
 
     Private Sub DoCarica()
@@ -549,7 +548,7 @@ Partial Public Class ImportXmlWindow
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Key.Return Then
+        If e.Key = Key.Return AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If
@@ -708,12 +707,14 @@ Partial Public Class ImportXmlWindow
 
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs) Handles mnuDelete.Click
         ' The file is moved to a fixed folder rather than deleted.
+        If lbxFiles.SelectedItem Is Nothing Then Return
         If MsgBox(Lingua.MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), vbQuestion + vbYesNo) = vbYes Then
 
             If Not Directory.Exists("C:\Temp\aa\removed") Then
                 Directory.CreateDirectory("C:\Temp\aa\removed")
             End If
 
+            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
             File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
 
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
@@ -733,16 +734,20 @@ Partial Public Class ImportXmlWindow
 
 
 
-        Dim dirInfo As New DirectoryInfo(txtFilesPath.Text)
+        Try
+            Dim dirInfo As New DirectoryInfo(txtFilesPath.Text)
 
-        Dim files As FileInfo() = dirInfo.GetFiles
+            Dim files As FileInfo() = dirInfo.GetFiles
 
-        lbxFiles.Items.Clear()
-        For Each dr As FileInfo In files
-            If dr.Extension.ToUpper = ".VXML" Then
-                lbxFiles.Items.Add(dr.Name)
-            End If
-        Next
+            lbxFiles.Items.Clear()
+            For Each dr As FileInfo In files
+                If dr.Extension.ToUpper = ".VXML" Then
+                    lbxFiles.Items.Add(dr.Name)
+                End If
+            Next
+        Catch ex As Exception
+            lbxFiles.Items.Clear()
+        End Try
     End Sub
     Private Function MultiSelectBoundReal() As Rect
         ' The ±1E+08 seeds are overwritten by the first aperture; with no apertures the seeds
