@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Linq
 
 Public Class frmPenColor
     Dim Color As String
@@ -8,14 +9,15 @@ Public Class frmPenColor
         ' Indexes must follow the order of the ComboBox items in the XAML, so reordering items
         ' changes both the stored type and the file written. This runs on every close, including
         ' the title bar button, which keeps the current selection.
+        If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
         Select Case lstTipoLav.SelectedIndex
             Case 0
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.UnKnown
             Case 1
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.UnKnown
                 ' Indexes 0 and 1 both give UnKnown, but only 1 records the colour. Each close
-                ' appends another line and creates the file if it is absent, so repeated choices
-                ' leave duplicate lines.
+                ' first removes the colour from every pen file, then appends it here, creating
+                ' the file if it is absent.
                 IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlack.ini", Color + vbCrLf)
             Case 2
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Cut
@@ -70,6 +72,18 @@ Public Class frmPenColor
         lstTipoLav.SelectedIndex = 0 'TypeOfCut.UnKnown
         ' The dialog is modal, so TipoLavorazione is set by the time open returns.
         ShowDialog()
+    End Sub
+
+    Private Sub RemoveColorFromPens()
+        For Each pen As String In {"PenBlack", "PenRed", "PenGreen", "PenBlue", "PenYellow", "PenBrown", "PenCyan",
+                                   "PenMagenta", "PenOrange", "PenPink", "PenIndigo", "PenViolet", "PenGray", "PenRed2"}
+            Dim path As String = My.Application.Info.DirectoryPath & "\" & pen & ".ini"
+            If IO.File.Exists(path) Then
+                Dim lines As String() = IO.File.ReadAllLines(path)
+                Dim kept As String() = lines.Where(Function(l) Not String.Equals(l.Trim(), Color, StringComparison.OrdinalIgnoreCase)).ToArray()
+                If kept.Length <> lines.Length Then IO.File.WriteAllLines(path, kept)
+            End If
+        Next
     End Sub
 
     Private Sub cmdOk_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
