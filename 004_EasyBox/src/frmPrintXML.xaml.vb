@@ -251,7 +251,7 @@ Public Class frmPrintXml
                 canvasPrev.Height = limitey * altezza / larghezza
                 If canvasPrev.Height >= limitex Then
                     canvasPrev.Height = limitex
-                    canvasPrev.Width = limitex * limitey / limitex
+                    canvasPrev.Width = limitex * larghezza / altezza
                 End If
             End If
             If larghezza < altezza Then
@@ -353,6 +353,7 @@ Public Class frmPrintXml
     End Sub
 
     Private Sub cmdFitPrint_Click(sender As Object, e As RoutedEventArgs) Handles cmdFitPrint.Click
+        Dim oldTransform As Transform = Me.LayoutTransform
         Try
             Dim oldW As Double = Me.Width
             Dim oldH As Double = Me.Height
@@ -383,6 +384,7 @@ Public Class frmPrintXml
                 Me.Arrange(New Rect(New Point(printCapabilities.PageImageableArea.OriginWidth, printCapabilities.PageImageableArea.OriginHeight), sz))
                 pDialog.PrintVisual(Me, txtTitle.Text)
             End If
+            Me.LayoutTransform = oldTransform
             Me.cmdClose.Visibility = Windows.Visibility.Visible
             Me.cmdFitPrint.Visibility = Windows.Visibility.Visible
             Me.cmdExport.Visibility = Windows.Visibility.Visible
@@ -396,6 +398,11 @@ Public Class frmPrintXml
             DoEvents(Dispatcher)
             Me.WindowState = WindowState.Normal
         Catch ex As Exception
+            Me.LayoutTransform = oldTransform
+            Me.cmdClose.Visibility = Windows.Visibility.Visible
+            Me.cmdFitPrint.Visibility = Windows.Visibility.Visible
+            Me.cmdExport.Visibility = Windows.Visibility.Visible
+            Me.cmdLogo.Visibility = Windows.Visibility.Visible
             Lingua.ImpostaLingua(Me, "Errore nella stampa")
             MsgBox(ex.Message)
         End Try
