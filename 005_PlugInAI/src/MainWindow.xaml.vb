@@ -11,11 +11,10 @@ Class MainWindow
 
     Private Sub cmdOk_Click(sender As Object, e As RoutedEventArgs) Handles cmdOk.Click
 
-        ' Non-numeric input ends the program without writing settings, leaving the flag as set on
-        ' load.
-        If IsNumeric(txtDimension.Text) = False Then End
-        If IsNumeric(txtXDist.Text) = False Then End
-        If IsNumeric(txtYDist.Text) = False Then End
+        ' Non-numeric input is reported and the window stays open so the values can be corrected.
+        If IsNumeric(txtDimension.Text) = False Then MsgBox("Please enter a numeric value.") : Return
+        If IsNumeric(txtXDist.Text) = False Then MsgBox("Please enter a numeric value.") : Return
+        If IsNumeric(txtYDist.Text) = False Then MsgBox("Please enter a numeric value.") : Return
 
         Dim dimension As String = txtDimension.Text
         Dim shapetype As String = ""
