@@ -52,7 +52,7 @@ Module Lingua
 
                     'tooltip del bottone
                     If myObj.tooltip <> "" Then
-                        If ((CType(myObj, Button)).ToolTip <> "^" And (CType(myObj, Button)).ToolTip <> "˅") Then
+                        If ((CType(myObj, Button)).ToolTip <> "˄" And (CType(myObj, Button)).ToolTip <> "˅") Then
                             For Each r As DataRow In tabLingua.Rows
                                 If r("form") = frm And r("nome") = myObj.name And r("proprieta") = "Tooltip" Then
                                     myObj.tooltip = r("testo")
@@ -258,6 +258,7 @@ Module Lingua
                 FileOpen(fnum1, path, OpenMode.Input)
                 Dim lineContent() As String
 
+                Try
                 Do Until EOF(fnum1)
                     lineContent = Split(LineInput(fnum1), ";")
 
@@ -274,7 +275,9 @@ Module Lingua
 
 
                 Loop
+                Finally
                 FileClose(fnum1)
+                End Try
             End If
 
 
@@ -311,6 +314,7 @@ Module Lingua
                 FileOpen(fnum1, path, OpenMode.Input)
                 Dim lineContent() As String
 
+                Try
                 Do Until EOF(fnum1)
                     lineContent = Split(LineInput(fnum1), ";")
 
@@ -322,7 +326,9 @@ Module Lingua
 
 
                 Loop
+                Finally
                 FileClose(fnum1)
+                End Try
             End If
 
         End If
@@ -375,6 +381,7 @@ Module Lingua
                     FileOpen(fnum1, path, OpenMode.Input)
                     Dim lineContent() As String
 
+                    Try
                     Do Until EOF(fnum1)
                         lineContent = Split(LineInput(fnum1), ";")
 
@@ -385,7 +392,9 @@ Module Lingua
 
 
                     Loop
+                    Finally
                     FileClose(fnum1)
+                    End Try
                 End If
 
             End If
