@@ -41,7 +41,7 @@ Partial Public Class frmDiagnostic
         InitializeComponent()
     End Sub
 
-    Private Sub frmDiagnostic_IsStylusCapturedChanged(sender As Object, e As DependencyPropertyChangedEventArgs) Handles Me.IsStylusCapturedChanged
+    Private Sub frmDiagnostic_IsStylusCapturedChanged(sender As Object, e As DependencyPropertyChangedEventArgs)
         Utility.CloseCnc()
     End Sub
 
