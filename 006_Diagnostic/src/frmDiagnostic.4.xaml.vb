@@ -40,9 +40,13 @@ Partial Public Class frmDiagnostic
                     STRConvert = ""
                     Dim MACCHNO As Long
                     ' The response is read as a number up to the first "-" and used as a bit mask.
-                    ' A non-numeric value there makes CLng throw, and nothing in this method
-                    ' catches it.
-                    MACCHNO = CLng(Utility.PlcResponse.ToString.Split("-"c)(0))
+                    ' A non-numeric value there makes CLng throw, and MACCHNO then falls back
+                    ' to 0, so no cause is decoded.
+                    Try
+                        MACCHNO = CLng(Utility.PlcResponse.ToString.Split("-"c)(0))
+                    Catch ex As Exception
+                        MACCHNO = 0
+                    End Try
                     ' Only the first matching bit in this chain is reported, so when several bits
                     ' are set the higher-priority cause wins. For example, a value of 8388608
                     ' (&H800000) shows THERMAL SWITCH even if lower bits are also set.
