@@ -560,7 +560,7 @@ Partial Public Class frmDiagnostic
         Dim sb As New System.Text.StringBuilder(200)
 
         CallTxCnc("%81 Q218" + vbCr, sb)
-        SiAcceso = sb.ToString.Substring(0, sb.Length - 1).Trim
+        SiAcceso = If(sb.Length = 0, "", sb.ToString.Substring(0, sb.Length - 1).Trim)
         If SiAcceso = "" Then SiAcceso = 0
 
 
@@ -579,7 +579,7 @@ Partial Public Class frmDiagnostic
         Dim sb As New System.Text.StringBuilder(200)
 
         CallTxCnc("%81 Q218" + vbCr, sb)
-        SiAcceso = sb.ToString.Substring(0, sb.Length - 1).Trim
+        SiAcceso = If(sb.Length = 0, "", sb.ToString.Substring(0, sb.Length - 1).Trim)
         If SiAcceso = "" Then SiAcceso = 0
 
         If CLng("&H" & SiAcceso And (2 ^ U)) <> 0 Then rispMacro = True Else rispMacro = False
