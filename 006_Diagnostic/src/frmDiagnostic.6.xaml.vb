@@ -448,7 +448,7 @@ Partial Public Class frmDiagnostic
             Exit Sub
         End If
         If System.Windows.Input.Keyboard.Modifiers = ModifierKeys.Control Then
-            If e.Key = Key.LeftCtrl Then
+            If e.Key = Key.LeftCtrl OrElse KeyInterop.VirtualKeyFromKey(e.Key) < 64 Then
                 Exit Sub
             End If
             Dim item As New ListBoxItem
