@@ -354,6 +354,7 @@ Partial Public Class frmDiagnostic
             lblYV32TS.Visibility = Windows.Visibility.Visible
             lblFilter.Visibility = Windows.Visibility.Visible
             lblFilter2.Visibility = Windows.Visibility.Visible
+            lblFilter3.Visibility = Windows.Visibility.Visible
             ' ReportCounter is never Nothing here. A Count of 0 means no record fell in the range,
             ' so the grids are emptied while the TS labels still show 0.
             If ReportCounter Is Nothing OrElse ReportCounter.Count = 0 Then
