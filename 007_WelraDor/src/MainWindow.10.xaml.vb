@@ -166,7 +166,7 @@ Partial Public Class MainWindow
             ' The cells presenter exists only after the row's template is applied, so scrolling to
             ' the cell forces it.
             If presenter Is Nothing Then
-                grid.ScrollIntoView(row, grid.Columns(column))
+                grid.ScrollIntoView(row.Item, grid.Columns(column))
                 presenter = GetVisualChild(Of DataGridCellsPresenter)(row)
             End If
             Dim cell As DataGridCell = DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(column), DataGridCell)
@@ -180,8 +180,11 @@ Partial Public Class MainWindow
         Dim fs As New FileStream(PathSettings & "\settings\toolsdetail.xml", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         Dim xmlDoc As New XmlDocument
         xmlDoc.XmlResolver = Nothing
-        xmlDoc.Load(fs)
-        fs.Close()
+        Try
+            xmlDoc.Load(fs)
+        Finally
+            fs.Close()
+        End Try
 
         Dim targa As XmlElement = xmlDoc.CreateElement("ToolsDetail")
 
