@@ -622,21 +622,21 @@ Partial Public Class MainWindow
 		' The folder picker comes from Windows Forms, which WPF on this framework does not
 		' provide.
 		Dim fd As New System.Windows.Forms.FolderBrowserDialog
-		fd.ShowDialog()
+		If fd.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
 		txtDefaultPasspartoutPath.Text = fd.SelectedPath
 	End Sub
 
 	Private Sub Button5_Click(sender As Object, e As RoutedEventArgs) Handles Button5.Click
 		Dim fd As New System.Windows.Forms.FolderBrowserDialog
-		fd.ShowDialog()
+		If fd.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
 		txtDefaultPLTPath.Text = fd.SelectedPath
 	End Sub
 
 	Private Sub cmdCornerPath_Click(sender As Object, e As RoutedEventArgs) Handles cmdCornerPath.Click
 		Dim fd As New System.Windows.Forms.FolderBrowserDialog
-		fd.ShowDialog()
+		If fd.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
 
 		txtDefaultCornerPath.Text = fd.SelectedPath
 	End Sub
