@@ -127,7 +127,7 @@ Partial Public Class MainWindow
             96, _
             PixelFormats.Default)
         rtb.Render(Me)
-        Dim encoder As New System.Windows.Media.Imaging.BmpBitmapEncoder
+        Dim encoder As New System.Windows.Media.Imaging.JpegBitmapEncoder
         encoder.Frames.Add(BitmapFrame.Create(rtb))
         ' OpenOrCreate does not truncate an existing file. Here the name was just checked to be
         ' unused, so the file is always new.
@@ -350,8 +350,7 @@ Partial Public Class MainWindow
 
     Private Sub Button9_Click(sender As Object, e As RoutedEventArgs) Handles Button9.Click
         Dim fbd As New FolderBrowserDialog
-        fbd.ShowDialog()
-        Me.txtCMSVGpath.Text = fbd.SelectedPath
+        If fbd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then Me.txtCMSVGpath.Text = fbd.SelectedPath
     End Sub
 
 
