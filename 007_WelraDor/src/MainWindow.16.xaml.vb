@@ -228,8 +228,9 @@ Partial Public Class MainWindow
     End Sub
     Private Sub cmdLanPath_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdLanPath.Click
         Dim frm As New FolderBrowserDialog
-        frm.ShowDialog()
-        txtLanPAth.Text = frm.SelectedPath
+        If frm.ShowDialog() = Global.System.Windows.Forms.DialogResult.OK Then
+            txtLanPAth.Text = frm.SelectedPath
+        End If
     End Sub
 
     Private Sub cboBackupMode_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboBackupMode.SelectionChanged
