@@ -26,8 +26,7 @@ Partial Public Class MainWindow
 
     Private Sub cmdImportPath_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdImportPath.Click
         Dim d As New Forms.FolderBrowserDialog
-        d.ShowDialog()
-        txtImportPath.Text = d.SelectedPath
+        If d.ShowDialog() = Forms.DialogResult.OK Then txtImportPath.Text = d.SelectedPath
 
     End Sub
 
@@ -81,8 +80,7 @@ Partial Public Class MainWindow
 
     Private Sub cmdHotFolderPath_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdHotFolderPath.Click
         Dim d As New Forms.FolderBrowserDialog
-        d.ShowDialog()
-        txtHotFolderPath.Text = d.SelectedPath
+        If d.ShowDialog() = Forms.DialogResult.OK Then txtHotFolderPath.Text = d.SelectedPath
 
     End Sub
 
@@ -198,14 +196,10 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub cboDefCutSide_DropDownOpened(sender As System.Object, e As System.EventArgs) Handles cboDefCutSide.DropDownOpened
-        ' This handler only disables the two cut-side items and never re-enables them, so a
-        ' disabled item stays disabled while the window is open.
-        If actualTool.ReverseCut = False Then
-            cboitemFD.IsEnabled = False
-        End If
-        If actualTool.TopSideCut = False Then
-            cboitemFU.IsEnabled = False
-        End If
+        ' This handler enables or disables the two cut-side items from the current tool each
+        ' time the dropdown opens.
+        cboitemFD.IsEnabled = actualTool.ReverseCut
+        cboitemFU.IsEnabled = actualTool.TopSideCut
     End Sub
 
 #End Region
@@ -349,9 +343,9 @@ Partial Public Class MainWindow
 
         For Each Ta In lstToolAccessories
             ' Index 0 lists every accessory. Any other selection keeps only accessories whose
-            ' ';'-separated ToolCodes string contains the selected item's text.
+            ' ';'-separated ToolCodes string has the selected item's text as one of its codes.
             If cboToolCodeA.SelectedIndex <> 0 Then
-                If Ta.ToolCodes.Contains(cboToolCodeA.SelectedItem.content) Then
+                If Array.IndexOf(Ta.ToolCodes.Split(";"), CStr(cboToolCodeA.SelectedItem.content)) >= 0 Then
                     AddThis = True
                 Else
                     AddThis = False
@@ -471,8 +465,7 @@ Partial Public Class MainWindow
 
     Private Sub cmdDataRecordingPath_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdDataRecordingPath.Click
         Dim d As New Forms.FolderBrowserDialog
-        d.ShowDialog()
-        txtDataRecordingPath.Text = d.SelectedPath
+        If d.ShowDialog() = Forms.DialogResult.OK Then txtDataRecordingPath.Text = d.SelectedPath
 
     End Sub
 
@@ -511,8 +504,7 @@ Partial Public Class MainWindow
 
     Private Sub cmdDefaultTracePath_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdDefaultTracePath.Click
         Dim d As New Forms.FolderBrowserDialog
-        d.ShowDialog()
-        txtDefaultTracePath.Text = d.SelectedPath
+        If d.ShowDialog() = Forms.DialogResult.OK Then txtDefaultTracePath.Text = d.SelectedPath
     End Sub
 
 #Region "Importa custodia"
