@@ -77,16 +77,16 @@ Partial Public Class MainWindow
             ' The new factor is read back from the text box, so the value set above is the one
             ' used.
             NewConv = CDbl(txtConvertFactor.Text)
-            updTopBorder.Text = ConvertUM(CDbl(updTopBorder.Text), OldConv, NewConv, Form)
-            updBottomBorder.Text = ConvertUM(CDbl(updBottomBorder.Text), OldConv, NewConv, Form)
-            updRightBorder.Text = ConvertUM(CDbl(updRightBorder.Text), OldConv, NewConv, Form)
-            updLeftBorder.Text = ConvertUM(CDbl(updLeftBorder.Text), OldConv, NewConv, Form)
-            updLayerDistances.Text = ConvertUM(CDbl(updLayerDistances.Text), OldConv, NewConv, Form)
+            updTopBorder.Text = ConvertUMText(updTopBorder.Text, OldConv, NewConv, Form)
+            updBottomBorder.Text = ConvertUMText(updBottomBorder.Text, OldConv, NewConv, Form)
+            updRightBorder.Text = ConvertUMText(updRightBorder.Text, OldConv, NewConv, Form)
+            updLeftBorder.Text = ConvertUMText(updLeftBorder.Text, OldConv, NewConv, Form)
+            updLayerDistances.Text = ConvertUMText(updLayerDistances.Text, OldConv, NewConv, Form)
 
-            updEBBorderT.Text = ConvertUM(CDbl(updEBBorderT.Text), OldConv, NewConv, Form)
-            updEBBorderR.Text = ConvertUM(CDbl(updEBBorderR.Text), OldConv, NewConv, Form)
-            updEBBorderB.Text = ConvertUM(CDbl(updEBBorderB.Text), OldConv, NewConv, Form)
-            updEBBorderL.Text = ConvertUM(CDbl(updEBBorderL.Text), OldConv, NewConv, Form)
+            updEBBorderT.Text = ConvertUMText(updEBBorderT.Text, OldConv, NewConv, Form)
+            updEBBorderR.Text = ConvertUMText(updEBBorderR.Text, OldConv, NewConv, Form)
+            updEBBorderB.Text = ConvertUMText(updEBBorderB.Text, OldConv, NewConv, Form)
+            updEBBorderL.Text = ConvertUMText(updEBBorderL.Text, OldConv, NewConv, Form)
         Catch ex As Exception
             txtConvertFactor.Text = 1
             txtUpDownIncrement.Text = 1
@@ -101,6 +101,13 @@ Partial Public Class MainWindow
     Public Function ConvertUM(ByVal Value As Double, ByVal OldConv As Double, ByVal NewConv As Double, ByVal formatString As String) As Double
         'vecchia conversione/nuova conversione*valore
         Return Format((OldConv / NewConv) * Value, formatString)
+    End Function
+
+    Private Function ConvertUMText(ByVal Value As String, ByVal OldConv As Double, ByVal NewConv As Double, ByVal formatString As String) As String
+        If Not IsNumeric(Value) Then
+            Return Value
+        End If
+        Return CStr(ConvertUM(CDbl(Value), OldConv, NewConv, formatString))
     End Function
 
     Private Sub cmdSaveSettings_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdSaveSettings.Click
@@ -222,9 +229,13 @@ Partial Public Class MainWindow
         File.Copy(PathSettings & "\settings\icsettings.xml", PathSettings & "\settings\icsettings-old.xml", True)
         Dim dtime As String
         Try
-            ' These two files may be absent, so a failed copy is ignored. If the first copy fails,
-            ' the second is not attempted.
+            ' These two files may be absent, so a failed copy is ignored. Each copy is attempted
+            ' on its own.
             File.Copy(PathSettings & "\settings\ToolCorrections.xml", PathSettings & "\settings\ToolCorrections-old.xml", True)
+        Catch ex As Exception
+
+        End Try
+        Try
             File.Copy(PathSettings & "\settings\ToolAccessories.xml", PathSettings & "\settings\ToolAccessories-old.xml", True)
         Catch ex As Exception
 
@@ -240,7 +251,7 @@ Partial Public Class MainWindow
 
                 ' Settings, Tools, ToolsDetail and MachineModels are matched with their case as
                 ' written, while the remaining names are matched in lower case.
-                If f1.FullName.Contains("Settings-") Then
+                If f1.FullName.Contains("Settings-") AndAlso Not f1.FullName.ToLower.Contains("ebsettings-") AndAlso Not f1.FullName.ToLower.Contains("icsettings-") Then
                     File.Copy(f1.FullName, PathSettings & "\settings\settings.xml", True)
                 End If
                 If f1.FullName.Contains("Tools-") Then
