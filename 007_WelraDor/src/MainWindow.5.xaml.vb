@@ -41,7 +41,7 @@ Partial Public Class MainWindow
                     ' Values are written before this check, so an all-zero origin is still saved
                     ' and only recorded in ZeroCheck.log.
                     If m.ZeroPezzo.X = 0 And m.ZeroPezzo.Y = 0 And m.X_ZeroPezzoDX = 0 And m.DistanzaBattutaCCW = 0 Then
-                        File.AppendAllText(My.Application.Info.DirectoryPath & "\ZeroCheck.log", "SaveUpgMachine - " & Now.Date.ToString.Replace("/", "-"))
+                        File.AppendAllText(My.Application.Info.DirectoryPath & "\ZeroCheck.log", "SaveUpgMachine - " & Now.ToString.Replace("/", "-") & Environment.NewLine)
                         Exit For
                     End If
                     ' Only the first element with this Model is updated; later duplicates keep
