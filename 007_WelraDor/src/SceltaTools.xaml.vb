@@ -41,7 +41,7 @@ Partial Public Class SceltaTool
                         txtTool.Foreground = New SolidColorBrush(Colors.Gainsboro)
                         stkTool.Children.Add(txtTool)
                         lstTool.Items.Add(stkTool)
-                        If OldTool.Contains(Tool.ToolCode) Then
+                        If OldTool = Tool.ToolCode Then
                             lstTool.SelectedItem = stkTool
 
                         End If
@@ -63,7 +63,7 @@ Partial Public Class SceltaTool
                         txtTool.Foreground = New SolidColorBrush(Colors.Gainsboro)
                         stkTool.Children.Add(txtTool)
                         lstTool.Items.Add(stkTool)
-                        If OldTool.Contains(Tool.ToolCode) Then
+                        If OldTool = Tool.ToolCode Then
                             lstTool.SelectedItem = stkTool
 
                         End If
@@ -79,6 +79,7 @@ Partial Public Class SceltaTool
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            Me.Close()
 
         End Try
 
