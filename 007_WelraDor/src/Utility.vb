@@ -201,6 +201,9 @@ Module Utility
             Return Colors.Transparent
         End If
 
+        Dim hashPos As Integer = hex.IndexOf("#"c)
+        If hashPos > 0 Then hex = hex.Substring(hashPos)
+
         Dim converter As ColorConverter = New ColorConverter
         Return CType(converter.ConvertFrom(hex), Color)
 
