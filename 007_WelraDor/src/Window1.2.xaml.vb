@@ -187,11 +187,12 @@ Partial Public Class MainWindow
 
     Private Sub rbEnabled_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles rbEnabled.Click, rbDisabled.Click, rbAll.Click
         Try
-            ' A failing save is swallowed, so the tool grid is always refreshed after the filter
-            ' changes.
+            ' A failing save is reported and the tool grid is not refreshed, so the current edits
+            ' stay on screen.
             Me.SaveActualTool()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, Me.Title, MessageBoxButton.OK, MessageBoxImage.Error)
+            Exit Sub
         End Try
         PopolaGrigliaTools()
     End Sub
