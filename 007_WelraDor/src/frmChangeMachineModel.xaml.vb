@@ -24,6 +24,7 @@ Public Class MachineModelPicker
             lstMach = (From tdet In xdoc.Descendants("MachineModels") _
                           Select New MachineModel With {.Model = tdet.Element("Model").Value, .Selected = tdet.Element("Selected").Value, .Stations = tdet.Element("Stations").Value, .LamaMotorizzata = tdet.Element("LamaMotorizzata").Value, .HeadsNumber = Val(tdet.Element("HeadsNumber").Value)}).ToList
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
 
         End Try
 
