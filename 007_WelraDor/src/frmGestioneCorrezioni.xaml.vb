@@ -23,7 +23,10 @@ Public Class frmGestioneCorrezioni
             Me.lblToolCode.Content = InitialCorrections.ToolCode
             Me.lblTypeOfCut.Content = InitialCorrections.CutTypeDescription
             Me.lblSide.Content = InitialCorrections.CutSide
-            Me.imgTool.Source = New BitmapImage(New Uri("/Images/" & Utility.GetToolIconName(InitialCorrections.ToolCode) & ".ico", UriKind.Relative))
+            Try
+                Me.imgTool.Source = New BitmapImage(New Uri("/Images/" & Utility.GetToolIconName(InitialCorrections.ToolCode) & ".ico", UriKind.Relative))
+            Catch
+            End Try
             Me.updCorrectionEnd.Text = InitialCorrections.CorrectionEnd
             Me.updCorrectionStart.Text = InitialCorrections.CorrectionStart
             Me.updSizeX.Text = InitialCorrections.OpeningSizeCorrectionX
@@ -41,7 +44,7 @@ Public Class frmGestioneCorrezioni
                 Me.updRetStart.IsEnabled = False
             End If
         Catch ex As Exception
-
+            Me.cmdOK.IsEnabled = False
         End Try
     End Sub
 
