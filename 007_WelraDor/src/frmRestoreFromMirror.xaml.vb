@@ -42,8 +42,9 @@ Public Class frmRestoreFromMirror
     Private Sub cmdLanPath_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdLanPath.Click
         Dim cartella As System.Windows.Forms.FolderBrowserDialog = _
             New System.Windows.Forms.FolderBrowserDialog()
-        cartella.ShowDialog()
-        Me.txtLanPAth.Text = cartella.SelectedPath
+        If cartella.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            Me.txtLanPAth.Text = cartella.SelectedPath
+        End If
     End Sub
 
 End Class
