@@ -21,7 +21,12 @@ Private streamEncoding As UnicodeEncoding
             len = Me.ioStream.ReadByte * 256
             len = len + Me.ioStream.ReadByte
             Dim inBuffer(len - 1) As Byte
-            Me.ioStream.Read(inBuffer, 0, len)
+            Dim offset As Integer = 0
+            Do While offset < len
+                Dim n As Integer = Me.ioStream.Read(inBuffer, offset, len - offset)
+                If n <= 0 Then Throw New IO.EndOfStreamException()
+                offset += n
+            Loop
 
             Return streamEncoding.GetString(inBuffer)
 
@@ -40,14 +45,14 @@ Private streamEncoding As UnicodeEncoding
         outBuffer = streamEncoding.GetBytes(outString)
         lenght = outBuffer.Length
         If lenght > UInt16.MaxValue Then
-            lenght = UInt16.MaxValue
+            lenght = UInt16.MaxValue - 1
         End If
         Me.ioStream.WriteByte(CByte(lenght \ 256))
         Me.ioStream.WriteByte(CByte(lenght And 255))
         Me.ioStream.Write(outBuffer, 0, lenght)
         Me.ioStream.Flush()
 
-        Return outBuffer.Length + 2
+        Return lenght + 2
     End Function
 
 End Class
