@@ -44,7 +44,7 @@ Public Class DisclaimerWindow
 
         ' True at the bottom, or at once if the text fits without scrolling. Procedi is never
         ' disabled again once enabled.
-        If txtD.VerticalOffset + txtD.ViewportHeight = txtD.ExtentHeight Then
+        If Math.Ceiling(txtD.VerticalOffset + txtD.ViewportHeight) >= Math.Floor(txtD.ExtentHeight) Then
             cmdAccetta.IsEnabled = True
         End If
     End Sub
