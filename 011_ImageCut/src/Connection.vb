@@ -98,7 +98,7 @@ Module Connection
                 Select Case model.PLCModel
 
                     Case ZenviTroClass.EnumClass.PLC.Goya
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "GOYA"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         ' comcnc takes 1000 plus the zero-based port index, so COM3 becomes 1002.
@@ -108,7 +108,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PLC
 
                     Case ZenviTroClass.EnumClass.PLC.Botticelli
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "BOTTICELLI"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = OpenCnc(1000 + COMs(0) - 1, 7, 2, 1)
@@ -116,7 +116,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PLC
 
                     Case ZenviTroClass.EnumClass.PLC.Rubens
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "RUBENS"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = OpenCnc(1000 + COMs(0) - 1, 4, 2, 1)
@@ -124,7 +124,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PLC
 
                     Case ZenviTroClass.EnumClass.PLC.T1100
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "T1100"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = inOpenCnc(COMs(0) - 1, 100, 0, 1, My.Application.Info.DirectoryPath & "\", True)
@@ -132,7 +132,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PC
 
                     Case ZenviTroClass.EnumClass.PLC.T1006
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "T1006"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = inOpenCnc(COMs(0) - 1, 101, 0, 1, My.Application.Info.DirectoryPath & "\", True)
@@ -140,7 +140,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PC
 
                     Case ZenviTroClass.EnumClass.PLC.EI400
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "EI400"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = inOpenCnc(COMs(0) - 1, 102, 0, 1, My.Application.Info.DirectoryPath & "\", True)
@@ -148,7 +148,7 @@ Module Connection
                         Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PC
 
                     Case ZenviTroClass.EnumClass.PLC.EI800
-                        frmI.lblConnection1.Content = "COM" & (COMs(0) - 1)
+                        frmI.lblConnection1.Content = "COM" & COMs(0)
                         frmI.lblConnection2.Content = "EI800"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         PlcRetVal = inOpenCnc(COMs(0) - 1, 103, 0, 1, My.Application.Info.DirectoryPath & "\", True)
@@ -175,6 +175,7 @@ Module Connection
                         frmI.lblConnection2.Content = "RUBENS 6"
                         MainWindow.DoEvents(frmI.Dispatcher)
                         Controllo = ZenviTroClass.EnumClass.PLC.Rubens
+                        Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PLC
                         PlcRetVal = OpenCnc(1000 + cnum - 1, 5, 2, 1)
 
 
@@ -309,7 +310,7 @@ Module Connection
                     ' unchanged.
                     If Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PLC Then
                         CallTxCnc("%80" & vbCr, PlcResponse)
-                        If Left(PlcResponse.ToString, 1) = 0 Then
+                        If Left(PlcResponse.ToString, 1) = "0" Then
                             MoltiplicatoreVelocità = 2
                         End If
                     End If
@@ -349,9 +350,9 @@ Module Connection
 
             Dim model As New ZenviTroClass.MachineModel(True)
 
-            ' This decides from the configured model's PLCBy, not from the Controlloby found at
+            ' This decides from the configured model's PLCBy and from the Controlloby found at
             ' connect time. CloseCnc runs in every case.
-            If model.PLCBy = ZenviTroClass.EnumClass.PLCBYCODE.PC Then
+            If model.PLCBy = ZenviTroClass.EnumClass.PLCBYCODE.PC OrElse Controlloby = ZenviTroClass.EnumClass.PLCBYCODE.PC Then
                 inCloseCnc()
             End If
             CloseCnc()
