@@ -434,6 +434,11 @@ Partial Public Class MainWindow
             IO.File.AppendAllText(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath + "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbNewLine)
 
         Catch ex As Exception
+            Me.Cursor = Cursors.Arrow
+            TerminaCicloAuto("N")
+            Dim myFrmMsg As New frmMessaggiCaricatore
+            myFrmMsg.Mess = ex.Message
+            myFrmMsg.ApriPerEmergenza()
         End Try
     End Sub
     Private Function CaricamentoFoglio() As Integer
