@@ -30,6 +30,7 @@ Module FunzioniMacchina
 
         indiceX = bufShowPos.ToString.IndexOf("Z") + 1
         ly = bufShowPos.ToString.IndexOf("Y") + 1
+        If ly < 2 Then Return Nothing
         ' The reply is split on the "Y" and "Z" letters. For "X120.5Y40Z0", ly = 7 and indiceX =
         ' 10, giving "120.5" (from char 2) and "40".
         Dim px As Double = ConvertUM("mm", Val(Mid(bufShowPos.ToString, 2, ly - 2)))
