@@ -267,6 +267,8 @@ Partial Public Class MainWindow
                                 File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbCrLf)
                                 Exit Sub
                             Catch ex As Exception
+                                MsgBox(ex.Message & " (OC not ready)", MsgBoxStyle.Critical)
+                                Exit Sub
                             End Try
                         End If
                         PipeMessageToServer("PipeServerCAM", "TOPMOST")
@@ -278,6 +280,8 @@ Partial Public Class MainWindow
                         App.ShowDialog()
                         File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex1.Description.ToString & " | " & ex1.Message.ToString & vbCrLf)
                     Catch ex As Exception
+                        MsgBox(ex.Message)
+                        If CicloAutoOn Then AbortLettura(False) Else AbortLettura(True)
                     End Try
                 Else
                     beldenoISOClass.InitCnc()
@@ -375,6 +379,7 @@ Partial Public Class MainWindow
                         App.ShowDialog()
                         File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex1.Description.ToString & " | " & ex1.Message.ToString & vbCrLf)
                     Catch ex As Exception
+                        MsgBox(ex.Message, MsgBoxStyle.Critical)
                     End Try
                 End If
             End If
@@ -491,6 +496,8 @@ Partial Public Class MainWindow
                     File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbCrLf)
                     Exit Sub
                 Catch ex As Exception
+                    MsgBox(ex.Message & " (OC not ready)", MsgBoxStyle.Critical)
+                    Exit Sub
                 End Try
             End If
             PipeMessageToServer("PipeServerCAM", "TOPMOST")
@@ -585,6 +592,8 @@ Partial Public Class MainWindow
                             File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbCrLf)
                             Exit Sub
                         Catch ex As Exception
+                            MsgBox(ex.Message & " (OC not ready)", MsgBoxStyle.Critical)
+                            Exit Sub
                         End Try
                     End If
                     PipeMessageToServer("PipeServerCAM", "TOPMOST")
