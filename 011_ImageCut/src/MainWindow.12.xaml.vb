@@ -407,7 +407,7 @@ Partial Public Class MainWindow
         End If
     End Sub
     Public Sub AlzaTestaExtraTool(NumExtraTool As Integer)
-        If Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool) <> -100 Then
+        If Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool) <> -100 Then
             OutCommand("G67 P" & Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool).ToString())
             OutCommand("G04 F" & Machine.Tempo_Attesa_Testa_Alta.ToString())
         End If
@@ -623,7 +623,9 @@ Partial Public Class MainWindow
             System.IO.File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", (Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString + " | " + ex.Message.ToString & vbNewLine))
 
         Catch er As Exception
-
+            Dim F2 As New frmEmergenza
+            F2.Mess = er.Message
+            F2.ShowDialog()
         End Try
     End Sub
 
