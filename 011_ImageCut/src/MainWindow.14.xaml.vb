@@ -7,6 +7,7 @@ Imports System.Windows.Media
 Imports System.Windows.Media.Animation
 Imports System.Windows.Shapes
 Imports System.IO
+Imports System.Linq
 Imports VStudioWDLL.LavorazioneShared
 Imports System.Xml
 Imports System.Printing
@@ -114,6 +115,7 @@ Partial Public Class MainWindow
             ' The file is rewritten from scratch with the newest path first and the older entries
             ' after it.
             File.Delete(pathRecentSettingFile)
+            a = a.Where(Function(s) s <> pathPassP).ToArray()
 
             'aggiungo in cima la pass attuale
             File.AppendAllText(pathRecentSettingFile, pathPassP)
@@ -223,7 +225,7 @@ Partial Public Class MainWindow
         Catch ex As Exception
             ' Any exception in the block above lands here, including one from a loader and not
             ' only a missing or unreadable LastFileType.dat. The top recent entry is then loaded
-            ' regardless of file type, and a second failure is ignored.
+            ' regardless of file type, and a second failure is reported to the user.
             Try
                 'Ricarica l'ultimo file utilizzato nella macchina DS11
                 Dim recentFileList As String() = File.ReadAllLines(PathSettings & "\" & "RecentsImg.dat")
@@ -252,6 +254,7 @@ Partial Public Class MainWindow
                     End If
                 End If
             Catch ex2 As Exception
+                MessageBox.Show(ex2.Message)
             End Try
         End Try
     End Sub
