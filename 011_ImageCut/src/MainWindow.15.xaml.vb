@@ -132,9 +132,9 @@ Partial Public Class MainWindow
             'Dimensiono il passepartout
             MyPassP.Width = (2 * C) + (2 * Y_Start_Buco) + B + (2 * XStart) + (2 * Scorr)
 
-            ' Height for the same example: 100 + 2 + 100 + 2 + 50 = 254. Width and height are set
+            ' Height for the same example: 100 + 4 + 100 + 4 + 50 = 258. Width and height are set
             ' before any element is drawn, because every Draw call below receives them.
-            MyPassP.Height = A + MaxY + (2 * C) + Y_Start_Buco + (2 * Scorr)
+            MyPassP.Height = A + (2 * MaxY) + (2 * C) + (2 * Y_Start_Buco) + (2 * Scorr)
 
             lblMatWValue.Content = MyPassP.Width
             lblMatHValue.Content = MyPassP.Height
