@@ -207,7 +207,7 @@ Partial Public Class MainWindow
 
                 ' For TP2PRIMO the outline stays open. The line from (3B, A) back to (0, A) is
                 ' added as a separate figure.
-                If CutP = TypeOfCut.TP2PRIMO Then
+                If CutA = TypeOfCut.TP2PRIMO Then
 
                     geometriaPath = New PathGeometry
                     PathFigure = New PathFigure
