@@ -367,13 +367,13 @@ Partial Public Class MainWindow
             MyPassP.PassElements.Add(elemento)
 
             'Parete Esterna
-            ToolAppoggio = GetToolByCode(ToolA)
+            ToolAppoggio = GetToolByCode(ToolB)
             XAppoggio = Thick * (ToolAppoggio.KResizingDiritto / 10) / Tan(ToolAppoggio.CuttingAngle * PI / 180)
             pfs.Clear()
             ListaCodTools.Clear()
             TipiTaglioList.Clear()
 
-            ' The outer top and bottom walls take ToolB and LavB. Their inset comes from the ToolA
+            ' The outer top and bottom walls take ToolB and LavB. Their inset comes from the ToolB
             ' offset computed just above.
             ListaCodTools.Add(ToolB)
             TipiTaglioList.Add(LavB)
