@@ -83,7 +83,7 @@ Partial Public Class MainWindow
                     If pel.CutIndex = -100 Then
                         ' Find returns a zero Point when nothing matches, so a mark whose top-left
                         ' is exactly (0,0) is treated as belonging to no reading.
-                        If Not listaLetture(t).CMList.Find(Function(temp) temp = pel.bottomBoundsreal.TopLeft) = Nothing Then
+                        If Not listaLetture(t).CMList.Find(Function(temp) temp = pel.bottomBoundsreal.TopLeft OrElse temp = New Point(CDbl(Format(pel.bottomBoundsreal.Left, "0.00")), CDbl(Format(pel.bottomBoundsreal.Top, "0.00")))) = Nothing Then
                             idlet = t
                             Exit For
                         End If
@@ -161,19 +161,23 @@ Partial Public Class MainWindow
         For i As Integer = 1 To myDataSet.Tables.Count - 1
             If Not VStudioClass.Utility.LayerValido(myDataSet.Tables(i).Rows(0)("Layer")) Then
                 MsgBox(VStudioClass.SharedLingua.MLingua(36, "Layer non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If Not VStudioClass.Utility.LavorazioneValida(myDataSet.Tables(i).Rows(0)("TypeOfCut")) Then
                 MsgBox(VStudioClass.SharedLingua.MLingua(37, "Tipo lavorazione non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If Not VStudioClass.Utility.ToolValido(myDataSet.Tables(i).Rows(0)("ToolCode"), ListaTool) Then
                 MsgBox(VStudioClass.SharedLingua.MLingua(38, "Untesile non valido"))
+                UNDO = True
                 Exit Sub
             End If
 
             If Not VStudioClass.Utility.ToolELavCongrui(myDataSet.Tables(i).Rows(0)("ToolCode"), myDataSet.Tables(i).Rows(0)("TypeOfCut"), ListaTool) Then
                 MsgBox(VStudioClass.SharedLingua.MLingua(39, "Tool e lavorazione non congrui"))
+                UNDO = True
                 Exit Sub
             End If
 
@@ -215,7 +219,7 @@ Partial Public Class MainWindow
             ' a trailing empty item. Stopping at Length-2 reads only whole pairs: " 10; 20; 30;
             ' 40;" gives 5 items and points (10,20) and (30,40).
             For i As Integer = 0 To temp.Length - 2 Step 2
-                CrociniPosizioneRelativaAdAngoli.Add(New Point(Val(temp(i)), Val(temp(i + 1))))
+                CrociniPosizioneRelativaAdAngoli.Add(New Point(Val(temp(i)) * FATTORECONV, Val(temp(i + 1)) * FATTORECONV))
             Next
         Catch ex As Exception
 
