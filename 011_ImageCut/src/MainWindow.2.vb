@@ -79,6 +79,8 @@ Partial Public Class MainWindow
                     IO.File.AppendAllText(LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbCrLf)
                     Exit Sub
                 Catch ex As Exception
+                    MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+                    Exit Sub
                 End Try
 
                 ' The extension test is case-insensitive through ToUpper. Any other extension
@@ -548,14 +550,15 @@ Partial Public Class MainWindow
                                     ' both converted with FromPixelToUM. Example with 0.05 per
                                     ' pixel, camera offset 50, head at 200 and the mark at pixel
                                     ' 700 of 1280: 50 + 200 + 35 - 32 = 253.
+                                    lstPosiozioneCrociniLetta.Clear()
                                     lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina1.X + myparse.FromPixelToUM(posCrocino1.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
                                                                   ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina1.Y + myparse.FromPixelToUM(posCrocino1.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
                                     lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina2.X + myparse.FromPixelToUM(posCrocino2.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
                                                                   ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina2.Y + myparse.FromPixelToUM(posCrocino2.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
-                                    lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina4.X + myparse.FromPixelToUM(posCrocino4.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
-                                                                  ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina4.Y + myparse.FromPixelToUM(posCrocino4.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
-                                    lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina4.X + myparse.FromPixelToUM(posCrocino4.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
-                                                                  ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina4.Y + myparse.FromPixelToUM(posCrocino4.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
+                                    lstPosiozioneCrociniLetta.Add(New Point(lstPosiozioneCrociniLetta(1).X + PosReale3.X - PosReale2.X,
+                                                                  lstPosiozioneCrociniLetta(1).Y + PosReale3.Y - PosReale2.Y))
+                                    lstPosiozioneCrociniLetta.Add(New Point(lstPosiozioneCrociniLetta(0).X + PosReale4.X - PosReale1.X,
+                                                                  lstPosiozioneCrociniLetta(0).Y + PosReale4.Y - PosReale1.Y))
                                     ' SoloLetturaCrocini is one-shot. After one reading stores
                                     ' positions without transforming anything, it is reset so the
                                     ' next reading transforms.
@@ -918,14 +921,15 @@ Partial Public Class MainWindow
                                         End If
                                     End If
                                 Else
+                                    lstPosiozioneCrociniLetta.Clear()
                                     lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina1.X + myparse.FromPixelToUM(posCrocino1.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
                                                                   ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina1.Y + myparse.FromPixelToUM(posCrocino1.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
                                     lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina2.X + myparse.FromPixelToUM(posCrocino2.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
                                                                   ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina2.Y + myparse.FromPixelToUM(posCrocino2.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
-                                    lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina4.X + myparse.FromPixelToUM(posCrocino4.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
-                                                                  ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina4.Y + myparse.FromPixelToUM(posCrocino4.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
-                                    lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina4.X + myparse.FromPixelToUM(posCrocino4.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
-                                                                  ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina4.Y + myparse.FromPixelToUM(posCrocino4.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
+                                    lstPosiozioneCrociniLetta.Add(New Point(ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.X) + posMacchina3.X + myparse.FromPixelToUM(posCrocino3.X) - myparse.FromPixelToUM(RisoluzioneBMP.Width / 2),
+                                                                  ConvertUM("mm", LavorazioneShared.Machine.OffsetCamera.Y) + posMacchina3.Y + myparse.FromPixelToUM(posCrocino3.Y) - myparse.FromPixelToUM(RisoluzioneBMP.Height / 2)))
+                                    lstPosiozioneCrociniLetta.Add(New Point(lstPosiozioneCrociniLetta(lstPosiozioneCrociniLetta.Count - 1).X + PosReale4.X - PosReale3.X,
+                                                                  lstPosiozioneCrociniLetta(lstPosiozioneCrociniLetta.Count - 1).Y + PosReale4.Y - PosReale3.Y))
                                     SoloLetturaCrocini = False
                                     Exit Sub
                                 End If
@@ -1397,8 +1401,8 @@ Partial Public Class MainWindow
                                     CalcolaCanvasSize()
                                     DoEvents(Me.Dispatcher)
 
-                                    ripartireDaSecondoCrocino = True
-                                    ripartireDaTerzoCrocino = True
+                                    ripartireDaSecondoCrocino = False
+                                    ripartireDaTerzoCrocino = False
 
                                     listaPosTeoricheCrocini.Clear()
 
@@ -1956,8 +1960,8 @@ Partial Public Class MainWindow
                         Dim nPosYend = rispostaEcu.ToString.IndexOf("Z") + 1
                         Dim nPosY = rispostaEcu.ToString.IndexOf("Y") + 1
                         ' If the reply has no Y, nPosY is 0 and Mid gets a negative length, which
-                        ' throws ArgumentException. The outer Catch ex As Exception then ends the
-                        ' handler without a message.
+                        ' throws ArgumentException. The outer Catch ex As Exception then shows the
+                        ' message and aborts the reading.
                         XReale = Val(Mid(rispostaEcu.ToString, 2, nPosY - 2))
                         YReale = Val(Mid(rispostaEcu.ToString, nPosY + 1, nPosYend - nPosY - 1))
 
@@ -1983,6 +1987,9 @@ Partial Public Class MainWindow
                     frm.ShowDialog()
                     IO.File.AppendAllText(LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & ex.Description.ToString & " | " & ex.Message.ToString & vbCrLf)
                 Catch ex As Exception
+                    cmdFound.IsEnabled = True
+                    MsgBox(ex.Message, MsgBoxStyle.Critical)
+                    If CicloAutoOn Then AbortLettura(False) Else AbortLettura(True)
                 End Try
             End If
         End If
