@@ -330,6 +330,7 @@ Partial Public Class MainWindow
                                     ' PassElements must not be empty here.
                                     CType(MyPassP, Passepartout).PassElements(CType(MyPassP, Passepartout).PassElements.Count - 1).Apertures(0).CutType = CurType
                                     CType(MyPassP, Passepartout).PassElements(CType(MyPassP, Passepartout).PassElements.Count - 1).Apertures(0).UtensileCode = toolcode
+                                    colore = Nothing
                                 End If
                                 NPGPREV = Nothing
                                 PrevNoStroke = False
@@ -337,9 +338,9 @@ Partial Public Class MainWindow
                             End If
                             ' And binds tighter than Or here. The test reads as: a
                             ' single-figure square in S mode, or a single-figure ellipse or
-                            ' circle in C mode. pg.Figures(0) is read before the count is
+                            ' circle in C mode. pg.Figures(0) is read only after the count is
                             ' checked.
-                            If VariabiliGlobali.TipoCrocino = "S" AndAlso IsRettangolo(pg.Figures(0).Clone) AndAlso pg.Figures.Count = 1 Or VariabiliGlobali.TipoCrocino = "C" AndAlso IsEllisseOCerchio(pg.Figures(0).Clone) AndAlso pg.Figures.Count = 1 Then
+                            If VariabiliGlobali.TipoCrocino = "S" AndAlso pg.Figures.Count = 1 AndAlso IsRettangolo(pg.Figures(0).Clone) Or VariabiliGlobali.TipoCrocino = "C" AndAlso pg.Figures.Count = 1 AndAlso IsEllisseOCerchio(pg.Figures(0).Clone) Then
                                 If Math.Abs(Format(pg.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(pg.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
                                     ' Any failure while reading the fill leaves the path
                                     ' treated as an ordinary cut.
