@@ -103,7 +103,7 @@ Partial Public Class MainWindow
                                 ' width and height must each be within 0.03 of dimCrocino. For
                                 ' example, 5.004 against 5 gives 0 and passes, while 5.04 gives
                                 ' 0.04 and fails.
-                                If Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
+                                If (Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
                                     ' Black and three near-black values are accepted at once, and
                                     ' coloreCrocino decides on other colours. The test reads the
                                     ' fill brush, not the pen colour kept in colore.
@@ -136,7 +136,7 @@ Partial Public Class MainWindow
                             End If
 
                             If VariabiliGlobali.TipoCrocino = "C" Then
-                                If Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
+                                If (Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
                                     Dim isblk As Boolean = CType(child.Brush, SolidColorBrush).Color = Colors.Black Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF2B2A29") Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF131516") Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF231F20")
                                     If isblk Or coloreCrocino(CType(child.Brush, SolidColorBrush).Color.ToString()) Then
                                         nc = nc + 1
@@ -152,7 +152,7 @@ Partial Public Class MainWindow
                         Case = "PathGeometry"
                             Dim NoColore As Boolean = False
                             Try
-                                colore = CType(CType(child.Geometry, System.Windows.Media.GeometryDrawing).Pen.Brush, SolidColorBrush).Color
+                                colore = CType(child.Pen.Brush, SolidColorBrush).Color
                             Catch ex As Exception
                                 ' When the stroke colour cannot be read, the geometry is kept for
                                 ' comparison with the next path.
@@ -190,7 +190,7 @@ Partial Public Class MainWindow
                             If Not Continuo Or Not UgualePrecedenteGeometria(preCr, preCroc) Then
                                 ' Only paths with a single figure can be marks, and that figure
                                 ' must match the chosen shape type.
-                                If (VariabiliGlobali.TipoCrocino = "S" AndAlso IsRettangolo(cActior.Figures(0).Clone()) AndAlso cActior.Figures.Count = 1) Or (VariabiliGlobali.TipoCrocino = "C" AndAlso IsEllisseOCerchio(cActior.Figures(0).Clone()) AndAlso cActior.Figures.Count = 1) Then
+                                If (VariabiliGlobali.TipoCrocino = "S" AndAlso cActior.Figures.Count = 1 AndAlso IsRettangolo(cActior.Figures(0).Clone())) Or (VariabiliGlobali.TipoCrocino = "C" AndAlso cActior.Figures.Count = 1 AndAlso IsEllisseOCerchio(cActior.Figures(0).Clone())) Then
                                     If Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
                                         ' A fill that is missing or not a SolidColorBrush makes
                                         ' the cast throw, and the mark is then not counted.
