@@ -180,7 +180,9 @@ Partial Public Class MainWindow
 
             End If
             If filename.ToUpper.EndsWith("PDF") Then
-                Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & filename & Chr(34)).WaitForExit()
+                Using pdfProc As Process = Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & filename & Chr(34))
+                    pdfProc.WaitForExit()
+                End Using
                 filename = My.Application.Info.DirectoryPath & "\Import.svg"
                 IO.File.WriteAllText(My.Application.Info.DirectoryPath & "\semaforo.done", "")
             End If
