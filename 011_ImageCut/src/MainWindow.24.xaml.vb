@@ -61,9 +61,9 @@ Partial Public Class MainWindow
     Private Sub EvidenziaArea(Lett As Lettura)
         Dim RC As New Rectangle
 
-        ' The rectangle bounds every contributing element. With none, it spans the ±100000000
-        ' start values.
+        ' The rectangle bounds every contributing element. With none, nothing is highlighted.
         Dim Rect As Rect = MultiSelectBottomBoundRealFromList(Lett.PassList)
+        If Rect.IsEmpty Then Exit Sub
         RC.Width = XVideo(Rect.Width, CanvasPP, MyPassP.Width)
         RC.Height = YVideoTop(Rect.Height, CanvasPP, MyPassP.Height)
         ' RimuoviArea finds highlight rectangles by this tag.
@@ -114,12 +114,14 @@ Partial Public Class MainWindow
             End If
         Next
 
+        If l > r Then Return Rect.Empty
         Dim p1 As New Point(l, t)
         Dim p2 As New Point(r, b)
         Return New Rect(p1, p2)
     End Function
 
     Private Sub Button2_Click(sender As Object, e As RoutedEventArgs) Handles Button2.Click
+        If SelectedPassElements.Count = 0 Then Exit Sub
         SelectedPassElements(0).Apertures(0).BrakePerforating(3, 2)
         RedrawPass()
 
@@ -345,6 +347,7 @@ TROVATO:
             Try
                 Concentrica(frmR.scale)
             Catch ex As Exception
+                System.Windows.MessageBox.Show(ex.Message)
             End Try
 
         End If
