@@ -75,11 +75,11 @@ Partial Public Class MainWindow
                 Parametri.Add(ee2.Attribute("height").Value)
                 Parametri.Add(ee2.Attribute("width").Value)
 
-                ' y holds the page width and x the page height. This implicit string-to-Double
-                ' conversion follows the current culture and throws on non-numeric text, unlike
+                ' y holds the page width and x the page height. This string-to-Double
+                ' conversion uses the invariant culture and throws on non-numeric text, unlike
                 ' Val.
-                y = Parametri(2)
-                x = Parametri(1)
+                y = Double.Parse(Parametri(2), System.Globalization.CultureInfo.InvariantCulture)
+                x = Double.Parse(Parametri(1), System.Globalization.CultureInfo.InvariantCulture)
 
                 minh1 = x
                 minw1 = y
