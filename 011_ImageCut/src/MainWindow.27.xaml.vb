@@ -107,7 +107,7 @@ Partial Public Class MainWindow
                 ' The loop counts the digits after the letter, and the count ends at the first
                 ' non-numeric character. For "Z32X", posizy ends three past Z, so Mid takes two
                 ' characters, "32".
-                For i As Integer = posizx + 1 To Len(msgg.ToString)
+                For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
                     posizy = posizy + 1
                     If Not IsNumeric(Mid(msgg.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -118,7 +118,7 @@ Partial Public Class MainWindow
             Dim mmm_ As New MachineModel(True)
             posizx = InStr(msgg.ToString, "W")
             If posizx <> 0 Then
-                For i As Integer = posizx + 1 To Len(msgg.ToString)
+                For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
                     posizy = posizy + 1
                     If Not IsNumeric(Mid(msgg.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -135,7 +135,7 @@ Partial Public Class MainWindow
             ' appears in the reply.
             posizx = InStr(msgg.ToString, "C")
             If posizx <> 0 Then
-                For i As Integer = posizx + 1 To Len(msgg.ToString)
+                For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
                     posizy = posizy + 1
                     If Not IsNumeric(Mid(msgg.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -145,7 +145,7 @@ Partial Public Class MainWindow
 
             posizx = InStr(msgg.ToString, "U")
             If posizx <> 0 Then
-                For i As Integer = posizx + 1 To Len(msgg.ToString)
+                For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
                     posizy = posizy + 1
                     If Not IsNumeric(Mid(msgg.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -155,7 +155,7 @@ Partial Public Class MainWindow
 
             posizx = InStr(msgg.ToString, "V")
             If posizx <> 0 Then
-                For i As Integer = posizx + 1 To Len(msgg.ToString)
+                For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
                     posizy = posizy + 1
                     If Not IsNumeric(Mid(msgg.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -164,8 +164,8 @@ Partial Public Class MainWindow
             End If
 
             ' A settings file that holds exactly "1" forces homing whatever the axis bits say. If
-            ' the file is missing, ReadAllText throws and the method ends before homing.
-            If File.ReadAllText(LavorazioneShared.PathSettings & "\_roxyneeded.dat") = "1" Then
+            ' the file is missing, homing is not forced.
+            If File.Exists(LavorazioneShared.PathSettings & "\_roxyneeded.dat") AndAlso File.ReadAllText(LavorazioneShared.PathSettings & "\_roxyneeded.dat") = "1" Then
                 AssiReady = False
             End If
 
