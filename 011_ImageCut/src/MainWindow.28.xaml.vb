@@ -76,11 +76,14 @@ Partial Public Class MainWindow
 
                     Exit Sub
                 Catch ex As Exception
+                    Dim msgErrore = New frmMessaggiCaricatore With {.Mess = ex.Message}
+                    msgErrore.ApriPerEmergenza()
+                    TerminaCicloAuto("N")
+                    Exit Sub
                 End Try
 
-                ' An empty result means either no QR code, an aborted read, or an exception
-                ' swallowed above. In the no-code case manual repositioning has already started,
-                ' so the cycle stays on and waits.
+                ' An empty result means either no QR code or an aborted read. In the no-code case
+                ' manual repositioning has already started, so the cycle stays on and waits.
                 If NewSVG = "" Then Exit Sub
 
 
@@ -152,6 +155,7 @@ Partial Public Class MainWindow
                         Dim msgEmergenza = New frmMessaggiCaricatore With {.Mess = MLingua(89, "*Project list incompatible with border only mode")}
                         msgEmergenza.ApriPerEmergenza()
                         TerminaCicloAuto("N")
+                        Exit Sub
                     End If
                 End If
             End If
@@ -549,11 +553,17 @@ Partial Public Class MainWindow
         Dim QrD As New QRCodeEncoderDecoderLibrary.QRDecoder()
         Dim srr As IO.FileStream
         srr = New IO.FileStream(My.Application.Info.DirectoryPath & "\cam\click.bmp", IO.FileMode.Open)
-        Dim Img As System.Drawing.Bitmap = New System.Drawing.Bitmap(srr)
-        srr.Flush()
-        srr.Close()
-        srr = Nothing
-        Dim snq As String = QRCodeEncoderDecoderLibrary.QRDecoder.QRCodeResult(QrD.ImageDecoder(Img))
+        Dim Img As System.Drawing.Bitmap = Nothing
+        Dim snq As String = ""
+        Try
+            Img = New System.Drawing.Bitmap(srr)
+            snq = QRCodeEncoderDecoderLibrary.QRDecoder.QRCodeResult(QrD.ImageDecoder(Img))
+        Finally
+            If Img IsNot Nothing Then Img.Dispose()
+            srr.Flush()
+            srr.Close()
+            srr = Nothing
+        End Try
         cmdFound.IsEnabled = True
         Delay(SecondiRitardo)
         IO.File.Delete(My.Application.Info.DirectoryPath & "\cam\click.bmp")
@@ -615,6 +625,7 @@ Partial Public Class MainWindow
             Dim msgEmergenza = New frmMessaggiCaricatore With {.Mess = "Unable to connect"}
             msgEmergenza.ApriPerEmergenza()
             TerminaCicloAuto("N")
+            Exit Sub
         End If
 
         If M47 Then OutCommand("M47")
