@@ -201,7 +201,7 @@ Partial Class MainWindow
 	End Sub
 
 	Private Sub cmdRedo_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmdRedo.Click
-		If ListForUndoRedo.Count = 0 Then
+		If ListForUndoRedo.Count = 0 OrElse ActualUndoStep = -1000 Then
 			MsgBox(SharedLingua.MLingua(3, "No More ReDo Step"), MsgBoxStyle.Information)
 			Exit Sub
 		End If
@@ -385,7 +385,7 @@ Partial Class MainWindow
 				Next
 			End If
 
-			If ApriMenuDitipoDiTaglio Then
+			If ApriMenuDitipoDiTaglio AndAlso SelectedPassElements.Count > 0 Then
 				If MyPassP IsNot Nothing Then
 					For Each ElementForAssociation As PassElement In MyPassP.PassElements
 						' The dialog is also skipped when an element outside the selection has the
