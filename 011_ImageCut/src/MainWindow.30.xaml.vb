@@ -382,7 +382,7 @@ Partial Public Class MainWindow
         ' The cut-type combo and interface are refreshed once, after all groups are drawn.
         AggiornacboSelectCutType()
         AggiornaInterfaccia()
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
 
         DoEvents(Me.Dispatcher)
     End Sub
