@@ -148,7 +148,7 @@ Partial Public Class MainWindow
                         Next
                 End Select
                 ' Figures made of one segment no longer than 0.01 mm are dropped.
-                If PathFig.Segments.Count > 1 Or Distanza(PathFig.StartPoint, CType(PathFig.Segments(0), LineSegment).Point) > ConvertUM("mm", 0.01) Then
+                If PathFig.Segments.Count > 1 OrElse (PathFig.Segments.Count = 1 AndAlso Distanza(PathFig.StartPoint, CType(PathFig.Segments(0), LineSegment).Point) > ConvertUM("mm", 0.01)) Then
                     NPG = New PathGeometry
                     NPG.Figures.Add(PathFig)
                     ' Fresh lists for every element, so no two elements share a list instance.
