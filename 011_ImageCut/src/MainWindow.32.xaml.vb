@@ -417,7 +417,7 @@ Partial Public Class MainWindow
         ' segment longer than 2 units ends the current run.
         Dim lim As Double = 10
         Dim x As New List(Of Point)
-        Dim ov As PathGeometry = DirectCast(MyPassP.PassElements(0).Apertures(0).GeoDraw.Geometry, PathGeometry)
+        Dim ov As New PathGeometry(New PathFigure() {pfOrg})
         Dim q As New List(Of Point)
         x.Add(ov.Figures(0).StartPoint)
         For i As Integer = 0 To ov.Figures(0).Segments.Count - 1
@@ -463,6 +463,9 @@ Partial Public Class MainWindow
                     Next
                 Else
                     q.AddRange(x)
+                    If i = ov.Figures(0).Segments.Count - 1 Then
+                        q.Add(DirectCast(ov.Figures(0).Segments(i), LineSegment).Point)
+                    End If
                 End If
                 ' The point that ended the run becomes the start of the next run.
                 totallength = 0
@@ -506,7 +509,10 @@ Partial Public Class MainWindow
 
             For Each a As Apertura In pel.Apertures
                 For Each pf As PathFigure In DirectCast(a.GeoDraw.Geometry, PathGeometry).Figures
-                    _distance = Utility.Distanza(pf.StartPoint, DirectCast(pf.Segments(pf.Segments.Count - 1), LineSegment).Point)
+                    _distance = 0
+                    If pf.Segments.Count > 1 AndAlso TypeOf pf.Segments(pf.Segments.Count - 1) Is LineSegment Then
+                        _distance = Utility.Distanza(pf.StartPoint, DirectCast(pf.Segments(pf.Segments.Count - 1), LineSegment).Point)
+                    End If
                     If pf.Segments.Count > 1 AndAlso (_distance > 0 And _distance < ConvertUM("mm", 0.5)) Then
                         If count = 0 Then
                             ' A single undo step is recorded before the first change, so one undo
