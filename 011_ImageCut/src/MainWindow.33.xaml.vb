@@ -140,6 +140,8 @@ Partial Public Class MainWindow
             File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", (Now.ToShortDateString + " " + Now.ToLongTimeString) + " - " + ex.Description.ToString + " | " + ex.Message.ToString + vbNewLine)
             Exit Sub
         Catch ex As Exception
+            MessageToWebCamApp("!" & ex.Message)
+            Exit Sub
         End Try
         Delay(SecondiRitardoFoto)
 
