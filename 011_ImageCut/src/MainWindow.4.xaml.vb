@@ -35,10 +35,6 @@ Partial Public Class MainWindow
 
 #Region "Event Handler"
     Private Sub mnuItemNew_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuItemNew.Click
-        ListForUndoRedo.Clear()
-        ' Undo history is cleared before the prompt, so it is gone even if the user then cancels.
-        ' The same -1000 value is set by addStepToUndoRedoList when it resets the step.
-        ActualUndoStep = -1000
         ' 7 is MsgBoxResult.No. Starting from it means a call from cmdReload skips the prompt and
         ' discards the mat without saving.
         Dim risp As Integer = 7
@@ -46,6 +42,10 @@ Partial Public Class MainWindow
             risp = MsgBox(VStudioClass.SharedLingua.MLingua(5, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
             If risp = MsgBoxResult.Cancel Then Return
         End If
+        ListForUndoRedo.Clear()
+        ' Undo history is cleared after the prompt, so it is kept if the user cancels.
+        ' The same -1000 value is set by addStepToUndoRedoList when it resets the step.
+        ActualUndoStep = -1000
         DirectCast(MyPassP, Passepartout).FaceDownCut = False
         ' No branch (7): discard the current mat and load the default size without saving.
         If risp = 7 Then
@@ -101,11 +101,16 @@ Partial Public Class MainWindow
             listaPosTeoricheCrocini.Clear()
             CanvasPP.Children.Clear()
             DirectCast(MyPassP, Passepartout).PassElements.Clear()
+            DirectCast(MyPassP, Passepartout).Path = ""
             Try
                 Dim MatList As List(Of DefaultSizes) = New List(Of DefaultSizes)()
                 MatList = (From mats In XDocument.Load(PathSettings & "\DefaultMats.xml").Descendants("MatSizes")
                            Where CType(mats.Element("IsDefault"), Boolean?)
                            Select New DefaultSizes() With {.Description = mats.Element("Description").Value, .SizeX = Val(mats.Element("SizeX").Value), .SizeY = Val(mats.Element("SizeY").Value), .Um = mats.Element("Um").Value, .IsDefault = mats.Element("IsDefault").Value}).ToList
+                For Each ElMat As DefaultSizes In MatList
+                    ElMat.SizeX = ConvertUM(ElMat.Um, ElMat.SizeX)
+                    ElMat.SizeY = ConvertUM(ElMat.Um, ElMat.SizeY)
+                Next
                 lblMatWValue.Content = MatList(0).SizeX
                 lblMatHValue.Content = MatList(0).SizeY
             Catch ex As Exception
@@ -182,6 +187,8 @@ Partial Public Class MainWindow
             For intnum = 0 To MaxUndoRedo - 2
                 ListForUndoRedo.Item(intnum) = ListForUndoRedo.Item(intnum + 1)
             Next
+            ListForUndoRedo.RemoveAt(MaxUndoRedo - 1)
+            If ActualUndoStep >= 0 Then ActualUndoStep -= 1
         End If
         Dim UniqueStepInList As New Passepartout(DirectCast(MyPassP, Passepartout).Width,
                                                  DirectCast(MyPassP, Passepartout).Height)
