@@ -11,7 +11,7 @@ Partial Public Class MainWindow
         Try
 
             ' The flag stays False while the panel writes cboL1 and is set back to True only at
-            ' the end. An exception caught below skips that reset and leaves it False.
+            ' the end. An exception caught below sets it back to True in the Catch.
             ScatenaSelectionChangedComboBox = False
             Dim n As Integer = VariabiliGlobali.selectedElements.Count
             If n = 0 Then
@@ -142,7 +142,8 @@ Partial Public Class MainWindow
             DoEvents(Dispatcher)
             If OKperUnioneTracciati() Then cmdUnione.IsEnabled = True Else cmdUnione.IsEnabled = False
         Catch ex As Exception
-
+            ScatenaSelectionChangedComboBox = True
+            System.Diagnostics.Debug.WriteLine(ex.ToString())
         End Try
     End Sub
 
