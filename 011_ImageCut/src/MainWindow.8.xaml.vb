@@ -178,12 +178,14 @@ Partial Public Class MainWindow
                 AggiornaInterfaccia()
 
                 SetBorder()
-                ' Requires selectedElement to be an Image at this point. With nothing selected,
-                ' reading Source throws.
-                TopRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.TopLeft.X)
-                BottomRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.BottomRight.X)
-                leftRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.TopLeft.Y)
-                RightRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.BottomRight.Y)
+                ' The ruler marks are set only when selectedElement is an Image. With nothing
+                ' selected, the marks are left as they are.
+                If TypeOf selectedElement Is Image Then
+                    TopRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.TopLeft.X)
+                    BottomRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.BottomRight.X)
+                    leftRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.TopLeft.Y)
+                    RightRuler.MarkPosition(CType(DirectCast(selectedElement, Image).Source, DrawingImage).Drawing.Bounds.BottomRight.Y)
+                End If
 
 
                 ' Called again because reselecting and the ruler marks run after the first
@@ -534,9 +536,11 @@ Partial Public Class MainWindow
                 End If
             Next
         Else
-            For Each el1 As DrawingGroup In el.Children
+            For Each el1 As Drawing In el.Children
 
-                setBevelRec(el1, setBevel)
+                If TypeOf el1 Is DrawingGroup Then
+                    setBevelRec(DirectCast(el1, DrawingGroup), setBevel)
+                End If
 
             Next
         End If
