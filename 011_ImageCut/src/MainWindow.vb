@@ -444,8 +444,8 @@ Partial Public Class MainWindow
                                 yy = ICSetting.PosizioneFoglioY + listaPosTeoricheCrocini(0).Y - tmpMM.OffsetCamera.Y
                             Else
                                 ' This runs when there are no theoretical marks. If listaLetture
-                                ' is also empty, the exception is caught by the bare Catch below
-                                ' and no move happens.
+                                ' is also empty, the exception is reported by the Catch below and
+                                ' neither the move nor the mark search happens.
                                 xx = ICSetting.PosizioneFoglioX + listaLetture(0).CMList(0).X - tmpMM.OffsetCamera.X
                                 yy = ICSetting.PosizioneFoglioY + listaLetture(0).CMList(0).Y - tmpMM.OffsetCamera.Y
                             End If
@@ -459,8 +459,9 @@ Partial Public Class MainWindow
 
                             File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & pex.Description.ToString & " | " & pex.Message.ToString & vbCrLf)
                             Exit Sub
-                        Catch
-
+                        Catch posEx As Exception
+                            MsgBox(posEx.Message, MsgBoxStyle.Exclamation)
+                            Exit Sub
                         End Try
 
                         Delay(VariabiliGlobali.SecondiRitardo)
