@@ -299,13 +299,10 @@ Public Class OpenPlt
 
             FileOpen(handle, Path, OpenMode.Input, OpenAccess.Default, OpenShare.Default)
 
+            Try
             Do While Not EOF(handle)
 
                 Riga = LineInput(handle).Trim
-                If Riga.StartsWith("SP") Then
-                    ' "SP2;" gives 2. The text after SP must be numeric.
-                    CodeSP = Mid(Riga, 3).Replace(";", "")
-                End If
 
                 ' Any line other than PD ends an open figure. The figure is stored together with
                 ' the current SP code, so pfg(n) and aryTools(n) always describe the same figure.
@@ -315,6 +312,11 @@ Public Class OpenPlt
                     pfg.Add(pf)
                     aryTools.Add(CodeSP)
                     bOpen = False
+                End If
+
+                If Riga.StartsWith("SP") Then
+                    ' "SP2;" gives 2. The text after SP must be numeric.
+                    CodeSP = Mid(Riga, 3).Replace(";", "")
                 End If
 
                 If Riga.StartsWith("PU") Then
@@ -375,7 +377,19 @@ Public Class OpenPlt
 
             Loop
 
-            FileClose(handle)
+            If bOpen Then
+                pf.Segments = peg
+                pfg.Add(pf)
+                aryTools.Add(CodeSP)
+                bOpen = False
+            End If
+
+            Catch ex As Exception
+                MsgBox(ex.Message)
+                Exit Sub
+            Finally
+                FileClose(handle)
+            End Try
 
             Dim pg As PathGeometry = New PathGeometry
             For intGeo = 0 To pfg.Count - 1
@@ -571,7 +585,7 @@ Public Class OpenPlt
     Private Sub Ricorsiva(ByVal nodo As TreeViewItem)
 
         For Each item As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count Then
+            If i < ParsePath.Count Then
                 If item.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
                     i += 1
                     item.IsExpanded = True
