@@ -53,8 +53,11 @@ Public Class WorkingCycleHistory
         Dim path As String = My.Application.Info.DirectoryPath & "\StoricoCicli.xml"
         If File.Exists(path) Then
             Dim Fs As FileStream = File.Open(path, FileMode.Open)
-            temp = serializer.Deserialize(Fs)
-            Fs.Close()
+            Try
+                temp = serializer.Deserialize(Fs)
+            Finally
+                Fs.Close()
+            End Try
         End If
         Return temp
     End Function
