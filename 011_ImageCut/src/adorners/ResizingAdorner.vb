@@ -286,9 +286,9 @@ Public Class ResizingAdorner
         CType(CType(DirectCast(AdornedElement, System.Windows.Controls.Image).Source, DrawingImage).Drawing, DrawingGroup).Transform = scale
 
         If Me.Proportional Then
-            ' The left edge follows the vertical change here, the same value that drives the
-            ' scale.
-            Canvas.SetLeft(Me.AdornedElement, Canvas.GetLeft(Me.AdornedElement) + args.VerticalChange)
+            ' The left edge follows the vertical change, the same value that drives the scale,
+            ' converted to a width change by the drawing's aspect ratio.
+            Canvas.SetLeft(Me.AdornedElement, Canvas.GetLeft(Me.AdornedElement) + args.VerticalChange * _r.Width / _r.Height)
             Canvas.SetTop(Me.AdornedElement, Canvas.GetTop(Me.AdornedElement) + args.VerticalChange)
         Else
             Canvas.SetLeft(Me.AdornedElement, Canvas.GetLeft(Me.AdornedElement) + args.HorizontalChange + snapX(Mouse.GetPosition(canv).X + (bottomRight.Width / 2) - Hoff))
