@@ -131,6 +131,7 @@ Partial Public Class frmConfigCaricatore
             val = mat.FeederTempoInversione()
             If updTempoInversione.Text + mat.FeederTempoInversione() < 0 Then val = -updTempoInversione.Text
             correzioniMDB.Carico.ExtraTempoInversione = val
+            correzioniMDB.Carico.QuotaCarico = mat.FeederQuotaCarico()
             correzioniMDB.Carico.DeltaQuotaCarico = mat.FeederOffsetSfoglia()
             correzioniMDB.WriteXML()
         End If
