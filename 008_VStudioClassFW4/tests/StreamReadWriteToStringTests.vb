@@ -15,4 +15,38 @@ Public Class StreamReadWriteToStringTests
             Assert.Equal("àè€ GO", r.ReadString())
         End Using
     End Sub
+
+    ' Delivers at most 8 bytes per Read, as a pipe may do.
+    Private Class TrickleStream
+        Inherits MemoryStream
+        Public Overrides Function Read(buffer() As Byte, offset As Integer, count As Integer) As Integer
+            Return MyBase.Read(buffer, offset, Math.Min(count, 8))
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub StringsDeliveredInSmallChunksReadBackWhole()
+        Using ms As New TrickleStream()
+            Dim w As New StreamReadWriteToString(ms)
+            w.WriteString("CAPTURE;1920;1080;PipeServerSC")
+            w.WriteString("GO")
+            ms.Position = 0
+            Dim r As New StreamReadWriteToString(ms)
+            Assert.Equal("CAPTURE;1920;1080;PipeServerSC", r.ReadString())
+            Assert.Equal("GO", r.ReadString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OverlongStringIsCutAtWholeCharacters()
+        Dim s As String = New String("a"c, 40000)
+        Using ms As New MemoryStream()
+            Dim w As New StreamReadWriteToString(ms)
+            Assert.Equal(2 + 65534, w.WriteString(s))
+            Assert.Equal(2 + 65534, ms.Length)
+            ms.Position = 0
+            Dim r As New StreamReadWriteToString(ms)
+            Assert.Equal(s.Substring(0, 32767), r.ReadString())
+        End Using
+    End Sub
 End Class
