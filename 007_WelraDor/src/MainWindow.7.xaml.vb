@@ -140,9 +140,12 @@ Partial Public Class MainWindow
         Dim doc As New System.Xml.XmlDocument()
         ' With no resolver, the document loads without fetching external DTDs or entities.
         doc.XmlResolver = Nothing
-        doc.Load(fs)
-        ' The read stream is closed before the same file is reopened for writing.
-        fs.Close()
+        Try
+            doc.Load(fs)
+        Finally
+            ' The read stream is closed before the same file is reopened for writing.
+            fs.Close()
+        End Try
 
         Dim newElem As System.Xml.XmlElement = doc.CreateElement("MatSizes")
 
@@ -372,8 +375,11 @@ Partial Public Class MainWindow
         Dim fs As New FileStream(VariabiliGlobali.PathSettings & "\DefaultOpenings.xml", FileMode.Open, System.IO.FileAccess.Read, FileShare.ReadWrite)
         Dim doc As New System.Xml.XmlDocument()
         doc.XmlResolver = Nothing
-        doc.Load(fs)
-        fs.Close()
+        Try
+            doc.Load(fs)
+        Finally
+            fs.Close()
+        End Try
 
         Dim newElem As System.Xml.XmlElement = doc.CreateElement("MatSizes")
 
