@@ -258,7 +258,7 @@ Partial Public Class MainWindow
             cbxBladeCode.Items.Clear()
             cbxBladeCode.Items.Add("-----")
             For Each acc As ToolAccessories In lstToolAccessories
-                If acc.ToolCodes = "" Or acc.ToolCodes.Contains(actualTool.ToolCode) Then cbxBladeCode.Items.Add(acc.Code)
+                If acc.ToolCodes = "" Or Array.IndexOf(acc.ToolCodes.Split(";"), actualTool.ToolCode) >= 0 Then cbxBladeCode.Items.Add(acc.Code)
             Next
 
         Catch ex As Exception

@@ -60,11 +60,11 @@ Public Class SceltaToolDet
                     sp.Children.Add(ltool)
                     lstTool.Items.Add(sp)
 
-                    If OldTool.Contains(tl.ToolCode) Then
+                    If (OldTool & " ").StartsWith(tl.ToolCode & " ") OrElse OldTool.StartsWith(tl.ToolCode & "-") Then
                         ' Selecting here raises lstTool_SelectionChanged during load, which fills
                         ' lstDet. That is why lstDet is cleared again below. OldTool may carry an
-                        ' appended bit or accessory code, so a containment test is used, and the
-                        ' last matching tool stays selected.
+                        ' appended bit or accessory code after "-", so only its leading code is
+                        ' matched.
                         lstTool.SelectedItem = sp
                     End If
                 End If
