@@ -88,7 +88,7 @@ Partial Public Class MainWindow
                 ' This runs only after the save, so the log records that all four home or border
                 ' values were stored as zero.
                 If updXAxisHome.Text = 0 And updYAxisHome.Text = 0 And updXAxisHomeRight.Text = 0 And updMinBorderDistCCW.Text = 0 Then
-                    File.AppendAllText(My.Application.Info.DirectoryPath & "\ZeroCheck.log", "SaveMachineParam - " & Now.Date.ToString.Replace("/", "-"))
+                    File.AppendAllText(My.Application.Info.DirectoryPath & "\ZeroCheck.log", "SaveMachineParam - " & Now.ToString.Replace("/", "-") & Environment.NewLine)
                 End If
 
                 ' Only the first node whose Model matches is updated.

@@ -75,7 +75,7 @@ Public Module ParametriMacchina
                     ' When all four zero references are zero, the event is logged before the
                     ' controller is read.
                     If Machine.ZeroPezzo.X = 0 And Machine.ZeroPezzo.Y = 0 And Machine.X_ZeroPezzoDX = 0 And Machine.DistanzaBattutaCCW = 0 Then
-                        File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 1 - " + Now.Date.ToString.Replace("/", "-"))
+                        File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 1 - " + Now.ToString.Replace("/", "-") + Environment.NewLine)
                     End If
 
                     Call LeggiParametriMacchina()
@@ -87,7 +87,7 @@ Public Module ParametriMacchina
                     ' is copied into LOG with a timestamp so the exchange that produced the zeros
                     ' is kept.
                     If Machine.ZeroPezzo.X = 0 And Machine.ZeroPezzo.Y = 0 And Machine.X_ZeroPezzoDX = 0 And Machine.DistanzaBattutaCCW = 0 Then
-                        File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 2 - " + Now.Date.ToString.Replace("/", "-"))
+                        File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 2 - " + Now.ToString.Replace("/", "-") + Environment.NewLine)
                         ' SerialComPort is stored as a bare port number by Connessione, and the
                         ' log index is that number minus one. COM 3 therefore maps to TXRX2.LOG.
                         If File.Exists(My.Application.Info.DirectoryPath + "\TXRX" + CStr(CInt(Vsettings.SerialComPort.Replace("COM ", "")) - 1) + ".LOG") Then
@@ -299,7 +299,7 @@ Public Module ParametriMacchina
             File.AppendAllText(PathSettings + "\Sincro.log", "Sctitti Settings " + vbCrLf)
 
             If Machine.ZeroPezzo.X = 0 And Machine.ZeroPezzo.Y = 0 And Machine.X_ZeroPezzoDX = 0 And Machine.DistanzaBattutaCCW = 0 Then
-                File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 3 - " + Now.Date.ToString.Replace("/", "-"))
+                File.AppendAllText(My.Application.Info.DirectoryPath + "\ZeroCheck.log", "Settings - WriteXML 3 - " + Now.ToString.Replace("/", "-") + Environment.NewLine)
                 If File.Exists(My.Application.Info.DirectoryPath + "\TXRX" + CStr(CInt(Vsettings.SerialComPort.Replace("COM ", "")) - 1) + ".LOG") Then
                     Dim targetFile As String
                     targetFile = My.Application.Info.DirectoryPath + "\LOG\TXRXZEROCHECK" + CStr(CInt(Vsettings.SerialComPort.Replace("COM ", "")) - 1) + "-" + CStr(Now.Day) + "-" + CStr(Now.Month) + "-" + CStr(Now.Year) + "-" + CStr(Now.Hour) + "-" + CStr(Now.Minute) + "-" + CStr(Now.Second) + ".LOG"
