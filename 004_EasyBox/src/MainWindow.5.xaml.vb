@@ -237,8 +237,8 @@ Partial Public Class MainWindow
                                 .UnitOfMeasure = mats.Element("Um").Value,
                                 .IsDefault = mats.Element("IsDefault").Value}
                 ActualMats = items.ToList
-                lblMatWValue.Content = ActualMats(0).SizeX
-                lblMatHValue.Content = ActualMats(0).SizeY
+                lblMatWValue.Content = FunzioniGeneriche.ConvertUM(ActualMats(0).UnitOfMeasure, ActualMats(0).SizeX)
+                lblMatHValue.Content = FunzioniGeneriche.ConvertUM(ActualMats(0).UnitOfMeasure, ActualMats(0).SizeY)
             Catch ex As Exception
 
             End Try
@@ -296,8 +296,8 @@ Partial Public Class MainWindow
                                 .UnitOfMeasure = mats.Element("Um").Value,
                                 .IsDefault = mats.Element("IsDefault").Value}
                 ActualMats = items.ToList
-                lblMatWValue.Content = ActualMats(0).SizeX
-                lblMatHValue.Content = ActualMats(0).SizeY
+                lblMatWValue.Content = FunzioniGeneriche.ConvertUM(ActualMats(0).UnitOfMeasure, ActualMats(0).SizeX)
+                lblMatHValue.Content = FunzioniGeneriche.ConvertUM(ActualMats(0).UnitOfMeasure, ActualMats(0).SizeY)
             Catch ex As Exception
 
             End Try
