@@ -15,6 +15,11 @@ Public Class CutTypeNameTests
     End Sub
 
     <Fact>
+    Public Sub IdentifierSpellingOfNormalCutGivesItsCode()
+        Assert.Equal(CInt(EnumClass.TypeOfCut.NormalCut), EasyBox.FunzioniGeneriche.GeEnumtCode("NormalCut"))
+    End Sub
+
+    <Fact>
     Public Sub UnknownNameGivesNoCode()
         Assert.Equal(-1, EasyBox.FunzioniGeneriche.GeEnumtCode("Laser"))
     End Sub
