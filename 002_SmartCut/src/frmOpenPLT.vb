@@ -327,9 +327,10 @@ Public Class frmOpenPlt
             Dim pf As New PathFigure
             Dim pfc As New PathFigureCollection
             FileOpen(r, path, OpenMode.Input)
+            Try
             While Not EOF(r)
                 Line1 = LineInput(r).Trim
-                ' A figure is added only once a line that isn't PD follows its segments; the flag
+                ' A figure is added once a line that isn't PD follows its segments, or at the end; the flag
                 ' is set only by a PD that moved, so no empty figure is added.
                 If Not Line1.StartsWith("PD") And LeggiPDCisStart = True Then
                     pf.Segments = pts
@@ -380,7 +381,13 @@ Public Class frmOpenPlt
                     End If
                 End If
             End While
-            FileClose(r)
+            Finally
+                FileClose(r)
+            End Try
+            If LeggiPDCisStart Then
+                pf.Segments = pts
+                pfc.Add(pf)
+            End If
             Dim pfStartPoint As String
             pfStartPoint = pf.StartPoint.X & " - " & pf.StartPoint.Y & vbCrLf
             Dim mygeo As New PathGeometry
@@ -533,7 +540,7 @@ Public Class frmOpenPlt
     Private Sub Ricorsiva(nodo As TreeViewItem)
 
         For Each subnodo As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count AndAlso subnodo.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
+            If i < ParsePath.Count AndAlso subnodo.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
                 i += 1
 
                 subnodo.IsExpanded = True
