@@ -481,6 +481,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = XX.Description
             lblErr2.Content = XX.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             VStudioWDLL.LavorazioneShared.StatoMacchina(VStudioClass.EnumClass.MachineStatus.Emergency)
             ' The folder is created first so the append cannot fail on a missing directory.
@@ -500,6 +501,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = XX.Description
             lblErr2.Content = XX.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             VStudioWDLL.LavorazioneShared.StatoMacchina(VStudioClass.EnumClass.MachineStatus.Emergency)
             IO.Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath)
@@ -522,6 +524,7 @@ Partial Public Class frmCutting
             SetActiveMessageGrid(TabItemError)
             lblErr1.Content = XX.Description
             lblErr2.Content = XX.Message
+            lblErr2.Visibility = Windows.Visibility.Visible
             Me.IsEnabled = True
             VStudioWDLL.LavorazioneShared.StatoMacchina(VStudioClass.EnumClass.MachineStatus.Emergency)
             IO.Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath)
