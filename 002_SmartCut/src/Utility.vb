@@ -707,8 +707,8 @@ Module Utility
     ''' Waits up to 8 seconds, pumping the window's messages, for the webcam's "GO".
     ''' </summary>
     Sub AspettaFoto()
-        Dim startT As Double = Timer
-        Do While Not FotoPronta And Timer - startT < 8
+        Dim startT As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        Do While Not FotoPronta And startT.Elapsed.TotalSeconds < 8
             Delay(0.05)
         Loop
     End Sub
