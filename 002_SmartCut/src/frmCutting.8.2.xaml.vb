@@ -23,7 +23,7 @@ Partial Public Class frmCutting
         Machine.Pause = False
         PausaFinePezzo = False
         LavorazioneON = False
-        If VSettings.MessaggiRidotti = False Then
+        If VSettings Is Nothing OrElse VSettings.MessaggiRidotti = False Then
             Machine.lastTool = ""
             Machine.lastBladePosition1 = -100
             Machine.lastBladePosition2 = -100
@@ -174,7 +174,7 @@ Partial Public Class frmCutting
         Button7.IsEnabled = True
         cmdLifeSaver.IsEnabled = True
         cmdPool.IsEnabled = True
-        If VSettings.ImportDaBarQRCodeParlante Then
+        If VSettings IsNot Nothing AndAlso VSettings.ImportDaBarQRCodeParlante Then
             cmdReader.Visibility = Windows.Visibility.Visible
             txtQR.Focus()
         Else
@@ -216,7 +216,7 @@ Partial Public Class frmCutting
         End Try
         cmdSettings.IsEnabled = True
 
-        If VSettings.HotFolder.Trim <> "" Then
+        If VSettings IsNot Nothing AndAlso VSettings.HotFolder.Trim <> "" Then
 
             tmrHotFolder.Start()
         End If
@@ -225,7 +225,7 @@ Partial Public Class frmCutting
         VStudioWDLL.LavorazioneShared.StatoMacchina(MachineStatus.INATTIVA)
         ' Button clamps that are not engaged are drawn in the theme colour on frmC's canvas, not
         ' this window's canvas. Only Ellipse children are recoloured.
-        If Machine.TipoBloccaggi.ToUpper = "BOTTONI" And VStudioWDLL.LavorazioneShared.BarClampsON = False Then
+        If VSettings IsNot Nothing AndAlso Machine.TipoBloccaggi.ToUpper = "BOTTONI" And VStudioWDLL.LavorazioneShared.BarClampsON = False Then
             Dim C As String = ""
             Select Case VStudioWDLL.LavorazioneShared.VSettings.ColorTheme.ToUpper
                 Case "RED"
