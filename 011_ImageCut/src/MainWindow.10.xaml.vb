@@ -108,20 +108,8 @@ Partial Public Class MainWindow
         While Not EOF(Channel)
             linea = LineInput(Channel).Trim
 
-            ' "SP0" leaves the previous code in force, while "SP00" parses to 0 and selects the
-            ' default tool below. The code is read before the flush below, so a figure closed by
-            ' an SP line gets the new code.
-            If linea.StartsWith("SP") Then
-                If Mid(linea, 3).Replace(";", "") = "0" Then
-
-                Else
-                    SPCode = Mid(linea, 3).Replace(";", "")
-                End If
-            End If
-
-
-            ' A figure is stored only when a line other than PD follows pen-down movement, so the
-            ' last figure of the file is kept only if some other command comes after its final PD.
+            ' A figure is stored when a line other than PD follows pen-down movement; the last
+            ' figure of the file is stored after the loop.
             If Not linea.StartsWith("PD") And première = True Then
                 GeoFigureG.Segments = GeoPLT
                 GeoFigureG = EliminaPuntiIntermediLineeOrtogonali(GeoFigureG)
@@ -134,6 +122,17 @@ Partial Public Class MainWindow
                 End If
 
                 première = False
+            End If
+
+            ' "SP0" leaves the previous code in force, while "SP00" parses to 0 and selects the
+            ' default tool below. The code is read after the flush above, so a figure closed by
+            ' an SP line keeps the code it was drawn with.
+            If linea.StartsWith("SP") Then
+                If Mid(linea, 3).Replace(";", "") = "0" Then
+
+                Else
+                    SPCode = Mid(linea, 3).Replace(";", "")
+                End If
             End If
 
 
@@ -186,6 +185,15 @@ Partial Public Class MainWindow
         End While
 
         FileClose(Channel)
+
+        If première = True Then
+            GeoFigureG.Segments = GeoPLT
+            GeoFigureG = EliminaPuntiIntermediLineeOrtogonali(GeoFigureG)
+            If Not (GeoFigureG.Segments.Count = 1 AndAlso Format(GeoFigureG.StartPoint.X, "0.000") = Format(DirectCast(GeoFigureG.Segments(0), LineSegment).Point.X, "0.000") AndAlso Format(GeoFigureG.StartPoint.Y, "0.000") = Format(DirectCast(GeoFigureG.Segments(0), LineSegment).Point.Y, "0.000")) Then
+                GeoG.Add(GeoFigureG)
+                spcodelist.Add(SPCode)
+            End If
+        End If
 
         ''adesso cerco di impilare i tutte le geometrie che ho in un grosso multisegment path
 
@@ -329,6 +337,12 @@ Partial Public Class MainWindow
 
             FileClose(Channel)
 
+            If première = True Then
+                GeoFigureG.Segments = GeoPLT
+                GeoFigureG = EliminaPuntiIntermediLineeOrtogonali(GeoFigureG)
+                GeoG.Add(GeoFigureG)
+                spcodelist.Add(SPCode)
+            End If
 
             ''  ''''''adesso cerco di impilare i tutte le geometrie che ho in un grosso multisegment path
             Dim MyGeometry1 As New PathGeometry
