@@ -177,6 +177,7 @@ Partial Public Class MainWindow
                     Else
                         Dim psipdf As Process = Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & sfn & Chr(34))
                         psipdf.WaitForExit()
+                        psipdf.Dispose()
                         System.IO.File.WriteAllText(My.Application.Info.DirectoryPath & "\semaforo.done", "")
                     End If
                 Else
