@@ -194,7 +194,8 @@ Partial Public Class MainWindow
                             File.AppendAllText(VSettings.DataRecordingPath + "\Emergency.log", Now.ToShortDateString + " " + Now.ToLongTimeString + " - " + exCNC.Description.ToString + " | " + exCNC.Message.ToString + Chr(13) + Chr(10))
                             Exit Sub
                         Catch ex As Exception
-
+                            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+                            Exit Sub
                         End Try
 
                         Delay(SecondiRitardo)
