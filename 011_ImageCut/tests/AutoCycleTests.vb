@@ -44,4 +44,21 @@ Public Class AutoCycleTests
             File.Delete(My.Application.Info.DirectoryPath & "\StoricoCicli.xml")
         End Try
     End Sub
+
+    <Fact>
+    Public Sub TruncatedHistoryFileCanBeRewrittenAfterFailedRead()
+        Dim f As String = Path.GetDirectoryName(GetType(WorkingCycleHistory).Assembly.Location) & "\StoricoCicli.xml"
+        File.WriteAllText(f, "<?xml version=""1.0"" encoding=""utf-8""?><WorkingCycleHistory><WorkingCycle><WorkCycleID>2026")
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() WorkingCycleHistory.ReadXML())
+            Dim h As New WorkingCycleHistory
+            h.ListaCicli.Add(New DatiCiclo With {.WorkCycleID = "20261214-101500", .Result = "NOT FINISHED"})
+            h.WriteXML()
+            Dim letta = WorkingCycleHistory.ReadXML()
+            Assert.Single(letta.ListaCicli)
+            Assert.Equal("NOT FINISHED", letta.ListaCicli(0).Result)
+        Finally
+            File.Delete(f)
+        End Try
+    End Sub
 End Class
