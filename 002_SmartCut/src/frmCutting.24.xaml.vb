@@ -59,9 +59,9 @@ Partial Public Class frmCutting
 
 
     ''' <summary>
-    ''' staz 0 selects the left station; any other value, including the 2 passed from the bar-clamp
-    ''' handler, takes the right-station branch. The X and Y fields are only changed when outside
-    ''' cut is checked, and are only calculated for modes 0 and 4; any other mode sets them to 0.
+    ''' staz 0 selects the left station; any other value takes the right-station branch. The X and
+    ''' Y fields are only changed when outside cut is checked, and are only calculated for modes 0
+    ''' and 4; any other mode sets them to 0.
     ''' </summary>
     Public Sub ImpostaDistanzeEsterna(ByVal staz As EnumClass.Stazioni)
         If frmC Is Nothing Then Exit Sub
@@ -291,11 +291,12 @@ Partial Public Class frmCutting
             MsgBox(SharedLingua.MLingua(105, "*Remove all pin clamps"))
 
         End If
-        ' Toggling clamps changes the usable area, so the canvas size, the outside cut type, the
-        ' right-station distances and every pass drawing are recomputed in this order.
+        ' Toggling clamps changes the usable area, so the canvas size, the outside cut type, both
+        ' stations' distances and every pass drawing are recomputed in this order.
         CalcolaCanvasSize()
         ImpostaTipoTaglioEsterno()
-        ImpostaDistanzeEsterna(2)
+        ImpostaDistanzeEsterna(EnumClass.Stazioni.Sinistra)
+        ImpostaDistanzeEsterna(EnumClass.Stazioni.Destra)
         RedrawAllPass(2)
 
     End Sub
