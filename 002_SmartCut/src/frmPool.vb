@@ -1820,6 +1820,7 @@ Public Class frmPool
 
         If Not Utility.IsValidQRcode(txtQR.Text.Replace(vbLf, "").Replace(vbCr, "")) Then
             MsgBox("Invalid Format: " & txtQR.Text)
+            txtQR.Text = ""
             Exit Sub
         End If
         'Campi presenti
