@@ -1169,14 +1169,20 @@ Public Class frmWizard
         Dim LineID As Integer
         Dim LstIDAperture As New List(Of Integer)
         FileOpen(NFile, Path, OpenMode.Input)
+        Dim FineFile As Boolean = False
         Try
-        While Not (EOF(NFile))
-            RigaLetta = LineInput(NFile).Trim
+        While Not FineFile
+            ' After the last line, one more pass with an empty line commits the open figure.
+            If EOF(NFile) Then
+                RigaLetta = ""
+                FineFile = True
+            Else
+                RigaLetta = LineInput(NFile).Trim
+            End If
             If RigaLetta.StartsWith("SP") Then
                 LineID = CInt(Mid(RigaLetta, 3).Replace(";", ""))
             End If
-            ' A figure is committed only when a line other than PD follows it. The last figure is
-            ' kept only if some such line comes after its final PD.
+            ' A figure is committed only when a line other than PD follows it.
             If Not RigaLetta.StartsWith("PD") And IsAperto = True Then
                 PathFigure1.Segments = PathCollection
                 PathFigure1 = EliminaPuntiIntermediLineeOrtogonali(PathFigure1)
