@@ -177,7 +177,8 @@ TROVATO:
                             AppendAllText(VStudioWDLL.LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString + " " + Now.ToLongTimeString + " - " + ex.Description.ToString + " | " + ex.Message.ToString + vbCrLf)
                             Exit Sub
                         Catch ex As Exception
-
+                            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+                            Exit Sub
                         End Try
                     End If
                     Delay(VariabiliGlobali.SecondiRitardo)
