@@ -566,7 +566,7 @@ Class frmTastierino
             Dim _string As String = "M39" & vbCr
             TxBuff = New StringBuilder(200)
             FunzioniMacchina.CallTxCnc(_string, TxBuff)
-            If True = Uscita(LavorazioneShared.Machine.TESTA_BASSA_1) Then
+            If True = Uscita(LavorazioneShared.Machine.TESTA_BASSA_2) Then
                 _string = "G67 P" & LavorazioneShared.Machine.ABBASSA_TESTA_2.ToString & vbCr
                 TxBuff = New StringBuilder(200)
                 FunzioniMacchina.CallTxCnc(_string, TxBuff)
@@ -591,12 +591,12 @@ Class frmTastierino
             Dim _string As String = "M39" & vbCr
             TxBuff = New StringBuilder(200)
             FunzioniMacchina.CallTxCnc(_string, TxBuff)
-            If True = Uscita(LavorazioneShared.Machine.LAMA_BASSA_1) Then
+            If True = Uscita(LavorazioneShared.Machine.LAMA_BASSA_2) Then
                 _string = "G67 P" & LavorazioneShared.Machine.ABBASSA_LAMA_2.ToString & vbCr
                 TxBuff = New StringBuilder(200)
                 FunzioniMacchina.CallTxCnc(_string, TxBuff)
 
-            ElseIf True = Uscita(LavorazioneShared.Machine.TESTA_BASSA_1) Then
+            ElseIf True = Uscita(LavorazioneShared.Machine.TESTA_BASSA_2) Then
                 _string = "G68 P" & LavorazioneShared.Machine.ABBASSA_LAMA_2.ToString & vbCr
                 TxBuff = New StringBuilder(200)
                 FunzioniMacchina.CallTxCnc(_string, TxBuff)
