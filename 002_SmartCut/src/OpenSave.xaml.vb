@@ -330,17 +330,17 @@ Class OpenSave
                 If dt.TableName.Contains("PassElement") Then
 
                     Dim TmpPasselement As New VStudioWDLL.PassElement(Nothing)
-                    TmpPasselement.OriginalTopSize = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("OriginalTopSize"))
-                    TmpPasselement.OriginalBottomSize = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("OriginalBottomSize"))
-                    TmpPasselement.OriginalPosition = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("OriginalPosition"))
+                    TmpPasselement.OriginalTopSize = CaricaESalva.ParseXaml(dt.Rows(0)("OriginalTopSize"))
+                    TmpPasselement.OriginalBottomSize = CaricaESalva.ParseXaml(dt.Rows(0)("OriginalBottomSize"))
+                    TmpPasselement.OriginalPosition = CaricaESalva.ParseXaml(dt.Rows(0)("OriginalPosition"))
                     TmpPasselement.TemplateCode = dt.Rows(0)("TemplateCode")
-                    TmpPasselement.Position = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("Position"))
+                    TmpPasselement.Position = CaricaESalva.ParseXaml(dt.Rows(0)("Position"))
                     TmpPasselement.Acceleration = dt.Rows(0)("Acceleration")
                     TmpPasselement.Speed = dt.Rows(0)("Speed")
                     TmpPasselement.LiftBlade = dt.Rows(0)("LiftBlade")
                     TmpPasselement.MyType = dt.Rows(0)("MyType")
-                    TmpPasselement.TopBoundsreal = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("TopBoundsReal"))
-                    TmpPasselement.bottomBoundsreal = System.Windows.Markup.XamlReader.Parse(dt.Rows(0)("BottomBoundsReal"))
+                    TmpPasselement.TopBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0)("TopBoundsReal"))
+                    TmpPasselement.bottomBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0)("BottomBoundsReal"))
                     Try
 
                         TmpPasselement.Groups = Split(dt.Rows(0)("Groups"), ";").ToList.ConvertAll(Of Integer)(Function(i) CInt(i))
@@ -361,8 +361,8 @@ Class OpenSave
 
 
                         Dim dtAp As DataTable = ds.Tables(x)
-                        tmpAp.GeoDraw = System.Windows.Markup.XamlReader.Parse(dtAp.Rows(0)("GeoDraw"))
-                        tmpAp.GeoDrawVideo = System.Windows.Markup.XamlReader.Parse(dtAp.Rows(0)("GeoDrawVideo"))
+                        tmpAp.GeoDraw = CaricaESalva.ParseXaml(dtAp.Rows(0)("GeoDraw"))
+                        tmpAp.GeoDrawVideo = CaricaESalva.ParseXaml(dtAp.Rows(0)("GeoDrawVideo"))
                         tmpAp.GeoDraw.Geometry = TrasformGeo.ToLineSegment(tmpAp.GeoDraw.Geometry)
                         tmpAp.GeoDrawVideo.Geometry = TrasformGeo.ToLineSegment(tmpAp.GeoDrawVideo.Geometry)
 

@@ -282,17 +282,17 @@ Partial Public Class frmCutting
             For Each dt As DataTable In ds.Tables
                 If dt.TableName.Contains("PassElement") = True Then
                     Dim pass_elem As New PassElement(Nothing)
-                    pass_elem.OriginalTopSize = XamlReader.Parse(dt.Rows(0).Item("OriginalTopSize"))
-                    pass_elem.OriginalBottomSize = XamlReader.Parse(dt.Rows(0).Item("OriginalBottomSize"))
-                    pass_elem.OriginalPosition = XamlReader.Parse(dt.Rows(0).Item("OriginalPosition"))
+                    pass_elem.OriginalTopSize = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalTopSize"))
+                    pass_elem.OriginalBottomSize = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalBottomSize"))
+                    pass_elem.OriginalPosition = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalPosition"))
                     pass_elem.TemplateCode = CType(dt.Rows(0).Item("TemplateCode"), String)
-                    pass_elem.Position = XamlReader.Parse(dt.Rows(0).Item("Position"))
+                    pass_elem.Position = CaricaESalva.ParseXaml(dt.Rows(0).Item("Position"))
                     pass_elem.Acceleration = CType(dt.Rows(0).Item("Acceleration"), Double)
                     pass_elem.Speed = CType(dt.Rows(0).Item("Speed"), Double)
                     pass_elem.LiftBlade = CType(dt.Rows(0).Item("LiftBlade"), Boolean)
                     pass_elem.MyType = CType(dt.Rows(0).Item("MyType"), String)
-                    pass_elem.TopBoundsreal = XamlReader.Parse(dt.Rows(0).Item("TopBoundsReal"))
-                    pass_elem.bottomBoundsreal = XamlReader.Parse(dt.Rows(0).Item("BottomBoundsReal"))
+                    pass_elem.TopBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0).Item("TopBoundsReal"))
+                    pass_elem.bottomBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0).Item("BottomBoundsReal"))
                     pass_elem.RotationAngle = Val(dt.Rows(0).Item("RotationAngle").ToString.Replace(",", "."))
 
                     Try
@@ -336,8 +336,8 @@ Partial Public Class frmCutting
                     For g As Integer = tableIndex + 2 To tableIndex + 2 + NumeroAperture - 1
                         Dim MyApertura As New Apertura(Nothing)
                         Dim dtApe As DataTable = ds.Tables(g)
-                        MyApertura.GeoDraw = XamlReader.Parse(dtApe.Rows(0).Item("GeoDraw"))
-                        MyApertura.GeoDrawVideo = XamlReader.Parse(dtApe.Rows(0).Item("GeoDrawVideo"))
+                        MyApertura.GeoDraw = CaricaESalva.ParseXaml(dtApe.Rows(0).Item("GeoDraw"))
+                        MyApertura.GeoDrawVideo = CaricaESalva.ParseXaml(dtApe.Rows(0).Item("GeoDrawVideo"))
 
                         MyApertura.GeoDraw.Geometry = TrasformGeo.ToLineSegment(MyApertura.GeoDraw.Geometry)
                         MyApertura.GeoDrawVideo.Geometry = TrasformGeo.ToLineSegment(MyApertura.GeoDrawVideo.Geometry)

@@ -300,17 +300,17 @@ Public Class NestingWindow
             For Each Tab As DataTable In myDs.Tables
                 If Tab.TableName.Contains("PassElement") Then
                     Dim PP As New PassElement
-                    PP.OriginalTopSize = Markup.XamlReader.Parse(Tab.Rows(0)("OriginalTopSize"))
-                    PP.OriginalBottomSize = Markup.XamlReader.Parse(Tab.Rows(0)("OriginalBottomSize"))
-                    PP.OriginalPosition = Markup.XamlReader.Parse(Tab.Rows(0)("OriginalPosition"))
+                    PP.OriginalTopSize = CaricaESalva.ParseXaml(Tab.Rows(0)("OriginalTopSize"))
+                    PP.OriginalBottomSize = CaricaESalva.ParseXaml(Tab.Rows(0)("OriginalBottomSize"))
+                    PP.OriginalPosition = CaricaESalva.ParseXaml(Tab.Rows(0)("OriginalPosition"))
                     PP.TemplateCode = Tab.Rows(0)("TemplateCode")
-                    PP.Position = Markup.XamlReader.Parse(Tab.Rows(0)("Position"))
+                    PP.Position = CaricaESalva.ParseXaml(Tab.Rows(0)("Position"))
                     PP.Acceleration = Tab.Rows(0)("Acceleration")
                     PP.Speed = Tab.Rows(0)("Speed")
                     PP.LiftBlade = Tab.Rows(0)("LiftBlade")
                     PP.MyType = Tab.Rows(0)("MyType")
-                    PP.TopBoundsreal = Markup.XamlReader.Parse(Tab.Rows(0)("TopBoundsReal"))
-                    PP.bottomBoundsreal = Markup.XamlReader.Parse(Tab.Rows(0)("BottomBoundsReal"))
+                    PP.TopBoundsreal = CaricaESalva.ParseXaml(Tab.Rows(0)("TopBoundsReal"))
+                    PP.bottomBoundsreal = CaricaESalva.ParseXaml(Tab.Rows(0)("BottomBoundsReal"))
                     Try
                         PP.Groups = Split(Tab.Rows(0)("Groups"), ";").ToList.ConvertAll(Function(ByVal value As String) CInt(value))
                     Catch ex As Exception
@@ -323,8 +323,8 @@ Public Class NestingWindow
                     For index = i + 2 To (i + 2) + nAp - 1
                         Dim ap As New Apertura
                         Dim tabAp As DataTable = myDs.Tables(index)
-                        ap.GeoDraw = Markup.XamlReader.Parse(tabAp.Rows(0)("GeoDraw"))
-                        ap.GeoDrawVideo = Markup.XamlReader.Parse(tabAp.Rows(0)("GeoDrawVideo"))
+                        ap.GeoDraw = CaricaESalva.ParseXaml(tabAp.Rows(0)("GeoDraw"))
+                        ap.GeoDrawVideo = CaricaESalva.ParseXaml(tabAp.Rows(0)("GeoDrawVideo"))
                         ap.GeoDraw.Geometry = TrasformGeo.ToLineSegment(ap.GeoDraw.Geometry)
                         ap.GeoDrawVideo.Geometry = TrasformGeo.ToLineSegment(ap.GeoDrawVideo.Geometry)
                         ap.Layer = tabAp.Rows(0)("Layer")

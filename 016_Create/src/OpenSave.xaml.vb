@@ -355,17 +355,17 @@ Public Class OpenSave
                     Dim objPass As New PassElement()
 
 
-                    objPass.OriginalTopSize = XamlReader.Parse(dt.Rows(0).Item("OriginalTopSize"))
-                    objPass.OriginalBottomSize = XamlReader.Parse(dt.Rows(0).Item("OriginalBottomSize"))
-                    objPass.OriginalPosition = XamlReader.Parse(dt.Rows(0).Item("OriginalPosition"))
+                    objPass.OriginalTopSize = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalTopSize"))
+                    objPass.OriginalBottomSize = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalBottomSize"))
+                    objPass.OriginalPosition = CaricaESalva.ParseXaml(dt.Rows(0).Item("OriginalPosition"))
                     objPass.TemplateCode = dt.Rows(0).Item("TemplateCode")
-                    objPass.Position = XamlReader.Parse(dt.Rows(0).Item("Position"))
+                    objPass.Position = CaricaESalva.ParseXaml(dt.Rows(0).Item("Position"))
                     objPass.Acceleration = dt.Rows(0).Item("Acceleration")
                     objPass.Speed = dt.Rows(0).Item("Speed")
                     objPass.LiftBlade = dt.Rows(0).Item("LiftBlade")
                     objPass.MyType = dt.Rows(0).Item("MyType")
-                    objPass.TopBoundsreal = XamlReader.Parse(dt.Rows(0).Item("TopBoundsReal"))
-                    objPass.bottomBoundsreal = XamlReader.Parse(dt.Rows(0).Item("BottomBoundsReal"))
+                    objPass.TopBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0).Item("TopBoundsReal"))
+                    objPass.bottomBoundsreal = CaricaESalva.ParseXaml(dt.Rows(0).Item("BottomBoundsReal"))
 
                     Try
                         objPass.Groups = Split(dt.Rows(0).Item("Groups"), ";").ToList.ConvertAll(Function(i) CInt(i))
@@ -393,8 +393,8 @@ Public Class OpenSave
                         Dim dtTemp As DataTable
 
                         dtTemp = DS.Tables.Item(N)
-                        objAp.GeoDraw = XamlReader.Parse(dtTemp.Rows(0).Item("GeoDraw"))
-                        objAp.GeoDrawVideo = XamlReader.Parse(dtTemp.Rows(0).Item("GeoDrawVideo"))
+                        objAp.GeoDraw = CaricaESalva.ParseXaml(dtTemp.Rows(0).Item("GeoDraw"))
+                        objAp.GeoDrawVideo = CaricaESalva.ParseXaml(dtTemp.Rows(0).Item("GeoDrawVideo"))
 
                         With objAp
                             .GeoDraw.Geometry = ToLineSegment(CType(.GeoDraw.Geometry, PathGeometry))

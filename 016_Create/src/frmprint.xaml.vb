@@ -119,20 +119,20 @@ Public Class frmPrint
             For Each table As DataTable In ds.Tables
                 If table.TableName.Contains("PassElement") Then
                     Dim pass As New PassElement
-                    pass.OriginalTopSize = XamlReader.Parse(table.Rows(0)("OriginalTopSize"))
-                    pass.OriginalBottomSize = XamlReader.Parse(table.Rows(0)("OriginalBottomSize"))
-                    pass.OriginalPosition = XamlReader.Parse(table.Rows(0)("OriginalPosition"))
+                    pass.OriginalTopSize = CaricaESalva.ParseXaml(table.Rows(0)("OriginalTopSize"))
+                    pass.OriginalBottomSize = CaricaESalva.ParseXaml(table.Rows(0)("OriginalBottomSize"))
+                    pass.OriginalPosition = CaricaESalva.ParseXaml(table.Rows(0)("OriginalPosition"))
                     pass.TemplateCode = table.Rows(0)("TemplateCode")
 
                     '
-                    pass.Position = XamlReader.Parse(table.Rows(0)("Position"))
+                    pass.Position = CaricaESalva.ParseXaml(table.Rows(0)("Position"))
                     pass.Acceleration = table.Rows(0)("Acceleration")
                     pass.Speed = table.Rows(0)("Speed")
                     pass.LiftBlade = table.Rows(0)("LiftBlade")
                     pass.MyType = table.Rows(0)("MyType")
                     '
-                    pass.TopBoundsreal = XamlReader.Parse(table.Rows(0)("TopBoundsReal"))
-                    pass.bottomBoundsreal = XamlReader.Parse(table.Rows(0)("BottomBoundsReal"))
+                    pass.TopBoundsreal = CaricaESalva.ParseXaml(table.Rows(0)("TopBoundsReal"))
+                    pass.bottomBoundsreal = CaricaESalva.ParseXaml(table.Rows(0)("BottomBoundsReal"))
                     '
                     Try
                         pass.Groups = Split(table.Rows(0)("Groups"), ";").ToList.ConvertAll(Of Integer)(Function(groupValue As String) CInt(groupValue))
@@ -156,8 +156,8 @@ Public Class frmPrint
                         Dim ape As New Apertura
                         Dim tab1 As DataTable = ds.Tables(tab)
 
-                        ape.GeoDraw = CType(System.Windows.Markup.XamlReader.Parse(CStr(tab1.Rows(0)("GeoDraw"))), System.Windows.Media.GeometryDrawing)
-                        ape.GeoDrawVideo = CType(System.Windows.Markup.XamlReader.Parse(CStr(tab1.Rows(0)("GeoDrawVideo"))), System.Windows.Media.GeometryDrawing)
+                        ape.GeoDraw = CType(CaricaESalva.ParseXaml(CStr(tab1.Rows(0)("GeoDraw"))), System.Windows.Media.GeometryDrawing)
+                        ape.GeoDrawVideo = CType(CaricaESalva.ParseXaml(CStr(tab1.Rows(0)("GeoDrawVideo"))), System.Windows.Media.GeometryDrawing)
 
                         ape.GeoDraw.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(ape.GeoDraw.Geometry)
                         ape.GeoDrawVideo.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(ape.GeoDrawVideo.Geometry)

@@ -65,22 +65,22 @@ Public Class WPassepartout
                 Dim PP As New PassElement(Nothing)
 
 
-                PP.OriginalTopSize = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalTopSize"))), System.Windows.Size)
+                PP.OriginalTopSize = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalTopSize"))), System.Windows.Size)
 
-                PP.OriginalBottomSize = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalBottomSize"))), System.Windows.Size)
+                PP.OriginalBottomSize = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalBottomSize"))), System.Windows.Size)
 
-                PP.OriginalPosition = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalPosition"))), Point)
+                PP.OriginalPosition = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalPosition"))), Point)
 
                 PP.TemplateCode = CStr(item.Rows(0).Item("TemplateCode"))
 
-                PP.Position = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("Position"))), Point)
+                PP.Position = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("Position"))), Point)
                 PP.Acceleration = CDbl(item.Rows(0).Item("Acceleration"))
                 PP.Speed = CDbl(item.Rows(0).Item("Speed"))
                 PP.LiftBlade = CBool(item.Rows(0).Item("LiftBlade"))
                 PP.MyType = CStr(item.Rows(0).Item("MyType"))
-                PP.TopBoundsreal = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("TopBoundsReal"))), Rect)
+                PP.TopBoundsreal = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("TopBoundsReal"))), Rect)
 
-                PP.bottomBoundsreal = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("BottomBoundsReal"))), Rect)
+                PP.bottomBoundsreal = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("BottomBoundsReal"))), Rect)
                 PP.RotationAngle = Val(item.Rows(0).Item("RotationAngle").ToString.Replace(",", "."))
                 Try
                     PP.CutIndex = CInt(item.Rows(0).Item("CutIndex"))
@@ -106,8 +106,8 @@ Public Class WPassepartout
                 For i = ct + 2 To ct + 2 + NumeroAperture - 1
                     Dim Ape As New Apertura(Nothing)
                     Dim myapertra As DataTable = OldSaved.Tables(i)
-                    Ape.GeoDraw = CType(Windows.Markup.XamlReader.Parse(CType(myapertra.Rows(0).Item("GeoDraw"), String)), System.Windows.Media.GeometryDrawing)
-                    Ape.GeoDrawVideo = CType(Windows.Markup.XamlReader.Parse(CType(myapertra.Rows(0).Item("GeoDrawVideo"), String)), System.Windows.Media.GeometryDrawing)
+                    Ape.GeoDraw = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CType(myapertra.Rows(0).Item("GeoDraw"), String)), System.Windows.Media.GeometryDrawing)
+                    Ape.GeoDrawVideo = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CType(myapertra.Rows(0).Item("GeoDrawVideo"), String)), System.Windows.Media.GeometryDrawing)
                     Ape.GeoDraw.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(Ape.GeoDraw.Geometry)
                     Ape.GeoDrawVideo.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(Ape.GeoDrawVideo.Geometry)
                     Ape.Layer = CInt(myapertra.Rows(0).Item("Layer"))
@@ -179,22 +179,22 @@ Public Class WPassepartout
                 Dim PP As New PassElement(Nothing)
 
 
-                PP.OriginalTopSize = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalTopSize"))), System.Windows.Size)
+                PP.OriginalTopSize = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalTopSize"))), System.Windows.Size)
 
-                PP.OriginalBottomSize = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalBottomSize"))), System.Windows.Size)
+                PP.OriginalBottomSize = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalBottomSize"))), System.Windows.Size)
 
-                PP.OriginalPosition = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("OriginalPosition"))), Point)
+                PP.OriginalPosition = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("OriginalPosition"))), Point)
 
                 PP.TemplateCode = CStr(item.Rows(0).Item("TemplateCode"))
 
-                PP.Position = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("Position"))), Point)
+                PP.Position = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("Position"))), Point)
                 PP.Acceleration = CDbl(item.Rows(0).Item("Acceleration"))
                 PP.Speed = CDbl(item.Rows(0).Item("Speed"))
                 PP.LiftBlade = CBool(item.Rows(0).Item("LiftBlade"))
                 PP.MyType = CStr(item.Rows(0).Item("MyType"))
-                PP.TopBoundsreal = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("TopBoundsReal"))), Rect)
+                PP.TopBoundsreal = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("TopBoundsReal"))), Rect)
 
-                PP.bottomBoundsreal = CType(Windows.Markup.XamlReader.Parse(CStr(item.Rows(0).Item("BottomBoundsReal"))), Rect)
+                PP.bottomBoundsreal = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CStr(item.Rows(0).Item("BottomBoundsReal"))), Rect)
                 PP.RotationAngle = Val(item.Rows(0).Item("RotationAngle").ToString.Replace(",", "."))
                 Try
                     PP.CutIndex = CInt(item.Rows(0).Item("CutIndex"))
@@ -220,8 +220,8 @@ Public Class WPassepartout
                 For i = ct + 2 To ct + 2 + NumeroAperture - 1
                     Dim Ape As New Apertura(Nothing)
                     Dim myapertra As DataTable = OldSaved.Tables(i)
-                    Ape.GeoDraw = CType(Windows.Markup.XamlReader.Parse(CType(myapertra.Rows(0).Item("GeoDraw"), String)), System.Windows.Media.GeometryDrawing)
-                    Ape.GeoDrawVideo = CType(Windows.Markup.XamlReader.Parse(CType(myapertra.Rows(0).Item("GeoDrawVideo"), String)), System.Windows.Media.GeometryDrawing)
+                    Ape.GeoDraw = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CType(myapertra.Rows(0).Item("GeoDraw"), String)), System.Windows.Media.GeometryDrawing)
+                    Ape.GeoDrawVideo = CType(_0_WPFLibrary.CaricaESalva.ParseXaml(CType(myapertra.Rows(0).Item("GeoDrawVideo"), String)), System.Windows.Media.GeometryDrawing)
                     Ape.GeoDraw.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(Ape.GeoDraw.Geometry)
                     Ape.GeoDrawVideo.Geometry = _0_WPFLibrary.TrasformGeo.ToLineSegment(Ape.GeoDrawVideo.Geometry)
                     Ape.Layer = CInt(myapertra.Rows(0).Item("Layer"))
