@@ -809,7 +809,7 @@ Public Class LavorazioneShared
         Dim Valore As Long
         Dim Sts
         If stato = EnumClass.Bloccaggi.T64_RitiraOnStartPezzo Then Sts = ("G67 P") Else Sts = ("G68 P")
-        If Stazione = EnumClass.Stazioni.Right And VSettings.Virtual2Stations = False Then Valore = Machine.BLOCCAGGIO_DX Else Valore = Machine.BLOCCAGGIO_SX
+        If Stazione = EnumClass.Stazioni.Right AndAlso (VSettings Is Nothing OrElse VSettings.Virtual2Stations = False) Then Valore = Machine.BLOCCAGGIO_DX Else Valore = Machine.BLOCCAGGIO_SX
         If Valore <> -100 Then OutCommand(Sts & Valore.ToString)
     End Sub
     ''' <summary>
