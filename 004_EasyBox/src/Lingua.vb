@@ -65,7 +65,7 @@ Module Lingua
                         ' already set on the control get translated. None is added where there was
                         ' none.
                         If child.tooltip <> "" Then
-                            If CType(child, Button).ToolTip <> "^" _
+                            If CType(child, Button).ToolTip <> "˄" _
                             And CType(child, Button).ToolTip <> "˅" Then
 
                                 For Each TabRow As DataRow In tabLingua.Rows
@@ -99,7 +99,7 @@ Module Lingua
                         End Try
 
                         If child.tooltip <> "" Then
-                            If CType(child, Primitives.ToggleButton).ToolTip <> "^" _
+                            If CType(child, Primitives.ToggleButton).ToolTip <> "˄" _
                             And CType(child, Primitives.ToggleButton).ToolTip <> "˅" Then
 
                                 For Each TabRow As DataRow In tabLingua.Rows
@@ -351,15 +351,17 @@ Module Lingua
                     ' Each line is testo;form;tipo;nome;proprieta, in that order. For example
                     ' "Apri;frmMain;Button;btnOpen;Content" sets btnOpen's Content on frmMain to
                     ' "Apri". Text cannot contain ';' because it would shift the fields. A line
-                    ' with fewer than five fields throws.
+                    ' with fewer than five fields is skipped.
                     Do While Not EOF(fnum)
                         temp = Split(LineInput(fnum), ";")
-                        tabLingua.Rows.Add()
-                        tabLingua.Rows(tabLingua.Rows.Count - 1).Item("testo") = temp(0)
-                        tabLingua.Rows(tabLingua.Rows.Count - 1).Item("form") = temp(1)
-                        tabLingua.Rows(tabLingua.Rows.Count - 1).Item("tipo") = temp(2)
-                        tabLingua.Rows(tabLingua.Rows.Count - 1).Item("nome") = temp(3)
-                        tabLingua.Rows(tabLingua.Rows.Count - 1).Item("proprieta") = temp(4)
+                        If temp.Length > 4 Then
+                            tabLingua.Rows.Add()
+                            tabLingua.Rows(tabLingua.Rows.Count - 1).Item("testo") = temp(0)
+                            tabLingua.Rows(tabLingua.Rows.Count - 1).Item("form") = temp(1)
+                            tabLingua.Rows(tabLingua.Rows.Count - 1).Item("tipo") = temp(2)
+                            tabLingua.Rows(tabLingua.Rows.Count - 1).Item("nome") = temp(3)
+                            tabLingua.Rows(tabLingua.Rows.Count - 1).Item("proprieta") = temp(4)
+                        End If
 
                     Loop
                     FileClose(fnum)
@@ -391,14 +393,15 @@ Module Lingua
 
                     FileOpen(fnum, path, OpenMode.Input)
 
-                    ' Each line is Text;ID;Notes. Notes must be present, because a line with only
-                    ' two fields throws.
+                    ' Each line is Text;ID;Notes. A line with only two fields is skipped.
                     Do While Not EOF(fnum)
                         temp = Split(LineInput(fnum), ";")
-                        tabLinguaMessaggi.Rows.Add()
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("Text") = temp(0)
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("ID") = temp(1)
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("Notes") = temp(2)
+                        If temp.Length > 2 Then
+                            tabLinguaMessaggi.Rows.Add()
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("Text") = temp(0)
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("ID") = temp(1)
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1).Item("Notes") = temp(2)
+                        End If
 
                     Loop
                     FileClose(fnum)
@@ -457,9 +460,11 @@ Module Lingua
 
                         Do While Not EOF(fnum)
                             temp = Split(LineInput(fnum), ";")
-                            tabLinguaHelp.Rows.Add()
-                            tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("ID") = temp(0)
-                            tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("Pag") = temp(1)
+                            If temp.Length > 1 Then
+                                tabLinguaHelp.Rows.Add()
+                                tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("ID") = temp(0)
+                                tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1).Item("Pag") = temp(1)
+                            End If
 
                         Loop
                         FileClose(fnum)
@@ -476,6 +481,7 @@ Module Lingua
             End If
         Next
 
+        If VariabiliGlobali.VSettings Is Nothing Then Exit Sub
         pathHelp = VariabiliGlobali.PathSettings & "\lang\" & VariabiliGlobali.VSettings.Language & "\Help.pdf"
 
         ' Passes Acrobat's /A open parameters: go to the page and show the bookmarks panel. With

@@ -49,7 +49,7 @@ Module Lingua
 
                     ' A Nothing tooltip compares equal to "", so only controls that already carry
                     ' a tooltip get a translated one.
-                    If ctrl.tooltip <> "" AndAlso (CType(ctrl, Button).ToolTip <> "^" And CType(ctrl, Button).ToolTip <> "˅") Then
+                    If ctrl.tooltip <> "" AndAlso (CType(ctrl, Button).ToolTip <> "˄" And CType(ctrl, Button).ToolTip <> "˅") Then
                         For Each r As DataRow In tabLingua.Rows
                             If r("form") = frm And r("nome") = ctrl.name And r("proprieta") = "Tooltip" Then
                                 ctrl.tooltip = r("testo")
@@ -244,17 +244,19 @@ Module Lingua
                 a = FreeFile()
                 FileOpen(a, path, OpenMode.Input)
                 While Not EOF(a)
-                    ' Each line must hold at least five fields in the order
+                    ' A line with fewer than five fields is skipped. The fields are, in the order
                     ' testo;form;tipo;nome;proprieta, for example
                     ' "Save;Main;Button;btnSave;Content". The text comes first and cannot itself
                     ' contain a semicolon.
                     Dim R() As String = Split(LineInput(a), ";")
-                    tabLingua.Rows.Add()
-                    tabLingua.Rows(tabLingua.Rows.Count - 1)("testo") = R(0)
-                    tabLingua.Rows(tabLingua.Rows.Count - 1)("form") = R(1)
-                    tabLingua.Rows(tabLingua.Rows.Count - 1)("tipo") = R(2)
-                    tabLingua.Rows(tabLingua.Rows.Count - 1)("nome") = R(3)
-                    tabLingua.Rows(tabLingua.Rows.Count - 1)("proprieta") = R(4)
+                    If R.Length > 4 Then
+                        tabLingua.Rows.Add()
+                        tabLingua.Rows(tabLingua.Rows.Count - 1)("testo") = R(0)
+                        tabLingua.Rows(tabLingua.Rows.Count - 1)("form") = R(1)
+                        tabLingua.Rows(tabLingua.Rows.Count - 1)("tipo") = R(2)
+                        tabLingua.Rows(tabLingua.Rows.Count - 1)("nome") = R(3)
+                        tabLingua.Rows(tabLingua.Rows.Count - 1)("proprieta") = R(4)
+                    End If
                 End While
                 FileClose(a)
             End If
@@ -281,12 +283,14 @@ Module Lingua
                 a = FreeFile()
                 FileOpen(a, path, OpenMode.Input)
                 While Not EOF(a)
-                    ' Message lines are Text;ID;Notes, so each line needs at least three fields.
+                    ' Message lines are Text;ID;Notes; a line with fewer fields is skipped.
                     Dim R() As String = Split(LineInput(a), ";")
-                    tabLinguaMessaggi.Rows.Add()
-                    tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Text") = R(0)
-                    tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("ID") = R(1)
-                    tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Notes") = R(2)
+                    If R.Length > 2 Then
+                        tabLinguaMessaggi.Rows.Add()
+                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Text") = R(0)
+                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("ID") = R(1)
+                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Notes") = R(2)
+                    End If
                 End While
                 FileClose(a)
             End If
@@ -329,10 +333,12 @@ Module Lingua
                     FileOpen(a, path, OpenMode.Input)
                     While Not EOF(a)
                         Dim R() As String = Split(LineInput(a), ";")
-                        tabLinguaHelp.Rows.Add()
-                        ' Help lines are ID;Pag, mapping a help id to a page of the manual.
-                        tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1)("ID") = R(0)
-                        tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1)("Pag") = R(1)
+                        If R.Length > 1 Then
+                            tabLinguaHelp.Rows.Add()
+                            ' Help lines are ID;Pag, mapping a help id to a page of the manual.
+                            tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1)("ID") = R(0)
+                            tabLinguaHelp.Rows(tabLinguaHelp.Rows.Count - 1)("Pag") = R(1)
+                        End If
                     End While
                     FileClose(a)
                 End If
