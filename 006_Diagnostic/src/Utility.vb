@@ -118,6 +118,7 @@ Module Utility
             If PlcRetVal <> 0 Then
                 For Each s As Integer In ComPorts
                     Controllo = PLC.VolkmannP
+                    ControlloBy = PLCBYCODE.CNCAPI
                     PlcRetVal = OpenCnc(s - 1, 5, 2, 1)
                     If PlcRetVal <> 0 Then
                         Controllo = PLC.VolkmannP

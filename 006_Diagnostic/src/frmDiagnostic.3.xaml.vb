@@ -300,9 +300,9 @@ Partial Public Class frmDiagnostic
 
     Private Sub cmdPath_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim fbd As New System.Windows.Forms.FolderBrowserDialog
-        fbd.ShowDialog()
-        ' The dialog result is ignored. On cancel a new dialog leaves SelectedPath empty, and
-        ' cmdCreateZIP_Click then rejects the empty path.
+        If fbd.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
+        ' On cancel the previous path is kept. An empty path is still rejected by
+        ' cmdCreateZIP_Click.
         txtExportPath.Text = fbd.SelectedPath
     End Sub
 

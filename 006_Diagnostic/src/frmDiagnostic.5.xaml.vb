@@ -688,6 +688,7 @@ Partial Public Class frmDiagnostic
             ' StartTime -0.2 and an elapsed time of 0.5.
             If Microsoft.VisualBasic.DateAndTime.Timer < StartTime Then StartTime -= 86400
             DoEvents(Me.Dispatcher)
+            System.Threading.Thread.Sleep(1)
 
         Loop
     End Sub

@@ -402,11 +402,10 @@ Partial Public Class frmDiagnostic
                 End
             End If
             System.IO.File.WriteAllText(PathSettings & "\_roxyneeded.dat", "1")
-            If macchina.PLCBy = VStudioClass.EnumClass.PLCBYCODE.BELDENO Then
+            If macchina.PLCBy = VStudioClass.EnumClass.PLCBYCODE.BELDENO OrElse ControlloBy = VStudioClass.EnumClass.PLCBYCODE.NOCNCAPI Then
                 dorvoNix.beldenoISOClass.inCloseCnc()
-            Else
-                CloseCnc()
             End If
+            CloseCnc()
         Catch ex As Exception
 
         End Try

@@ -166,10 +166,9 @@ Partial Public Class frmDiagnostic
             Delay(4)
 
             ' The serial minus its last five characters selects the model. For example,
-            ' "ABC1234567" becomes "ABC12". File.Copy without an overwrite flag throws if
-            ' AppPass.vds already exists. The error then goes to the message box, and the
-            ' application does not shut down even though the CNC was already closed.
-            System.IO.File.Copy(PathSettings & "\MDFMilling\MDFMilling_" & MachineModel.CodStringaModello(lblVSerial.Content.ToString.Substring(0, lblVSerial.Content.ToString.Length - 5)) & "_" & MySettings.UM & ".VDS", PathSettings & "\AppPass.vds")
+            ' "ABC1234567" becomes "ABC12". File.Copy overwrites an AppPass.vds that already
+            ' exists.
+            System.IO.File.Copy(PathSettings & "\MDFMilling\MDFMilling_" & MachineModel.CodStringaModello(lblVSerial.Content.ToString.Substring(0, lblVSerial.Content.ToString.Length - 5)) & "_" & MySettings.UM & ".VDS", PathSettings & "\AppPass.vds", True)
             System.IO.File.Delete(PathSettings & "\RecentMats.Dat")
             ' 0 To 24 writes 25 placeholder lines into the freshly emptied list.
             For i As Integer = 0 To 24

@@ -46,7 +46,8 @@ Partial Public Class frmRestoreFromMirror
     Private Sub cmdLanPath_Click(sender As Object, e As RoutedEventArgs) Handles cmdLanPath.Click
         Dim fd As New Windows.Forms.FolderBrowserDialog
 
-        fd.ShowDialog()
-        txtLanPAth.Text = fd.SelectedPath
+        If fd.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            txtLanPAth.Text = fd.SelectedPath
+        End If
     End Sub
 End Class

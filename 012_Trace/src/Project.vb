@@ -57,8 +57,11 @@ Public Class Project
         ' A missing file gives a new empty Project instead of an exception.
         If File.Exists(path) Then
             Dim test As FileStream = File.Open(path, FileMode.Open)
-            mypr = ser.Deserialize(test)
-            test.Close()
+            Try
+                mypr = ser.Deserialize(test)
+            Finally
+                test.Close()
+            End Try
         End If
         Return mypr
     End Function

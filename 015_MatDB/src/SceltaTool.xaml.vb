@@ -42,6 +42,7 @@ Partial Public Class SceltaTool
             UpdateList()
         Catch ex As Exception
             MsgBox(ex.Message)
+            Me.Close()
             Return
         End Try
 

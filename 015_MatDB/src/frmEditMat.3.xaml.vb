@@ -12,10 +12,13 @@ Partial Public Class frmEditMat
     Private Sub InsertDet(DetCode As String, IconVal As String)
         Dim MyText As System.IO.FileStream = New System.IO.FileStream(pathSettings & "\settings\cuttingparameter.xml", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         Dim oDoc As New XmlDocument()
-        oDoc.Load(MyText)
-        ' The read stream is closed here; the whole document is then rewritten through a second
-        ' stream below.
-        MyText.Close()
+        Try
+            oDoc.Load(MyText)
+        Finally
+            ' The read stream is closed here; the whole document is then rewritten through a second
+            ' stream below.
+            MyText.Close()
+        End Try
         Dim MyNode As XmlNode
         ' The new entry uses DetCode as both Key and Description. Numeric fields start at 0,
         ' BitCode starts as "-----" and the flags start as "False". SaveDet and DeleteSelectedDet

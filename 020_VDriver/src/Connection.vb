@@ -141,6 +141,7 @@ Module Connection
                     VariabiliGlobali.frmI.lblConnection2.Content = "RUBENS 6"
                     DoEvents(VariabiliGlobali.frmI.Dispatcher)
                     LavorazioneShared.Controllo = EnumClass.PLC.RUBENS
+                    LavorazioneShared.ControlloBy = EnumClass.PLCBYCODE.CODE
                     LavorazioneShared.PlcRetVal = OpenCnc(i - 1, 5, 2, 1)
                     If LavorazioneShared.PlcRetVal <> VStudioClass.EnumClass.TxCnCError.Err_None Then
                         VariabiliGlobali.frmI.lblConnection1.Content = "COM" & i.ToString
@@ -295,10 +296,9 @@ Module Connection
                     LavorazioneShared.CallTxCnc("%80" & vbCr, LavorazioneShared.PlcResponse)
                     Risposta = Strings.Left(LavorazioneShared.PlcResponse.ToString, 1)
 
-                    ' CDbl throws on an empty or non-numeric first character. That sends control
-                    ' to the outer Catch, which marks the machine disconnected even though the
-                    ' port was opened.
-                    If CDbl(Risposta) = 0 Then
+                    ' Only a reply starting with 0 sets the multiplier; an empty or other first
+                    ' character leaves it unchanged.
+                    If Risposta = "0" Then
                         'Cut o Zero singola testa
                         LavorazioneShared.MoltiplicatoreVelocità = 2
                     End If
@@ -477,9 +477,9 @@ Module Connection
 
     Sub Disconnessione()
 
-        ' The ISO channel is closed based on the stored model's PLCBy, not the live ControlloBy.
+        ' The ISO channel is closed based on the stored model's PLCBy and the live ControlloBy.
         ' CloseCnc always runs.
-        If New VStudioClass.MachineModel(True).PLCBy = VStudioClass.EnumClass.PLCBYCODE.ISO Then beldenoISOClass.inCloseCnc()
+        If New VStudioClass.MachineModel(True).PLCBy = VStudioClass.EnumClass.PLCBYCODE.ISO OrElse LavorazioneShared.ControlloBy = VStudioClass.EnumClass.PLCBYCODE.ISO Then beldenoISOClass.inCloseCnc()
         CloseCnc()
         RisultatoConnessione = 0
         VariabiliGlobali.frmI.imgConnected.Visibility = Windows.Visibility.Hidden

@@ -58,7 +58,7 @@ Namespace WPFDemo
             Private m_Y As Double
 
             ''' <summary>
-            ''' The Length of (3, 4) is 5. The glide continues while this is above zero.
+            ''' The Length of (3, 4) is 5. The glide continues while this is at least one pixel.
             ''' </summary>
             Public ReadOnly Property Length As Double
                 Get
@@ -308,7 +308,7 @@ Namespace WPFDemo
         Else
             'We're no longer actively being dragged, but look for ongoing _momentum_ that is applied to 
             'the scrolled movement until the _momentum_ decays.
-            If Me.Momentum.Length > 0 Then
+            If Me.Momentum.Length >= 1 Then
                 'We're still in _momentum mode, so adjust and do another scroll
                 'Adjust for decay based on friction.
                 Me.Momentum *= (1 - _friction / 4)
