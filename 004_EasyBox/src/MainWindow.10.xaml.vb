@@ -137,6 +137,7 @@ Partial Public Class MainWindow
                 ' the call has already waited for the process to exit.
                 Dim proc1 As Process = Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & FileResult & Chr(34))
                 proc1.WaitForExit()
+                proc1.Dispose()
                 File.WriteAllText(My.Application.Info.DirectoryPath & "\semaforo.done", "")
             Else
 

@@ -187,6 +187,7 @@ Partial Public Class MainWindow
                             ' PassElements, and that it has an aperture at index 0.
                             VariabiliGlobali.MyPassP.PassElements.Item(VariabiliGlobali.MyPassP.PassElements.Count - 1).Apertures.Item(0).CutType = finalcuttype
                             VariabiliGlobali.MyPassP.PassElements.Item(VariabiliGlobali.MyPassP.PassElements.Count - 1).Apertures.Item(0).UtensileCode = cutcode
+                            colore = Nothing
                         End If
                         _previousGeometry = Nothing
                         PrevNoStroke = False

@@ -357,7 +357,7 @@ Partial Public Class MainWindow
         AggiornacboSelectCutType()
 
         AggiornaInterfaccia()
-        Mouse.OverrideCursor = System.Windows.Input.Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
         DoEvents(Me.Dispatcher)
 
     End Sub

@@ -442,7 +442,10 @@ Partial Public Class MainWindow
         For Each pel As PassElement In pels
             For Each ap As Apertura In pel.Apertures
                 For Each f As PathFigure In DirectCast(ap.GeoDraw.Geometry, PathGeometry).Figures
-                    Dim dist As Double = Distanza(f.StartPoint, DirectCast(f.Segments(f.Segments.Count - 1), LineSegment).Point)
+                    Dim dist As Double = 0
+                    If f.Segments.Count > 1 AndAlso TypeOf f.Segments(f.Segments.Count - 1) Is LineSegment Then
+                        dist = Distanza(f.StartPoint, DirectCast(f.Segments(f.Segments.Count - 1), LineSegment).Point)
+                    End If
                     ' This closes figures whose end lies within 0.5 mm of the start but not on it.
                     ' Single-segment figures are left alone.
                     If f.Segments.Count > 1 And dist > 0 And dist < ConvertUM("mm", 0.5) Then

@@ -176,7 +176,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub cmdRedo_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdRedo.Click
-        If ListForUndoRedo.Count = 0 Then
+        If ListForUndoRedo.Count = 0 OrElse ActualUndoStep = -1000 Then
             MsgBox(MLingua(3, "No More ReDo Step"), MsgBoxStyle.Information)
         Else
             ' Right after an undo the index already sits one below the snapshot on screen, so it

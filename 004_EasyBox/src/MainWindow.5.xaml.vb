@@ -281,6 +281,7 @@ Partial Public Class MainWindow
             ' This reset runs whether or not a save took place above.
             CanvasPP.Children.Clear()
             MyPassP.PassElements.Clear()
+            MyPassP.Path = ""
             Try
                 Dim ActualMats As New List(Of DefaultSizes)
 

@@ -367,8 +367,8 @@ Partial Public Class MainWindow
         Next
     End Sub
     ''' <summary>
-    ''' Walks down nested groups until it reaches one marked with opacity 0.99. Every child must be
-    ''' a DrawingGroup, or the For Each cast throws.
+    ''' Walks down nested groups until it reaches one marked with opacity 0.99, skipping other
+    ''' drawings. Every child of that group must be a DrawingGroup, or the For Each cast throws.
     ''' </summary>
     Private Sub setBevelRec(el As DrawingGroup, setBevel As Boolean)
         If el.Opacity = 0.99 Then
@@ -385,8 +385,10 @@ Partial Public Class MainWindow
                 End If
             Next
         Else
-            For Each dg As DrawingGroup In el.Children
-                setBevelRec(dg, setBevel)
+            For Each dg As Drawing In el.Children
+                If TypeOf dg Is DrawingGroup Then
+                    setBevelRec(DirectCast(dg, DrawingGroup), setBevel)
+                End If
             Next
         End If
 

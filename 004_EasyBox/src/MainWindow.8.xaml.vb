@@ -465,10 +465,11 @@ Partial Public Class MainWindow
 
         ' Nothing changes when the path is already first. Otherwise the file is rewritten with the
         ' new path, then at most nine earlier lines (indices 0..8). Example: 12 earlier lines give
-        ' the new path plus 9, which is 10 in total. The same path further down the list is kept
-        ' as well.
+        ' the new path plus 9, which is 10 in total. The same path further down the list is
+        ' removed first.
         If recents.Count <= 0 OrElse pathPassP <> recents(0) Then
             File.Delete(FileEB)
+            recents = recents.Where(Function(s) s <> pathPassP).ToArray()
 
             File.AppendAllText(FileEB, pathPassP)
             Dim count As Integer = 8

@@ -183,15 +183,6 @@ Partial Public Class MainWindow
         Do While Not EOF(freeF) Or newLine
             stringaClipArt = If(EOF(freeF), "", LineInput(freeF).Trim)
 
-            If stringaClipArt.StartsWith("SP") Then
-                If Mid(stringaClipArt, 3).Replace(";", "") = "0" Then
-                Else
-                    ' SP0 leaves newCut unchanged, so figures keep the last non-zero pen.
-                    ' Non-numeric text after SP makes the conversion throw.
-                    newCut = Mid(stringaClipArt, 3).Replace(";", "")
-                End If
-            End If
-
             ' A figure is stored once a non-PD line follows a PD that moved the pen. CutColl grows
             ' with PFC, so CutColl(i) below belongs to PFC(i).
             If Not stringaClipArt.StartsWith("PD") And newLine Then
@@ -214,6 +205,15 @@ Partial Public Class MainWindow
                 End If
 
                 newLine = False
+            End If
+
+            If stringaClipArt.StartsWith("SP") Then
+                If Mid(stringaClipArt, 3).Replace(";", "") = "0" Then
+                Else
+                    ' SP0 leaves newCut unchanged, so figures keep the last non-zero pen.
+                    ' Non-numeric text after SP makes the conversion throw.
+                    newCut = Mid(stringaClipArt, 3).Replace(";", "")
+                End If
             End If
 
             If stringaClipArt.StartsWith("PU") Then
@@ -273,7 +273,7 @@ Partial Public Class MainWindow
         Loop
 
         Catch
-            Mouse.OverrideCursor = Cursors.Arrow
+            Mouse.OverrideCursor = Nothing
             Throw
         Finally
             FileClose(freeF)
@@ -341,7 +341,7 @@ Partial Public Class MainWindow
         SetZindex()
 
         'Rimetto Il Cursore Freccia
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
         DoEvents(Me.Dispatcher)
 
     End Sub

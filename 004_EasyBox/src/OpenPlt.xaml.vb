@@ -309,11 +309,6 @@ Public Class OpenPlt
 
                 DxfLine = LineInput(FileNumber).Trim
 
-                If DxfLine.StartsWith("SP") Then
-                    ' For example, "SP3;" gives 3. The code is kept until the next SP line.
-                    SPCode = CInt(Mid(DxfLine, 3).Replace(";", ""))
-                End If
-
                 ' Any line other than PD ends the current figure. The figure and the pen code
                 ' active at that moment are appended together, so pfc(k) and SPCodeList(k) always
                 ' match.
@@ -323,6 +318,11 @@ Public Class OpenPlt
                     SPCodeList.Add(SPCode)
 
                     DxfFigure = False
+                End If
+
+                If DxfLine.StartsWith("SP") Then
+                    ' For example, "SP3;" gives 3. The code is kept until the next SP line.
+                    SPCode = CInt(Mid(DxfLine, 3).Replace(";", ""))
                 End If
 
                 'Punto di inizio disegno

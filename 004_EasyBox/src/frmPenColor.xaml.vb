@@ -3,12 +3,17 @@ Imports System.Linq
 
 Public Class frmPenColor
     Dim Color As String
+    Dim Confermato As Boolean
     Public TipoLavorazione As VStudioClass.EnumClass.TypeOfCut
 
     Private Sub frmPenColor_Closing(sender As System.Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Indexes must follow the order of the ComboBox items in the XAML, so reordering items
-        ' changes both the stored type and the file written. This runs on every close, including
-        ' the title bar button, which keeps the current selection.
+        ' changes both the stored type and the file written. This runs on every close; only a
+        ' close through OK applies the current selection.
+        If Not Confermato Then
+            TipoLavorazione = -1
+            Exit Sub
+        End If
         If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
         Select Case lstTipoLav.SelectedIndex
             Case 0
@@ -65,6 +70,7 @@ Public Class frmPenColor
     Sub open(ByVal colore As String)
         Rectangle1.Fill = New SolidColorBrush(Hex2RGB(colore))
         Color = colore
+        Confermato = False
         ' Only the label drops the "#": "#FF8000" shows as "(FF8000)", while Color keeps the "#"
         ' and is written to file that way.
         lblColor.Content = "(" & colore.Replace("#", "") & ")"
@@ -87,6 +93,7 @@ Public Class frmPenColor
     End Sub
 
     Private Sub cmdOk_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
+        Confermato = True
         Me.Close()
     End Sub
 
@@ -97,7 +104,7 @@ Public Class frmPenColor
     Private Sub cmdCancel_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdCancel.Click
         ' Index -1 matches no case in Closing, so nothing is written and the -1 below is kept.
         lstTipoLav.SelectedIndex = -1
-        ' -1 marks Cancel for the caller; Closing never assigns it.
+        ' -1 marks Cancel for the caller.
         TipoLavorazione = -1
         Me.Close()
     End Sub
