@@ -105,6 +105,7 @@ Partial Public Class MainWindow
         'leggo tutto il file riga per riga fino ad incontrare il primo SP altrimenti salgo lo stack faccio una nuova PathFigure e riparto da li fino ad arrivare a fine file
         '"SP00" "SP0" "SP29" etc sono i codici per gli fseti
 
+        Try
         While Not EOF(Channel)
             linea = LineInput(Channel).Trim
 
@@ -139,10 +140,12 @@ Partial Public Class MainWindow
             If linea.StartsWith("PU") Then
                 pos = InStr(linea, " ")
                 ' For "PU100 200;" pos is 6, so x reads "100 " and y reads the three characters
-                ' "200", dropping the trailing ';'. A line with no space gives pos 0, and Mid
-                ' raises on the negative length.
-                x = Val(Mid(linea, 3, pos - 2))
-                y = Val(Mid(linea, pos + 1, linea.Length - pos - 1))
+                ' "200", dropping the trailing ';'. A bare PU with no space keeps the last
+                ' coordinates, so the pen stays put.
+                If pos > 0 Then
+                    x = Val(Mid(linea, 3, pos - 2))
+                    y = Val(Mid(linea, pos + 1, linea.Length - pos - 1))
+                End If
                 ' Scales plotter units before adding the offset: with RatioPLTUI 0, x = 2000 gives
                 ' 2000 * 25.4 / 1000 = 50.8, and ox is then added in that same unit.
                 X1 = ConvertUM("mm", (x * 25.4) / (1000 + VStudioWDLL.LavorazioneShared.VSettings.RatioPLTUI) + ox)
@@ -183,8 +186,9 @@ Partial Public Class MainWindow
 
             End If
         End While
-
-        FileClose(Channel)
+        Finally
+            FileClose(Channel)
+        End Try
 
         If première = True Then
             GeoFigureG.Segments = GeoPLT
@@ -273,6 +277,7 @@ Partial Public Class MainWindow
 
             'leggo tutto il file riga per riga fino ad incontrare il primo SP altrimenti salgo lo stack faccio una nuova PathFigure e riparto da li fino ad arrivare a fine file
             '"SP00" "SP0" "SP29" etc sono i codici per gli fseti
+            Try
             While Not EOF(Channel)
                 linea = LineInput(Channel).Trim
 
@@ -296,8 +301,10 @@ Partial Public Class MainWindow
 
                 If linea.StartsWith("PU") Then
                     pos = InStr(linea, " ")
-                    x = Val(Mid(linea, 3, pos - 2))
-                    y = Val(Mid(linea, pos + 1, linea.Length - pos - 1))
+                    If pos > 0 Then
+                        x = Val(Mid(linea, 3, pos - 2))
+                        y = Val(Mid(linea, pos + 1, linea.Length - pos - 1))
+                    End If
                     X1 = ConvertUM("mm", (x * 25.4) / (1000 + VStudioWDLL.LavorazioneShared.VSettings.RatioPLTUI) + ox)
                     y1 = ConvertUM("mm", (y * 25.4) / (1000 + VStudioWDLL.LavorazioneShared.VSettings.RatioPLTUI) + oy)
                     oldx = X1
@@ -334,8 +341,9 @@ Partial Public Class MainWindow
 
                 End If
             End While
-
-            FileClose(Channel)
+            Finally
+                FileClose(Channel)
+            End Try
 
             If première = True Then
                 GeoFigureG.Segments = GeoPLT

@@ -9,6 +9,8 @@ Imports _0_WPFLibrary
 Partial Public Class MainWindow
     Inherits Window
 
+    Private UltimoImportOk As Boolean
+
     Sub XMLExport(ByVal path As String, ByVal dtInfo As DataTable)
         Dim CrociniPosAng As List(Of Point) = CrociniPosizioneRelativaAdAngoli
         Dim DATASET As New DataSet
@@ -144,6 +146,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub XMLImport(ByVal FileToLoad As String)
+        UltimoImportOk = False
         RegistraLastLoaded(FileToLoad)
         listaLetture.Clear()
         listaPosTeoricheCrocini.Clear()
@@ -262,7 +265,12 @@ Partial Public Class MainWindow
             End Try
 
             Dim NuovoElementcomp As New VStudioWDLL.PassElement(ApperturaE, listaLayer, TypeOfCut, UtensileCodeL, True, Nothing)
-            Dim CutIndex As String = myDataSet.Tables(i).Rows(0)("CutIndex")
+            Dim CutIndex As String = ""
+            Try
+                CutIndex = myDataSet.Tables(i).Rows(0)("CutIndex").ToString
+            Catch ex As Exception
+
+            End Try
             If IsNumeric(CutIndex) AndAlso CutIndex <> -100 Then
                 NuovoElementcomp.CutIndex = CutIndex
             Else
@@ -274,7 +282,7 @@ Partial Public Class MainWindow
             ' TipoCrocino and both sides match dimCrocino within 0.03 mm. Otherwise it loads as an
             ' ordinary element with no cut index. With dimCrocino at 5 mm, 5.02 is accepted and
             ' 5.04 is not.
-            If CutIndex = -100 Then
+            If IsNumeric(CutIndex) AndAlso CutIndex = -100 Then
 
                 If TipoCrocino = "S" Then
                     If IsRettangolo(DirectCast(NuovoElementcomp.Apertures(0).GeoDraw.Geometry, PathGeometry).Figures(0)) Then
@@ -417,6 +425,7 @@ Partial Public Class MainWindow
         UNDO = True
         SetZindex()
         addTo10Recent(FileToLoad)
+        UltimoImportOk = True
         Try
             dopNamePass.Content = FileToLoad.Substring(FileToLoad.LastIndexOf("\") + 1)
             CType(MyPassP, VStudioWDLL.Passepartout).Info = FileToLoad

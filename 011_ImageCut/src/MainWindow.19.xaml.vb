@@ -64,7 +64,7 @@ Partial Public Class MainWindow
             ' The current job is cleared only when it holds elements.
             If MyPassP.PassElements.Count > 0 Then mnuItemNew_Click(Me, Nothing)
             XMLImport(MyFile.FileName)
-            If LavorazioneShared.VSettings.VXMLAutoDeleteFile And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
+            If UltimoImportOk And LavorazioneShared.VSettings.VXMLAutoDeleteFile And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
                 ' File.Move throws if the target exists, so an existing archive copy leaves the
                 ' source in place.
                 If Not File.Exists(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(MyFile.FileName)) Then

@@ -204,7 +204,7 @@ Partial Public Class MainWindow
                     mnuItemNew_Click(Me, Nothing)
                 End If
                 XMLImport(BC.fileName)
-                If LavorazioneShared.VSettings.VXMLAutoDeleteFile And Not LavorazioneShared.VSettings.VXMLDeletedDefaultPath = "" Then
+                If UltimoImportOk And LavorazioneShared.VSettings.VXMLAutoDeleteFile And Not LavorazioneShared.VSettings.VXMLDeletedDefaultPath = "" Then
                     ' After a successful import the file is moved to the configured folder. If a
                     ' file with the same name is already there, it stays in place and a message is
                     ' shown.

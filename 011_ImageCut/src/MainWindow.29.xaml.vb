@@ -426,6 +426,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ProcessMessage(ByVal pipeserverloc As NamedPipeServerStream)
+        MessaggioRicevuto = ""
         Try
             Dim ssss As New StreamReadWriteToString(pipeserverloc)
             ssss.WriteString("SelnoVel")
@@ -489,6 +490,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ProcessMessageCam(ByVal pipeserverloc As NamedPipeServerStream)
+        MessaggioRicevuto = ""
         Try
             Dim ssss As New StreamReadWriteToString(pipeserverloc)
             ssss.WriteString("SelnoVel")

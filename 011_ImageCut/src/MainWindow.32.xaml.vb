@@ -228,6 +228,8 @@ Partial Public Class MainWindow
                     ' the group stored on the aperture.
                     If cg.StartsWith("Cutting Group # ") Then
                         cg = cg.Replace("Cutting Group # ", "")
+                    ElseIf cg = "Main" Then
+                        cg = ""
                     End If
                     For Each pel As PassElement In MyPassP.PassElements
                         ' Only the first aperture's group decides membership, so each element
@@ -240,14 +242,15 @@ Partial Public Class MainWindow
                         End If
                     Next
 
-                    ' No element in this group: colours are reset and the method returns without
-                    ' clearing the list selection.
+                    ' No element in this group: colours are reset, the list selection is cleared
+                    ' and the method returns.
                     If SelectedPassElements.Count = 0 Then
                         For Each pel As PassElement In MyPassP.PassElements
                             pel.Recolor(False)
                         Next
                         AggiornaInterfaccia()
                         AggiornaStatusBar()
+                        sender.selectedindex = -1
                         Exit Sub
                     End If
 
@@ -262,7 +265,7 @@ Partial Public Class MainWindow
                                         pel.Recolor(True)
                                         Exit For
                                     End If
-                                    pel.Recolor(True)
+                                    pel.Recolor(False)
                                     Exit For
                                 End If
                             Next
@@ -462,6 +465,9 @@ Partial Public Class MainWindow
 
                     Next
                 Else
+                    If i > 0 AndAlso rd > 2 AndAlso Not Point.Equals(x(x.Count - 1), DirectCast(ov.Figures(0).Segments(i - 1), LineSegment).Point) Then
+                        x.Add(DirectCast(ov.Figures(0).Segments(i - 1), LineSegment).Point)
+                    End If
                     q.AddRange(x)
                     If i = ov.Figures(0).Segments.Count - 1 Then
                         q.Add(DirectCast(ov.Figures(0).Segments(i), LineSegment).Point)

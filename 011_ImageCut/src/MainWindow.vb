@@ -522,10 +522,17 @@ Partial Public Class MainWindow
         Try
 
             ' This kills every process whose name contains IMAGECUT, which can include this one,
-            ' so it runs last.
+            ' so it runs last. A process that cannot be killed is skipped; this one is killed last.
+            Dim cur As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
             For Each p As System.Diagnostics.Process In System.Diagnostics.Process.GetProcesses()
-                If p.ProcessName.ToString.ToUpper.Contains("IMAGECUT") Then p.Kill()
+                If p.Id <> cur.Id AndAlso p.ProcessName.ToString.ToUpper.Contains("IMAGECUT") Then
+                    Try
+                        p.Kill()
+                    Catch exKill As Exception
+                    End Try
+                End If
             Next
+            If cur.ProcessName.ToString.ToUpper.Contains("IMAGECUT") Then cur.Kill()
         Catch
 
         End Try

@@ -64,8 +64,9 @@ Public Class OpenPlt
 
             End Try
 
-            ' A missing folder throws here. The outer handler shows the message, and the
-            ' favourites below are not loaded.
+            ' A missing folder throws here. The message is shown, and the favourites below are
+            ' still loaded.
+            Try
             Dim dir As New DirectoryInfo(txtFilesPath.Text)
             Dim fils As FileInfo() = dir.GetFiles()
             lbxFiles.Items.Clear()
@@ -74,6 +75,9 @@ Public Class OpenPlt
                     lbxFiles.Items.Add(fil.Name)
                 End If
             Next
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
 
             ' This must match the path in Window_Closing, so that favourites are read from the
             ' same file they are written to.
@@ -324,8 +328,10 @@ Public Class OpenPlt
                     ' The line must have the form "PUx y;". For "PU100 200;" Fin is 6, X reads
                     ' "100 " and Y reads "200", with the last character dropped.
                     Fin = InStr(Riga, " ")
-                    X = Val(Mid(Riga, 3, Fin - 2))
-                    Y = Val(Mid(Riga, Fin + 1, Riga.Length - Fin - 1))
+                    If Fin > 0 Then
+                        X = Val(Mid(Riga, 3, Fin - 2))
+                        Y = Val(Mid(Riga, Fin + 1, Riga.Length - Fin - 1))
+                    End If
 
                     ' With RatioPLTUI at 0, a value of 1000 becomes 25.4 before ConvertUM.
                     X1 = CSng(ConvertUM("mm", X * 25.4 / (1000 + LavorazioneShared.VSettings.RatioPLTUI)))
@@ -530,7 +536,11 @@ Public Class OpenPlt
             i += 1
         Next
 
-        tmpTable.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Try
+            tmpTable.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
 
 
     End Sub
@@ -542,7 +552,7 @@ Public Class OpenPlt
     ''' </summary>
     Private Sub lbxFiles_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles lbxFiles.KeyDown
 
-        If e.Key = Windows.Input.Key.Return Then
+        If e.Key = Windows.Input.Key.Return AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If

@@ -123,9 +123,8 @@ Class frmCutPanel
 
         DoEvents(Me.Dispatcher)
 
-        ' Settings are reloaded from disk on every start. Any failure is swallowed: lists loaded
-        ' before the failing file are updated and later ones keep their previous contents.
-        ' listaDetTools or listaMatsDet stay empty if their own load throws after Clear.
+        ' Settings are reloaded from disk on every start. A failure is shown on the error tab
+        ' and stops the start.
         Try
             Lav = NewLavorazioneClass()
 
@@ -145,6 +144,13 @@ Class frmCutPanel
             SetFixedToolAccessory()
 
         Catch ex As Exception
+            TabControlMessaggi.SelectedIndex = 2
+            lblErr1.Content = ex.Message & " " & Mid(ex.StackTrace, ex.StackTrace.LastIndexOf("\") + 2)
+            lblErr1.FontSize = 12
+            lblErr2.Visibility = Visibility.Hidden
+            Me.IsEnabled = True
+            If CicloAutoOn Then frmI.TerminaCicloAuto("N")
+            Exit Sub
         End Try
 
         VacuumNeeded = VacuumRichiesto()
@@ -178,6 +184,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -455,6 +462,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -707,6 +715,7 @@ Class frmCutPanel
 
         lblErr1.Content = myex.Description
         lblErr2.Content = myex.Message
+        lblErr2.Visibility = Visibility.Visible
         Me.IsEnabled = True
 
         If CicloAutoOn Then frmI.TerminaCicloAuto("N")
@@ -1114,6 +1123,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1132,6 +1142,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1149,6 +1160,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1168,6 +1180,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1188,6 +1201,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1209,6 +1223,7 @@ Class frmCutPanel
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Me.IsEnabled = True
             StatoMacchina(MachineStatus.Emergenza)
 
@@ -1261,6 +1276,7 @@ Class frmCutPanel
         Catch myCNCEx As CNCException
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Exit Sub
         End Try
         Try
@@ -1269,6 +1285,7 @@ Class frmCutPanel
         Catch myCNCEx As CNCException
             lblErr1.Content = myCNCEx.Description
             lblErr2.Content = myCNCEx.Message
+            lblErr2.Visibility = Visibility.Visible
             Exit Sub
         End Try
 

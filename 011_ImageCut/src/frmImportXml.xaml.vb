@@ -237,11 +237,11 @@ Partial Public Class frmImportXml
             End Try
         Next
         threadList.Clear()
+        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
         Dim TH1 As New System.Threading.Thread(AddressOf DoCarica)
         threadList.Add(TH1)
         TH1.Start()
         DoEvents(Dispatcher)
-        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
     End Sub
     ''' <summary>
     ''' The helper thread only queues carica at Background priority and waits; an abort from the UI
@@ -568,7 +568,7 @@ Partial Public Class frmImportXml
         Me.Close()
     End Sub
     Private Sub lbxFiles_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Windows.Input.Key.Enter Then
+        If e.Key = Windows.Input.Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If
@@ -711,15 +711,17 @@ Partial Public Class frmImportXml
 
     End Sub
     ''' <summary>
-    ''' The file is moved, not deleted, into a fixed folder. File.Move throws if that folder already
-    ''' holds a file of the same name.
+    ''' The file is moved, not deleted, into a fixed folder. A file of the same name already in that
+    ''' folder is replaced.
     ''' </summary>
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuDelete.Click
+        If lbxFiles.SelectedItem Is Nothing Then Return
         If MsgBox(VStudioClass.SharedLingua.MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), vbQuestion + vbYesNo) = vbYes Then
 
             If Not Directory.Exists("C:\Temp\aa\removed") Then
                 Directory.CreateDirectory("C:\Temp\aa\removed")
             End If
+            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
             File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
             lbxFiles.SelectedIndex = -1
@@ -734,14 +736,18 @@ Partial Public Class frmImportXml
         Catch ex As Exception
         End Try
 
-        Dim ddir As New DirectoryInfo(txtFilesPath.Text)
-        Dim Files() As FileInfo = ddir.GetFiles
-        lbxFiles.Items.Clear()
-        For Each f In Files
-            If f.Extension.ToUpper = ".VXML" Then
-                lbxFiles.Items.Add(f.Name)
-            End If
-        Next
+        Try
+            Dim ddir As New DirectoryInfo(txtFilesPath.Text)
+            Dim Files() As FileInfo = ddir.GetFiles
+            lbxFiles.Items.Clear()
+            For Each f In Files
+                If f.Extension.ToUpper = ".VXML" Then
+                    lbxFiles.Items.Add(f.Name)
+                End If
+            Next
+        Catch ex As Exception
+            lbxFiles.Items.Clear()
+        End Try
     End Sub
 
     ''' <summary>

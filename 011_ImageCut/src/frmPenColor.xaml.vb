@@ -4,25 +4,31 @@ Imports System.Windows
 Imports System.Windows.Media
 
 ''' <summary>
-''' Maps one pen colour to a machining type. The choice is applied on close, not when OK is pressed.
+''' Maps one pen colour to a machining type. The choice is applied on close, and only after OK.
 ''' </summary>
 Public Class frmPenColor
     Dim Color As String
+    Dim Confermato As Boolean
     Public TipoLavorazione As VStudioClass.EnumClass.TypeOfCut
 
     ''' <summary>
-    ''' Runs on every close. Cancel sets the index to -1 first, so no case matches and nothing is
-    ''' written. Any other way of closing records the current selection.
+    ''' Runs on every close; only a close through OK records the current selection. The colour is
+    ''' first removed from every pen list file, so it ends up in one list only.
     ''' </summary>
     Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        If Not Confermato Then
+            TipoLavorazione = CType(-1, VStudioClass.EnumClass.TypeOfCut)
+            Exit Sub
+        End If
+        If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
         Select Case lstTipoLav.SelectedIndex
             ' Index 0 sets the type but adds the colour to no list file.
             Case 0
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Stop_Cut
             Case 1
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Stop_Cut
-                ' AppendAllText creates the file if it is absent and does not check for
-                ' duplicates, so repeating a colour adds another line.
+                ' AppendAllText creates the file if it is absent. The colour was removed from
+                ' every list file above, so it is listed once.
                 IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlack.ini", Color & vbCrLf)
             Case 2
                 TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Laser_Cut
@@ -72,6 +78,7 @@ Public Class frmPenColor
     Public Sub open(ByVal colore As String)
         Rectangle1.Fill = New SolidColorBrush(VStudioWDLL.FunzioniESub.Hex2RGB(colore))
         Color = colore
+        Confermato = False
         ' The hash is dropped for display, e.g. "#FF8000" shows as "(FF8000)".
         lblColor.Content = "(" & colore.Replace("#", "") & ")"
         ' With this default, pressing OK unchanged writes no file.
@@ -79,7 +86,20 @@ Public Class frmPenColor
         Me.ShowDialog()
     End Sub
 
+    Private Sub RemoveColorFromPens()
+        For Each pen As String In {"PenBlack", "PenRed", "PenGreen", "PenBlue", "PenYellow", "PenBrown", "PenCyan",
+                                   "PenMagenta", "PenOrange", "PenPink", "PenIndigo", "PenViolet", "PenGray", "PenRed2"}
+            Dim path As String = My.Application.Info.DirectoryPath & "\" & pen & ".ini"
+            If IO.File.Exists(path) Then
+                Dim lines As String() = IO.File.ReadAllLines(path)
+                Dim kept As String() = lines.Where(Function(l) Not String.Equals(l.Trim(), Color, StringComparison.OrdinalIgnoreCase)).ToArray()
+                If kept.Length <> lines.Length Then IO.File.WriteAllLines(path, kept)
+            End If
+        Next
+    End Sub
+
     Private Sub cmdOk_Click(sender As Object, e As RoutedEventArgs) Handles cmdOk.Click
+        Confermato = True
         Me.Close()
     End Sub
 

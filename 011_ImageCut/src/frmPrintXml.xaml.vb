@@ -271,7 +271,7 @@ Public Class frmPrintXml
                 'controllare che la height non sia troppo grande!
                 If Me.canvasPrev.Height >= CanvasSizeMax Then
                     Me.canvasPrev.Height = CanvasSizeMax
-                    Me.canvasPrev.Width = ((CanvasSizeMax * CanvasSizeMin) / CanvasSizeMax)
+                    Me.canvasPrev.Width = (CanvasSizeMax * cw) / (ch)
                 End If
             End If
             If cw < ch Then
@@ -380,6 +380,7 @@ Public Class frmPrintXml
 
     Private Sub cmdFitPrint_Click(sender As Object, e As RoutedEventArgs) Handles cmdFitPrint.Click
 
+        Dim oldTransform As Transform = Me.LayoutTransform
         Try
 
             ' The size is saved before printing, because the transform and Measure/Arrange below
@@ -421,6 +422,7 @@ Public Class frmPrintXml
 
             End If
 
+            Me.LayoutTransform = oldTransform
             Me.cmdClose.Visibility = Windows.Visibility.Visible
             Me.cmdFitPrint.Visibility = Windows.Visibility.Visible
             Me.cmdExport.Visibility = Windows.Visibility.Visible
@@ -445,6 +447,11 @@ Public Class frmPrintXml
             Me.WindowState = WindowState.Normal
 
         Catch ex As Exception
+            Me.LayoutTransform = oldTransform
+            Me.cmdClose.Visibility = Windows.Visibility.Visible
+            Me.cmdFitPrint.Visibility = Windows.Visibility.Visible
+            Me.cmdExport.Visibility = Windows.Visibility.Visible
+            Me.cmdLogo.Visibility = Windows.Visibility.Visible
             MsgBox(ex.Message)
         End Try
 

@@ -45,7 +45,7 @@ Module FunzioniGeneriche
     ''' </summary>
     Public Function GeEnumtCode(name As String) As Integer
         Select Case name
-            Case "normalCut", "Normal Cut"
+            Case "NormalCut", "normalCut", "Normal Cut"
                 Return 0
             Case "ReverseCut", "Reverse Cut"
                 Return 1
@@ -698,14 +698,14 @@ Module FunzioniGeneriche
     End Sub
 
     ''' <summary>
-    ''' Keeps pumping the dispatcher so the UI stays responsive while waiting.
+    ''' Keeps pumping the dispatcher so the UI stays responsive while waiting. A short sleep
+    ''' between pumps keeps the CPU from spinning.
     ''' </summary>
     Public Sub Delay(ByVal sec As Double)
-        Dim t As Double
-        t = Microsoft.VisualBasic.DateAndTime.Timer
-        While Microsoft.VisualBasic.DateAndTime.Timer - t < sec
+        Dim t As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        While t.Elapsed.TotalSeconds < sec
             DoEvents(frmI.Dispatcher)
-
+            System.Threading.Thread.Sleep(1)
         End While
     End Sub
 End Module
