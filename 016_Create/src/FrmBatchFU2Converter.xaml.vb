@@ -18,15 +18,14 @@ Partial Public Class frmBatchFU2Converter
 
     Private Sub Button1_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Button1.Click
         Dim dlg As New System.Windows.Forms.FolderBrowserDialog
-        ' The dialog result is not checked, so cancelling copies SelectedPath into the box. For a
-        ' new dialog that value is empty.
-        dlg.ShowDialog()
+        ' Cancelling leaves the box as it was.
+        If dlg.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         Me.txtFUBasePath.Text = dlg.SelectedPath
     End Sub
 
     Private Sub Button2_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Button2.Click
         Dim dlg As New System.Windows.Forms.FolderBrowserDialog
-        dlg.ShowDialog()
+        If dlg.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         Me.txtVDSBasePath.Text = dlg.SelectedPath
     End Sub
 

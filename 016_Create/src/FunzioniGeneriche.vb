@@ -45,7 +45,7 @@ Module FunzioniGeneriche
     ''' </summary>
     Function GeEnumtCode(ByVal name As String) As Integer
         Select Case name
-            Case "normalCut", "Normal Cut"
+            Case "NormalCut", "normalCut", "Normal Cut"
                 Return TypeOfCut.Cut
             Case "ReverseCut", "Reverse Cut"
                 Return TypeOfCut.ReverseCut

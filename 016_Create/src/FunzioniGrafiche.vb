@@ -60,9 +60,10 @@ Module FunzioniGrafiche
                 End If
 
                 If TypeOf PS Is BezierSegment Then
-                    PS.Point1 = New Point(XVideo(PS.point1.X, plotCanvas, RealXcanv), YVideo(PS.point1.Y, plotCanvas, RealYcanv))
-                    PS.Point2 = New Point(XVideo(PS.point2.X, plotCanvas, RealXcanv), YVideo(PS.point2.Y, plotCanvas, RealYcanv))
-                    PS.Point3 = New Point(XVideo(PS.point3.X, plotCanvas, RealXcanv), YVideo(PS.point3.Y, plotCanvas, RealYcanv))
+                    Dim P1 As New Point(XVideo(PS.point1.X, plotCanvas, RealXcanv), YVideo(PS.point1.Y, plotCanvas, RealYcanv))
+                    Dim P2 As New Point(XVideo(PS.point2.X, plotCanvas, RealXcanv), YVideo(PS.point2.Y, plotCanvas, RealYcanv))
+                    Dim P3 As New Point(XVideo(PS.point3.X, plotCanvas, RealXcanv), YVideo(PS.point3.Y, plotCanvas, RealYcanv))
+                    copiaPf.Segments.Add(New BezierSegment(P1, P2, P3, True))
                 End If
             Next
 
@@ -85,9 +86,10 @@ Module FunzioniGrafiche
                 End If
 
                 If TypeOf PS Is BezierSegment Then
-                    PS.Point1 = New Point(XReal(PS.point1.X, plotCanvas, RealXcanv), YReal(PS.point1.Y, plotCanvas, RealYcanv))
-                    PS.Point2 = New Point(XReal(PS.point2.X, plotCanvas, RealXcanv), YReal(PS.point2.Y, plotCanvas, RealYcanv))
-                    PS.Point3 = New Point(XReal(PS.point3.X, plotCanvas, RealXcanv), YReal(PS.point3.Y, plotCanvas, RealYcanv))
+                    Dim P1 As New Point(XReal(PS.point1.X, plotCanvas, RealXcanv), YReal(PS.point1.Y, plotCanvas, RealYcanv))
+                    Dim P2 As New Point(XReal(PS.point2.X, plotCanvas, RealXcanv), YReal(PS.point2.Y, plotCanvas, RealYcanv))
+                    Dim P3 As New Point(XReal(PS.point3.X, plotCanvas, RealXcanv), YReal(PS.point3.Y, plotCanvas, RealYcanv))
+                    copiaPf.Segments.Add(New BezierSegment(P1, P2, P3, True))
                 End If
             Next
 

@@ -76,15 +76,15 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub menuItem4_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemNew.Click
-        ' The undo history is reset on every call, including when the FU2 import handlers call
-        ' this method.
-        ListForUndoRedo.Clear()
-        ActualUndoStep = -1000
         Dim a As Integer
         a = MsgBox(MLingua(79, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
         ' MsgBox returns 2 for Cancel, 6 for Yes and 7 for No. Cancel skips every reset step,
         ' including the focus steps at the end.
         If Not a = 2 Then
+            ' The undo history is reset after the prompt, so it is kept if the user cancels,
+            ' including when the FU2 import handlers call this method.
+            ListForUndoRedo.Clear()
+            ActualUndoStep = -1000
             ' Settings are reloaded from settings.xml on every No or Yes, so the toggles and
             ' borders below show the saved defaults, not the last session's state.
             Dim tmp As String = (PathSettings & "\settings\settings.xml")

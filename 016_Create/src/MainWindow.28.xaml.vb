@@ -280,19 +280,11 @@ Partial Public Class MainWindow
         DeselectAll()
 
         FileOpen(filenum, Path, OpenMode.Input, OpenAccess.Default)
-        Do Until EOF(filenum) = True
-            s = LineInput(filenum).Trim
-            ' SP0 keeps the previous pen, and the pen in force is stored with each figure as it
-            ' closes.
-            If s.StartsWith("SP") Then
-                sp = i
-                i = CType(Mid(s, 3).Replace(";", ""), Integer)
-                If i = 0 Then
-                    i = sp
-                End If
-            End If
-            ' This must run before the PU block below, because PU replaces mpfigure and Segments
-            ' with new ones.
+        Try
+        Do Until EOF(filenum) = True And Illustrator = False
+            s = If(EOF(filenum), "", LineInput(filenum).Trim)
+            ' This must run before the SP and PU blocks below, because SP changes the pen and PU
+            ' replaces mpfigure and Segments with new ones.
             If s.StartsWith("PD") = False And Illustrator = True Then
                 mpfigure.Segments = Segments
                 mpfigure = EliminaPuntiIntermediLineeOrtogonali(mpfigure)
@@ -308,12 +300,24 @@ Partial Public Class MainWindow
                 ListSPPF.Add(i)
 skipadd:        Illustrator = False
             End If
+            ' SP0 keeps the previous pen, and the pen in force is stored with each figure as it
+            ' closes, so a figure closed by an SP line keeps the pen it was drawn with.
+            If s.StartsWith("SP") Then
+                sp = i
+                i = CType(Mid(s, 3).Replace(";", ""), Integer)
+                If i = 0 Then
+                    i = sp
+                End If
+            End If
             If s.StartsWith("PU") Then
                 ' This expects the form "PUx y;". X is read up to the first space, and Y runs to
-                ' the character before the last one.
+                ' the character before the last one. A bare PU with no space keeps the last
+                ' coordinates.
                 Dim c As Integer = InStr(s, " ")
-                X = Val(Mid$(s, 3, c - 2))
-                Y = Val(Mid$(s, c + 1, s.Length - c - 1))
+                If c > 0 Then
+                    X = Val(Mid$(s, 3, c - 2))
+                    Y = Val(Mid$(s, c + 1, s.Length - c - 1))
+                End If
                 ' With RatioPLTUI at 0, 1000 plotter units give 25.4 mm.
                 xi = FunzioniGeneriche.ConvertUM("mm", X * 25.4 / (1000 + VariabiliGlobali.VSettings.RatioPLTUI))
                 yi = FunzioniGeneriche.ConvertUM("mm", Y * 25.4 / (1000 + VariabiliGlobali.VSettings.RatioPLTUI))
@@ -355,7 +359,12 @@ skipadd:        Illustrator = False
             End If
 
         Loop
-        FileClose(filenum)
+        Catch
+            Cursor = Cursors.Arrow
+            Throw
+        Finally
+            FileClose(filenum)
+        End Try
 
         DoEvents(Me.Dispatcher)
         If United Then
@@ -477,7 +486,7 @@ skipadd:        Illustrator = False
     ''' dropped. Diagonal points are kept.
     ''' </summary>
     Private Function EliminaPuntiIntermediLineeOrtogonali(ByVal myPathFigure As PathFigure) As PathFigure
-        If myPathFigure.Segments.Count = 1 Then Return myPathFigure
+        If myPathFigure.Segments.Count <= 1 Then Return myPathFigure
         Dim retfigure As New PathFigure
         retfigure.StartPoint = myPathFigure.StartPoint
         Dim Last As New LineSegment(retfigure.StartPoint, True)

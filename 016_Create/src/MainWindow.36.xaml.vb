@@ -88,8 +88,10 @@ Partial Public Class MainWindow
                 End If
             Next
         Else
-            For Each dg As DrawingGroup In el.Children
-                setBevelRec(dg, setBevel)
+            For Each dg As Drawing In el.Children
+                If TypeOf dg Is DrawingGroup Then
+                    setBevelRec(DirectCast(dg, DrawingGroup), setBevel)
+                End If
             Next
         End If
 

@@ -307,12 +307,13 @@ Partial Public Class MainWindow
         ReDim tmparray(File.ReadAllLines(recent).Count)
         ' An empty file gives an empty array, newext becomes -1, and only the new path is written.
         tmparray = File.ReadAllLines(recent)
+        tmparray = tmparray.Where(Function(s) s <> pathPassP).ToArray()
         File.Delete(recent)
         ' The newest path goes first. It is written without a line break, and each older line is
         ' prefixed with one, so no blank line is left at the end.
         File.AppendAllText(recent, pathPassP)
         ' At most nine old entries (indices 0 to 8) are kept, making ten in all. A path that is
-        ' already in the list is not removed, so it can appear twice.
+        ' already in the list is removed from the old entries, so it appears only once.
         newext = 8
         If tmparray.Count < 9 Then newext = tmparray.Count - 1
         For i As Integer = 0 To newext

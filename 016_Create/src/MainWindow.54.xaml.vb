@@ -48,6 +48,7 @@ Partial Public Class MainWindow
 
             Dim g As New PathGeometry
 
+            colore = New Color
             ' Geometry types not listed here leave g empty, so the drawing adds nothing and still
             ' returns True.
             Select Case ODGChild.Geometry.GetType.Name
@@ -55,7 +56,7 @@ Partial Public Class MainWindow
                     Dim rect As RectangleGeometry = ODGChild.Geometry
                     Try
                         ' If the pen is missing or its brush is not a SolidColorBrush, colore
-                        ' keeps its current value, which is the reset value from the previous use.
+                        ' keeps the reset value, as it is reset before every drawing.
                         colore = CType(CType(ODGChild, GeometryDrawing).Pen.Brush, SolidColorBrush).Color
                     Catch ex As Exception
                     End Try

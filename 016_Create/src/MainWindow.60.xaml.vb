@@ -14,6 +14,8 @@ Imports System.Windows.Forms
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
+    Private UltimoImportOk As Boolean
+
     ''' <summary>
     ''' Leaves cut-index mode by re-enabling the menus and tool panels, showing the tool tabs again
     ''' and hiding the cut-index tab.
@@ -173,7 +175,7 @@ Partial Public Class MainWindow
                 ' After import the source file is moved into the configured folder. If a file of
                 ' that name is already there, the move is skipped with a message and the source
                 ' stays where it was.
-                If VariabiliGlobali.VSettings.VXMLAutoDeleteFile = True And VariabiliGlobali.VSettings.VXMLDeletedDefaultPath <> "" Then
+                If UltimoImportOk And VariabiliGlobali.VSettings.VXMLAutoDeleteFile = True And VariabiliGlobali.VSettings.VXMLDeletedDefaultPath <> "" Then
                     If File.Exists(VariabiliGlobali.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(barcode.fileName)) = False Then
                         File.Move(barcode.fileName, VariabiliGlobali.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(barcode.fileName))
                     Else
@@ -283,6 +285,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub XMLImport(ByVal FileToLoad As String)
 
+        UltimoImportOk = False
         RegistraLastLoaded(FileToLoad)
         UNDO = False
         addStepToUndoRedoList(True)
@@ -294,18 +297,22 @@ Partial Public Class MainWindow
         For iD As Integer = 1 To dst.Tables.Count - 1
             If VStudioClass.Utility.LayerValido(dst.Tables.Item(iD).Rows.Item(0).Item("Layer")) = False Then
                 MsgBox(MLingua(136, "Layer non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If VStudioClass.Utility.LavorazioneValida(dst.Tables.Item(iD).Rows.Item(0).Item("TypeOfCut")) = False Then
                 MsgBox(MLingua(137, "Tipo lavorazione non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If VStudioClass.Utility.ToolValido(dst.Tables.Item(iD).Rows.Item(0).Item("ToolCode"), VariabiliGlobali.ListaTool) = False Then
                 MsgBox(MLingua(138, "Untesile non valido"))
+                UNDO = True
                 Exit Sub
             End If
             If VStudioClass.Utility.ToolELavCongrui(dst.Tables.Item(iD).Rows.Item(0).Item("ToolCode"), dst.Tables.Item(iD).Rows.Item(0).Item("TypeOfCut"), VariabiliGlobali.ListaTool) = False Then
                 MsgBox(MLingua(139, "Tool e lavorazione non congrui"))
+                UNDO = True
                 Exit Sub
             End If
         Next
@@ -375,7 +382,12 @@ Partial Public Class MainWindow
             End Try
 
             ' A CutIndex that is not numeric is stored as 0.
-            Dim idxCut As String = dst.Tables.Item(ii).Rows.Item(0).Item("CutIndex")
+            Dim idxCut As String = ""
+            Try
+                idxCut = dst.Tables.Item(ii).Rows.Item(0).Item("CutIndex").ToString
+            Catch ex As Exception
+
+            End Try
             If IsNumeric(idxCut) Then
                 tmpPpEl.CutIndex = idxCut
             Else
@@ -407,6 +419,7 @@ Partial Public Class MainWindow
 
         'cancella AutoSaved.vds
         IO.File.Delete(My.Application.Info.DirectoryPath & "\AutoSaved.vds")
+        UltimoImportOk = True
 
 
     End Sub
@@ -420,7 +433,7 @@ Partial Public Class MainWindow
             End If
             XMLImport(openDlg.FileToLoad)
 
-            If VariabiliGlobali.VSettings.VXMLAutoDeleteFile = True And VariabiliGlobali.VSettings.VXMLDeletedDefaultPath <> "" Then
+            If UltimoImportOk And VariabiliGlobali.VSettings.VXMLAutoDeleteFile = True And VariabiliGlobali.VSettings.VXMLDeletedDefaultPath <> "" Then
                 If File.Exists(VariabiliGlobali.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(openDlg.FileToLoad)) = False Then
                     File.Move(openDlg.FileToLoad, VariabiliGlobali.VSettings.VXMLDeletedDefaultPath & "\" & Path.GetFileName(openDlg.FileToLoad))
                 Else

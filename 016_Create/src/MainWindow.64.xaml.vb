@@ -24,7 +24,7 @@ Partial Public Class MainWindow
     Private Sub LoadCF2(ByVal nomefile As String)
 
         ' The wait cursor is set and the dispatcher pumped so it appears before the blocking load.
-        ' Both return paths set it back to Arrow.
+        ' Both return paths clear the override again.
         Mouse.OverrideCursor = Cursors.Wait
         DoEvents(Dispatcher)
 
@@ -316,7 +316,7 @@ Partial Public Class MainWindow
             ' An unmapped color stops the import. Elements of earlier cut types stay on the
             ' canvas, and AggiornaInterfaccia is not called for them.
             If TypeOfConv = -1 Then
-                Mouse.OverrideCursor = Cursors.Arrow
+                Mouse.OverrideCursor = Nothing
                 DoEvents(Dispatcher)
                 Return
             End If
@@ -363,7 +363,7 @@ Partial Public Class MainWindow
         Next
         DoEvents(Dispatcher)
         AggiornaInterfaccia()
-        Mouse.OverrideCursor = Cursors.Arrow
+        Mouse.OverrideCursor = Nothing
         DoEvents(Dispatcher)
         Exit Sub
     End Sub

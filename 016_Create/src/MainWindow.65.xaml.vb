@@ -140,7 +140,7 @@ Partial Public Class MainWindow
                 End Select
                 ' Only figures with more than one segment, or whose single segment is longer than
                 ' 0.01 mm, are kept. This drops zero-length leftovers.
-                If ((NewFigure.Segments.Count > 1 Or Distanza(NewFigure.StartPoint, CType(NewFigure.Segments(0), LineSegment).Point) > ConvertUM("mm", 0.01))) Then
+                If ((NewFigure.Segments.Count > 1 OrElse (NewFigure.Segments.Count > 0 AndAlso Distanza(NewFigure.StartPoint, CType(NewFigure.Segments(0), LineSegment).Point) > ConvertUM("mm", 0.01)))) Then
                     am = New PathGeometry()
                     am.Figures.Add(NewFigure)
                     Gruppo = New List(Of PathGeometry)

@@ -245,7 +245,7 @@ Partial Public Class MainWindow
                 ' ActualUndoStep is set to -1000 unless the caller passes False.
                 If UpdateActualStep = True Then ActualUndoStep = -1000
                 ' When the list holds MaxUndoRedo snapshots, each entry moves down one and the
-                ' oldest at index 0 is overwritten. Add then appends the new snapshot.
+                ' oldest at index 0 is overwritten. The new snapshot then replaces the last entry.
                 If ListForUndoRedo.Count = MaxUndoRedo Then
                     For i = 0 To MaxUndoRedo - 2
                         ListForUndoRedo(i) = ListForUndoRedo(i + 1)
@@ -279,7 +279,11 @@ Partial Public Class MainWindow
                     End With
 
                 Next
-                ListForUndoRedo.Add(newPassp)
+                If ListForUndoRedo.Count = MaxUndoRedo Then
+                    ListForUndoRedo(MaxUndoRedo - 1) = newPassp
+                Else
+                    ListForUndoRedo.Add(newPassp)
+                End If
             End If
         End If
 

@@ -103,6 +103,7 @@ Partial Public Class OpenPlt
 
             End Try
 
+            Try
             Dim dir As New DirectoryInfo(txtFilesPath.Text)
             Dim dummy() As System.IO.FileInfo = dir.GetFiles()
             lbxFiles.Items.Clear()
@@ -115,6 +116,9 @@ Partial Public Class OpenPlt
                     lbxFiles.Items.Add(di.Name)
                 End If
             Next
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
             Try
                 lbxFiles.SelectedIndex = 0
             Catch ex As Exception
@@ -373,6 +377,7 @@ Partial Public Class OpenPlt
 
 
 
+        Try
         While Not EOF(fileNo)
 
             ln = LineInput(fileNo)
@@ -393,9 +398,11 @@ Partial Public Class OpenPlt
                 i = InStr(ln, " ")
                 ' Column 3 up to the space is X. The Y length leaves out the last character, so
                 ' "PU100 200;" gives X = 100 and Y = 200. Val stops at the first character that is
-                ' not part of a number.
-                X = Val(Mid$(ln, 3, i - 2))
-                Y = Val(Mid$(ln, i + 1, ln.Length - i - 1))
+                ' not part of a number. A bare PU with no space keeps the last coordinates.
+                If i > 0 Then
+                    X = Val(Mid$(ln, 3, i - 2))
+                    Y = Val(Mid$(ln, i + 1, ln.Length - i - 1))
+                End If
                 ' Plotter units become drawing units by 25.4 / (1000 + RatioPLTUI). With
                 ' RatioPLTUI = 0, X = 1000 gives 25.4.
                 LastX = X * 25.4 / (1000 + VSettings.RatioPLTUI)
@@ -438,7 +445,17 @@ Partial Public Class OpenPlt
             End If
         End While
 
-        FileClose(fileNo)
+            If isPD Then
+                PathSegCol.Segments = FigureCollections
+                PathFigColl.Add(PathSegCol)
+            End If
+        Catch ex As Exception
+            Cursor = Cursors.Arrow
+            MsgBox(ex.Message)
+            Exit Sub
+        Finally
+            FileClose(fileNo)
+        End Try
         Dim pip As New Point
         pip = PathSegCol.StartPoint
         Dim mch As String = pip.X.ToString & " - " & pip.Y.ToString & vbCrLf
@@ -535,12 +552,16 @@ Partial Public Class OpenPlt
             dplt.Rows(i).Item("path") = pp
             i += 1
         Next
-        dplt.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Try
+            dplt.WriteXml(PathSettings & "\preferitesPlt.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Private Sub lbxFiles_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) _
         Handles lbxFiles.KeyDown
-        If e.Key = Key.Enter Then
+        If e.Key = Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If
@@ -575,7 +596,7 @@ Partial Public Class OpenPlt
     Private Sub Ricorsiva(ByVal nodo As TreeViewItem)
 
         For Each node As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count Then
+            If i < ParsePath.Count Then
                 If node.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
 
                     i += 1

@@ -78,16 +78,20 @@ Public Class OpenSave
             End Try
 
 
-            Dim df As New DirectoryInfo(txtFilesPath.Text)
+            Try
+                Dim df As New DirectoryInfo(txtFilesPath.Text)
 
-            Dim fls() As FileInfo = df.GetFiles()
-            Dim fl As FileInfo
-            lbxFiles.Items.Clear()
-            For Each fl In fls
-                If fl.Extension.ToUpper = ".VDS" Then
-                    lbxFiles.Items.Add(fl.Name)
-                End If
-            Next
+                Dim fls() As FileInfo = df.GetFiles()
+                Dim fl As FileInfo
+                lbxFiles.Items.Clear()
+                For Each fl In fls
+                    If fl.Extension.ToUpper = ".VDS" Then
+                        lbxFiles.Items.Add(fl.Name)
+                    End If
+                Next
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
 
 
             If System.Diagnostics.Debugger.IsAttached = True Then
@@ -117,7 +121,7 @@ Public Class OpenSave
 
             Me.Width += 1
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
 
@@ -230,13 +234,12 @@ Public Class OpenSave
         Next
         threadList.Clear()
 
+        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
         Dim oThread = New Thread(AddressOf DoCarica) 'Creo un delegate ad un metodo
         threadList.Add(oThread)
         oThread.Start() 'Avvio il thread
 
         DoEvents(Me.Dispatcher)
-
-        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
 
     End Sub
 
@@ -283,13 +286,12 @@ Public Class OpenSave
         Next
         threadList.Clear()
 
+        _SelectedFile = lbxPreferites.SelectedItem
         Dim oThread = New Thread(AddressOf DoCarica) 'Creo un delegate ad un metodo
         threadList.Add(oThread)
         oThread.Start() 'Avvio il thread
 
         DoEvents(Me.Dispatcher)
-
-        _SelectedFile = lbxPreferites.SelectedItem
 
     End Sub
 
@@ -319,6 +321,7 @@ Public Class OpenSave
         Dim s As String = _SelectedFile
 
         If File.Exists(s) Then
+          Try
             If s <> _SelectedFile Then
                 lbxFiles.InvalidateArrange()
                 Exit Sub
@@ -481,6 +484,9 @@ Public Class OpenSave
 
             SetZindex()
 
+          Catch ex As Exception
+            MsgBox(ex.Message)
+          End Try
 
         End If
 
@@ -603,7 +609,11 @@ Public Class OpenSave
         Next
 
 
-        dtToPref.WriteXml(PathSettings + "\preferites.xml")
+        Try
+            dtToPref.WriteXml(PathSettings + "\preferites.xml")
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
 
         _SelectedFile = ""
         For Each thread In threadList
@@ -621,7 +631,7 @@ Public Class OpenSave
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Key.Enter Then
+        If e.Key = Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If
@@ -679,6 +689,7 @@ Public Class OpenSave
     Dim ParsePath As String()
     Dim i As Integer = 0
     Private Sub ExpandTree()
+        i = 0
         ParsePath = txtFilesPath.Text.Split("\")
 
         For Each tvi As TreeViewItem In TreeView1.Items
@@ -693,7 +704,7 @@ Public Class OpenSave
 
     Private Sub Ricorsiva(nodo As TreeViewItem)
         For Each tvi As TreeViewItem In nodo.Items
-            If i <= ParsePath.Count AndAlso tvi.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
+            If i < ParsePath.Count AndAlso tvi.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
                 i += 1
                 tvi.IsExpanded = True
                 If i = ParsePath.Count Then
@@ -776,15 +787,21 @@ Public Class OpenSave
     End Sub
 
     Private Sub mnuDelete_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles mnuDelete.Click
+        If lbxFiles.SelectedItem Is Nothing Then Exit Sub
         If MsgBox(MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), vbQuestion + vbYesNo) = MsgBoxResult.Yes Then
-            File.Delete(txtFilesPath.Text & "\" & lbxFiles.SelectedItem)
-            lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
-            lbxFiles.SelectedIndex = -1
+            Try
+                File.Delete(txtFilesPath.Text & "\" & lbxFiles.SelectedItem)
+                lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
+                lbxFiles.SelectedIndex = -1
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
         End If
 
     End Sub
 
     Private Sub mnuEdit_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles mnuEdit.Click
+        If lbxFiles.SelectedItem Is Nothing Then Exit Sub
         Dim f As New frmRenameFile
         f.FileName = lbxFiles.SelectedItem.ToString.Substring(0, lbxFiles.SelectedItem.ToString.Length - 4)
         f.ShowDialog()

@@ -139,6 +139,7 @@ Partial Public Class SceltaTool
         Dim ListaDetTool As List(Of VStudioClass.ToolAccessories)
 
 
+        lbltc.Text = lstTool.SelectedItem.tag
         If FunzioniGeneriche.GetToolByCode(lstTool.SelectedItem.tag).BitCode <> "-----" And FunzioniGeneriche.GetToolByCode(lstTool.SelectedItem.tag).BitCode.Trim <> "" Then
             Exit Sub
         End If
@@ -163,7 +164,7 @@ Partial Public Class SceltaTool
         If AllowNoAccessoriesSelect = False Then
             If lstDet.SelectedIndex = -1 Then lstDet.SelectedIndex = 0
         End If
-        ' lbltc is updated only here, on a change of tool.
+        ' lbltc is updated on a change of tool.
         lbltc.Text = lstTool.SelectedItem.tag
 
 

@@ -143,7 +143,10 @@ Partial Public Class MainWindow
         SceltaTool.OldTool = LayerGetObject("IMGL", Microsoft.VisualBasic.Right(sender.name, 1)).tooltip
         SceltaTool.TipoDiTaglio = LayerGetObject("CBOL", Microsoft.VisualBasic.Right(sender.name, 1)).text
         ' A layer whose cut-type box is empty opens no dialog.
-        If SceltaTool.TipoDiTaglio = "" Then Exit Sub
+        If SceltaTool.TipoDiTaglio = "" Then
+            UNDO = True
+            Exit Sub
+        End If
         NonMassimizzare = True
         SceltaTool.ShowDialog()
 

@@ -294,6 +294,7 @@ Partial Public Class frmExportPlt
         Dim vk As Integer = FreeFile()
         FileOpen(vk, path, OpenMode.Input)
 
+        Try
         While Not EOF(vk)
             Testo = LineInput(vk).Trim
             ' Any line that is not PD ends the current run of segments; the figure joins pfc only
@@ -310,12 +311,14 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PU") Then
 
                 inode = InStr(Testo, " ")
-                ' Each PU/PD line must have a space between X and Y, or InStr returns 0 and Mid
+                ' Each PD line must have a space between X and Y, or InStr returns 0 and Mid
                 ' gets a negative length. Example "PU100 200;": inode = 6, Mid from char 3 gives
                 ' "100 " and Val stops at the space, so X = 100; the Y slice drops the last
-                ' character, giving "200".
-                X = Val(Mid(Testo, 3, inode - 2))
-                Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                ' character, giving "200". A bare PU with no space keeps the last coordinates.
+                If inode > 0 Then
+                    X = Val(Mid(Testo, 3, inode - 2))
+                    Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                End If
                 ' Example: with RatioPLTUI = 0, X = 1000 gives 1000 * 25.4 / 1000 = 25.4. A larger
                 ' ratio shrinks every coordinate by the same factor.
                 xpr = X * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
@@ -354,7 +357,13 @@ Partial Public Class frmExportPlt
             End If
         End While
 
-        FileClose(vk)
+            If res Then
+                pf.Segments = sgm
+                pfc.Add(pf)
+            End If
+        Finally
+            FileClose(vk)
+        End Try
 
         Dim t As String = pf.StartPoint.X & " - " & pf.StartPoint.Y & vbCrLf
         Dim pathgeo As New PathGeometry
@@ -427,6 +436,7 @@ Partial Public Class frmExportPlt
         Dim vk As Integer = FreeFile()
         FileOpen(vk, path, OpenMode.Input)
 
+        Try
         While Not EOF(vk)
             Testo = LineInput(vk).Trim
             If Not Testo.StartsWith("PD") Then
@@ -440,8 +450,10 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PU") Then
 
                 inode = InStr(Testo, " ")
-                X = Val(Mid(Testo, 3, inode - 2))
-                Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                If inode > 0 Then
+                    X = Val(Mid(Testo, 3, inode - 2))
+                    Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                End If
                 xpr = X * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 ypr = Y * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 xPiccolo = xpr
@@ -478,7 +490,13 @@ Partial Public Class frmExportPlt
 
         End While
 
-        FileClose(vk)
+            If res Then
+                pf.Segments = sgm
+                pfc.Add(pf)
+            End If
+        Finally
+            FileClose(vk)
+        End Try
 
         Dim t As String = pf.StartPoint.X & " - " & pf.StartPoint.Y & vbCrLf
         Dim pathgeo As New PathGeometry

@@ -251,7 +251,7 @@ Partial Public Class frmImportXml
 
         For Each item As TreeViewItem In nodo.Items
 
-            If i <= ParsePath.Count - 0 Then
+            If i < ParsePath.Count - 0 Then
                 If item.Header.ToString.ToUpper = ParsePath(i).ToUpper Then
 
                     i += 1
@@ -285,11 +285,11 @@ Partial Public Class frmImportXml
         ' there, so carica itself runs on the UI thread. A ThreadAbortException raised during that
         ' wait is caught in DoCarica; a load that is already running is stopped by the pathGO
         ' checks in carica.
+        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
         Dim myTh As Thread = New Thread(AddressOf DoCarica)
         threadList.Add(myTh)
         myTh.Start()
         DoEvents(Me.Dispatcher)
-        _SelectedFile = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
     End Sub
     Private Sub DoCarica()
 
@@ -629,7 +629,7 @@ Partial Public Class frmImportXml
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Key.Enter Then
+        If e.Key = Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
 
             _FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
@@ -795,11 +795,13 @@ Partial Public Class frmImportXml
     ''' File.Move returns.
     ''' </summary>
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs) Handles mnuDelete.Click
+        If lbxFiles.SelectedItem Is Nothing Then Return
 
         If MsgBox(MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             If Directory.Exists("C:\Temp\aa\removed") = False Then
                 Directory.CreateDirectory("C:\Temp\aa\removed")
             End If
+            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
             File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
 
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
@@ -819,15 +821,19 @@ Partial Public Class frmImportXml
 
         End Try
 
-        Dim d As New DirectoryInfo(txtFilesPath.Text)
-        Dim Files As FileInfo() = d.GetFiles()
-        Dim file As FileInfo
-        lbxFiles.Items.Clear()
-        For Each file In Files
-            If file.Extension.ToUpper = ".VXML" Then
-                lbxFiles.Items.Add(file.Name)
-            End If
-        Next
+        Try
+            Dim d As New DirectoryInfo(txtFilesPath.Text)
+            Dim Files As FileInfo() = d.GetFiles()
+            Dim file As FileInfo
+            lbxFiles.Items.Clear()
+            For Each file In Files
+                If file.Extension.ToUpper = ".VXML" Then
+                    lbxFiles.Items.Add(file.Name)
+                End If
+            Next
+        Catch ex As Exception
+            lbxFiles.Items.Clear()
+        End Try
     End Sub
 
     ''' <summary>

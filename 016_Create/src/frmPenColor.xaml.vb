@@ -4,21 +4,27 @@ Imports System.Windows
 Imports VStudioClass.EnumClass
 Public Class frmPenColor
     Dim Color As String
+    Dim Confermato As Boolean
     Public TipoLavorazione As TypeOfCut
 
 
     ''' <summary>
-    ''' Runs on every close, including the title-bar button, so the item selected at that moment is
-    ''' stored. Case numbers follow the ComboBoxItem order in the XAML.
+    ''' Runs on every close; only a close through OK stores the item selected at that moment, and
+    ''' the title-bar button acts as Cancel. Case numbers follow the ComboBoxItem order in the XAML.
     ''' </summary>
     Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        If Not Confermato Then
+            TipoLavorazione = -1
+            Exit Sub
+        End If
+        If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
         Select Case lstTipoLav.SelectedIndex
             Case 0
                 TipoLavorazione = TypeOfCut.BlackPen
             Case 1
                 TipoLavorazione = TypeOfCut.BlackPen
-                ' AppendAllText creates the file if absent and adds one line per close, so the
-                ' same colour chosen twice is written twice.
+                ' The colour is first removed from every pen file, then AppendAllText adds it
+                ' here, creating the file if absent.
                 File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlack.ini", Color & vbCrLf)
             Case 2
                 TipoLavorazione = TypeOfCut.Forbici
@@ -60,13 +66,27 @@ Public Class frmPenColor
     Sub open(ByVal colore As String)
         Rectangle1.Fill = New System.Windows.Media.SolidColorBrush(FunzioniGrafiche.Hex2RGB(colore))
         Color = colore
+        Confermato = False
         ' "#FF0000" shows as "(FF0000)".
         lblColor.Content = "(" & colore.Replace("#", "") & ")"
         lstTipoLav.SelectedIndex = 0
         Me.ShowDialog()
     End Sub
 
+    Private Sub RemoveColorFromPens()
+        For Each pen As String In {"PenBlack", "PenRed", "PenGreen", "PenBlue", "PenYellow", "PenBrown", "PenCyan",
+                                   "PenMagenta", "PenOrange", "PenPink", "PenIndigo", "PenViolet", "PenGray", "PenRed2"}
+            Dim path As String = My.Application.Info.DirectoryPath & "\" & pen & ".ini"
+            If File.Exists(path) Then
+                Dim lines As String() = File.ReadAllLines(path)
+                Dim kept As String() = lines.Where(Function(l) Not String.Equals(l.Trim(), Color, StringComparison.OrdinalIgnoreCase)).ToArray()
+                If kept.Length <> lines.Length Then File.WriteAllLines(path, kept)
+            End If
+        Next
+    End Sub
+
     Private Sub cmdOk_Click(sender As Object, e As RoutedEventArgs) Handles cmdOk.Click
+        Confermato = True
         Me.Close()
     End Sub
 

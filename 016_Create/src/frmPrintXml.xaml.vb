@@ -285,7 +285,7 @@ Public Class frmPrintXml
                 canvasPrev.Height = FixW * CanvHeight / CanvWidth
                 If canvasPrev.Height >= FixH Then
                     canvasPrev.Height = FixH
-                    canvasPrev.Width = FixH * FixW / FixH
+                    canvasPrev.Width = FixH * CanvWidth / CanvHeight
                 End If
             End If
 
@@ -390,6 +390,7 @@ Public Class frmPrintXml
 
     Private Sub cmdFitPrint_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdFitPrint.Click
 
+        Dim oldTransform As Transform = Me.LayoutTransform
         Try
 
             Dim W As Double = Me.Width
@@ -424,6 +425,7 @@ Public Class frmPrintXml
                 dialog.PrintVisual(Me, txtTitle.Text)
 
             End If
+            Me.LayoutTransform = oldTransform
 
             cmdClose.Visibility = Windows.Visibility.Visible
             cmdFitPrint.Visibility = Windows.Visibility.Visible
@@ -440,6 +442,11 @@ Public Class frmPrintXml
             WindowState = Windows.WindowState.Normal
 
         Catch ex As Exception
+            Me.LayoutTransform = oldTransform
+            cmdClose.Visibility = Windows.Visibility.Visible
+            cmdFitPrint.Visibility = Windows.Visibility.Visible
+            cmdExport.Visibility = Windows.Visibility.Visible
+            cmdLogo.Visibility = Windows.Visibility.Visible
             MsgBox(ex.Message)
         End Try
 

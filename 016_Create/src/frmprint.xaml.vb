@@ -335,6 +335,7 @@ Public Class frmPrint
         'THIS RESIZE THE WINDOW TO EASY PRINT
 
 
+        Dim oldTransform As Transform = Me.LayoutTransform
         Try
             Dim actualW As Double = Me.Width
             Dim actualH As Double = Me.Height
@@ -377,6 +378,7 @@ Public Class frmPrint
 
                 pDialog.PrintVisual(Me, txtTitle.Text)
             End If
+            Me.LayoutTransform = oldTransform
 
             'fine sezione
             cmdClose.Visibility = Visibility.Visible
@@ -395,6 +397,11 @@ Public Class frmPrint
 
 
         Catch ex As Exception
+            Me.LayoutTransform = oldTransform
+            cmdClose.Visibility = Visibility.Visible
+            cmdFitPrint.Visibility = Visibility.Visible
+            cmdExport.Visibility = Visibility.Visible
+            cmdLogo.Visibility = Visibility.Visible
             MsgBox(ex.Message)
 
 

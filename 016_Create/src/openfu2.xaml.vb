@@ -183,7 +183,7 @@ Public Class Openfu2
     End Sub
 
     Private Sub lbxFiles_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles lbxFiles.KeyDown
-        If e.Key = Key.Enter Then
+        If e.Key = Key.Enter AndAlso lbxFiles.SelectedItem IsNot Nothing Then
             FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
             Me.Close()
         End If

@@ -657,7 +657,7 @@ Public Class ResizingAdorner
 
                 If Proportional And Not LineaVerticale Then
 
-                    Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.VerticalChange)
+                    Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.VerticalChange * _r.Width / _r.Height)
                     Canvas.SetTop(AdornedElement, Canvas.GetTop(AdornedElement) + args.VerticalChange)
                 Else
                     If Not LineaVerticale Then Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.HorizontalChange + snapX(Mouse.GetPosition(canv).X + bottomRight.Width / 2 - Hoff))
@@ -1289,9 +1289,9 @@ Public Class ResizingAdorner
 
                 ' The height shrinks by exactly the total vertical change, so shifting top by each
                 ' change keeps the bottom edge fixed. The left shift uses the same vertical
-                ' change.
+                ' change, converted to a width change by the drawing's aspect ratio.
                 If Proportional And Not LineaVerticale Then
-                    Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.VerticalChange)
+                    Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.VerticalChange * _r.Width / _r.Height)
                     Canvas.SetTop(AdornedElement, Canvas.GetTop(AdornedElement) + args.VerticalChange)
                 Else
                     If Not LineaVerticale Then Canvas.SetLeft(AdornedElement, Canvas.GetLeft(AdornedElement) + args.HorizontalChange + snapX(Mouse.GetPosition(canv).X + bottomRight.Width / 2 - Hoff))
