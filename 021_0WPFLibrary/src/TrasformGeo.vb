@@ -117,7 +117,7 @@ Public Class TrasformGeo
                     ' Arc radii change only when the transform is a ScaleTransform. Under any
                     ' other transform the arc keeps its original Size, and only its end point
                     ' moves.
-                    If TypeOf trasformazione Is ScaleTransform Then pnt = trasformazione.Transform(pnt)
+                    If TypeOf trasformazione Is ScaleTransform Then pnt = New Point(pnt.X * CType(trasformazione, ScaleTransform).ScaleX, pnt.Y * CType(trasformazione, ScaleTransform).ScaleY)
                     tas.Size = New Size(pnt.X, pnt.Y)
                     tas.SweepDirection = S.SweepDirection
                     tas.IsLargeArc = S.IsLargeArc
@@ -228,8 +228,8 @@ Public Class TrasformGeo
                 ' Drawing.Bounds includes the stroke. Adding half of PEN_SIZE moves the edge back
                 ' onto the outline's centre line. For example, a stroked left edge at 9 with a pen
                 ' width of 2 is stored as 10.
-                If bnds.TopLeft.X < pMin.X Then pMin.X = bnds.TopLeft.X + PEN_SIZE / 2
-                If bnds.TopLeft.Y < pMin.Y Then pMin.Y = bnds.TopLeft.Y + PEN_SIZE / 2
+                If bnds.TopLeft.X + PEN_SIZE / 2 < pMin.X Then pMin.X = bnds.TopLeft.X + PEN_SIZE / 2
+                If bnds.TopLeft.Y + PEN_SIZE / 2 < pMin.Y Then pMin.Y = bnds.TopLeft.Y + PEN_SIZE / 2
             Else
                 ' Without the pen, every leaf must be a GeometryDrawing, or the conversion throws
                 ' InvalidCastException.
@@ -254,8 +254,8 @@ Public Class TrasformGeo
                 Dim bnds As New Rect
                 bnds = vDraw.Bounds
 
-                If bnds.BottomRight.X > pMax.X Then pMax.X = bnds.BottomRight.X - PEN_SIZE / 2
-                If bnds.BottomRight.Y > pMax.Y Then pMax.Y = bnds.BottomRight.Y - PEN_SIZE / 2
+                If bnds.BottomRight.X - PEN_SIZE / 2 > pMax.X Then pMax.X = bnds.BottomRight.X - PEN_SIZE / 2
+                If bnds.BottomRight.Y - PEN_SIZE / 2 > pMax.Y Then pMax.Y = bnds.BottomRight.Y - PEN_SIZE / 2
             Else
                 Dim bnds As New Rect
                 bnds = CType(vDraw, GeometryDrawing).Geometry.Bounds
@@ -313,6 +313,7 @@ Public Class TrasformGeo
             For Each S As Object In Path.Segments
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x, S.Point.Y + 2 * (y1 - S.Point.y))
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x, S.Point1.y + 2 * (y1 - S.Point1.y))
@@ -428,6 +429,7 @@ Public Class TrasformGeo
             For Each S As Object In Path.Segments
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x, S.Point.Y + 2 * (bnds - S.Point.y))
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x, S.Point1.y + 2 * (bnds - S.Point1.y))
@@ -446,6 +448,7 @@ Public Class TrasformGeo
             For Each S As Object In Path.Segments
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x + 2 * (bnds - S.Point.x), S.Point.y)
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x + 2 * (bnds - S.Point1.x), S.Point1.y)
@@ -498,6 +501,7 @@ Public Class TrasformGeo
                     tas.SweepDirection = S.SweepDirection
                     tas.IsLargeArc = S.IsLargeArc
                     tas.RotationAngle = S.RotationAngle
+                    If TypeOf trasformazione Is RotateTransform Then tas.RotationAngle += CType(trasformazione, RotateTransform).Angle
                     Segmentsc.Add(tas)
 
                 End If
