@@ -472,9 +472,10 @@ Public Class FunzioniESub
                     newpf.Segments.Add(newseg)
                 End If
                 If TypeOf seg Is BezierSegment Then
-                    seg.Point1 = New Point(XVideo(seg.point1.X, plotCanvas, RealXcanv), YVideo(seg.point1.Y, plotCanvas, RealYcanv))
-                    seg.Point2 = New Point(XVideo(seg.point2.X, plotCanvas, RealXcanv), YVideo(seg.point2.Y, plotCanvas, RealYcanv))
-                    seg.Point3 = New Point(XVideo(seg.point3.X, plotCanvas, RealXcanv), YVideo(seg.point3.Y, plotCanvas, RealYcanv))
+                    Dim P1 As New Point(XVideo(seg.point1.X, plotCanvas, RealXcanv), YVideo(seg.point1.Y, plotCanvas, RealYcanv))
+                    Dim P2 As New Point(XVideo(seg.point2.X, plotCanvas, RealXcanv), YVideo(seg.point2.Y, plotCanvas, RealYcanv))
+                    Dim P3 As New Point(XVideo(seg.point3.X, plotCanvas, RealXcanv), YVideo(seg.point3.Y, plotCanvas, RealYcanv))
+                    newpf.Segments.Add(New BezierSegment(P1, P2, P3, True))
                 End If
             Next
             pg.Figures.Add(newpf)
@@ -498,9 +499,10 @@ Public Class FunzioniESub
                     newpf.Segments.Add(newseg)
                 End If
                 If TypeOf seg Is BezierSegment Then
-                    seg.Point1 = New Point(XReal(seg.point1.X, plotCanvas, RealXcanv), YReal(seg.point1.Y, plotCanvas, RealYcanv))
-                    seg.Point2 = New Point(XReal(seg.point2.X, plotCanvas, RealXcanv), YReal(seg.point2.Y, plotCanvas, RealYcanv))
-                    seg.Point3 = New Point(XReal(seg.point3.X, plotCanvas, RealXcanv), YReal(seg.point3.Y, plotCanvas, RealYcanv))
+                    Dim P1 As New Point(XReal(seg.point1.X, plotCanvas, RealXcanv), YReal(seg.point1.Y, plotCanvas, RealYcanv))
+                    Dim P2 As New Point(XReal(seg.point2.X, plotCanvas, RealXcanv), YReal(seg.point2.Y, plotCanvas, RealYcanv))
+                    Dim P3 As New Point(XReal(seg.point3.X, plotCanvas, RealXcanv), YReal(seg.point3.Y, plotCanvas, RealYcanv))
+                    newpf.Segments.Add(New BezierSegment(P1, P2, P3, True))
                 End If
             Next
             pg.Figures.Add(newpf)
@@ -520,14 +522,14 @@ Public Class FunzioniESub
 
 
     ''' <summary>
-    ''' Blocks the caller until sec seconds pass on Microsoft.VisualBasic.Timer, which counts
-    ''' seconds since midnight, and calls CallDoEvents on every pass. A value of zero or less
-    ''' returns at once.
+    ''' Blocks the caller until sec seconds have elapsed, and calls CallDoEvents on every pass,
+    ''' with a short sleep between passes. A value of zero or less returns at once.
     ''' </summary>
     Public Shared Sub Delay(ByVal sec As Double)
-        Dim ora As Double = Microsoft.VisualBasic.Timer
-        Do While Microsoft.VisualBasic.Timer - ora < sec
+        Dim ora As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        Do While ora.Elapsed.TotalSeconds < sec
             CallDoEvents()
+            System.Threading.Thread.Sleep(1)
         Loop
     End Sub
 

@@ -854,14 +854,14 @@ Public Class LavorazioneShared
     End Function
     ''' <summary>
     ''' The output number maps to bit U here, so U 5 tests mask 32, whereas Uscita uses bit U-1. An
-    ''' empty reply makes Left throw.
+    ''' empty reply counts as all outputs off.
     ''' </summary>
     Public Shared Function TestaBassaExtraTool(ByVal U As Long) As Boolean
         If LavorazioneShared.Machine.Connected = False Then Return False
         Dim VAs As String
         Dim VA As Long
         OutCommand("%81 Q218") 'USCITE
-        VAs = Left(PlcResponse.ToString, PlcResponse.Length - 1).Trim
+        VAs = If(PlcResponse.Length = 0, "", Left(PlcResponse.ToString, PlcResponse.Length - 1).Trim)
         If VAs = "" Then VAs = 0
         VA = CLng("&H" & VAs) 'USCITE
         If (VA And (2 ^ (U))) Then Return True
@@ -1189,7 +1189,7 @@ Public Class LavorazioneShared
             ABC = ABC And (r1 And 32) <> 0
             p = InStr(Risposta.ToString, "Z")
             If p <> 0 Then
-                For i As Integer = p + 1 To Len(Risposta.ToString)
+                For i As Integer = p + 1 To Len(Risposta.ToString) + 1
                     p1 += 1
                     If Not IsNumeric(Mid(Risposta.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -1198,7 +1198,7 @@ Public Class LavorazioneShared
             End If
             p = InStr(Risposta.ToString, "W")
             If p <> 0 Then
-                For i As Integer = p + 1 To Len(Risposta.ToString)
+                For i As Integer = p + 1 To Len(Risposta.ToString) + 1
                     p1 += 1
                     If Not IsNumeric(Mid(Risposta.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -1207,7 +1207,7 @@ Public Class LavorazioneShared
             End If
             p = InStr(Risposta.ToString, "C")
             If p <> 0 Then
-                For i As Integer = p + 1 To Len(Risposta.ToString)
+                For i As Integer = p + 1 To Len(Risposta.ToString) + 1
                     p1 += 1
                     If Not IsNumeric(Mid(Risposta.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -1216,7 +1216,7 @@ Public Class LavorazioneShared
             End If
             p = InStr(Risposta.ToString, "U")
             If p <> 0 Then
-                For i As Integer = p + 1 To Len(Risposta.ToString)
+                For i As Integer = p + 1 To Len(Risposta.ToString) + 1
                     p1 += 1
                     If Not IsNumeric(Mid(Risposta.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -1225,7 +1225,7 @@ Public Class LavorazioneShared
             End If
             p = InStr(Risposta.ToString, "V")
             If p <> 0 Then
-                For i As Integer = p + 1 To Len(Risposta.ToString)
+                For i As Integer = p + 1 To Len(Risposta.ToString) + 1
                     p1 += 1
                     If Not IsNumeric(Mid(Risposta.ToString, i, 1).ToString) Then Exit For
                 Next
@@ -1233,9 +1233,8 @@ Public Class LavorazioneShared
                 ABC = ABC And (r1 And 32) <> 0
             End If
             ' A "1" in this file forces homing even when all axes report homed. Roxy writes "0"
-            ' back only after a complete run. The file must exist; if it is missing, the exception
-            ' reaches EccezioneGenerica and homing is skipped.
-            If File.ReadAllText(PathSettings & "\_roxyneeded.dat") = "1" Then ABC = False
+            ' back only after a complete run. If the file is missing, homing is not forced.
+            If File.Exists(PathSettings & "\_roxyneeded.dat") AndAlso File.ReadAllText(PathSettings & "\_roxyneeded.dat") = "1" Then ABC = False
             If ABC = False Then
                 Roxy()
                 If Machine.AllowPresetFixedTool Then

@@ -77,9 +77,9 @@ Public Class ToolAccessories
             If TCode <> "" Then
                 Dim listatemp As New List(Of ToolAccessories)
                 For Each A In Risultato
-                    ' This is a substring match, so a tool code that contains TCode inside a
-                    ' longer code is kept too.
-                    If Not A.ToolCodes.Contains(TCode) Then listatemp.Add(A)
+                    ' TCode must be one of the ';'-separated codes, so a longer code that
+                    ' merely contains TCode does not count.
+                    If Array.IndexOf(A.ToolCodes.Split(";"), TCode) < 0 Then listatemp.Add(A)
                 Next
                 ' Entries are removed in a second pass because removing items from Risultato while
                 ' looping over it would throw.

@@ -155,8 +155,11 @@ Public Class HeadsConfig
         Dim fs As FileStream
         If System.IO.File.Exists(filename) Then
             fs = System.IO.File.Open(filename, FileMode.Open)
-            hc = ser.Deserialize(fs)
-            fs.Close()
+            Try
+                hc = ser.Deserialize(fs)
+            Finally
+                fs.Close()
+            End Try
         End If
 
 
