@@ -402,7 +402,7 @@ Public Class KeypadWindow
             CallTxCnc("%81 Q218" & Chr(13), HeadStringData)
             ' The last character of the reply is a terminator and is dropped. An empty remainder
             ' is read as 0, so all outputs count as off.
-            Stringvar = Strings.Left(HeadStringData.ToString, HeadStringData.Length - 1).Trim
+            Stringvar = If(HeadStringData.Length = 0, "", Strings.Left(HeadStringData.ToString, HeadStringData.Length - 1).Trim)
             If Stringvar = "" Then
                 Stringvar = CStr(0)
             End If

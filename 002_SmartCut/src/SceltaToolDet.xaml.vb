@@ -66,11 +66,11 @@ Public Class SceltaToolDet
                     sp.Children.Add(ltool)
                     lstTool.Items.Add(sp)
 
-                    If OldTool.Contains(tl.ToolCode) Then
+                    If OldTool = tl.ToolCode OrElse OldTool.StartsWith(tl.ToolCode & "-", StringComparison.Ordinal) Then
                         ' Selecting here raises lstTool_SelectionChanged during load, which fills
                         ' lstDet. That is why lstDet is cleared again below. OldTool may carry an
-                        ' appended bit or accessory code, so a containment test is used, and the
-                        ' last matching tool stays selected.
+                        ' appended bit or accessory code, so the tool code must match either the
+                        ' whole of OldTool or the part before the appended "-" code.
                         lstTool.SelectedItem = sp
                     End If
                 End If
@@ -132,6 +132,7 @@ Public Class SceltaToolDet
 
         Dim tx = ListaTools.Find(Function(p) p.ToolCode = lstTool.SelectedItem.tag)
 
+        lbltc.Text = lstTool.SelectedItem.tag
         If tx.BitCode <> "-----" And tx.BitCode.Trim <> "" Then
             Exit Sub
         End If
@@ -151,6 +152,7 @@ Public Class SceltaToolDet
         Next
         If Not (AllowNoAccessoriesSelect) Then
             If (lstDet.SelectedIndex = -1) Then lstDet.SelectedIndex = 0
+            cmdDelAcc.Visibility = Visibility.Hidden
         End If
         lbltc.Text = lstTool.SelectedItem.tag
     End Sub

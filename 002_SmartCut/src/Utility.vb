@@ -119,9 +119,10 @@ Module Utility
                     newpf.Segments.Add(ls)
                 End If
                 If TypeOf (PathSeg) Is Windows.Media.BezierSegment Then
-                    PathSeg.Point1 = New Windows.Point(XVideo(PathSeg.point1.x, plotCanvas, RealXcanv), YVideo(PathSeg.point1.y, plotCanvas, RealYcanv))
-                    PathSeg.Point2 = New Windows.Point(XVideo(PathSeg.point2.x, plotCanvas, RealXcanv), YVideo(PathSeg.point2.y, plotCanvas, RealYcanv))
-                    PathSeg.Point3 = New Windows.Point(XVideo(PathSeg.point3.x, plotCanvas, RealXcanv), YVideo(PathSeg.point3.y, plotCanvas, RealYcanv))
+                    Dim P1 As New Windows.Point(XVideo(PathSeg.point1.x, plotCanvas, RealXcanv), YVideo(PathSeg.point1.y, plotCanvas, RealYcanv))
+                    Dim P2 As New Windows.Point(XVideo(PathSeg.point2.x, plotCanvas, RealXcanv), YVideo(PathSeg.point2.y, plotCanvas, RealYcanv))
+                    Dim P3 As New Windows.Point(XVideo(PathSeg.point3.x, plotCanvas, RealXcanv), YVideo(PathSeg.point3.y, plotCanvas, RealYcanv))
+                    newpf.Segments.Add(New Windows.Media.BezierSegment(P1, P2, P3, True))
 
                 End If
             Next
@@ -148,9 +149,10 @@ Module Utility
                     newpf.Segments.Add(ls)
                 End If
                 If TypeOf (PathSeg) Is Windows.Media.BezierSegment Then
-                    PathSeg.Point1 = New Windows.Point(XReal(PathSeg.point1.x, plotCanvas, RealXcanv), YReal(PathSeg.point1.y, plotCanvas, RealYcanv))
-                    PathSeg.Point2 = New Windows.Point(XReal(PathSeg.point2.x, plotCanvas, RealXcanv), YReal(PathSeg.point2.y, plotCanvas, RealYcanv))
-                    PathSeg.Point3 = New Windows.Point(XReal(PathSeg.point3.x, plotCanvas, RealXcanv), YReal(PathSeg.point3.y, plotCanvas, RealYcanv))
+                    Dim P1 As New Windows.Point(XReal(PathSeg.point1.x, plotCanvas, RealXcanv), YReal(PathSeg.point1.y, plotCanvas, RealYcanv))
+                    Dim P2 As New Windows.Point(XReal(PathSeg.point2.x, plotCanvas, RealXcanv), YReal(PathSeg.point2.y, plotCanvas, RealYcanv))
+                    Dim P3 As New Windows.Point(XReal(PathSeg.point3.x, plotCanvas, RealXcanv), YReal(PathSeg.point3.y, plotCanvas, RealYcanv))
+                    newpf.Segments.Add(New Windows.Media.BezierSegment(P1, P2, P3, True))
 
                 End If
             Next

@@ -364,10 +364,9 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
                 If LavorazioneShared.Machine.PLCBy = VStudioClass.EnumClass.PLCBYCODE.Rubens Then
                     LavorazioneShared.CallTxCnc("%80" & vbCr, LavorazioneShared.PlcResponse)
                     ' Only the first character of the "%80" reply is used. "0" sets
-                    ' MoltiplicatoreVelocità to 2; any other digit leaves the current value. An
-                    ' empty or non-numeric reply makes CDbl throw into the outer Catch, which
-                    ' reports the connection as failed.
-                    If CDbl(Left(LavorazioneShared.PlcResponse.ToString(), 1)) = 0 Then
+                    ' MoltiplicatoreVelocità to 2; any other reply, empty or not numeric,
+                    ' leaves the current value.
+                    If Left(LavorazioneShared.PlcResponse.ToString(), 1) = "0" Then
                         LavorazioneShared.MoltiplicatoreVelocità = 2
                     End If
                 End If

@@ -172,8 +172,8 @@ Partial Public Class frmCutting
         ' LavorazioneON is cleared, or when CamAttiva is set elsewhere.
         CamAttiva = False
         'Attendi risposta durante timeout
-        Dim startT As Double = Timer()
-        Do While Timer() - startT < 8 And CamAttiva = False
+        Dim startT As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+        Do While startT.Elapsed.TotalSeconds < 8 And CamAttiva = False
             Utility.PipeMessageToServer("PipeServerCAM", "TESTCAMISSTARTED;PipeServerSC")
             'Sleep 0,4 sec
             Delay(0.4)

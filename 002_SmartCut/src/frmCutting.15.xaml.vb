@@ -49,14 +49,6 @@ Partial Public Class frmCutting
             End If
             Linea = Linea.Trim
             '-------------------------------------------------------------
-            If Linea.StartsWith("SP") Then
-                ' "SP0" leaves ToolNumber as it was. Before any other SP, ToolNumber stays 0.
-                If Mid(Linea, 3).Replace(";", "") = "0" Then
-                Else
-                    ToolNumber = CInt(Mid(Linea, 3).Replace(";", ""))
-                End If
-            End If
-            '------------------------------------------------------------------
             If Not (Linea.StartsWith("PD")) And EsitoDoc = True Then
                 PathFD.Segments = Ps
                 PathFD = EliminaPuntiIntermediLineeOrtogonali(PathFD)
@@ -76,15 +68,25 @@ Partial Public Class frmCutting
                 EsitoDoc = False
             End If
             '------------------------------------------------------------------
+            If Linea.StartsWith("SP") Then
+                ' "SP0" leaves ToolNumber as it was. Before any other SP, ToolNumber stays 0.
+                If Mid(Linea, 3).Replace(";", "") = "0" Then
+                Else
+                    ToolNumber = CInt(Mid(Linea, 3).Replace(";", ""))
+                End If
+            End If
+            '------------------------------------------------------------------
             If Linea.StartsWith("PU") Then
                 ' Expects "PU<x> <y>;" with one space between the numbers. X is read from
                 ' character 3 up to that space and Y from after it, dropping the last character
                 ' (the ";"). Example: "PD1200 450;" gives a space at 7, so X = Val("1200 ") = 1200
-                ' and Y = Val("450") = 450. A line with no space makes the Mid length negative,
-                ' and Mid raises an error.
+                ' and Y = Val("450") = 450. A bare PU with no space keeps the last coordinates,
+                ' so the pen stays put.
                 i = InStr(Linea, " ")
-                X = Val(Mid$(Linea, 3, i - 2))
-                Y = Val(Mid$(Linea, i + 1, Linea.Length - i - 1))
+                If i > 0 Then
+                    X = Val(Mid$(Linea, 3, i - 2))
+                    Y = Val(Mid$(Linea, i + 1, Linea.Length - i - 1))
+                End If
                 ' Plotter units become millimetres at 1000 + RatioPLTUI units per inch. With
                 ' RatioPLTUI = 0, X = 1000 gives 1000 * 25.4 / 1000 = 25.4.
                 PrevOrigX = CSng(ConvertUM("mm", CSng(X * 25.4 / (1000 + VSettings.RatioPLTUI))))

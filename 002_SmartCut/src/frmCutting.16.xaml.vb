@@ -15,7 +15,10 @@ Partial Public Class frmCutting
 
 #Region "Draw"
 
+    Private UltimoImportOk As Boolean
+
     Private Sub XMLImport(ByVal FileToLoad As String, ByVal PathToSave As String)
+        UltimoImportOk = False
         ResetResume()
         Dim myDataSet As New DataSet
         ' The schema is read first, so the tables and columns come from the file's schema and are
@@ -124,6 +127,7 @@ Partial Public Class frmCutting
         ' Info keeps the path of the source file, which is written out by Salva.
         PasseLoc.Info = FileToLoad
         Salva(PasseLoc, PathToSave)
+        UltimoImportOk = True
 
     End Sub
 

@@ -32,7 +32,7 @@ Partial Public Class frmCutting
                 XMLImport(_f.fileName.ToUpper(), LavorazioneShared.PathSettings & "\AppPassVXML.VDS")
                 ' File.Move throws if the target already exists, so a file of the same name in the
                 ' deleted folder is removed first and then overwritten by the move.
-                If LavorazioneShared.VSettings.VXMLAutoDeleteFile = True And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
+                If UltimoImportOk And LavorazioneShared.VSettings.VXMLAutoDeleteFile = True And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
                     If File.Exists(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName)) = True Then File.Delete(LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName))
                     File.Move(_f.fileName, LavorazioneShared.VSettings.VXMLDeletedDefaultPath & "\" & IO.Path.GetFileName(_f.fileName))
                 End If

@@ -340,9 +340,11 @@ Public Class frmOpenPlt
                 If Line1.StartsWith("PU") Then
                     ii = InStr(Line1, " ")
                     ' Expects "PUx y;" with the last character dropped, e.g. "PU1000 2000;" gives
-                    ' 1000 and 2000.
-                    lxx = Val(Mid(Line1, 3, ii - 2))
-                    lyy = Val(Mid(Line1, ii + 1, Line1.Length - ii - 1))
+                    ' 1000 and 2000. A bare PU with no space keeps the last coordinates.
+                    If ii > 0 Then
+                        lxx = Val(Mid(Line1, 3, ii - 2))
+                        lyy = Val(Mid(Line1, ii + 1, Line1.Length - ii - 1))
+                    End If
                     ' With RatioPLTUI = 0, 1000 plotter units become 25.4.
                     xx = lxx * 25.4 / (1000 + VSettings.RatioPLTUI)
                     yy = lyy * 25.4 / (1000 + VSettings.RatioPLTUI)

@@ -14,11 +14,12 @@ Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.Can
         TipoLavorazione = -1
         Exit Sub
     End If
+    If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
     Select Case lstTipoLav.SelectedIndex
         ' The plain cut item records the type but appends to no pen file.
         Case 0
             TipoLavorazione = EnumClass.TypeOfCut.Taglio
-        ' Each choice appends one line, so the same colour can be appended more than once.
+        ' Each choice first removes the colour from every pen file, then appends one line.
         Case 1
             TipoLavorazione = EnumClass.TypeOfCut.Taglio
             System.IO.File.AppendAllText(My.Application.Info.DirectoryPath & "\PenBlack.ini", Color & vbCrLf)
@@ -74,6 +75,18 @@ Public Sub open(ByVal colore As String)
     lstTipoLav.SelectedIndex = 0
     ' Modal; the caller reads TipoLavorazione after this returns.
     Me.ShowDialog()
+End Sub
+
+Private Sub RemoveColorFromPens()
+    For Each pen As String In {"PenBlack", "PenRed", "PenGreen", "PenBlue", "PenYellow", "PenBrown", "PenCyan",
+                               "PenMagenta", "PenOrange", "PenPink", "PenIndigo", "PenViolet", "PenGray", "PenRed2"}
+        Dim path As String = My.Application.Info.DirectoryPath & "\" & pen & ".ini"
+        If System.IO.File.Exists(path) Then
+            Dim lines As String() = System.IO.File.ReadAllLines(path)
+            Dim kept As String() = lines.Where(Function(l) Not String.Equals(l.Trim(), Color, StringComparison.OrdinalIgnoreCase)).ToArray()
+            If kept.Length <> lines.Length Then System.IO.File.WriteAllLines(path, kept)
+        End If
+    Next
 End Sub
 
 Private Sub cmdOk_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click

@@ -1693,7 +1693,7 @@ Public Class frmPool
                     MyCutType0.Add(TheSet.Tables(t).Rows(0).Item("TypeOfCut"))
                     Dim MyTerm0 As New List(Of String)
                     MyTerm0.Add(VStudioClass.Utility.ConvertiToolCode(TheSet.Tables(t).Rows(0).Item("ToolCode")))
-                    Dim CutIndexLoc As Integer
+                    Dim CutIndexLoc As Object
                     Dim CutGrouploc As String = ""
 
                     Try
@@ -1709,7 +1709,7 @@ Public Class frmPool
                     CutIndexLoc = TheSet.Tables(t).Rows(0).Item("CutIndex")
 
                     If IsNumeric(CutIndexLoc) Then
-                        L000B.CutIndex = CutIndexLoc
+                        L000B.CutIndex = CInt(CutIndexLoc)
                     Else
                         L000B.CutIndex = 0
                     End If

@@ -1204,11 +1204,14 @@ Public Class frmWizard
             End If
             If RigaLetta.StartsWith("PU") Then
                 ' Example: for "PU100 200;" the space is at position 6. X reads "100 ", and Y
-                ' reads "200", with the trailing semicolon left off by the length.
+                ' reads "200", with the trailing semicolon left off by the length. A bare PU with
+                ' no space keeps the last coordinates.
                 counter = InStr(RigaLetta, " ")
 
-                X = Val(Mid(RigaLetta, 3, counter - 2))
-                Y = Val(Mid(RigaLetta, counter + 1, RigaLetta.Length - counter - 1))
+                If counter > 0 Then
+                    X = Val(Mid(RigaLetta, 3, counter - 2))
+                    Y = Val(Mid(RigaLetta, counter + 1, RigaLetta.Length - counter - 1))
+                End If
                 ' Plotter units are divided by 1000 + RatioPLTUI per inch. With RatioPLTUI 0, 2000
                 ' units give 2000 × 25.4 / 1000 = 50.8, which then passes through ConvertUM with
                 ' the unit mm.

@@ -126,6 +126,7 @@ Public Class SceltaToolDet
 
         Dim tx = ListaTools.Find(Function(p) p.ToolCode = lstTool.SelectedItem.tag)
 
+        lbltc.Text = lstTool.SelectedItem.tag
         If tx.BitCode <> "-----" And tx.BitCode.Trim <> "" Then
             Exit Sub
         End If
