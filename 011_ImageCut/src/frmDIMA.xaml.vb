@@ -86,6 +86,7 @@ Public Class frmDIMA
             (ofd.FileName.ToUpper.EndsWith("SVG") = False And _
          ofd.FileName.ToUpper.EndsWith("DXF") = False And
              ofd.FileName.ToUpper.EndsWith("PDF") = False And
+             ofd.FileName.ToUpper.EndsWith("CF2") = False And
              ofd.FileName.ToUpper.EndsWith("XML") = False) Then
 
         Else
