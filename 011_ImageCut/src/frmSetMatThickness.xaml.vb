@@ -69,7 +69,7 @@ Partial Public Class frmSetMatThickness
                         Dim p = System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\cam\webcam.exe")
                         ' DoEvents keeps this dialog responsive while waiting for the camera
                         ' window.
-                        Do Until p.MainWindowHandle <> 0
+                        Do Until p.HasExited OrElse p.MainWindowHandle <> 0
                             'aspetto partenza processo
                             DoEvents(Me.Dispatcher)
                         Loop
@@ -103,7 +103,7 @@ Partial Public Class frmSetMatThickness
                             updW.Text = Format(ConvertUM("mm", Val(words(0))), LavorazioneShared.VSettings.FormatString)
                             updH.Text = Format(ConvertUM("mm", Val(words(1))), LavorazioneShared.VSettings.FormatString)
 
-                            lblSpessoreInquadrature.Content = Format(Val(words(2)), LavorazioneShared.VSettings.FormatString) & " " & LavorazioneShared.VSettings.UM
+                            lblSpessoreInquadrature.Content = Format(ConvertUM("mm", Val(words(2))), LavorazioneShared.VSettings.FormatString) & " " & LavorazioneShared.VSettings.UM
 
                         Catch ex As Exception
 
