@@ -177,11 +177,11 @@ Partial Public Class frmTemplateCubo
     End Sub
 
     ''' <summary>
-    ''' OK closes only when A, B and C are all numeric and greater than 0; otherwise nothing happens
-    ''' and the dialog stays open (for example A = 0 keeps it open).
+    ''' OK closes only when A, B and C are all numeric and greater than 0 and the thickness is numeric;
+    ''' otherwise nothing happens and the dialog stays open (for example A = 0 keeps it open).
     ''' </summary>
     Private Sub cmdOKK_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOKK.Click
-        If IsNumeric(updA.Text) And IsNumeric(updB.Text) And IsNumeric(updC.Text) Then
+        If IsNumeric(updA.Text) And IsNumeric(updB.Text) And IsNumeric(updC.Text) And IsNumeric(updTick.Text) Then
             If CDbl(updA.Text) > 0 And CDbl(updB.Text) > 0 And CDbl(updC.Text) > 0 Then
                 A = CDbl(updA.Text)
                 B = CDbl(updB.Text)
