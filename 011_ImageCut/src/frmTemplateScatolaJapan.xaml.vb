@@ -54,7 +54,7 @@ Public Class frmTemplateScatolaJapan
     Private Sub cmdOKK_Click(sender As Object, e As RoutedEventArgs) Handles cmdOKK.Click
 
         'verifico che siano dei numeri
-        If IsNumeric(updA.Text) And IsNumeric(updB.Text) And IsNumeric(updC.Text) And IsNumeric(updTick.Text) Then
+        If IsNumeric(updA.Text) And IsNumeric(updB.Text) And IsNumeric(updC.Text) And IsNumeric(updD.Text) And IsNumeric(updTick.Text) Then
             ' A zero or negative value leaves the window open, with no message.
             If updA.Text > 0 And updB.Text > 0 And updC.Text > 0 And updTick.Text > 0 Then
                 A = updA.Text
