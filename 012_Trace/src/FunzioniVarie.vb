@@ -233,9 +233,10 @@ Module FunzioniVarie
         If ang1 < 0 Then ang1 += 360
         ang2 = Vector.AngleBetween(Axis, v2)
         If ang2 < 0 Then ang2 += 360
-        ' Needs exactly the same direction, with no tolerance. A p3 lying back towards p1 differs
-        ' by 180° and returns False.
-        If ang1 = ang2 Then Return True Else Return False
+        ' Same or opposite direction, within 0.0001°. A p3 lying back towards p1 differs
+        ' by 180° and also returns True.
+        Dim diff As Double = Math.Abs(ang1 - ang2) Mod 180
+        If diff < 0.0001 Or diff > 180 - 0.0001 Then Return True Else Return False
     End Function
 
     Function EquivalentPoint(ByVal p1 As Point, ByVal p2 As Point, ByVal Rounded As Integer) As Boolean
