@@ -7,10 +7,11 @@ Public Class Grid
     End Sub
     Public Sub New(ByVal pas As Double, ByVal pagesize As Size)
         Me.Passo = pas
+        Points = New List(Of Point)
         GeneraPoints(pagesize)
     End Sub
     Public Sub GeneraPoints(ByVal pagesize As Size)
-        ' A step of zero or less leaves Points untouched, which is Nothing after the two-argument
+        ' A step of zero or less leaves Points untouched, which is an empty list after either
         ' constructor.
         If Not Passo <= 0 Then
             Dim ii As Integer
