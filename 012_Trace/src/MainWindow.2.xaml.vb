@@ -239,13 +239,13 @@ Partial Public Class MainWindow
                 lastclick = e.GetPosition(CanvasPP)
                 Dim MousePosition As Point
                 ' The second point of a three-point arc and every polyline point snap to the grid
-                ' only. Other points snap to nodes first, then to the grid, so the grid snap is
+                ' only. Other points snap to the grid first, then to nodes, so the node snap is
                 ' applied last.
                 If (SelectedMode = Modalità.AR3 And lstNodes.Count = 1) Or SelectedMode = Modalità.POL Then
                     MousePosition = SnapToGridPoint(e.GetPosition(CanvasPP))
                 Else
-                    MousePosition = SnapToOtherShapeExtremeNode(SnapToFirstNode(e.GetPosition(CanvasPP)))
-                    MousePosition = SnapToGridPoint(MousePosition)
+                    MousePosition = SnapToGridPoint(e.GetPosition(CanvasPP))
+                    MousePosition = SnapToOtherShapeExtremeNode(SnapToFirstNode(MousePosition))
                 End If
                 Select Case SelectedMode
                     Case Modalità.AR2
@@ -278,7 +278,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
         If DrawingElement = True Then
-            ' The preview snaps in the opposite order from the click handler: grid first, then
+            ' The preview snaps in the same order as the click handler: grid first, then
             ' nodes.
             MousePosition = SnapToGridPoint(e.GetPosition(CanvasPP))
             MousePosition = SnapToOtherShapeExtremeNode(SnapToFirstNode(MousePosition))
