@@ -311,6 +311,9 @@ Partial Public Class MainWindow
         DockPanelPageInfo.Visibility = Windows.Visibility.Collapsed
         DockPanelSegmentInfo.Visibility = Windows.Visibility.Collapsed
         DockPanelLineInfo.Visibility = Windows.Visibility.Collapsed
+        DockPanel2PArcInfo.Visibility = Windows.Visibility.Collapsed
+        DockPanel3PArcInfo.Visibility = Windows.Visibility.Collapsed
+        DockPanelPLInfo.Visibility = Windows.Visibility.Collapsed
         Select Case m
             Case VStudioClass.EnumClass.Modalità.Free, VStudioClass.EnumClass.Modalità.Nothing
                 ShowInfoPanel("P")
