@@ -165,15 +165,25 @@ Partial Public Class MainWindow
         DrawProject()
         BuildTreeView()
         If CanvasFMD.Visibility = Visibility.Visible Then
-            ' Drawing resumes from the last node of the last shape. This needs at least one shape
-            ' with an element and a node, or the indexing throws.
-            BuildingShape = Prj.Shapes(Prj.Shapes.Count - 1)
-            Dim p As Point = New Point(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes.Count - 1).X, BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes.Count - 1).Y)
+            ' Drawing resumes from the last node of the last shape, when there is one. That shape
+            ' needs an element and a node, or the indexing throws.
+            If Prj.Shapes.Count > 0 Then
+                BuildingShape = Prj.Shapes(Prj.Shapes.Count - 1)
+                Dim p As Point = New Point(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes.Count - 1).X, BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes(BuildingShape.ShapeElements(BuildingShape.ShapeElements.Count - 1).Nodes.Count - 1).Y)
 
-            LastPoint = New Point(XVideo(p.X, CanvasPP, PageSize.Width), YVideo(p.Y, CanvasPP, PageSize.Height))
-            lstNodes = New List(Of Point)
-            lstNodes.Add(LastPoint) 'First element
-            DrawingElement = True
+                LastPoint = New Point(XVideo(p.X, CanvasPP, PageSize.Width), YVideo(p.Y, CanvasPP, PageSize.Height))
+                lstNodes = New List(Of Point)
+                lstNodes.Add(LastPoint) 'First element
+                DrawingElement = True
+            Else
+                ' No shape to continue: the panel goes back to Start Element, as cmdClose_Click
+                ' leaves it, so no direction button runs without a building shape.
+                DrawingElement = False
+                For Each B As UIElement In CanvasFMD.Children
+                    If B.GetType.Name = "Button" Then B.IsEnabled = False
+                Next
+                cmdStartP.IsEnabled = True : cmdClose.IsEnabled = True
+            End If
 
 
             txtX.Visibility = Visibility.Hidden : txtY.Visibility = Visibility.Hidden
@@ -334,7 +344,12 @@ Partial Public Class MainWindow
             DrawGrid()
             CurrentProjectPath = ofd.FileName
             'remove AutoSaved Ptp
-            File.Delete(My.Application.Info.DirectoryPath & "\AutoSaved.ptp")
+            If Not String.Equals(ofd.FileName, My.Application.Info.DirectoryPath & "\AutoSaved.ptp", StringComparison.OrdinalIgnoreCase) Then
+                File.Delete(My.Application.Info.DirectoryPath & "\AutoSaved.ptp")
+            Else
+                ' Recovered work counts as unsaved, so closing offers to save it elsewhere.
+                PrjChanged = True
+            End If
         End If
 
     End Sub
