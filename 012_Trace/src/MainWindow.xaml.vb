@@ -40,6 +40,7 @@ Partial Public Class MainWindow
             Dim Sc As MsgBoxResult = MsgBox(MLingua(6, "* Save current change?"), MsgBoxStyle.YesNoCancel)
             If Sc = MsgBoxResult.Cancel Then
                 e.Cancel = True
+                Exit Sub
             ElseIf Sc = MsgBoxResult.Yes Then
                 ' The path is asked for when the project has none or is the autosave file, because
                 ' that file is deleted right after.
