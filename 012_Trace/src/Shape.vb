@@ -63,9 +63,9 @@ Public Class Shape
         DS.Tag = Tag & "TEMP"
         For i As Integer = 0 To ShapeElements.Count - 1
             DS.ShapeElements.Add(ShapeElements(i).clone)
-            ' Insert(8, ...) needs element tags of at least 8 characters; "EL-2-427" becomes
-            ' "EL-2-427TEMP", while "NULL" raises ArgumentOutOfRangeException.
-            DS.ShapeElements(i).Tag = DS.ShapeElements(i).Tag.Insert(8, "TEMP")
+            ' Inserts at index 8, or at the end of shorter tags; "EL-2-427" becomes
+            ' "EL-2-427TEMP", while "NULL" becomes "NULLTEMP".
+            DS.ShapeElements(i).Tag = DS.ShapeElements(i).Tag.Insert(Math.Min(8, DS.ShapeElements(i).Tag.Length), "TEMP")
         Next
         Return DS
     End Function
