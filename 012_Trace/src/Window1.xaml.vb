@@ -113,8 +113,8 @@ Partial Public Class MainWindow
 
                 ' Scale factors are the typed size over the current size. With Width 10 and a
                 ' typed 20, FW is 2 and every horizontal step doubles.
-                Dim FW As Double = CDbl(updPLW.Text) / SelectedShapeElement.Width
-                Dim FH As Double = CDbl(updPLH.Text) / SelectedShapeElement.Height
+                Dim FW As Double = If(SelectedShapeElement.Width <> 0, CDbl(updPLW.Text) / SelectedShapeElement.Width, 1)
+                Dim FH As Double = If(SelectedShapeElement.Height <> 0, CDbl(updPLH.Text) / SelectedShapeElement.Height, 1)
 
                 ' Nodes(0) stays fixed as the anchor. Each new node is the previous new node plus
                 ' the original step scaled, so the element grows away from its start.
@@ -164,8 +164,8 @@ Partial Public Class MainWindow
 
                     AddUndo(False)
 
-                    Dim FW As Double = CDbl(updPLW.Text) / SelectedShapeElement.Width
-                    Dim FH As Double = CDbl(updPLH.Text) / SelectedShapeElement.Height
+                    Dim FW As Double = If(SelectedShapeElement.Width <> 0, CDbl(updPLW.Text) / SelectedShapeElement.Width, 1)
+                    Dim FH As Double = If(SelectedShapeElement.Height <> 0, CDbl(updPLH.Text) / SelectedShapeElement.Height, 1)
 
                     ListNodes.Add(SelectedShapeElement.Nodes(0))
                     For i = 1 To SelectedShapeElement.Nodes.Count - 1
