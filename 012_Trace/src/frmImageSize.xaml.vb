@@ -41,5 +41,11 @@ Public Class frmImageSize
         End If
     End Sub
 
+    Private Sub txtWidth_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtWidth.TextChanged
+        If Me.IsLoaded AndAlso IsNumeric(txtWidth.Text) Then
+            lblH.Content = Format(CDbl(txtWidth.Text) * Ratio, "0.00")
+        End If
+    End Sub
+
 
 End Class
