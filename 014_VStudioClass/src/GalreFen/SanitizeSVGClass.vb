@@ -24,10 +24,10 @@ Public Class SanitizeSVGClass
         ' Prefixes are dropped first because the "style" lookups match by qualified name, so a
         ' prefixed style element would otherwise be missed.
         RemoveNamespaces(doc)
-        ' Class and id rules run before inline style, and ApplyStyles never overwrites an existing
+        ' Inline style runs before id and class rules, and ApplyStyles never overwrites an existing
         ' attribute, so the first source to set a property keeps it.
-        ConvertCssToAttributes(doc)
         ConvertInlineStyleAttributes(doc)
+        ConvertCssToAttributes(doc)
         FixNumbers(doc)
         ' Must stay after ConvertCssToAttributes, which reads these style elements.
         RemoveStyleNodes(doc)
@@ -50,18 +50,18 @@ Public Class SanitizeSVGClass
         Dim sheet = ParseCssRules(doc)
 
         For Each el As XmlElement In doc.SelectNodes("//*")
+            ' ---- by id ----
+            If el.HasAttribute("id") Then
+                Dim key = "#" & el.GetAttribute("id")
+                If sheet.ContainsKey(key) Then ApplyStyles(el, sheet(key))
+            End If
+
             ' ---- by class (supports multiple classes) ----
             If el.HasAttribute("class") Then
                 For Each c As String In el.GetAttribute("class").Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
                     Dim key = "." & c
                     If sheet.ContainsKey(key) Then ApplyStyles(el, sheet(key))
                 Next
-            End If
-
-            ' ---- by id ----
-            If el.HasAttribute("id") Then
-                Dim key = "#" & el.GetAttribute("id")
-                If sheet.ContainsKey(key) Then ApplyStyles(el, sheet(key))
             End If
         Next
     End Sub
@@ -86,7 +86,9 @@ Public Class SanitizeSVGClass
                         result(s) = ParseStyleBlock(m.Groups(2).Value)
                     Else
                         Dim extra = ParseStyleBlock(m.Groups(2).Value)
-                        result(s).Add(extra.Keys(0), extra.Values(0))
+                        For Each kv In extra
+                            result(s)(kv.Key) = kv.Value
+                        Next
                     End If
                 Next
             Next
@@ -173,7 +175,7 @@ Public Class SanitizeSVGClass
         ' 2. leading-dot chain:  ".312.8209.2047"
         Dim rxLeadDot = New Regex("(-?\.\d+)\.(?=\d)")
         ' 3. missing space before a minus:  "24.5127-0.7385" → 24.5127 -0.7385
-        Dim rxSpaceMinus = New Regex("(\d)(-\d)")
+        Dim rxSpaceMinus = New Regex("(\d)(?=-\d)")
 
         For Each el As XmlElement In doc.SelectNodes(
                    "//*[local-name()='path' or local-name()='polygon' or local-name()='polyline']")
@@ -190,7 +192,7 @@ Public Class SanitizeSVGClass
                 End While
                 ' Exponents such as "1e-5" are untouched because the letter before the minus is
                 ' not a digit.
-                v = rxSpaceMinus.Replace(v, "$1 $2")
+                v = rxSpaceMinus.Replace(v, "$1 ")
                 attr.Value = v
             End If
         Next
