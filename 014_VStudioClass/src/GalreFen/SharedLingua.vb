@@ -58,12 +58,14 @@ Public Class SharedLingua
                     gTabZenviTro = FreeFile()
                     FileOpen(gTabZenviTro, path, OpenMode.Input)
                     Do While Not EOF(gTabZenviTro)
-                        ' Each line must hold at least three fields, "text;id;notes".
+                        ' Each line must hold at least three fields, "text;id;notes"; other lines are skipped.
                         Dim arr() As String = Split(LineInput(gTabZenviTro), ";")
-                        tabLinguaMessaggi.Rows.Add()
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Text") = arr(0)
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("ID") = arr(1)
-                        tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Notes") = arr(2)
+                        If arr.Length >= 3 Then
+                            tabLinguaMessaggi.Rows.Add()
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Text") = arr(0)
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("ID") = arr(1)
+                            tabLinguaMessaggi.Rows(tabLinguaMessaggi.Rows.Count - 1)("Notes") = arr(2)
+                        End If
                     Loop
                     FileClose(gTabZenviTro)
                 End If
