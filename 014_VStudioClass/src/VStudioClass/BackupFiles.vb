@@ -69,10 +69,10 @@ Public Class BackupFiles
 
             Using wStream As New GZipStream(obFileStr, CompressionMode.Decompress, False)
 
-                ' Reading continues only while the previous read filled the whole 4097-byte
-                ' buffer. A shorter read, zero at end of stream, or an exception (which sets
-                ' readcount to 0) ends the loop and keeps whatever was already written.
-                While (readcount = 4097)
+                ' Reading continues while the previous read returned any bytes. Zero at end of
+                ' stream, or an exception (which sets readcount to 0), ends the loop and keeps
+                ' whatever was already written.
+                While (readcount > 0)
                     Try
                         readcount = wStream.Read(bRead, 0, bRead.Length)
 
@@ -91,8 +91,8 @@ Public Class BackupFiles
             cmpFileStr.Close()
         Catch exp As Exception
 
-            obFileStr.Close()
-            cmpFileStr.Close()
+            If obFileStr IsNot Nothing Then obFileStr.Close()
+            If cmpFileStr IsNot Nothing Then cmpFileStr.Close()
         End Try
 
     End Sub
@@ -120,14 +120,20 @@ Public Class BackupFiles
                 Dim fileitem As New FileInfo(file)
                 ' EndsWith is case-sensitive here, so a name ending in "BKB" is not matched.
                 If fileitem.FullName.EndsWith("bkb") Then
-                    fileitem.Delete()
+                    Try
+                        fileitem.Delete()
+                    Catch exDel As Exception
+                    End Try
                 End If
             Next
             For Each file As String In Files
 
                 Dim fileitem As New FileInfo(file)
                 If fileitem.FullName.EndsWith(".gz") Then
-                    UncompressFile(fileitem.FullName)
+                    Try
+                        UncompressFile(fileitem.FullName)
+                    Catch exUnc As Exception
+                    End Try
                 End If
             Next
         Catch ex As Exception
@@ -350,7 +356,10 @@ Public Class BackupFiles
 
                 Dim fileitem As New FileInfo(file)
                 If fileitem.FullName.EndsWith("bkb") Then
-                    fileitem.Delete()
+                    Try
+                        fileitem.Delete()
+                    Catch exDel As Exception
+                    End Try
                 End If
             Next
             For Each file As String In Files
