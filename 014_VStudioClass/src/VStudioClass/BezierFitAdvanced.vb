@@ -104,7 +104,7 @@ Public Module BezierFitAdvanced
                                    (lastLeft.Y + firstRight.Y) / 2)
 
             ' Reimposto
-            leftPts.Remove(leftPts.Last)
+            leftPts.RemoveAt(leftPts.Count - 1)
             leftPts.Add(New Point(common.X, common.Y))
 
             rightPts.Remove(rightPts.First)
