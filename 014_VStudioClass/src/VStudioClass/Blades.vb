@@ -59,6 +59,7 @@ Public Class Blades
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         End Try
 
         Return ItemList
