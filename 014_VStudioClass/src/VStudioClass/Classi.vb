@@ -255,6 +255,7 @@ Public Class ToolsDetail
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         End Try
         Return ListaTD
     End Function
@@ -301,6 +302,7 @@ Public Class ToolsDetail
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Throw
         End Try
         Return ListaTD
     End Function
