@@ -69,7 +69,7 @@ Public Class CropMarkSettings
                 If subElement.Name.ToString() = "MMShotXThickMat" Then VariableFound = True
             Next
             If VariableFound = False Then
-                anyChangesMade = VariableFound 'WorkAround
+                anyChangesMade = True
                 element.SetElementValue("MMShotXThickMat", "0")
             Else : VariableFound = False
             End If
