@@ -97,6 +97,7 @@ Public Class DXFDocument
     End Sub
     Private Sub ReadLayer()
         Dim pos As Long = FileRows.FindIndex(Function(p) (p.GroupCode = 2 And p.Value = "LAYER"))
+        If pos = -1 Then Exit Sub
         pos = FileRows.FindIndex(pos, Function(p) (p.GroupCode = 70))
         For i As Integer = 0 To CInt(FileRows(pos).Value) - 1
             pos = FileRows.FindIndex(pos + 1, Function(p) (p.GroupCode = 0 And p.Value = "LAYER"))
@@ -129,6 +130,9 @@ Public Class DXFDocument
                     If bl.BlockName <> "*Model_Space" And bl.BlockName <> "*Paper_Space" And bl.BlockName <> "*Paper_Space0" Then
                         cplg += 1
                         Dim blin As Long = posin
+                        Dim secend As Long = posend
+                        posend = FileRows.FindIndex(posin, posend - posin, Function(p) (p.GroupCode = 0 And p.Value = "ENDBLK"))
+                        If posend = -1 Then posend = secend
                         While blin <> -1
                             blin = FileRows.FindIndex(blin + 1, posend - blin - 1, Function(p) (p.GroupCode = 0 And p.Value = "POLYLINE"))
 
@@ -225,6 +229,7 @@ Public Class DXFDocument
 
                         End While
 
+                        posend = secend
                         Blocks.Add(bl)
                     End If
 
@@ -579,7 +584,7 @@ Public Class DXFDocument
         Dim yfin As Double = Val(FileRows(FileRows.FindIndex(i + 1, Function(p) (p.GroupCode = 21))).Value)
         Dim isCircle As Boolean = False
         Dim majorAxis As Double
-        If Math.Round(xfin, 6) = Math.Round(x, 6) Then
+        If Math.Round(xfin, 6) = 0 Then
             'si tratta di una circonferenza
             majorAxis = 2 * Math.Abs(yfin)
             isCircle = True
@@ -696,6 +701,7 @@ Public Class DXFDocument
         Dim Name As String = FileRows(FileRows.FindIndex(i, f - i, Function(p) (p.GroupCode = 2))).Value
         'read the block with his name
         Dim bl As DXFBlock = Blocks.Find(Function(p) p.BlockName = Name)
+        If bl Is Nothing Then Exit Sub
         For Each ent In bl.Entities
             Entities.Add(ent)
         Next
