@@ -309,12 +309,13 @@ Partial Public Class MachineModel
                     .CenterParkPositionOffset = tdet.Element("CenterParkPositionOffset").Value,
                     .TipoBloccaggi = tdet.Element("TipoBloccaggi").Value}).ToList
         Catch ex As Exception
-            ' Execution continues after the message. The list stays empty, so the list(0) read
-            ' that follows throws.
+            ' After the message the original exception is passed on to the caller.
             MsgBox("New Machine : " & ex.Message, MsgBoxStyle.Critical)
+            Throw
         End Try
         ' At least one machine must be marked Selected. If several are marked, only the first in
         ' document order is used and the others are ignored.
+        If list.Count = 0 Then Throw New InvalidOperationException("New Machine : no machine marked Selected in machinemodels.xml")
         Dim newmachine As MachineModel = list(0)
         'prima versione visual studio non memorizza la macchina con l'offset della telecamera, ne la corse della macchina ... array
         Me.Model = newmachine.Model
