@@ -21,7 +21,7 @@ Partial Public Class MachineModel
 
             ' Every MachineModels element at any depth becomes a model. Each listed child element
             ' must exist, because Element(...).Value on a missing one throws. The whole query runs
-            ' in ToList, so one bad model discards all of them. CBool, CInt, CLng and CDbl throw
+            ' in ToList, so one bad model discards all of them. CBool, CInt and CLng throw
             ' on text they cannot convert, and they read numbers with the current culture's
             ' separators. Val always treats "." as the decimal point, stops at the first character
             ' it cannot read, and gives 0 for non-numeric text, so fields read with Val never
@@ -43,7 +43,7 @@ Partial Public Class MachineModel
                                                .FixedTool = (tdet.Element("FixedTool").Value),
                                                .TastieraABordo = CBool(tdet.Element("TastieraABordo").Value),
                                                .VisualizzareTastieraSoftware = CBool(tdet.Element("VisualizzareTastieraSoftware").Value),
-                                               .ExtraCorsaDestra = CDbl(tdet.Element("ExtraCorsaDestra").Value),
+                                               .ExtraCorsaDestra = Double.Parse(tdet.Element("ExtraCorsaDestra").Value, System.Globalization.CultureInfo.InvariantCulture),
                                                .PLCModel = CType(CInt(tdet.Element("PLCModel").Value), EnumClass.PLC),
                                                .ABBASSA_TESTA = CInt(tdet.Element("ABBASSA_TESTA").Value),
                                                .ABBASSA_LAMA = CInt(tdet.Element("ABBASSA_LAMA").Value),
@@ -79,7 +79,7 @@ Partial Public Class MachineModel
                                                .LimiteVelocitàG1_Misto = CLng(tdet.Element("LimiteVelocitàG1_Misto").Value),
                                                .LimiteVelocitàG1_Obliqui = CLng(tdet.Element("LimiteVelocitàG1_Obliqui").Value),
                                                .XY_HeadChangePosition = getPoint(tdet.Element("XY_HeadChangePosition").Value),
-                                               .Z_HeadChangePosition = CDbl(tdet.Element("Z_HeadChangePosition").Value),
+                                               .Z_HeadChangePosition = Double.Parse(tdet.Element("Z_HeadChangePosition").Value, System.Globalization.CultureInfo.InvariantCulture),
                                                .XY_BladeChangePosition = getPoint(tdet.Element("XY_BladeChangePosition").Value),
                                                .ZeroPezzo = getPoint(tdet.Element("ZeroPezzo").Value),
                                                .X_ZeroPezzoDX = Val(tdet.Element("X_ZeroPezzoDX").Value),
@@ -120,7 +120,7 @@ Partial Public Class MachineModel
                                                .TaTaSuRoxy = CBool(tdet.Element("TaTaSuRoxy").Value),
                                                .Caricatore = CBool(tdet.Element("Caricatore").Value),
                                                .RaggioMinValue = (Val(tdet.Element("RaggioMinValue").Value)),
-                                               .ExtraCorsaSuperiore = CDbl(tdet.Element("ExtraCorsaSuperiore").Value),
+                                               .ExtraCorsaSuperiore = Double.Parse(tdet.Element("ExtraCorsaSuperiore").Value, System.Globalization.CultureInfo.InvariantCulture),
                                                .PLCBy = CType(CInt(tdet.Element("PLCBy").Value), EnumClass.PLCBYCODE),
                                                .Tastatore = CBool(tdet.Element("Tastatore").Value),
                                                .PomelloneMotorizzato = CBool(tdet.Element("PomelloneMotorizzato").Value),
@@ -148,7 +148,7 @@ Partial Public Class MachineModel
                                                .At12Vertical = tdet.Element("At12Vertical").Value,
                                                .At54Oblique = tdet.Element("At54Oblique").Value,
                                                .At12Oblique = tdet.Element("At12Oblique").Value,
-                                               .CenterParkPositionOffset = CDbl(tdet.Element("CenterParkPositionOffset").Value),
+                                               .CenterParkPositionOffset = Double.Parse(tdet.Element("CenterParkPositionOffset").Value, System.Globalization.CultureInfo.InvariantCulture),
                                                .TipoBloccaggi = tdet.Element("TipoBloccaggi").Value}).ToList()
 
         Catch ex As Exception
