@@ -498,7 +498,7 @@ Public Class Mat
     ''' Updates the first Mats whose MatCode matches. MatCode serves as the key and can't be changed
     ''' here. If nothing matches, nothing is written and no error is raised. There is no Try, so
     ''' load, missing-element and save errors reach the caller. Every element written must exist,
-    ''' which the load methods ensure for the feeder fields and Preferite.
+    ''' which the load methods ensure for BladeCode, the feeder fields and Preferite.
     ''' </summary>
     Public Shared Sub SaveMat(ByVal filename As String, ByRef m As Mat)
         Dim xml As XDocument = XDocument.Load(filename)
@@ -510,6 +510,7 @@ Public Class Mat
                 x.Element("Brand").SetValue(m.Brand)
                 x.Element("Color").SetValue(m.Color)
                 x.Element("Note").SetValue(m.Note)
+                x.Element("BladeCode").SetValue(m.BladeCode)
                 ' Str always writes "." as the decimal separator and puts a leading space before
                 ' non-negative values, so 2.5 is stored as " 2.5". Val skips the space and reads
                 ' "." in any culture, so the value round-trips. CStr would write "2,5" under a
