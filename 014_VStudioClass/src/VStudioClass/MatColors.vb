@@ -26,8 +26,8 @@ Public Class MatColors
     ''' example, "#FF102030" gives R=16, G=32, B=48.
     ''' </summary>
     Public Sub New(ByVal colorcode As String)
-        ' A "#FF" code of the wrong length becomes opaque white before any parsing.
-        If colorcode.Length <> 9 AndAlso colorcode.StartsWith("#FF") Then
+        ' A code of the wrong length becomes opaque white before any parsing.
+        If colorcode.Length <> 9 Then
             colorcode = "#FFFFFFFF"
         End If
 
