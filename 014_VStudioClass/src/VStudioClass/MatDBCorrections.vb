@@ -553,12 +553,12 @@ Public Class MatDBCorrections
         Dim TblIndex As Integer = 0
         For Each CorrTemp As MatDBCorrections In ListaCorr
             dsTemp.Tables("MatDbCorrections").Rows.Add()
-            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("MatCode") = CorrTemp.MatCode
-            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("ToolCode") = CorrTemp.ToolCode
+            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("MatCode") = If(CorrTemp.MatCode, String.Empty)
+            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("ToolCode") = If(CorrTemp.ToolCode, String.Empty)
             dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("CutTypeCode") = CorrTemp.CutTypeCode
-            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("CutTypeDescription") = CorrTemp.CutTypeDescription
-            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("CutSide") = CorrTemp.CutSide
-            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("BitCode") = CorrTemp.BitCode
+            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("CutTypeDescription") = If(CorrTemp.CutTypeDescription, String.Empty)
+            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("CutSide") = If(CorrTemp.CutSide, String.Empty)
+            dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("BitCode") = If(CorrTemp.BitCode, String.Empty)
             dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("KnobDepth") = CorrTemp.KnobDepth
             dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("HeadKnobDepth") = CorrTemp.HeadKnobDepth
             dsTemp.Tables("MatDbCorrections").Rows(TblIndex).Item("StartAdjustment") = CorrTemp.StartAdjustment
@@ -596,23 +596,24 @@ Public Class MatDBCorrections
     End Sub
 
     ''' <summary>
-    ''' Reads the schema and then the data from the same file, and returns the first table. It
-    ''' assumes the file yields at least one table.
+    ''' Reads the schema and then the data from the same file, and returns the first table, or an
+    ''' empty one when the file holds no records.
     ''' </summary>
     Public Shared Function GetDataTable(ByVal NomeFile As String) As DataTable
         Dim dsTemp As New DataSet()
         dsTemp.ReadXmlSchema(NomeFile)
         dsTemp.ReadXml(NomeFile)
+        If dsTemp.Tables.Count = 0 Then Return New DataTable("MatDbCorrections")
         Return dsTemp.Tables(0)
     End Function
     ''' <summary>
-    ''' Tables.Add throws if dt already belongs to another DataSet, so the table passed in must not
-    ''' be part of one. The table name becomes the row element name and must be "MatDbCorrections"
-    ''' for LoadFromFile to see the rows.
+    ''' A copy of the table is added, so a table that already belongs to another DataSet, such as
+    ''' the one returned by GetDataTable, can be saved. The table name becomes the row element name
+    ''' and must be "MatDbCorrections" for LoadFromFile to see the rows.
     ''' </summary>
     Public Shared Sub WriteDataTable(ByVal NomeFile As String, ByVal dt As DataTable)
         Dim ds As New DataSet()
-        ds.Tables.Add(dt)
+        ds.Tables.Add(dt.Copy())
         ds.WriteXml(NomeFile)
     End Sub
 
@@ -890,6 +891,7 @@ Public Class MatDBCorrections
     Private Shared Function BuildFromOldMode(ByVal CPFileName As String) As List(Of MatDBCorrections)
         Dim ListCuttingParameter As New List(Of CuttingParameter)
         Dim ListMatDBCorrection As New List(Of MatDBCorrections)
+        If Not System.IO.File.Exists(CPFileName) Then Return ListMatDBCorrection
         ListCuttingParameter = CuttingParameter.loadMatDet(CPFileName, "")
         For Each CPTemp As CuttingParameter In ListCuttingParameter
             ' The tools file sits beside the legacy file; its path is the upper-cased path with
