@@ -228,12 +228,12 @@ Public Class ToolCorrections
             ' added.
             ds.Tables("ToolCorrections").Rows.Add()
 
-            ds.Tables("ToolCorrections").Rows(i)("ToolCode") = Corr.ToolCode
+            ds.Tables("ToolCorrections").Rows(i)("ToolCode") = If(Corr.ToolCode, String.Empty)
             ' The enum is stored as its integer value. On load, any number is cast back, even one
             ' that matches no TypeOfCut member.
             ds.Tables("ToolCorrections").Rows(i)("CutTypeCode") = Corr.CutTypeCode
-            ds.Tables("ToolCorrections").Rows(i)("CutTypeDescription") = Corr.CutTypeDescription
-            ds.Tables("ToolCorrections").Rows(i)("CutSide") = Corr.CutSide
+            ds.Tables("ToolCorrections").Rows(i)("CutTypeDescription") = If(Corr.CutTypeDescription, String.Empty)
+            ds.Tables("ToolCorrections").Rows(i)("CutSide") = If(Corr.CutSide, String.Empty)
 
             ds.Tables("ToolCorrections").Rows(i)("CorrectionStart") = Corr.CorrectionStart
             ds.Tables("ToolCorrections").Rows(i)("CorrectionEnd") = Corr.CorrectionEnd
@@ -266,6 +266,9 @@ Public Class ToolCorrections
         ds.ReadXml(NomeFile)
 
         ' Only the first table is returned. The file is expected to hold a single record type.
+        If ds.Tables.Count = 0 Then
+            Return New DataTable("ToolCorrections")
+        End If
         Return ds.Tables(0)
 
     End Function
@@ -274,10 +277,10 @@ Public Class ToolCorrections
 
         Dim ds As New DataSet
 
-        ' Adding a table that already belongs to another DataSet, such as the one returned by
-        ' GetDataTable, raises an exception. The table name becomes the record element name, so
-        ' LoadFromFile finds the rows only if the table is named "ToolCorrections".
-        ds.Tables.Add(dt)
+        ' A copy of the table is added, so a table that already belongs to another DataSet, such
+        ' as the one returned by GetDataTable, can be saved. The table name becomes the record
+        ' element name, so LoadFromFile finds the rows only if the table is named "ToolCorrections".
+        ds.Tables.Add(dt.Copy())
         ds.WriteXml(NomeFile)
 
     End Sub
