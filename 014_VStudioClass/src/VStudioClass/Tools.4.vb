@@ -254,12 +254,12 @@ Partial Public Class Tools
         ' Default flags from the file are kept unchanged, including when several tools are
         ' default. This scan only decides whether a default must be chosen.
         For Each linea In mcbResult
-            If linea.IsDefault Then
+            If linea.IsDefault And linea.Enabled Then
                 defaultnotfound = False
                 Exit For
             End If
         Next
-        ' A default is chosen only when the file marks none. An enabled cutting tool is preferred,
+        ' A default is chosen only when the file marks no enabled tool. An enabled cutting tool is preferred,
         ' then any enabled tool. If no tool is enabled, or the list is empty, the list is returned
         ' with no default.
         If defaultnotfound Then
