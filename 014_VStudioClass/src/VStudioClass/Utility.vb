@@ -282,7 +282,7 @@ Public Class Utility
             Else
                 Sweep = Stop_ + (360 - Start)
             End If
-            If Bulge > 1 Then
+            If Bulge < -1 Then
                 If Sweep > 180 Then
                     PuntoMedioArco = New Windows.Point(center.X, center.Y)
                 Else
