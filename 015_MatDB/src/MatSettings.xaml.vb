@@ -468,7 +468,7 @@ Partial Public Class frmEditMat
             End If
         Next
         'controllo se il cut type è stato nascosto
-        If CType(cboCutTypeT.SelectedItem, ComboBoxItem).Visibility = Windows.Visibility.Collapsed Then
+        If cboCutTypeT.SelectedItem IsNot Nothing AndAlso CType(cboCutTypeT.SelectedItem, ComboBoxItem).Visibility = Windows.Visibility.Collapsed Then
             ' Picks the first visible cut type. If none is visible, the hidden selection stays.
             For i As Integer = 0 To cboCutTypeT.Items.Count - 1
                 If CType(Me.cboCutTypeT.Items.Item(i), ComboBoxItem).Visibility = Windows.Visibility.Visible Then
