@@ -89,6 +89,7 @@ Partial Public Class SceltaTool
     End Function
 
     Private Sub lstTool_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles lstTool.MouseDoubleClick
+        If lstTool.SelectedItem Is Nothing Then Return
         ChosenCode = lstTool.SelectedItem.tag
         ' If several tools share a code, the icon of the last match is kept.
         For Each utensile As Tools In ListaTools
@@ -101,6 +102,7 @@ Partial Public Class SceltaTool
     End Sub
 
     Private Sub cmdOkDefOp_Click(sender As Object, e As RoutedEventArgs) Handles cmdOkDefOp.Click
+        If lstTool.SelectedItem Is Nothing Then Return
         ChosenCode = lstTool.SelectedItem.tag
         For Each utensile As Tools In ListaTools
             If utensile.ToolCode = lstTool.SelectedItem.tag Then
