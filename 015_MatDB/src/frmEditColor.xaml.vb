@@ -88,8 +88,15 @@ Public Class frmEditColor
         Me.txtB.Text = nresB
 
         Me.MatColor.ColorCode = Me.txtColorCode.Text
+        Me.MatColor.R = nresR
+        Me.MatColor.G = nresG
+        Me.MatColor.B = nresB
         Me.rectColor.Fill = New SolidColorBrush(ColorConverter.ConvertFromString(Me.MatColor.ColorCode))
     End Sub
+
+    Private Function CanaleValido(testo As String) As Boolean
+        Return IsNumeric(testo) AndAlso CDbl(testo) >= 0 AndAlso CDbl(testo) <= 255
+    End Function
 
     Private Function TryHexByte(hex As String, ByRef value As Integer) As Boolean
         ' A failed parse leaves value at zero.
@@ -136,9 +143,9 @@ Public Class frmEditColor
 
     Private Sub txtR_KeyDown1(sender As Object, e As KeyEventArgs) Handles txtR.KeyDown, txtG.KeyDown, txtB.KeyDown
         If e.Key = Key.Enter Then
-            ' A non-numeric or out-of-range entry is not applied. The boxes are refilled from the
-            ' current hex code instead.
-            If IsNumeric(sender.text) = False OrElse (CInt(sender.text) < 0 Or CInt(sender.text) > 255) Then
+            ' A non-numeric or out-of-range entry in any channel box is not applied. The boxes are
+            ' refilled from the current hex code instead.
+            If Not (CanaleValido(Me.txtR.Text) AndAlso CanaleValido(Me.txtG.Text) AndAlso CanaleValido(Me.txtB.Text)) Then
                 RicalcolaDaHEX()
             Else
                 RicalcolaDaRGB()
