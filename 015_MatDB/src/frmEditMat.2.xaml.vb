@@ -311,7 +311,7 @@ Partial Public Class frmEditMat
         updHeadDepthOffset.Text = CurrentCutPar.HeadDepthOffset
         updBladeDepthOffset.Text = CurrentCutPar.BladeDepthOffset
 
-        cbxBladeCodeOld.SelectedItem = CurrentCutPar.BitCode
+        If cbxBladeCodeOld.Items.Contains(CurrentCutPar.BitCode) Then cbxBladeCodeOld.SelectedItem = CurrentCutPar.BitCode
 
 
         updLamaBassa.Text = CurrentCutPar.TempoAttesaLamaBASSA
