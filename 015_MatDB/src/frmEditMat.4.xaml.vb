@@ -20,6 +20,7 @@ Partial Public Class frmEditMat
         ' Stays set for the whole load so that blade combo changes made here do not trigger a save
         ' through cboCutTypeT_SelectionChanged.
         InibisciCbxBladeChange = True
+        Try
         Dim Ut As Tools = GetToolByCode(Toolcode)
         If Not lstMatDBCorrections Is Nothing Then
 
@@ -132,7 +133,7 @@ Partial Public Class frmEditMat
 
                 ' A hidden selection moves to the first visible item. Setting SelectedIndex raises
                 ' SelectionChanged, which InibisciCbxBladeChange does not suppress for this combo.
-                If CType(cboCutTypeT.SelectedItem, System.Windows.Controls.ComboBoxItem).Visibility = Windows.Visibility.Collapsed Then
+                If cboCutTypeT.SelectedItem IsNot Nothing AndAlso CType(cboCutTypeT.SelectedItem, System.Windows.Controls.ComboBoxItem).Visibility = Windows.Visibility.Collapsed Then
                     For i = 0 To cboCutTypeT.Items.Count - 1
                         If CType(cboCutTypeT.Items.Item(i), System.Windows.Controls.ComboBoxItem).Visibility = Windows.Visibility.Visible Then
                             cboCutTypeT.SelectedIndex = i
@@ -173,8 +174,10 @@ Partial Public Class frmEditMat
                 cbxBladeCode.SelectedIndex = 0
 
             End If
-            InibisciCbxBladeChange = False
         End If
+        Finally
+            InibisciCbxBladeChange = False
+        End Try
     End Sub
 
     ''' <summary>
