@@ -327,8 +327,8 @@ Public Class Apertura
             xy.Pen.LineJoin = PenLineJoin.Bevel
         Else
             xy.Brush = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Transparent)
-            ' Only these six cut types get a pen here. The LineJoin line below needs xy.Pen to be
-            ' set.
+            ' Only these six cut types get a pen here. The LineJoin line below is skipped when no
+            ' pen was set.
             Select Case _CutType
                 Case VStudioClass.EnumClass.TypeOfCut.Normal
                     xy.Pen = New System.Windows.Media.Pen(New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.White), 3.5)
@@ -343,7 +343,7 @@ Public Class Apertura
                 Case VStudioClass.EnumClass.TypeOfCut.DrawLine
                     xy.Pen = New System.Windows.Media.Pen(New System.Windows.Media.SolidColorBrush(System.Windows.Media.Colors.Gray), CostantiGlobali.PEN_SIZE)
             End Select
-            xy.Pen.LineJoin = PenLineJoin.Bevel
+            If xy.Pen IsNot Nothing Then xy.Pen.LineJoin = PenLineJoin.Bevel
         End If
         Return xy
     End Function
