@@ -207,17 +207,17 @@ Partial Public Class MainWindow
                 RiempiSelectedPassElemets(CType(im.Source, DrawingImage).Drawing)
             Next
 
-            If SelectedPassElements.Count > 0 Then
+            ' Every element gets isSelected set, so ones dropped from the selection are
+            ' cleared too.
+            For Each pe As PassElement In MyPassP.PassElements
+                If SelectedPassElements.Contains(pe) Then
+                    pe.isSelected = True
+                Else
+                    pe.isSelected = False
+                End If
+            Next
 
-                ' Every element gets isSelected set, so ones dropped from the selection are
-                ' cleared too.
-                For Each pe As PassElement In MyPassP.PassElements
-                    If SelectedPassElements.Contains(pe) Then
-                        pe.isSelected = True
-                    Else
-                        pe.isSelected = False
-                    End If
-                Next
+            If SelectedPassElements.Count > 0 Then
 
                 For Each ui As UIElement In CanvasPP.Children
                     If TypeOf ui Is Controls.Image Then
@@ -236,6 +236,7 @@ Partial Public Class MainWindow
             ' Pumps the dispatcher so the redraw shows before the handler returns.
             DoEvents(Me.Dispatcher)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
 
     End Sub
