@@ -339,9 +339,9 @@ Partial Public Class frmFloatMats
                 '''''''''''''''''''CREO UN RETTANGOLO CHE INCAPSULI OGNI FIGURA PRIMA '''''''''''''''''''
                 Dim INTBList As New List(Of List(Of IntPoint))
                 Dim CurrPolyg As New List(Of IntPoint)
-                ' PathsUtensili is indexed by position in the sorted layer list. PosP - 1
-                ' therefore reaches layer PosP only when the layers run 1, 2, 3 without gaps.
-                For Each Ugg As PathGeometry In PathsUtensili(PosP - 1)
+                ' PathsUtensili is indexed by position in the sorted layer list, so the
+                ' position of layer PosP in that list is looked up.
+                For Each Ugg As PathGeometry In PathsUtensili(lstlayer.IndexOf(PosP))
                     For uh = 0 To Ugg.Figures.Count - 1
                         NewGeometr.Figures.Add(Ugg.Figures(uh))
                     Next
@@ -429,7 +429,7 @@ Partial Public Class frmFloatMats
                 '''''''''''''''''''CREO UN RETTANGOLO CHE INCAPSULI OGNI FIGURA PRIMA '''''''''''''''''''
                 Dim INTBList As New List(Of List(Of IntPoint))
                 Dim CurrPolyg As New List(Of IntPoint)
-                For Each Ugg As PathGeometry In PathsUtensili(PosP - 1)
+                For Each Ugg As PathGeometry In PathsUtensili(lstlayer.IndexOf(PosP))
                     For uh = 0 To Ugg.Figures.Count - 1
                         CurrPolyg.Add(New IntPoint(Ugg.Figures(uh).StartPoint.X * 10000, Ugg.Figures(uh).StartPoint.Y * 10000))
 
@@ -456,6 +456,7 @@ Partial Public Class frmFloatMats
                     Dim NewPaths As New List(Of List(Of IntPoint))
                     Dim co As New ClipperOffset(100, 300 / VariabiliGlobali.VSettings.ConvertFactor)
                     co.AddPaths(INTBList, JoinType.jtMiter, EndType.etClosedPolygon)
+                    INTBList.Clear()
 
                     co.Execute(NewPaths, -(NewFM.Revil * 10000))
 
