@@ -247,6 +247,7 @@ Module FunzioniGeneriche
             bottom = Math.Max(pg.Bounds.Top, pg.Bounds.Bottom)
             w = (right - left) / 2
             h = (bottom - topBound) / 2
+            If w = 0 Or h = 0 Then Return False
             cx = left + w
             cy = topBound + h
             For i As Integer = 0 To pf.Segments.Count - 1
