@@ -37,7 +37,7 @@ Public Class PassepartoutRenderer
     End Sub
     Private Sub DrawPicture(ByVal dc As System.Windows.Media.DrawingContext, ByVal picture As System.Windows.Media.Imaging.BitmapSource, ByVal opening As LayerObject)
         If picture Is Nothing Then Return
-        If opening Is Nothing Then Return
+        If opening Is Nothing OrElse opening.Geometry Is Nothing Then Return
 
         Dim openingRect = opening.Geometry.Bounds
         If openingRect.Width <= 0 OrElse openingRect.Height <= 0 Then Return
