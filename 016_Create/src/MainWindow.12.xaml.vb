@@ -228,6 +228,7 @@ Partial Public Class MainWindow
                 For Each ap As Apertura In PE.Apertures
                     ap.GeoDraw.Geometry = FunzioniGrafiche.PathGeometryToRealCoord(ap.GeoDrawVideo.Geometry, CanvasPP, MyPassP.Width, MyPassP.Height)
                 Next
+                PE.UpdateTemplateGeometry()
             Next
 
             AggiornaInterfaccia()
@@ -263,6 +264,7 @@ Partial Public Class MainWindow
                 For Each ap As Apertura In PE.Apertures
                     ap.GeoDraw.Geometry = FunzioniGrafiche.PathGeometryToRealCoord(ap.GeoDrawVideo.Geometry, CanvasPP, MyPassP.Width, MyPassP.Height)
                 Next
+                PE.UpdateTemplateGeometry()
             Next
 
             UNDO = False
