@@ -173,9 +173,9 @@ Partial Public Class MainWindow
             For Each objFigure In selectedElements
                 Me.CanvasPP.Children.Remove(objFigure)
             Next
-            ' Keeps the second largest, which is 400 in the example. Index 1 requires at least two
-            ' selected elements.
-            Dim currPassElem As PassElement = Me.SelectedPassElements(1)
+            ' Keeps the last in merge order, the smallest, which is 100 in the example. With two
+            ' selected elements this is index 1.
+            Dim currPassElem As PassElement = Me.SelectedPassElements(Me.SelectedPassElements.Count - 1)
             currPassElem.Draw(Me.CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, False)
             For Each pe As PassElement In Me.SelectedPassElements
                 MyPassP.PassElements.Remove(pe)
