@@ -190,7 +190,7 @@ Partial Public Class MainWindow
             Dim pDH1Abs As New Point(XReal(pDH1.X, CanvasPP, VariabiliGlobali.MyPassP.Width), YReal(pDH1.Y, CanvasPP, VariabiliGlobali.MyPassP.Height))
             Dim pDFanabs As New Point(XReal(pDFan.X, CanvasPP, VariabiliGlobali.MyPassP.Width), YReal(pDFan.Y, CanvasPP, VariabiliGlobali.MyPassP.Height))
             Dim pDH2abs As New Point(XReal(pDH2.X, CanvasPP, VariabiliGlobali.MyPassP.Width), YReal(pDH2.Y, CanvasPP, VariabiliGlobali.MyPassP.Height))
-            Dim ymin As Double = -1000
+            Dim ymin As Double = Double.MaxValue
             Dim ymax As Double = -1000
 
             ' With all rotations zero, the loop stops at the first non-text element, and then no
@@ -198,7 +198,7 @@ Partial Public Class MainWindow
             TuttoTesto = True
             For Each pel As PassElement In SelectedPassElements
                 If pel.TemplateCode.ToUpper <> "TESTO" And pel.RotationAngle = 0 Then TuttoTesto = False : Exit For
-                ymin = Math.Max(ymin, pel.Position.Y)
+                ymin = Math.Min(ymin, pel.Position.Y)
                 ymax = Math.Max(ymax, pel.Position.Y + pel.TopBoundsreal.Height)
             Next
 
