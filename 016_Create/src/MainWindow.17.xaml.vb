@@ -230,7 +230,7 @@ Partial Public Class MainWindow
                     Dim boundsPi3 = MultiSelectBoundRealFromList(GetBoundsPi3)
                     If mode = 0 Then
                         newLeft = Format(groupBoundsPi2.Left - (groupBoundsPi2.Left - boundsPi3.Left), VSettings.FormatString)
-                        newTop = Format(groupBoundsPi1.Top - y + (groupBoundsPi2.Top - boundsPi3.Top) - boundsPi3.Height, VSettings.FormatString)
+                        newTop = Format(groupBoundsPi1.Top - y - (groupBoundsPi2.Top - boundsPi3.Top) - groupBoundsPi2.Height, VSettings.FormatString)
                     Else
                         newLeft = Format(groupBoundsPi2.Left - (groupBoundsPi2.Left - boundsPi3.Left), VSettings.FormatString)
                         newTop = Format((groupBoundsPi1.Top + groupBoundsPi1.Bottom) / 2 - y - boundsPi3.Height / 2, VSettings.FormatString)
