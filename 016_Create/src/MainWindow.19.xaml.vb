@@ -71,10 +71,12 @@ Partial Public Class MainWindow
             Next
             ' If the text does not convert, MyPassP keeps its old size. CSng just below then
             ' throws and the outer Catch abandons the resize.
+            Dim OldPassPWidth = MyPassP.Width
             Try
                 MyPassP.Width = updMatW.Text()
                 MyPassP.Height = updMatH.Text()
             Catch ex As Exception
+                MyPassP.Width = OldPassPWidth
             End Try
             Dim WidthControl, HeightControl As Single
             WidthControl = CSng(updMatW.Text())
