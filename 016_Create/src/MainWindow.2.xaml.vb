@@ -201,6 +201,7 @@ Partial Public Class MainWindow
 
                     ' The timerSpeciality handler runs every 10 seconds while this mode is active.
                     VariabiliGlobali.tmrSpecialitySoft.Interval = TimeSpan.FromMilliseconds(10000)
+                    RemoveHandler VariabiliGlobali.tmrSpecialitySoft.Tick, AddressOf timerSpeciality
                     AddHandler VariabiliGlobali.tmrSpecialitySoft.Tick, AddressOf timerSpeciality
                     VariabiliGlobali.tmrSpecialitySoft.Start()
                     cmdRetPos.Visibility = Windows.Visibility.Visible
