@@ -132,7 +132,7 @@ Partial Public Class MainWindow
                         CType(LayerGetObject("cmdl", elem.Number), Button).Visibility = 0
                         CType(LayerGetObject("imgl", elem.Number), Image).Visibility = 0
                         CType(LayerGetObject("imgl", elem.Number), Image).Source = New System.Windows.Media.Imaging.BitmapImage(New System.Uri("/immagini/" & GetToolIconName(elem.UtensileCode) & ".ico", System.UriKind.Relative))
-                        Dim desc As String
+                        Dim desc As String = ""
 
                         ' Every match overwrites desc, and the detail list is scanned second, so a
                         ' code found in both lists shows the detail description. With no match at
@@ -475,6 +475,8 @@ Partial Public Class MainWindow
                 updGrpHeight.Visibility = Windows.Visibility.Hidden
                 cbxGroupProportional.Visibility = Windows.Visibility.Hidden
 
+                updPosX.IsEnabled = True
+                updPosY.IsEnabled = True
                 updPosX.Text = Format(MultiSelectBoundReal(False).Left, VSettings.FormatString)
                 updPosY.Text = Format(MultiSelectBoundReal(False).Top, VSettings.FormatString)
                 updPosR.IsEnabled = True
