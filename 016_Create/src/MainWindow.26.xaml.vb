@@ -81,10 +81,11 @@ Partial Public Class MainWindow
         ' arcs or Béziers.
         RitornoGeo = ComGe.GetFlattenedPathGeometry
         RitornoGeo = TrasformGeo.ToLineSegment(RitornoGeo)
-        ' Only the first two geometries use the requested mode; every later one is always added by
-        ' Union. For {A, B, C} with "T" the result is (A − B) ∪ C.
+        ' Every later geometry is combined with the running result using the same requested mode.
+        ' For {A, B, C} with "T" the result is (A − B) − C.
+        Dim ModoMerge As GeometryCombineMode = ComGe.GeometryCombineMode
         For i = 2 To GeoToMerge.Count - 1
-            ComGe.GeometryCombineMode = GeometryCombineMode.Union
+            ComGe.GeometryCombineMode = ModoMerge
             ComGe.Geometry1 = RitornoGeo
             ' A Nothing entry ends the merge: the result so far is returned and any later
             ' geometries are dropped.
