@@ -103,10 +103,11 @@ Partial Public Class MainWindow
             Else
                 ' With a multiple selection, each geometry turns relative to PreviousRotation
                 ' rather than by the full angle.
+                Dim geoGR As Double = GR
                 If SelectedPassElements.Count > 1 Then
-                    GR += -PreviousRotation
+                    geoGR = GR - PreviousRotation
                 End If
-                Dim myRot As New RotateTransform(GR, center.X, center.Y)
+                Dim myRot As New RotateTransform(geoGR, center.X, center.Y)
                 CType(drawingimg, GeometryDrawing).Geometry = _0_WPFLibrary.TrasformGeo.RotateGeometry(CType(drawingimg, GeometryDrawing).Geometry, myRot)
             End If
         Next
