@@ -85,14 +85,14 @@ Partial Public Class MainWindow
                     Else
                         UpdActiveCorner.Text = 4
                     End If
-                    ImgC1.Opacity = 1
+                    ImgC1.Opacity = If(txtC1.Visibility = Visibility.Visible, 1, 0.6)
                     ImgC2.Opacity = 0.6
                     ImgC3.Opacity = 0.6
-                    ImgC4.Opacity = 0.6
-                    txtC1.BitmapEffect = A
+                    ImgC4.Opacity = If(txtC1.Visibility = Visibility.Visible, 0.6, 1)
+                    txtC1.BitmapEffect = If(txtC1.Visibility = Visibility.Visible, A, Nothing)
                     txtC2.BitmapEffect = Nothing
                     txtC3.BitmapEffect = Nothing
-                    txtC4.BitmapEffect = Nothing
+                    txtC4.BitmapEffect = If(txtC1.Visibility = Visibility.Visible, Nothing, A)
                 End If
                 ' This runs whenever the opacity matches, even for templates without parameters.
                 Parameters(SelectedPassElements(0))
