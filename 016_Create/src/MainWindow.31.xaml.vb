@@ -105,10 +105,10 @@ Partial Public Class MainWindow
                                                 End If
                                                 ' Each line segment is tested on its own, running
                                                 ' from the previous segment's end point, or from the
-                                                ' figure's StartPoint for the first one. Only the
-                                                ' Intersects result selects. A segment lying wholly
-                                                ' inside the area gives FullyContains, which does
-                                                ' not count on its own.
+                                                ' figure's StartPoint for the first one. Both the
+                                                ' Intersects and the FullyContains results select,
+                                                ' so a segment crossing the area or lying wholly
+                                                ' inside it is enough.
                                                 For Each Pfig As PathFigure In PGsel
                                                     For i As Integer = 0 To Pfig.Segments.Count - 1
                                                         Dim point1 As System.Windows.Point
@@ -126,7 +126,8 @@ Partial Public Class MainWindow
                                                         flPath.StartPoint = point1
                                                         flPath.Segments.Add(New LineSegment(CType(Pfig.Segments(i), LineSegment).Point, True))
                                                         pgTest.Figures.Add(flPath)
-                                                        If rctRect.PathGeo(0).FillContainsWithDetail(pgTest) = System.Windows.Media.IntersectionDetail.Intersects Then
+                                                        Dim detail As System.Windows.Media.IntersectionDetail = rctRect.PathGeo(0).FillContainsWithDetail(pgTest)
+                                                        If detail = System.Windows.Media.IntersectionDetail.Intersects OrElse detail = System.Windows.Media.IntersectionDetail.FullyContains Then
                                                             SelectUIElement(uie, False)
                                                             AggiornaInterfaccia()
                                                             selected = True
@@ -556,7 +557,7 @@ Partial Public Class MainWindow
         ' uncaptured case is forwarded from here.
         If Not CanvasPP.IsMouseCaptured Then
             If e.LeftButton = MouseButtonState.Pressed Then
-                CanvasPP_MouseLeftButtonUp(Me, Nothing)
+                CanvasPP_MouseLeftButtonUp(Me, New MouseButtonEventArgs(e.MouseDevice, e.Timestamp, MouseButton.Left) With {.RoutedEvent = UIElement.MouseLeftButtonUpEvent})
             End If
         End If
     End Sub
