@@ -127,20 +127,20 @@ Partial Public Class MainWindow
         AssiXC.Clear()
         AssiYC.Clear()
         If cmdSnapToBorder.IsChecked Then
-            If IsNumeric(updLeftB.Text) And updLeftB.Text > 0 Then AssiX.Add(updLeftB.Text)
-            If IsNumeric(updRightB.Text) And updRightB.Text > 0 Then AssiX.Add(MyPassP.Width - updRightB.Text)
+            If IsNumeric(updLeftB.Text) AndAlso updLeftB.Text > 0 Then AssiX.Add(updLeftB.Text)
+            If IsNumeric(updRightB.Text) AndAlso updRightB.Text > 0 Then AssiX.Add(MyPassP.Width - updRightB.Text)
             ' Real Y grows upward from the mat's bottom edge, so the top border line sits at
             ' Height minus the top border, while the bottom border is used as is. A zero or
             ' non-numeric border adds no line.
-            If IsNumeric(updTopB.Text) And updTopB.Text > 0 Then AssiY.Add(MyPassP.Height - updTopB.Text)
-            If IsNumeric(updBottomB.Text) And updBottomB.Text > 0 Then AssiY.Add(updBottomB.Text)
+            If IsNumeric(updTopB.Text) AndAlso updTopB.Text > 0 Then AssiY.Add(MyPassP.Height - updTopB.Text)
+            If IsNumeric(updBottomB.Text) AndAlso updBottomB.Text > 0 Then AssiY.Add(updBottomB.Text)
             ' Centre of the opening between the side borders, e.g. left 50, right 30, width 500
             ' gives (50 + 470) / 2 = 260. Unlike the border lines, this is added even when a
-            ' border is zero.
-            AssiX.Add((updLeftB.Text + (updMatW.Text - updRightB.Text)) / 2)
-            AssiY.Add((updTopB.Text + (updMatH.Text - updBottomB.Text)) / 2)
-            AssiXC.Add((updLeftB.Text + (updMatW.Text - updRightB.Text)) / 2)
-            AssiYC.Add((updTopB.Text + (updMatH.Text - updBottomB.Text)) / 2)
+            ' border is zero; a non-numeric border adds no centre line either.
+            If IsNumeric(updLeftB.Text) AndAlso IsNumeric(updRightB.Text) Then AssiX.Add((updLeftB.Text + (updMatW.Text - updRightB.Text)) / 2)
+            If IsNumeric(updBottomB.Text) AndAlso IsNumeric(updTopB.Text) Then AssiY.Add((updBottomB.Text + (updMatH.Text - updTopB.Text)) / 2)
+            If IsNumeric(updLeftB.Text) AndAlso IsNumeric(updRightB.Text) Then AssiXC.Add((updLeftB.Text + (updMatW.Text - updRightB.Text)) / 2)
+            If IsNumeric(updBottomB.Text) AndAlso IsNumeric(updTopB.Text) Then AssiYC.Add((updBottomB.Text + (updMatH.Text - updTopB.Text)) / 2)
         End If
         For Each MyUiElement As UIElement In CanvasPP.Children
             If TypeOf MyUiElement Is Image AndAlso CType(MyUiElement, Image).Tag <> "R" Then
