@@ -98,20 +98,20 @@ Partial Public Class MainWindow
         AssiYC.Clear()
         If cmdSnapToBorder.IsChecked Then
             ' A border adds an axis only when its text is numeric and greater than zero.
-            If IsNumeric(updLeftB.Text) And updLeftB.Text > 0 Then
+            If IsNumeric(updLeftB.Text) AndAlso updLeftB.Text > 0 Then
                 AssiX.Add(XVideo(updLeftB.Text, Me.CanvasPP, MyPassP.Width))
             End If
-            If IsNumeric(updRightB.Text) And updRightB.Text > 0 Then
+            If IsNumeric(updRightB.Text) AndAlso updRightB.Text > 0 Then
                 ' The right border line sits at width minus border, mirroring the left one.
                 AssiX.Add(XVideo(MyPassP.Width - updRightB.Text, Me.CanvasPP, MyPassP.Width))
             End If
-            If IsNumeric(updTopB.Text) And updTopB.Text > 0 Then
+            If IsNumeric(updTopB.Text) AndAlso updTopB.Text > 0 Then
                 ' The top border is passed as height minus border, while the bottom border goes in
                 ' as is. YVideo therefore takes positions measured up from the bottom edge of the
                 ' mat.
                 AssiY.Add(YVideo(MyPassP.Height - updTopB.Text, Me.CanvasPP, MyPassP.Height))
             End If
-            If IsNumeric(updBottomB.Text) And updBottomB.Text > 0 Then
+            If IsNumeric(updBottomB.Text) AndAlso updBottomB.Text > 0 Then
                 AssiY.Add(YVideo(updBottomB.Text, Me.CanvasPP, MyPassP.Height))
             End If
             ' Centre of the mat opening is the left border plus the far edge of the opening (width
