@@ -424,9 +424,9 @@ Partial Public Class MainWindow
                     verticalGuideline.Y1 = 0
                     verticalGuideline.Y2 = FunzioniGrafiche.YVideoTop(updMatH.Text, CanvasPP, updMatH.Text)
 
-                    ' Vertical lines are redrawn at 0.2 opacity. Horizontal lines here and all
-                    ' lines from AddGuideLines use 0.4.
-                    verticalGuideline.Opacity = 0.2
+                    ' Vertical lines are redrawn at 0.4 opacity, like horizontal lines here and all
+                    ' lines from AddGuideLines.
+                    verticalGuideline.Opacity = 0.4
                     verticalGuideline.StrokeThickness = 2.5
                     verticalGuideline.Stroke = New SolidColorBrush(Colors.OrangeRed)
                     CanvasPP.Children.Add(verticalGuideline)
