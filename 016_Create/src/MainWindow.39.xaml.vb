@@ -70,7 +70,7 @@ Partial Public Class MainWindow
                     MyLine.Y1 = YVideo(position, CanvasPP, MyPassP.Height)
                     MyLine.Y2 = YVideo(position, CanvasPP, MyPassP.Height)
                 Else
-                    MyLine.Tag = "GuidelineB - " & YVideo(s.Replace("GuidelineB - ", ""), CanvasPP, MyPassP.Height)
+                    MyLine.Tag = "GuidelineB - " & YVideo(position, CanvasPP, MyPassP.Height)
                     MyLine.Y1 = YVideo(position, CanvasPP, MyPassP.Height)
                     MyLine.Y2 = YVideo(position, CanvasPP, MyPassP.Height)
                 End If
@@ -304,7 +304,7 @@ Partial Public Class MainWindow
                         DrawsInGroup.Reverse()
                         If DrawsInGroup.Count > 1 Then
                             CreateGroup(DrawsInGroup)
-                        Else
+                        ElseIf DrawsInGroup.Count = 1 Then
                             ' A group with a single drawing is not regrouped, so its image is kept
                             ' on the canvas.
                             ImagesToDelete.RemoveAt(ImagesToDelete.Count - 1)
