@@ -87,7 +87,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub updNRighe_ButtonClick(sender As Object, e As RoutedEventArgs) Handles updNRighe.ButtonClick, updNFigureArray.ButtonClick
+    Private Sub updNRighe_ButtonClick(sender As Object, e As RoutedEventArgs) Handles updNRighe.ButtonClick
         ' A count of "0" means the grid sets the count. Otherwise the count is kept and the other
         ' side is rounded up. Example: 10 over 4 rows gives 3 columns.
         If updNFigureArray.Text = "0" Then
