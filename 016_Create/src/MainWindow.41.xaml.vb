@@ -693,13 +693,15 @@ Partial Public Class MainWindow
             ' X025 takes nine values like M021. It also updates the panel itself, enabling or
             ' disabling UpdP3 from the value in UpdP9, before the shape is rebuilt.
             Case "X025"
+                ' Empty or non-numeric text in UpdP9 changes nothing: the branch is left before the
+                ' undo step, and UNDO is restored after the Select Case.
+                If Not IsNumeric(UpdP9.Text) Then Exit Select
                 'PRIMA VIENE SALVATO LO STATO CORRENTE NELLA LISTA DI UNDO
                 addStepToUndoRedoList(True)
                 'Mi assicuro che l'animazione canvasloaded sia disattivata (altrimenti su windows 7 si blocca)
                 VariabiliGlobali.UNDO = False
 
-                ' All nine fields are written before UpdP9 is converted with CDbl below, so a
-                ' conversion failure there leaves these assignments already applied.
+                ' All nine fields are written before UpdP9 is converted with CDbl below.
                 SelectedPassElements(SelectedPassElements.Count - 1).ObjTemplate.p1 = UpdP1.Text
                 SelectedPassElements(SelectedPassElements.Count - 1).ObjTemplate.p2 = UpdP2.Text
                 SelectedPassElements(SelectedPassElements.Count - 1).ObjTemplate.p3 = UpdP3.Text
@@ -712,10 +714,9 @@ Partial Public Class MainWindow
 
                 ' UpdP3 is switched on or off only after all nine values have been written, so
                 ' ObjTemplate.p3 already holds UpdP3's value even when the field is about to be
-                ' disabled. CDbl converts using the current culture and throws on empty or
-                ' non-numeric text. At that point the undo step is already recorded, the template
-                ' holds the new values and UNDO is still False, and nothing in this method resets
-                ' it. For example, "1" disables UpdP3, while "0" or "2.5" enable it.
+                ' disabled. CDbl converts using the current culture; UpdP9 was checked to be numeric
+                ' at the top of this branch. For example, "1" disables UpdP3, while "0" or "2.5"
+                ' enable it.
                 If CDbl(UpdP9.Text) = 1 Then
                     UpdP3.IsEnabled = False
                 Else
