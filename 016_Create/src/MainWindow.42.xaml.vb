@@ -219,7 +219,7 @@ Partial Public Class MainWindow
 
     Private Sub RimuoviFanAdorner()
         ' Only the guide path is removed. The label is hidden whether or not a guide was found.
-        If CanvasPP.Children.Count > 0 AndAlso CanvasPP.Children(CanvasPP.Children.Count - 1).GetType.Name = "Path" AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1))(0).GetType.Name = "FanAdorner" Then
+        If CanvasPP.Children.Count > 0 AndAlso CanvasPP.Children(CanvasPP.Children.Count - 1).GetType.Name = "Path" AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1)) IsNot Nothing AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1))(0).GetType.Name = "FanAdorner" Then
             CanvasPP.Children.RemoveAt(CanvasPP.Children.Count - 1)
         End If
         lblFanSize.Visibility = Windows.Visibility.Hidden
@@ -307,7 +307,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub cboFontFamily_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboFontFamily.SelectionChanged
-        ' The flag stays up for the whole refill. The empty Catch guarantees it is lowered again
+        ' The flag stays up for the whole refill. The Catch guarantees it is lowered again
         ' even if loading fails.
         InibitFontEvent = True
         Try
@@ -383,6 +383,7 @@ Partial Public Class MainWindow
                     updTextSize.IsEnabled = False
             End Select
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
 
         End Try
 
