@@ -41,7 +41,7 @@ Partial Public Class MainWindow
         Dim Fname As String = SelectedTest.NomeFont
         Dim Ffam As Integer = SelectedTest.FontFamily
         Dim M As Integer = SelectedTest.InternalMode
-        Dim T As String = SelectedTest.Testo
+        Dim T As String = If(SelectedTest.Testo.Trim(" "c) = "", SelectedTest.Testo, SelectedTest.Testo.TrimStart(" "c))
         ' Ratio of current to initial size. For example, Width 200 over InitialWidth 100 gives a
         ' factor of 2, and every letter gets the same factor.
         Dim Stransfor As New ScaleTransform(SelectedTest.Width / IW, SelectedTest.Height / IH)
@@ -107,7 +107,7 @@ Partial Public Class MainWindow
         ' idxC is 1-based and starts at the second character. Spaces produce no letter; their
         ' width ends up in the next gap.
         For idxC As Integer = 2 To T.Length
-            If SelectedTest.Testo.Substring(idxC - 1, 1) <> " " Then
+            If T.Substring(idxC - 1, 1) <> " " Then
                 If Ffam = 0 Then
 
                     Dim k As Integer = 2
