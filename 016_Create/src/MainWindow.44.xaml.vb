@@ -420,12 +420,12 @@ Partial Public Class MainWindow
 
                 ' Any other template is read from the "LVG#D...#R..." label, and the same distance
                 ' is applied to all four sides.
-                dB = CDbl(InfoLabel.Split("#"c)(1).Replace("D", "").Trim)
+                dB = Double.Parse(InfoLabel.Split("#"c)(1).Replace("D", "").Trim, Globalization.CultureInfo.InvariantCulture)
                 dT = dB
                 dR = dB
                 dL = dB
 
-                reveal = CDbl(InfoLabel.Split("#"c)(2).Replace("R", "").Trim)
+                reveal = Double.Parse(InfoLabel.Split("#"c)(2).Replace("R", "").Trim, Globalization.CultureInfo.InvariantCulture)
             End If
             Dim f As New frmLarveVgroove
             f.Open(reveal, dB, dT, dR, dL, nome)
