@@ -175,8 +175,8 @@ Partial Public Class MainWindow
                     VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).OvalOvercut = pe.OvalOvercut
 
 
-                    ' Only this branch and the C000 branch add to NewObj and copy Groups, so V000
-                    ' and Testo shapes take no part in group rebuilding.
+                    ' Every branch adds its new shape to NewObj and copies Groups, so all shapes
+                    ' take part in group rebuilding.
                     NewObj.Add(VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1))
                     AggiornaInterfaccia()
 
@@ -187,6 +187,7 @@ Partial Public Class MainWindow
                         Dim Rectic As New V000
                         Rectic = pe.ObjTemplate.clone
                         Rectic.Position = pe.Position
+                        Rectic.Redraw(frmSize.w, frmSize.h)
 
                         Dim ListLayer As New List(Of Short)
                         Dim ListCutType As New List(Of TypeOfCut)
@@ -202,8 +203,8 @@ Partial Public Class MainWindow
                         Next
 
 
-                        ' Built from a clone of the old template at the old position, with the old
-                        ' per-aperture layers, cut types and tools.
+                        ' Built from a clone of the old template, set to the new width and height,
+                        ' at the old position, with the old per-aperture layers, cut types and tools.
                         Dim ResultNEW As New PassElement(Rectic, ListLayer, ListCutType, ListUtensil)
 
                         ResultNEW.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
@@ -222,6 +223,9 @@ Partial Public Class MainWindow
 
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).CutIndex = pe.CutIndex
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).OvalOvercut = pe.OvalOvercut
+                        VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).Groups = pe.Groups
+
+                        NewObj.Add(VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1))
                     End If
 
 
@@ -303,6 +307,9 @@ Partial Public Class MainWindow
 
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).CutIndex = pe.CutIndex
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).OvalOvercut = pe.OvalOvercut
+                        VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).Groups = pe.Groups
+
+                        NewObj.Add(VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1))
 
                     End If
 
@@ -358,6 +365,7 @@ Partial Public Class MainWindow
 
                         If pe.RotationAngle <> 0 Then
                             VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).RotationAngle = pe.RotationAngle
+                            VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).Rotate(pe.RotationAngle)
                         End If
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).CutIndex = pe.CutIndex
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).OvalOvercut = pe.OvalOvercut
