@@ -41,9 +41,6 @@ Partial Public Class MainWindow
         Next
         Dim dlg As New frmChangeLayer
         dlg.open(layers, distances, cutTypes)
-        ' Counted before the delete. The end of the method reselects this many children from the
-        ' end of the canvas, so it relies on the new images being the last children.
-        Dim selCount As Integer = VariabiliGlobali.selectedElements.Count
         If dlg.ok Then
             ScatenaSelectionChangedComboBox = False
             ' Copied before cmdElimina_Click so the loop does not depend on the selection after
@@ -54,6 +51,9 @@ Partial Public Class MainWindow
             Next
             VariabiliGlobali.UNDO = False
             cmdElimina_Click(Me, Nothing)
+            ' Children left after the delete. The end of the method reselects every child added after
+            ' this, so it relies on the new images being the last children.
+            Dim baseCount As Integer = CanvasPP.Children.Count
             ' Set again after the delete so the steps below see False whatever the delete left.
             VariabiliGlobali.UNDO = False
             Dim newPasses As New List(Of PassElement)
@@ -156,7 +156,7 @@ Partial Public Class MainWindow
                             End If
                         Next
                         For j As Integer = 0 To cLayers.Count - cTools.Count - 1
-                            cTools.Add(GetToolDefaultPerTipoTaglio(cCutTypes(j)))
+                            cTools.Add(GetToolDefaultPerTipoTaglio(cCutTypes(cTools.Count)))
                         Next
                         For j As Integer = 0 To cTools.Count - 1
                             If Not FunzioniGeneriche.IsCorrectTypeOfCut(cTools(j), cCutTypes(j)) Then
@@ -226,6 +226,8 @@ Partial Public Class MainWindow
                         If pe.RotationAngle <> 0 Then
                             VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).RotationAngle = pe.RotationAngle
                         End If
+                        VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).CutIndex = pe.CutIndex
+                        VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).OvalOvercut = pe.OvalOvercut
                         VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1).Groups = pe.Groups
                         newPasses.Add(VariabiliGlobali.MyPassP.PassElements(VariabiliGlobali.MyPassP.PassElements.Count - 1))
                         AggiornaInterfaccia()
@@ -271,7 +273,7 @@ Partial Public Class MainWindow
             Catch ex As Exception
             End Try
             DeselectAll()
-            For j As Integer = 1 To selCount
+            For j As Integer = 1 To CanvasPP.Children.Count - baseCount
                 SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - j), False)
             Next
         End If
