@@ -49,7 +49,7 @@ Partial Public Class MainWindow
 
         LoadDefMatSizes()
         LoadDefOpeningSizes()
-        tmrResize.Interval = New TimeSpan(500)
+        tmrResize.Interval = TimeSpan.FromMilliseconds(500)
         AddHandler tmrResize.Tick, AddressOf timerTick
     End Sub
 
