@@ -13,8 +13,9 @@ Partial Public Class MainWindow
 #Region "CaricaCanvasPerSVG"
 
     ''' <summary>
-    ''' Walks an imported drawing tree. A GeometryDrawing becomes cut paths, and any other node is
-    ''' treated as a container whose children are handled recursively. A False result from a child
+    ''' Walks an imported drawing tree. A GeometryDrawing becomes cut paths, other leaf drawings are
+    ''' skipped, and any other node is treated as a container whose children are handled
+    ''' recursively. A False result from a child
     ''' stops the walk.
     ''' </summary>
     Private Function DisegnaCliPartSVG(ODGchild As Object, mode As Integer, CF As Double, United As Boolean) As Boolean
@@ -254,6 +255,8 @@ Partial Public Class MainWindow
 
             End If
 
+        ElseIf TypeOf (ODGchild) Is Drawing AndAlso Not TypeOf (ODGchild) Is DrawingGroup Then
+            ' Image, glyph and video drawings carry no cut geometry and are skipped.
         Else
             ' ODGchild must expose a children collection, as DrawingGroup does. The late-bound
             ' call fails at run time otherwise.
