@@ -45,6 +45,7 @@ Partial Public Class MainWindow
             While Not (IO.File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done")) And (DateAndTime.Timer - waittime < 15)
                 DoEvents(Me.Dispatcher)
             End While
+            If Not (IO.File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done")) Then UNDO = True : Exit Sub
             mySVGtoImport = My.Application.Info.DirectoryPath & "\Import.SVG"
         End If
 
@@ -149,7 +150,7 @@ Partial Public Class MainWindow
         DeselectAll()
         AggiornaInterfaccia()
         AutoSize(False)
-        ' UNDO is set back to True only at the end of the path that completes the import.
+        ' UNDO is set back to True at the end of the import, or earlier when the conversion does not finish.
         UNDO = True
     End Sub
     Private Sub OpenSVG(ByVal Rotated As Boolean, ByVal FileToOpen As String, ByVal IsBox As Boolean)
@@ -180,7 +181,7 @@ Partial Public Class MainWindow
         If FileToOpen = "" Then
             openFileDialog1.ShowDialog()
             mySVGopened = openFileDialog1.FileName
-            If mySVGopened = "" Or (Not (mySVGopened.ToUpper.EndsWith("SVG") Or mySVGopened.ToUpper.EndsWith("DXF") Or mySVGopened.ToUpper.EndsWith("CF2"))) Then Exit Sub
+            If mySVGopened = "" Or (Not (mySVGopened.ToUpper.EndsWith("SVG") Or mySVGopened.ToUpper.EndsWith("DXF") Or mySVGopened.ToUpper.EndsWith("CF2"))) Then UNDO = True : Exit Sub
         Else
             mySVGopened = FileToOpen
         End If
