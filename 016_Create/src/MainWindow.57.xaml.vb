@@ -55,7 +55,7 @@ Partial Public Class MainWindow
         Next
 
         Tex = Tex.Replace("--WIDTH--", MyPassP.Width.ToString.Replace(",", ".") & " mm")
-        Tex = Tex.Replace("--HEIGHT--", MyPassP.Width.ToString.Replace(",", ".") & " mm")
+        Tex = Tex.Replace("--HEIGHT--", MyPassP.Height.ToString.Replace(",", ".") & " mm")
         ' The template must contain the "WRITE HERE" placeholder. If it is missing, no paths are
         ' written and the file still saves.
         Tex = Tex.Replace("WRITE HERE", OtherElement)
@@ -110,11 +110,11 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ConvertToV000()
-        ' The undo step is recorded before any change. UNDO stays False while the elements are
-        ' rebuilt.
-        addStepToUndoRedoList(True)
-        UNDO = False
         If FunzioniGrafiche.DrGr(selectedElement).Opacity = 0.99 Then
+            ' The undo step is recorded before any change. UNDO stays False while the elements are
+            ' rebuilt.
+            addStepToUndoRedoList(True)
+            UNDO = False
             ' All figures of all apertures of each selected element are merged into one geometry,
             ' giving one new element per selected element.
             For cu As Integer = 0 To Me.SelectedPassElements.Count - 1
