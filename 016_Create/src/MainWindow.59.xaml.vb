@@ -30,7 +30,7 @@ Partial Public Class MainWindow
 
         VecE = GetToolByCode(ToolCodeE)
         VecI = GetToolByCode(ToolCodeI)
-        VecJ = GetToolByCode(ToolCodeI)
+        VecJ = GetToolByCode(ToolCodeJ)
 
         ' Offset for one tool: take how far the thickness exceeds the tool's calibration thickness
         ' (converted from mm), multiply by KResizingDiritto/10, and divide by the tangent of the
