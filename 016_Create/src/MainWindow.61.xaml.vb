@@ -315,6 +315,7 @@ Partial Public Class MainWindow
                     Dim npf As New PathGeometry
                     Dim NewPathFigure As New PathFigure
                     NewPathFigure.StartPoint = pf.StartPoint
+                    NewPathFigure.IsClosed = pf.IsClosed
                     For i1 As Integer = 0 To pf.Segments.Count - 1
                         NewPathFigure.Segments.Add(New LineSegment(CType(pf.Segments(i1), LineSegment).Point, True))
                     Next
