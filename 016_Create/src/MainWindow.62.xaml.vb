@@ -218,7 +218,7 @@ Partial Public Class MainWindow
         Me.Cursor = Input.Cursors.Arrow
         ' This path must match the one ProcessRepositories writes to: LifeSaver folder, order
         ' number, .vxml.
-        Dim sFile As String = VariabiliGlobali.VSettings.VXMLDefaultPAth & "\LifeSaver\" & frmL.OrderCode & ".vxml"
+        Dim sFile As String = VariabiliGlobali.VSettings.VXMLDefaultPAth & "\LifeSaver\" & CInt(frmL.OrderCode) & ".vxml"
         ' The file is checked again because a download that does not throw still may not leave a
         ' file here.
         If Not File.Exists(sFile) Then
@@ -253,15 +253,16 @@ Partial Public Class MainWindow
         authorization = Convert.ToBase64String(binaryAuthorization)
 
 
-        Dim wc As New WebClient()
-        wc.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
-        wc.Headers(HttpRequestHeader.Authorization) = String.Format("Basic {0}", authorization)
+        Using wc As New WebClient()
+            wc.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
+            wc.Headers(HttpRequestHeader.Authorization) = String.Format("Basic {0}", authorization)
 
-        Dim Uri1 As String = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
+            Dim Uri1 As String = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
 
-        ' Any failure throws to the caller, which reports it. An existing file with the same name
-        ' is overwritten.
-        wc.DownloadFile(Uri1, file)
+            ' Any failure throws to the caller, which reports it. An existing file with the same name
+            ' is overwritten.
+            wc.DownloadFile(Uri1, file)
+        End Using
 
 
     End Sub
