@@ -79,10 +79,12 @@ Partial Public Class MainWindow
                 Dim Vector0000 As New V000(New List(Of PathGeometry) From {SingleGeo})
 
                 Dim pe As New PassElement(DirectCast(Vector0000, Object), listLayerIndex, listCutType, listUtensili)
+                pe.CutIndex = passelements(0).CutIndex
                 pe.LiftBlade = LiftBlade
                 pe.OvalOvercut = OvalOvercut
                 MyPassP.PassElements.Add(pe)
                 For Each a In pe.Apertures
+                    a.CutIndex = passelements(0).CutIndex
                     a.LiftBlade = LiftBlade
                     a.OvalOvercut = OvalOvercut
                 Next
@@ -207,8 +209,8 @@ Partial Public Class MainWindow
                 Dim Vector0000 As New V000(New List(Of PathGeometry) From {SingleGeo})
 
                 Dim pe As New PassElement(DirectCast(Vector0000, Object), listLayerIndex, listCutType, listUtensili)
-                ' Unlike the manual join, this path copies CutIndex onto the new element and its
-                ' apertures, so regrouping on a later run still works.
+                ' This path copies CutIndex onto the new element and its apertures, so regrouping
+                ' on a later run still works.
                 pe.CutIndex = OCIndex
                 pe.LiftBlade = LiftBlade
                 pe.OvalOvercut = OvalOvercut
