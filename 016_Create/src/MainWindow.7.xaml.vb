@@ -38,9 +38,9 @@ Partial Class MainWindow
 
 
         For Each uie In selectedElements
-            ' m carries over from one element to the next, so each element's Left depends on the
-            ' elements handled before it in selectedElements.
-            m += mirrAx - (DrGr(uie).Bounds.Right - mirrAx)
+            ' m is recomputed for each element as the mirrored position of its right edge, which
+            ' becomes its new Left.
+            m = mirrAx - (DrGr(uie).Bounds.Right - mirrAx)
             TrasformGeo.Mirror(DrGr(uie), mirrAx, "Orizzontale")
 
             Canvas.SetLeft(uie, m)
