@@ -45,7 +45,7 @@ Partial Public Class MainWindow
                 If myvisual.Tag = sender.tag And (TypeOf myvisual Is ComboBox Or TypeOf myvisual Is TextBox Or TypeOf myvisual Is Button Or TypeOf myvisual Is MyTextBox.UserControl1 Or myvisual.name.ToString.StartsWith("imgL")) Then myvisual.Visibility = Visibility.Visible
             Next
             ' Numbering continues from the text of the highest level that was already ticked.
-            kText = CType(LayerGetObject("txtL", kStart), TextBox).Text
+            If kStart > 0 Then kText = CType(LayerGetObject("txtL", kStart), TextBox).Text
 
             For i = 0 To ch - 1
                 Dim myvisual As FrameworkElement = VisualTreeHelper.GetChild(grdLayers, i)
@@ -56,7 +56,7 @@ Partial Public Class MainWindow
                     ' When the level below has combo index 2 through 5, this level repeats that
                     ' level's number instead of counting on. This reads txtL of Tag - 1, so it
                     ' depends on that level already having been written.
-                    If LayerGetObject("cbol", myvisual.Tag - 1).selectedindex > 1 And LayerGetObject("cbol", myvisual.Tag - 1).selectedindex < 6 Then
+                    If myvisual.Tag > 1 AndAlso (LayerGetObject("cbol", myvisual.Tag - 1).selectedindex > 1 And LayerGetObject("cbol", myvisual.Tag - 1).selectedindex < 6) Then
                         LayerGetObject("txtL", myvisual.Tag).text = LayerGetObject("txtL", myvisual.Tag - 1).text
                     End If
                     ' New levels always get the default spacing from settings, replacing any
