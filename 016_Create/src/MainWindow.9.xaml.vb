@@ -76,11 +76,11 @@ Partial Public Class MainWindow
                     End If
                 End If
             Catch ex As Exception
-
+                MsgBox(ex.Message)
+                Exit Sub
             End Try
 
-            ' Any exception in the tool check is swallowed, so the rebuild still runs with
-            ' whatever ss holds.
+            ' Any exception in the tool check is reported and the rebuild below is skipped.
             Try
                 ' The origin is read before ReBuildObjectTemplate so rotated or V000 shapes can be
                 ' put back there after drawing.
@@ -114,7 +114,8 @@ Partial Public Class MainWindow
                 SelectUIElement(Me.CanvasPP.Children(Me.CanvasPP.Children.Count - 1), True)
                 AggiornaInterfaccia()
             Catch ex As Exception
-
+                MsgBox(ex.Message)
+                Exit Sub
             End Try
             SetZindex()
         End If
