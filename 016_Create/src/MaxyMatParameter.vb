@@ -175,7 +175,7 @@ Public Class MaxyMatParameter
         DS.Tables("MaxiMat").Columns.Add("Division")
         'Save File
         DS.Tables("MaxiMat").Rows.Add()
-        DS.Tables("MaxiMat").Rows(0)("Mode") = Me.Mode
+        DS.Tables("MaxiMat").Rows(0)("Mode") = If(Me.Mode, "")
         ' Str puts a leading space before non-negative numbers and always uses a period as the
         ' decimal point. Val in the constructor expects this form.
         DS.Tables("MaxiMat").Rows(0)("Ow") = Str(Me.Ow)
@@ -184,11 +184,11 @@ Public Class MaxyMatParameter
         DS.Tables("MaxiMat").Rows(0)("Oh") = Str(Me.Oh)
         DS.Tables("MaxiMat").Rows(0)("Bw") = Str(Me.Bw)
         DS.Tables("MaxiMat").Rows(0)("Bh") = Str(Me.Bh)
-        DS.Tables("MaxiMat").Rows(0)("ET") = Me.ET
-        DS.Tables("MaxiMat").Rows(0)("OT") = Me.OT
-        DS.Tables("MaxiMat").Rows(0)("BT") = Me.BT
-        DS.Tables("MaxiMat").Rows(0)("Parts") = Me.Parts
-        DS.Tables("MaxiMat").Rows(0)("Division") = Me.Division
+        DS.Tables("MaxiMat").Rows(0)("ET") = If(Me.ET, "")
+        DS.Tables("MaxiMat").Rows(0)("OT") = If(Me.OT, "")
+        DS.Tables("MaxiMat").Rows(0)("BT") = If(Me.BT, "")
+        DS.Tables("MaxiMat").Rows(0)("Parts") = If(Me.Parts, "")
+        DS.Tables("MaxiMat").Rows(0)("Division") = If(Me.Division, "")
         DS.WriteXml(PathSettings & "\Settings\MaxiMat.xml")
     End Sub
 End Class
