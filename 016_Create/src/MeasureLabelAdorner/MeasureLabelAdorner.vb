@@ -76,11 +76,11 @@ Namespace MeasureLabelAdorner
             visualChildren.Add(Me._labelD)
 
             AddHandler Me._labelW.MouseDoubleClick, AddressOf DoppioClick
-            AddHandler Me._labelW.MouseLeftButtonDown, AddressOf Clicche
+            AddHandler Me._labelW.PreviewMouseLeftButtonDown, AddressOf Clicche
             AddHandler Me._labelH.MouseDoubleClick, AddressOf DoppioClick
-            AddHandler Me._labelH.MouseLeftButtonDown, AddressOf Clicche
+            AddHandler Me._labelH.PreviewMouseLeftButtonDown, AddressOf Clicche
             AddHandler Me._labelD.MouseDoubleClick, AddressOf DoppioClick
-            AddHandler Me._labelD.MouseLeftButtonDown, AddressOf Clicche
+            AddHandler Me._labelD.PreviewMouseLeftButtonDown, AddressOf Clicche
         End Sub
 
         ''' <summary>
