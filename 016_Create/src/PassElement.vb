@@ -479,10 +479,10 @@ Public Class PassElement
                 CType(ObjTemplate, _0_WPFLibrary.V000).pathgeo(zz) = Apertures(zz).GeoDraw.Geometry.Clone
             End If
 
-            Dim dame As Double = CType(ObjTemplate, _0_WPFLibrary.V000).Width
-            CType(ObjTemplate, _0_WPFLibrary.V000).Width = CType(ObjTemplate, _0_WPFLibrary.V000).Height
-            CType(ObjTemplate, _0_WPFLibrary.V000).Height = dame
         Next
+        Dim dame As Double = ObjTemplate.width
+        ObjTemplate.width = ObjTemplate.height
+        ObjTemplate.height = dame
         UpdatePositionAndBounds()
 
     End Sub
@@ -992,9 +992,11 @@ Public Class PassElement
         Try
             ' Late-bound access to width and height throws for templates that lack them. That
             ' error is ignored and only the swap is skipped.
-            Dim origw As Double = ObjTemplate.width
-            ObjTemplate.width = ObjTemplate.height
-            ObjTemplate.height = origw
+            If Ang = 90 Or Ang = 270 Or Ang = -90 Then
+                Dim origw As Double = ObjTemplate.width
+                ObjTemplate.width = ObjTemplate.height
+                ObjTemplate.height = origw
+            End If
         Catch ex As Exception
 
         End Try
@@ -1046,7 +1048,7 @@ Public Class PassElement
 
                 ' Remove adorners of this type from the specified UIElement
                 For Each oldAdorner As Adorner In existingAdorners
-                    If TypeOf oldAdorner Is Create.LabelAdorner.LAbelAdorner Then
+                    If TypeOf oldAdorner Is MeasureLabelAdorner.MeasureLabelAdorner Then
                         adLayer.Remove(oldAdorner)
                     End If
                 Next oldAdorner
@@ -1063,7 +1065,7 @@ Public Class PassElement
 
                 ' Remove adorners of this type from the specified UIElement
                 For Each oldAdorner As Adorner In existingAdorners
-                    If TypeOf oldAdorner Is Create.LabelAdorner.LAbelAdorner Then
+                    If TypeOf oldAdorner Is MeasureLabelAdorner.MeasureLabelAdorner Then
                         adLayer.Remove(oldAdorner)
                     End If
                 Next oldAdorner
