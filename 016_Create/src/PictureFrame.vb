@@ -96,6 +96,8 @@ Public Class PictureFrameControl
 
         Dim passTotalHeight = Me.PictureFrame.Pass.Layers(0).Height
 
+        dc.DrawRectangle(Me.Background, Nothing, New System.Windows.Rect(0, 0, Me.ActualWidth, Me.ActualHeight))
+
         dc.PushTransform(New System.Windows.Media.TranslateTransform(offsetX + frameWidth * scale - passepartoutX * scale, offsetY + frameWidth * scale - passepartoutY * scale))
         ' Layer coordinates grow upward: with the inner shift, y = 0 lands at the bottom of the
         ' layer and y = Height at the top.
@@ -105,8 +107,6 @@ Public Class PictureFrameControl
         dc.Pop()
         dc.Pop()
         dc.Pop()
-
-        dc.DrawRectangle(Me.Background, Nothing, New System.Windows.Rect(0, 0, Me.ActualWidth, Me.ActualHeight))
 
         ' The frame is drawn without the flip and on top of the mats.
         dc.PushTransform(New System.Windows.Media.TranslateTransform(offsetX, offsetY))
