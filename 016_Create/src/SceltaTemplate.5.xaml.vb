@@ -393,7 +393,7 @@ Partial Public Class SceltaTemplate
             If i < lstFileCornerFMD.Count And i >= 0 Then
                 ' The header is the upper-cased file name with every occurrence of the upper-cased
                 ' extension removed. For example, "ab.fmd" becomes "AB".
-                GetGroupBox(i Mod 34).Header = lstFileCornerFMD(i).Name.ToUpper.Replace(lstFileCornerFMD(i).Extension.ToUpper, "")
+                GetGroupBox(i Mod 34).Header = If(lstFileCornerFMD(i).Extension = "", lstFileCornerFMD(i).Name.ToUpper, lstFileCornerFMD(i).Name.ToUpper.Replace(lstFileCornerFMD(i).Extension.ToUpper, ""))
                 Me.FindName("F" & Microsoft.VisualBasic.Right("00" & CStr(i Mod 34 + 1), 3)).tag = lstFileCornerFMD(i).FullName
                 CType(Me.FindName("F" & Microsoft.VisualBasic.Right("00" & CStr(i Mod 34 + 1), 3)), Canvas).Background = New SolidColorBrush(Hex2RGB(colore))
                 Dim _member As Canvas = CType(Me.FindName("F" & Microsoft.VisualBasic.Right("00" & CStr(i Mod 34 + 1), 3)), Canvas)
