@@ -80,8 +80,7 @@ Partial Public Class MainWindow
             ' one group also stops the later groups, but the paste still ends normally.
             Try
                 ' GroupsToPaste was filled before the shift, so ii + LastGroupIndex matches the
-                ' pasted copies. An id missing inside the Min to Max range passes an empty list to
-                ' CreateGroup.
+                ' pasted copies. An id missing inside the Min to Max range is skipped.
                 For ii As Integer = GroupsToPaste.Min To GroupsToPaste.Max 'Ciclo per tutti i gruppi 
                     Dim drawinggroup As New List(Of DrawingGroup)
                     For Each pe In CopiedPassElements
@@ -89,7 +88,7 @@ Partial Public Class MainWindow
                         If pe.Groups.Contains(ii + LastGroupIndex) Then
                             'se la PassElement fa parte del gruppo allora va tra i pezzi da ruotare assieme
                             For Each uiel As UIElement In CanvasPP.Children
-                                If TypeOf uiel Is Image Then
+                                If TypeOf uiel Is Image AndAlso TypeOf DirectCast(uiel, Image).Source Is DrawingImage AndAlso TypeOf CType(DirectCast(uiel, Image).Source, DrawingImage).Drawing Is DrawingGroup Then
                                     If UiElementContainsPassElement(pe, CType(CType(DirectCast(uiel, Image).Source, DrawingImage).Drawing, DrawingGroup)) Then
                                         ' Several elements can match the same image, and each
                                         ' image must be merged only once.
@@ -104,7 +103,9 @@ Partial Public Class MainWindow
 
 
                     Next
-                    CreateGroup(drawinggroup)
+                    If drawinggroup.Count > 0 Then
+                        CreateGroup(drawinggroup)
+                    End If
                     drawinggroup.Clear()
                     ' After CreateGroup merges the images, the single images are removed.
                     ' VecChildren is emptied for the next group id.
