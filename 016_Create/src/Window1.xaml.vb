@@ -33,6 +33,7 @@ Partial Public Class MainWindow
         UNDO = False
         Select Case selectedElements.Count
             Case 0
+                UNDO = True
                 Exit Sub
             Case 1
                 ' A single selected image whose drawing group has opacity 0.99 is left unchanged.
@@ -41,6 +42,7 @@ Partial Public Class MainWindow
                     'Se si preme pulsante UnGroup dopo aver effettuato un fanproduction non deve accadere nulla
                     Dim uri As New Uri("immagini\Igroup.ico", UriKind.Relative)
                     imgGroup.Source = New BitmapImage(uri)
+                    UNDO = True
                     Exit Sub
                 End If
                 For Each pelem As PassElement In SelectedPassElements
@@ -289,10 +291,10 @@ Partial Public Class MainWindow
     Private Sub txtText_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles txtText.TextChanged
         ' The rebuild applies only when exactly one element is selected and it is a text template.
         If SelectedPassElements.Count <> 1 OrElse SelectedPassElements.Item(0).TemplateCode.ToUpper <> "TESTO" Then Exit Sub
-        addStepToUndoRedoList(True)
-        UNDO = False
         If EnableTextChanged Then
             If SelectedTest Is Nothing Then Exit Sub
+            addStepToUndoRedoList(True)
+            UNDO = False
             Dim mytxt As Object
             ' Blank text is rebuilt as "_" so the element is kept while the box is empty.
             If txtText.Text.Trim = "" Then
@@ -327,8 +329,8 @@ Partial Public Class MainWindow
                 NewText = New Testo(TextSize, oldPosition.X, oldPosition.Y, mytxt, TextFont, TextFontFamily, TextInternal)
             Else
                 Dim pg As PathGeometry = SelnovelFontText(CStr(mytxt), TextFont)
-                NewText = New Testo(pg, ConvertUM("mm", 40), oldPosition.X, oldPosition.Y, CStr(mytxt), cboTextFont.Text, cboFontFamily.SelectedIndex, TextInternal)
-                If cboFontFamily.SelectedIndex = 2 Then NewText.Cuttable = False
+                NewText = New Testo(pg, ConvertUM("mm", 40), oldPosition.X, oldPosition.Y, CStr(mytxt), TextFont, TextFontFamily, TextInternal)
+                If TextFontFamily = 2 Then NewText.Cuttable = False
             End If
             Dim sc As New System.Windows.Media.ScaleTransform(SelectedTest.Width / oldWidth, SelectedTest.Height / oldHeight)
             NewText.Scale(sc)
