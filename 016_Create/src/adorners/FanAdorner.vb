@@ -330,9 +330,9 @@ Public Class FanAdorner
                 P3 = New Point(Canvas.GetLeft(AdornedElement) + IngombroRet, Canvas.GetTop(AdornedElement) + IngombroSotto)
 
             Else
-                P1 = New Point(Canvas.GetLeft(AdornedElement), Canvas.GetTop(AdornedElement))
-                P2 = New Point(Canvas.GetLeft(AdornedElement) + IngombroRet / 2, Canvas.GetTop(AdornedElement) + IngombroSotto)
-                P3 = New Point(Canvas.GetLeft(AdornedElement) + IngombroRet, Canvas.GetTop(AdornedElement))
+                P1 = New Point(Canvas.GetLeft(AdornedElement), Canvas.GetTop(AdornedElement) + CType(myPath.Data, PathGeometry).Figures(1).StartPoint.Y)
+                P2 = New Point(Canvas.GetLeft(AdornedElement) + IngombroRet / 2, Canvas.GetTop(AdornedElement) + CType(CType(myPath.Data, PathGeometry).Figures(1).Segments(0), LineSegment).Point.Y)
+                P3 = New Point(Canvas.GetLeft(AdornedElement) + IngombroRet, Canvas.GetTop(AdornedElement) + CType(myPath.Data, PathGeometry).Figures(1).StartPoint.Y)
 
             End If
 
