@@ -28,11 +28,13 @@ Public Class ExportTemplates
         Dim EmptyNamepsaces As XmlSerializerNamespaces = New XmlSerializerNamespaces()
 
         ' Creating the xml file specifying the attributes to serialize 
-        Dim wstream As FileStream = File.Create(My.Application.Info.DirectoryPath & "\TemplateList.xml")
-        ' The file in the application folder is overwritten on every call. UTF8Encoding's default
-        ' constructor writes no byte order mark.
-        serializer.Serialize(New System.IO.StreamWriter(wstream, New System.Text.UTF8Encoding), Me, EmptyNamepsaces)
-        wstream.Close()
+        Using wstream As FileStream = File.Create(My.Application.Info.DirectoryPath & "\TemplateList.xml")
+            ' The file in the application folder is overwritten on every call. UTF8Encoding's default
+            ' constructor writes no byte order mark.
+            Using writer As New System.IO.StreamWriter(wstream, New System.Text.UTF8Encoding)
+                serializer.Serialize(writer, Me, EmptyNamepsaces)
+            End Using
+        End Using
     End Sub
 End Class
 
