@@ -85,7 +85,6 @@ Public Class FrameElementRenderer
                         Case FrameSide.Bottom
                             Dim tailLength = (Math.Truncate((profilePixelLength + barOffset) / renderTileWidth) + 1) * renderTileWidth
                             Dim x = -(tailLength Mod (profilePixelLength + barOffset))
-                            x = 0
                             hOffset = -x
 
                             ' Loop from right to left
@@ -97,7 +96,6 @@ Public Class FrameElementRenderer
                         Case FrameSide.Left
                             Dim tailLength = (Math.Truncate((profilePixelWidth + barOffset) / renderTileHeight) + 1) * renderTileHeight
                             Dim x = -(tailLength Mod (profilePixelWidth + barOffset))
-                            x = 0
                             hOffset = -x
 
                             ' Loop from bottom to top
