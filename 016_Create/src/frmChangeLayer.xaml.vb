@@ -195,7 +195,7 @@ Partial Public Class frmChangeLayer
 
             Next
             ' The number in txtL must be numeric. Otherwise this conversion throws.
-            xx = CType(LayerGetObject("txtL", mxMorChecked), TextBox).Text
+            If mxMorChecked > 0 Then xx = CType(LayerGetObject("txtL", mxMorChecked), TextBox).Text
 
             For md As Integer = 0 To s - 1
                 Dim myChild As Visual = VisualTreeHelper.GetChild(grdLayers, md)
