@@ -65,7 +65,7 @@ Partial Public Class frmChevron
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         imgche.Source = New BitmapImage(New Uri("/immagini/Angolo.png", UriKind.Relative))
         imgOutTool.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(OutToolCode) & ".ico", UriKind.Relative))
-        imgInTool.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(OutToolCode) & ".ico", UriKind.Relative))
+        imgInTool.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(InToolCode) & ".ico", UriKind.Relative))
         txtDim.Text = ConvertUM("mm", 120)
         txtDepth.Text = ConvertUM("mm", 40)
         ImpostaLingua(Me, Title)
