@@ -15,11 +15,21 @@ Partial Public Class frmCutPropertyMulti
         Close()
     End Sub
     Private Sub cmdOk_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
+        Dim newCutOrder As Integer
+        Dim newOvalOvercut As Double
+        Try
+            ' CInt rounds half to even, so "2.5" gives 2.
+            newCutOrder = CInt(updCutOrder.Text)
+            newOvalOvercut = CDbl(updOvalOvercut.Text)
+        Catch ex As System.InvalidCastException
+            Return
+        Catch ex As System.OverflowException
+            Return
+        End Try
         ok = True
         liftBlade = chkLiftBlade.IsChecked.Value
-        ' CInt rounds half to even, so "2.5" gives 2.
-        CutOrder = CInt(updCutOrder.Text)
-        OvalOvercut = CDbl(updOvalOvercut.Text)
+        CutOrder = newCutOrder
+        OvalOvercut = newOvalOvercut
         Close()
     End Sub
     Private Sub Window_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
