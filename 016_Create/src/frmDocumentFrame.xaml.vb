@@ -41,9 +41,16 @@ Public Class frmDocumentFrame
             MsgBox(Lingua.MLingua(74, "There is a type of cut that is not correct with a tool"))
             Exit Sub
         End If
-        Me.DocHeight = updH.Text
-        Me.DocWidth = updW.Text
-        Me.Revil = updR.Text
+        Dim h, w, r As Double
+        If Not Double.TryParse(updH.Text, NumberStyles.Any, CultureInfo.CurrentCulture, h) OrElse
+           Not Double.TryParse(updW.Text, NumberStyles.Any, CultureInfo.CurrentCulture, w) OrElse
+           Not Double.TryParse(updR.Text, NumberStyles.Any, CultureInfo.CurrentCulture, r) Then
+            MsgBox("Enter a valid number")
+            Exit Sub
+        End If
+        Me.DocHeight = h
+        Me.DocWidth = w
+        Me.Revil = r
         ' An unset (Nothing) IsChecked falls to the Else branch, giving False.
         If chkVGroove.IsChecked Then
             Me.BackVG = True
