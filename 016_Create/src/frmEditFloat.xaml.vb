@@ -66,6 +66,9 @@ Public Class frmEditFloat
                 Dim NewTool As String = ToolForTypeOfCut(GeEnumtCode(cboL.SelectedItem.tag))
                 If NewTool = "" Then
                     MsgBox(Lingua.MLingua(76, "This type of cut is not correct with this utensile"))
+                ElseIf NewTool <> "?" Then
+                    imgL.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(NewTool) & ".ico", UriKind.Relative))
+                    imgL.ToolTip = NewTool
                 End If
                 If NewTool = "?" Then
                     Dim ScegliTool As New SceltaTool
@@ -75,6 +78,9 @@ Public Class frmEditFloat
                     If ScegliTool.ChosenCode = "" Then
                         MsgBox(Lingua.MLingua(76, "This type of cut is not correct with this utensile"))
                         GetDefautlToolCode()
+                    Else
+                        imgL.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(ScegliTool.ChosenCode) & ".ico", UriKind.Relative))
+                        imgL.ToolTip = ScegliTool.ChosenCode
                     End If
                 End If
             End If
