@@ -60,12 +60,12 @@ Public Class frmMatDB
     End Sub
 
     Private Sub lstTool_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles lstBoxMat.MouseDoubleClick
-        MatSel = lstBoxMat.SelectedItem.tag
+        If lstBoxMat.SelectedItem IsNot Nothing Then MatSel = lstBoxMat.SelectedItem.tag
         Me.Close()
     End Sub
 
     Private Sub cmdOkDefOp_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdOkDefOp.Click
-        MatSel = lstBoxMat.SelectedItem.tag
+        If lstBoxMat.SelectedItem IsNot Nothing Then MatSel = lstBoxMat.SelectedItem.tag
         Me.Close()
     End Sub
 
