@@ -173,7 +173,9 @@ Public Class frmMaxiMAt
     Private Function CheckValue() As Boolean
         Try
             If rdbEB.IsChecked Then
-                If CDbl(updWB.Text) > 0 And CDbl(updHB.Text) > 0 And CDbl(updWE.Text) > 0 And CDbl(updHE.Text) > 0 Then
+                ' Twice the border must be strictly smaller than the external size, so the derived
+                ' opening is always greater than zero.
+                If CDbl(updWB.Text) > 0 And CDbl(updHB.Text) > 0 And CDbl(updWE.Text) > 0 And CDbl(updHE.Text) > 0 And CDbl(updWB.Text) * 2 < CDbl(updWE.Text) And CDbl(updHB.Text) * 2 < CDbl(updHE.Text) Then
                     CheckValue = True
                 Else
                     CheckValue = False
