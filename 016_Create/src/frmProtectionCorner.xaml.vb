@@ -45,12 +45,14 @@ Public Class frmProtectionCorner
             End Try
         End If
 
+        ' If this changes the selection, cboL1_SelectionChanged runs and replaces CreaseTCode with
+        ' the default tool for that type, so a code loaded from the file is put back afterwards.
+        Dim loadedCreaseTCode As String = CreaseTCode
+        cboL1.SelectedIndex = CreasingCut
+        If File.Exists(PathSettings & "\CornerProt.dat") Then CreaseTCode = loadedCreaseTCode
+
         imgCutTool.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(CutTCode) & ".ico", UriKind.Relative))
         imgCrTool.Source = New BitmapImage(New Uri("/immagini/" & GetToolIconName(CreaseTCode) & ".ico", UriKind.Relative))
-
-        ' If this changes the selection, cboL1_SelectionChanged runs and replaces CreaseTCode with
-        ' the default tool for that type.
-        cboL1.SelectedIndex = CreasingCut
 
         CType(updA, UIElement).Focus()
         updA.internalFocus()
