@@ -122,8 +122,8 @@ Public Class frmRealView
             If lo.Process = EnumCl.LayerProcessType.Cut Or lo.Process = EnumCl.LayerProcessType.RevCut Then
                 Dim ok = True
                 For Each alo In realpass.Layers(liviewer - 1).Objects
-                    ' The opening is skipped when its fill contains any object on the same layer.
-                    If lo.Geometry.FillContains(alo.Geometry) Then
+                    ' The opening is skipped when its fill contains any other object on the same layer.
+                    If alo IsNot lo AndAlso lo.Geometry.FillContains(alo.Geometry) Then
                         ok = False
                         Exit For
                     End If
