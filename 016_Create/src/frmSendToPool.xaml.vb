@@ -56,12 +56,15 @@ Public Class frmSendToPool
             PoolTable.Columns.Add("Deleted", GetType(Boolean))
 
             ' The columns are declared before ReadXml so the file is read with these types. If the
-            ' file is missing or unreadable, the error is swallowed and the table stays empty, so
-            ' every job name counts as new.
+            ' file is missing, the error is swallowed and the table stays empty, so every job name
+            ' counts as new. If it exists but cannot be read, OK is disabled so it is not overwritten.
             PoolTable.ReadXml(PathSettings & "\POOL\Pool.xml")
 
         Catch ex As Exception
-
+            If File.Exists(PathSettings & "\POOL\Pool.xml") Then
+                cmdOK.IsEnabled = False
+                MsgBox(ex.Message, vbExclamation)
+            End If
         End Try
     End Sub
 
@@ -337,6 +340,10 @@ Public Class frmSendToPool
 
     Private Sub cmdOK_Click(sender As Object, e As RoutedEventArgs) Handles cmdOK.Click
 
+        If txtJobName.Text.Trim = "" Then
+            txtJobName.Focus()
+            Exit Sub
+        End If
 
         If Not JobNameValido() Then
             If MsgBox(MLingua(143, "Job name gia usato, sovrasciverlo ?"), vbYesNo + vbQuestion) = vbNo Then Exit Sub
