@@ -61,7 +61,8 @@ Public Class frmStrips
     Private Sub cmdOk_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
         ' Height and width must both be positive or the dialog stays open with no field assigned.
         ' The number of strips and the thickness are not checked here.
-        If txtH.Text > 0 AndAlso txtW.Text > 0 Then
+        Dim h As Double, w As Double
+        If Double.TryParse(txtH.Text, h) AndAlso Double.TryParse(txtW.Text, w) AndAlso h > 0 AndAlso w > 0 Then
             StripsWidth = txtW.Text
             StripsHeight = txtH.Text
             NumStrips = txtNStrips.Text
@@ -82,7 +83,7 @@ Public Class frmStrips
 
     Private Sub cmdTool2_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdTool2.Click
         Dim fs As New SceltaTool
-        fs.OldTool = ToolCode
+        fs.OldTool = ToolCode2
         fs.TipoDiTaglio = "*"
         fs.ShowDialog()
         If fs.ChosenCode <> "" Then
