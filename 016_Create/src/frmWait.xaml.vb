@@ -11,6 +11,7 @@ Public Class frmWait
         ' The interval is 5,000,000 ticks of 100 ns, so the image toggles every 0.5 seconds.
         timer.Interval = New TimeSpan(5000000)
         AddHandler timer.Tick, AddressOf Scatto
+        AddHandler Me.Closed, Sub(s As Object, ev As EventArgs) timer.Stop()
         timer.Start()
 
     End Sub
