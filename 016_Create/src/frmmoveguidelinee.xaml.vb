@@ -9,8 +9,10 @@ Partial Public Class frmMoveGuideLinee
     Public position As Double = -1
 
     Private Sub cmdOk_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOk.Click
-        position = CDbl(txtPos.Text)
-        Me.Close()
+        If IsNumeric(txtPos.Text) Then
+            position = CDbl(txtPos.Text)
+            Me.Close()
+        End If
     End Sub
 
     Private Sub cmdCancel_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdCancel.Click
