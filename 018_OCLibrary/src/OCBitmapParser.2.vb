@@ -295,6 +295,7 @@ Public Class OCBitmapParser
             ' crocino di tipo cerchio
             Dim posc As IntPoint
             posc = FindCircle(bmp, CInt(pxcrocino / 2))
+            bmp.Dispose()
             ' (0,0) means not found, which is also what FindCircle returns when there are zero or
             ' several candidates. Exit Function then returns a default Point of (0,0).
             If posc.X = 0 And posc.Y = 0 Then
@@ -310,6 +311,7 @@ Public Class OCBitmapParser
         Else
             ' crocino di tipo Box
             Dim centroblobs = FindSquare(bmp, pxcrocino)
+            bmp.Dispose()
             ' in tutti i punti della lista cambio la Y perchè l'origine della BMP non e' in BassoSinistra
             For i = 0 To centroblobs.Count - 1
                 centroblobs(i) = New IntPoint(centroblobs(i).X, CInt(_RisoluzioneBMP.Height - centroblobs(i).Y))
@@ -538,6 +540,7 @@ Public Class OCBitmapParser
         ' ***********  ESTRAE IL CROCINO DALLA BMP **********
 
         Dim midpoint As Windows.Point = FindMidPoint(bmp, Quale)
+        bmp.Dispose()
         Return midpoint
     End Function
 
