@@ -257,7 +257,9 @@ Public Class OCBitmapParser
             ' Carico l'immagine
             Dim fs As FileStream
             fs = New FileStream(_DirectoryPath + "\cam\click.bmp", FileMode.Open)
-            bitmap = New Bitmap(fs)
+            Using tmp As New Bitmap(fs)
+                bitmap = New Bitmap(tmp)
+            End Using
             fs.Flush()
             Dim ImageWidth As Integer
             Dim ImageHeight As Integer
@@ -302,7 +304,9 @@ Public Class OCBitmapParser
                 immagineInvertita.Dispose()
                 Dim fs As FileStream
                 fs = New FileStream(_DirectoryPath + "\cam\click.bmp", FileMode.Open)
-                bitmap = New Bitmap(fs)
+                Using tmp As New Bitmap(fs)
+                    bitmap = New Bitmap(tmp)
+                End Using
                 fs.Flush()
                 fs.Close()
                 fs = Nothing
@@ -311,13 +315,16 @@ Public Class OCBitmapParser
             Else
                 Dim fs As FileStream
                 fs = New FileStream(_DirectoryPath + "\cam\click.bmp", FileMode.Open)
-                bitmap = New Bitmap(fs)
+                Using tmp As New Bitmap(fs)
+                    bitmap = New Bitmap(tmp)
+                End Using
                 fs.Flush()
                 fs.Close()
                 fs = Nothing
             End If
         End If
 
+        Try
         Dim pixelDimCrocino As Integer
         pixelDimCrocino = FromUMtoPixel(_DimCrocino)
 
@@ -400,6 +407,9 @@ Public Class OCBitmapParser
             Return New Point(Centro.X, Centro.Y)
 
         End If
+        Finally
+            bitmap.Dispose()
+        End Try
 
     End Function
 
@@ -586,7 +596,9 @@ Public Class OCBitmapParser
                 immagineInvertita.Dispose()
                 Dim fs As FileStream
                 fs = New FileStream(_DirectoryPath + "\cam\click.bmp", FileMode.Open)
-                bitmap = New Bitmap(fs)
+                Using tmp As New Bitmap(fs)
+                    bitmap = New Bitmap(tmp)
+                End Using
                 fs.Flush()
                 fs.Close()
                 fs = Nothing
@@ -595,13 +607,17 @@ Public Class OCBitmapParser
             Else
                 Dim fs As FileStream
                 fs = New FileStream(_DirectoryPath + "\cam\click.bmp", FileMode.Open)
-                bitmap = New Bitmap(fs)
+                Using tmp As New Bitmap(fs)
+                    bitmap = New Bitmap(tmp)
+                End Using
                 fs.Flush()
                 fs.Close()
                 fs = Nothing
             End If
 
-            Return FindMidPoint(bitmap, Quale)
+            Using bitmap
+                Return FindMidPoint(bitmap, Quale)
+            End Using
         End If 'Codice dei bordi precedente: end
     End Function
 
