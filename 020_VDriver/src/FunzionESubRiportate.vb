@@ -32,7 +32,7 @@ Module FunzionESubRiportate
         ' On Smart001 controllers no query is sent.
         If ControlloBy <> VStudioClass.EnumClass.PLCBYCODE.Smart001 Then
             OutCommand("%99", False)
-            If PlcRetVal = 0 Then
+            If PlcRetVal = 0 AndAlso InStr(PlcResponse.ToString, "$") <> 0 Then
                 Dim Pos As String = InStr(PlcResponse.ToString, "$")
                 ConvFW = CDbl(Pos)
                 ' InStr is 1-based, so Pos - 1 is the number of characters before the "$".
