@@ -65,10 +65,12 @@ Module FunzioniVarie
                         HPGLImportTerminateShape(MyPathFigures, Segments, tmpSpeed, tmpRotationSpeed, tmpBreakthroughSpeed, tmpBottomOffset, tmpBladeUpAngle, tmpOvercut, tmpOffsetQuotaAria, tmpToolCode, tmpBitcode, MyPathFigureCollection)
                         OpenPath = False
                     End If
-                    iX = ConvertUM("mm", Val(params(0)) * (0.0001))
-                    iY = ConvertUM("mm", Val(params(1)) * (0.0001))
-                    X1 = iX
-                    Y1 = iY
+                    If params.Count > 1 Then
+                        iX = ConvertUM("mm", Val(params(0)) * (0.0001))
+                        iY = ConvertUM("mm", Val(params(1)) * (0.0001))
+                        X1 = iX
+                        Y1 = iY
+                    End If
                     MyPathFigures = New ExtendedPathFigure
                     MyPathFigures.Pf.IsClosed = False
                     Segments = New PathSegmentCollection
