@@ -54,6 +54,7 @@ Partial Public Class C999
                 c.Distances.Add(dist)
             Next
             c.Layers = .Layers
+            c.LargeVG = .LargeVG
 
         End With
         Return c
