@@ -32,11 +32,11 @@ Partial Public Module CaricaESalva
                 nP = 1
             Case "X013", "X014", "X015", "X016", "X017", "X018", "X019", "X020", "X021", "X022", "X026", "M008", "M009"
                 nP = 2
-            Case "X001", "X002", "X003", "X006", "X007", "X008", "X010", "X011", "X023", "X024", "M001", "M002", "M003", "M020"
+            Case "X001", "X002", "X003", "X006", "X007", "X008", "X010", "X011", "X023", "M001", "M002", "M003", "M020"
                 nP = 3
             Case "M004", "M013", "M014"
                 nP = 4
-            Case "M005", "M012"
+            Case "M005", "M012", "X024"
                 nP = 5
             Case "M015", "M016", "M017", "M019"
                 nP = 6
@@ -613,6 +613,8 @@ Public Class C000
             ctmp.C4 = C4.Clone
         End If
         ctmp.WithParameters = Me.WithParameters
+        ctmp.Cuttable = Me.Cuttable
+        ctmp.LargeVG = Me.LargeVG
         ctmp.Width = Me.Width
         ctmp.Height = Me.Height
         ctmp.Position = Me.Position
@@ -622,14 +624,15 @@ Public Class C000
         For Each ds As Double In Me.Distances
             ctmp.Distances.Add(ds)
         Next
-        For Each ds As Double In Me.Distances
-            offset += ds
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Me.Distances.Count) - 1
+            offset += Me.Distances(i)
         Next
 
-        ' Redraw subtracts half the growth of the outer layer from Ox, Oy. Adding the summed
-        ' distances back restores the same origin when each layer grows by twice its distance.
-        ' Example: Position -15, distances {5,10}: Ox = 0, giving -15 again.
-        Call ctmp.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + offset, Position.Y + offset)
+        ' Redraw subtracts half the growth of the outer layer from Ox, Oy. Adding back the
+        ' distances the drawn layers used (all but the last layer's) restores the same origin
+        ' when each layer grows by twice its distance.
+        ' Example: three layers, Position -15, distances {5,10}: Ox = 0, giving -15 again.
+        Call ctmp.Redraw(Width, Height, PathGeo.Count, ctmp.Distances, Position.X + offset, Position.Y + offset)
         Return ctmp
     End Function
 
