@@ -730,8 +730,9 @@ Partial Public Module CaricaESalva
                 OT.P1 = Val(dtt.Rows(0)("P1").ToString.Replace(",", "."))
                 OT.P2 = Val(dtt.Rows(0)("P2").ToString.Replace(",", "."))
                 OT.P3 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
-                OT.P4 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
-                OT.P5 = Val(dtt.Rows(0)("P3").ToString.Replace(",", "."))
+                ' Files saved before X024 stored P4 and P5 have only P1 to P3; they load as before.
+                OT.P4 = Val(dtt.Rows(0)(If(dtt.Columns.Contains("P4"), "P4", "P3")).ToString.Replace(",", "."))
+                OT.P5 = Val(dtt.Rows(0)(If(dtt.Columns.Contains("P5"), "P5", "P3")).ToString.Replace(",", "."))
                 Try
                     OT.Distances = Split(CStr(dtt.Rows(0)("Distances")), ";").ToList.ConvertAll(Of Double)(Function(i) Val(i.ToString.Replace(",", ".")))
                 Catch ex As Exception
