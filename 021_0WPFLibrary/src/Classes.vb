@@ -363,13 +363,21 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         Next
 
 
-        ' Works out an origin from Position. Horizontally this gives Ox - j + DistancesTotal,
-        ' with j the last layer's spacing. In the second Position branch the y returns to Oy
+        ' Works out an origin from Position. Horizontally this adds back j, the last layer's
+        ' accumulated spacing. In the second Position branch the y returns to Oy
         ' exactly: with Oy = 50, DistancesTotal = 5, P3 = 2, P2 = 4, Position.Y is 29 and 29 +
         ' 5 + 16 = 50.
-        g.Redraw(Width, Height, PathGeo.Count, Distances, P1,
-     P2, P3, P4, P5, P6, P7, Position.X + DistancesTotal + OffsetOriginPosition.Width, _
-      Position.Y + DistancesTotal + OffsetOriginPosition.Height)
+        Dim LastOffset As Double
+        For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
+            LastOffset = LastOffset + _Distances(kk)
+        Next
+        Dim OriginY As Double = Position.Y + DistancesTotal + OffsetOriginPosition.Height
+        If P6 > P2 + DistancesTotal Then
+            OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
+        End If
+        g.Redraw(Width, Height, PathGeo.Count, g.Distances, P1,
+     P2, P3, P4, P5, P6, P7, Position.X + LastOffset + OffsetOriginPosition.Width, _
+      OriginY)
 
 
         Return g
@@ -764,9 +772,17 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         Next
         ' Origin recovery is the same as in M010.clone; the layer count comes from
         ' PathGeo.Count.
-        g.Redraw(Width, Height, PathGeo.Count, Distances, P1,
-     P2, P3, P4, P5, P6, P7, Position.X + DistancesTotal + OffsetOriginPosition.Width, _
-      Position.Y + DistancesTotal + OffsetOriginPosition.Height)
+        Dim LastOffset As Double
+        For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
+            LastOffset = LastOffset + _Distances(kk)
+        Next
+        Dim OriginY As Double = Position.Y + DistancesTotal + OffsetOriginPosition.Height
+        If P6 > P2 + DistancesTotal Then
+            OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
+        End If
+        g.Redraw(Width, Height, PathGeo.Count, g.Distances, P1,
+     P2, P3, P4, P5, P6, P7, Position.X + LastOffset + OffsetOriginPosition.Width, _
+      OriginY)
 
         Return g
     End Function
