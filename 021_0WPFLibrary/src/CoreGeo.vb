@@ -203,8 +203,8 @@ Imports System.Windows.Media.Media3D
             distance += pDistance
         Next
         ' The layer count is not stored, so it comes from PathGeo.Count. The new origin is
-        ' Position moved by twice the sum of Distances.
-        KOpening.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + distance + OffsetOriginPosition.Width, Position.Y + distance + OffsetOriginPosition.Height)
+        ' Position moved back by the sum of Distances plus P2.
+        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance + P2, Position.Y + distance + P2)
         Return KOpening
     End Function
 
@@ -427,7 +427,7 @@ End Class
             distance += pDistance
         Next
         ' The layer count comes from PathGeo.Count, because it is not stored anywhere else.
-        KOpening.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + distance + OffsetOriginPosition.Width, Position.Y + distance + OffsetOriginPosition.Height)
+        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance + P2, Position.Y + distance + P2)
         Return KOpening
     End Function
 
