@@ -348,6 +348,11 @@ Public Class F000
         MyClone.P1 = Me.P1
         MyClone.P2 = Me.P2
 
+        MyClone.WithParameters = Me.WithParameters
+        MyClone.Cuttable = Me.Cuttable
+        MyClone.LargeVG = Me.LargeVG
+        MyClone.UseSeXSeY = Me.UseSeXSeY
+
         Return MyClone
     End Function
 
@@ -369,6 +374,7 @@ Public Class F000
             Dim X2 As Single
             Dim Y2 As Single
 
+            Try
             Do Until EOF(nf0)
 
                 s0 = LineInput(nf0)
@@ -433,6 +439,10 @@ Public Class F000
                     End If
                 End If
             Loop
+            Catch ex As Exception
+                FileClose(nf0)
+                Throw
+            End Try
             ' Reaching the end of the file without a closing non-PD line sets no corner.
             FileClose(nf0)
 
@@ -448,6 +458,7 @@ Public Class F000
             Nicaf = FreeFile()
 
             FileOpen(Nicaf, Path, OpenMode.Input)
+            Try
             ' The first line names the unit in quotes, the next four are skipped, and the sixth
             ' holds the entry count. CA has rows up to 400.
             s0 = LineInput(Nicaf)
@@ -486,6 +497,10 @@ Public Class F000
                     End Select
                 Next
             Next
+            Catch ex As Exception
+                FileClose(Nicaf)
+                Throw
+            End Try
             FileClose(Nicaf)
 
             ' Carico inizialmente in figura generatrice di punti 
