@@ -181,7 +181,7 @@ Public Class S003
         Next
         ' PathGeo.Count is the layer count this shape was built with, so the clone gets as many
         ' layers. Its origin is this Position moved by OffsetOriginPosition.
-        _clone.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        _clone.Redraw(Width, Height, PathGeo.Count, _clone.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
         Return _clone
     End Function
 
@@ -380,7 +380,7 @@ Public Class S004
         For Each myd In Distances
             _clone.Distances.Add(myd)
         Next
-        _clone.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        _clone.Redraw(Width, Height, PathGeo.Count, _clone.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
         Return _clone
     End Function
 
@@ -603,7 +603,7 @@ Public Class S005
         For Each myd In Distances
             _clone.Distances.Add(myd)
         Next
-        _clone.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        _clone.Redraw(Width, Height, PathGeo.Count, _clone.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
         Return _clone
     End Function
 
