@@ -9,7 +9,13 @@ Public Class M004
     Private _width, _height As Double
 
     Private _Position As Windows.Point
+    <NonSerialized()>
     Private _PathGeo As List(Of Windows.Media.PathGeometry) = New List(Of Windows.Media.PathGeometry)
+
+    <System.Runtime.Serialization.OnDeserialized()>
+    Private Sub RestorePathGeo(ByVal context As System.Runtime.Serialization.StreamingContext)
+        If _PathGeo Is Nothing Then _PathGeo = New List(Of Windows.Media.PathGeometry)
+    End Sub
     Private _Distances As List(Of Double) = New List(Of Double)
 
     Public Property P1 As Double
@@ -242,7 +248,7 @@ Public Class M004
 
 
 
-        Temp.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
+        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
         Return Temp
     End Function
 
