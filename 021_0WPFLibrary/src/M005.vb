@@ -254,6 +254,10 @@ Public Class M005
         Temp.P3 = P3
         Temp.P4 = P4
         Temp.P5 = P5
+        Temp.WithParameters = WithParameters
+        Temp.Cuttable = Cuttable
+        Temp.LargeVG = LargeVG
+        Temp.UseSeXSeY = UseSeXSeY
         Temp.PathGeo.Clear()
         Temp.Distances.Clear()
         Dim SumOffMain As Double
@@ -265,7 +269,7 @@ Public Class M005
         Next
 
 
-        Temp.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
+        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, P5, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
         Return Temp
     End Function
 
