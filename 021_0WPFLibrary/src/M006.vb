@@ -185,6 +185,7 @@ Imports System.Windows.Media
         Dim fig As PathFigure
         Dim pathGeometr As PathGeometry
         Dim xDistPrec As Double = 0
+        Dim xDistLast As Double = 0
         _PathGeo.Clear()
         Dim WMask, EMask, NMask, SMask As Double
 
@@ -201,6 +202,7 @@ Imports System.Windows.Media
             ' P2 high and starts P7 right of Ox, whatever the layer growth. It ends P3 above the
             ' layer's top edge.
             If n = NLayer - 1 Then
+                xDistLast = xDistPrec
                 fig = New PathFigure()
                 'top
                 fig.StartPoint = New Windows.Point(Ox + Me.P7, Oy - xDistPrec - Me.P3 - Me.P2)
@@ -262,7 +264,7 @@ Imports System.Windows.Media
         If Me.P6 > Me.P2 Then
             _Position = New Windows.Point(WMask, NMask)
         Else
-            _Position = New Windows.Point(WMask, Oy - xDistPrec - Me.P3 - Me.P2)
+            _Position = New Windows.Point(WMask, Oy - xDistLast - Me.P3 - Me.P2)
         End If
 
     End Sub
@@ -288,14 +290,13 @@ Imports System.Windows.Media
             res.Distances.Add(d)
         Next
         Dim sumDist As Double
-        For Each d As Double In _Distances
-            sumDist += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
+            sumDist += _Distances(i)
         Next
-        ' Adding the summed distances and OffsetOriginPosition to Position yields the original Ox
-        ' and Oy only when every Distances entry from index NLayer - 1 on is zero. Redraw then
-        ' leaves res pointing at this object's own Distances list, replacing the entries copied
-        ' above.
-        res.Redraw(Me.Width, Me.Height, PathGeo.Count, _Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.Position.X + sumDist + Me.OffsetOriginPosition.Width, Me.Position.Y + sumDist + Me.OffsetOriginPosition.Height)
+        ' Adding the drawn growth (the first NLayer - 1 distances) and OffsetOriginPosition to
+        ' Position yields the original Ox and Oy. Redraw then keeps res on its own list with the
+        ' entries copied above.
+        res.Redraw(Me.Width, Me.Height, PathGeo.Count, res.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.Position.X + sumDist + Me.OffsetOriginPosition.Width, Me.Position.Y + sumDist + Me.OffsetOriginPosition.Height)
         Return res
     End Function
     ''' <summary>
