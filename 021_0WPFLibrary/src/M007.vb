@@ -251,10 +251,10 @@ Imports System.Windows.Media
                 pathGeometr.Figures.Add(fig)
             End If
             PathGeo.Add(pathGeometr)
-            ' A missing distance adds nothing. After the last layer is drawn, DistancesVal(NLayer
-            ' - 1) is still added when present.
+            ' A missing distance adds nothing. DistancesVal(NLayer - 1) is not added after the
+            ' last layer is drawn.
             Try
-                xDistPrec += DistancesVal(n)
+                If n < NLayer - 1 Then xDistPrec += DistancesVal(n)
             Catch ex As Exception
 
             End Try
@@ -293,13 +293,12 @@ Imports System.Windows.Media
             res.Distances.Add(d)
         Next
         Dim sumDist As Double
-        For Each d As Double In _Distances
-            sumDist += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
+            sumDist += _Distances(i)
         Next
-        ' This yields the original Ox and Oy only when every Distances entry from index NLayer - 1
-        ' on is zero. Afterwards res holds this object's own Distances list in place of the copied
-        ' entries.
-        res.Redraw(Me.Width, Me.Height, PathGeo.Count, _Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.Position.X + sumDist + Me.OffsetOriginPosition.Width, Me.Position.Y + sumDist + Me.OffsetOriginPosition.Height)
+        ' Only the distances before the outermost layer shift Position, so this yields the
+        ' original Ox and Oy. Afterwards res keeps its own list with the entries copied above.
+        res.Redraw(Me.Width, Me.Height, PathGeo.Count, res.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.Position.X + sumDist + Me.OffsetOriginPosition.Width, Me.Position.Y + sumDist + Me.OffsetOriginPosition.Height)
         Return res
     End Function
     ''' <summary>
