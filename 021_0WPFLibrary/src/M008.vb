@@ -203,7 +203,7 @@ Public Class M008
         ' with no layers. When Distances has exactly NLayer values and Width and Height are at
         ' least P1, this recovers the original origin. For example, Ox = 0 with o = 15 gives
         ' Position.X = −15, and −15 + 15 + 0 = 0.
-        ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
+        ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris
     End Function
     ''' <summary>
@@ -422,7 +422,7 @@ Public Class M009
         Next
         ' This recovers the original origin when Distances has exactly NLayer values and Width and
         ' Height are at least P1. The layer count comes from PathGeo.Count.
-        ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
+        ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris
     End Function
     Public Function OffsetOriginPosition() As Windows.Size
