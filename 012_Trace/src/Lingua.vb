@@ -282,7 +282,7 @@ Module Lingua
 
                     Case "Canvas"
                         If CType(child, Canvas).ContextMenu IsNot Nothing Then
-                            For Each ci As MenuItem In CType(child, Canvas).ContextMenu.Items
+                            For Each ci As MenuItem In CType(child, Canvas).ContextMenu.Items.OfType(Of MenuItem)()
                                 For Each TabRow As DataRow In tabLingua.Rows
                                     If TabRow("form") = frm And TabRow("nome") = ci.Name _
                                     And TabRow("proprieta") = "Header" Then
