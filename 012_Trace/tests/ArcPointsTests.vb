@@ -26,6 +26,15 @@ Public Class ArcPointsTests
     End Sub
 
     <Fact>
+    Public Sub ThirdPointOnTheLineOfTheFirstTwoGivesNoArc()
+        ' A third click back between the first two, or on the line but for float noise, is
+        ' refused as an arc point; otherwise the arc gets an infinite or NaN centre.
+        Assert.True(FunzioniVarie.PuntiSuStessaRetta(New Point(0, 0), New Point(10, 0), New Point(5, 0)))
+        Assert.True(FunzioniVarie.PuntiSuStessaRetta(New Point(1.1, 2.2), New Point(3.3, 4.4), New Point(5.5, 6.6)))
+        Assert.False(FunzioniVarie.PuntiSuStessaRetta(New Point(0, 0), New Point(10, 10), New Point(20, 10)))
+    End Sub
+
+    <Fact>
     Public Sub QuarterArcJoinsItsTwoNodesAndTheDirectionPicksTheSide()
         Dim p1 As New Point(0, 0), p2 As New Point(3, 4)
         Dim cw As List(Of Point) = FunzioniVarie.ListaPuntiArco90Gradi(p1, p2, EnumClass.ArcDirection.CW)
