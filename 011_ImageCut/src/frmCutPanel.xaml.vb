@@ -29,6 +29,14 @@ Class frmCutPanel
             e.Cancel = True
         End If
     End Sub
+    Private Sub frmCutPanel_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        RemoveHandler EnableMainForm, AddressOf MainFormEnable
+        RemoveHandler EccezioneCNC, AddressOf GestisciEccezioneCNC
+        RemoveHandler EccezioneGenerica, AddressOf GestisciEccezione
+        RemoveHandler EnableStart, AddressOf Start
+        RemoveHandler MessaggioAttesaVuoto, AddressOf MessAttesaVuoto
+        RemoveHandler DoDoEvents, AddressOf DoEv
+    End Sub
     Private GestioneChange As Boolean = True
     Private Sub frmCutPanel_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ListaPassLeft.Clear()
@@ -75,7 +83,7 @@ Class frmCutPanel
         VerificaCongruenzaLayer()
 
         ' These handlers are attached to shared events rather than to the Lav instance, so they
-        ' stay subscribed when Lav is replaced or cleared.
+        ' stay subscribed when Lav is replaced or cleared, until frmCutPanel_Closed removes them.
         AddHandler EnableMainForm, AddressOf MainFormEnable
         AddHandler EccezioneCNC, AddressOf GestisciEccezioneCNC
         AddHandler EccezioneGenerica, AddressOf GestisciEccezione
@@ -219,6 +227,7 @@ Class frmCutPanel
             lblBar.Content = "."
 
             cmdStartCut.IsEnabled = False
+            Dim confPrimaISO = LastHeadsConfig.clone
             Try
                 If ListaPassLeft.Count > 0 Then
                     ' WorkingConfigurations is restored from this station's own copy before
@@ -293,6 +302,10 @@ Class frmCutPanel
                 WriteFileIso = False
 
                 MsgBox(ex.Message & vbCrLf & ex.StackTrace)
+                LastHeadsConfig = confPrimaISO
+                cmdStartCut.IsEnabled = True
+                If CicloAutoOn Then frmI.TerminaCicloAuto("N")
+                Exit Sub
             End Try
 
             cmdStartCut.IsEnabled = True
@@ -1156,6 +1169,7 @@ Class frmCutPanel
         Try
             SetVelocità(Velocità.Fast, TipoTratto.G0, 0)
             OutCommand("G0 X0", False)
+            AttendiFineIstruzioni()
         Catch myCNCEx As CNCException
             TabControlMessaggi.SelectedIndex = 2
             lblErr1.Content = myCNCEx.Description
@@ -1167,7 +1181,6 @@ Class frmCutPanel
             Directory.CreateDirectory(VSettings.DataRecordingPath)
             File.AppendAllText(VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & myCNCEx.Description.ToString & " | " & myCNCEx.Message.ToString & vbCrLf)
         End Try
-        AttendiFineIstruzioni()
 
     End Sub
     Private Sub cmdToRight_PreviewMouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles cmdToRight.PreviewMouseLeftButtonUp, cmdToRight2.PreviewMouseLeftButtonUp
@@ -1345,9 +1358,10 @@ Class frmCutPanel
         If Not IsNumeric(Right(sender.name, 2)) Then
             pcode = Right(sender.name, 1)
         End If
-        Dim prc As Process = Process.Start(sprog, txtL1Bis.Text)
-        ' Blocks the UI thread until MatDB exits, and the accessory check below runs only then.
-        prc.WaitForExit()
+        Using prc As Process = Process.Start(sprog, txtL1Bis.Text)
+            ' Blocks the UI thread until MatDB exits, and the accessory check below runs only then.
+            prc.WaitForExit()
+        End Using
 
         SetAccessories()
 
@@ -1492,11 +1506,13 @@ Class frmCutPanel
             ' Maps the slider to the value sent with "&30,": value × 199 / 10 − 99, rounded by
             ' CInt to the nearest even number on .5. For example, 10 gives 100, 0 gives −99, and 5
             ' gives 0.5, which rounds to 0.
-            Dim myCmd As String = "&30," & CInt(sldSpeedControl.Value * 199 / 10 - 99) & vbCr
-            Dim myPre As StringBuilder = New StringBuilder(200)
-            FunzioniMacchina.CallTxCnc(myCmd, myPre)
-
-            GestioneChange = True
+            Try
+                Dim myCmd As String = "&30," & CInt(sldSpeedControl.Value * 199 / 10 - 99) & vbCr
+                Dim myPre As StringBuilder = New StringBuilder(200)
+                FunzioniMacchina.CallTxCnc(myCmd, myPre)
+            Finally
+                GestioneChange = True
+            End Try
         End If
 
     End Sub
