@@ -148,7 +148,7 @@ Partial Public Class frmImportXml
                 End If
             Loop
             ActualPath = SelectedPath
-            txtFilesPath.Text = SelectedPath.Replace("\\", "\")
+            txtFilesPath.Text = If(SelectedPath.StartsWith("\\"), "\", "") & SelectedPath.Replace("\\", "\")
             Dim ddir As New DirectoryInfo(SelectedPath)
             Try
                 Dim Files() As FileInfo = ddir.GetFiles
