@@ -241,11 +241,11 @@ Class frmTastierino
     End Sub
 
     ''' <summary>
-    ''' Runs the MAN toggle once on close, so a window closed in manual mode sends the leave-manual
-    ''' sequence. The handler never reads e, which is why Nothing is passed.
+    ''' Runs the MAN toggle on close when manual mode is on, so a window closed in manual mode sends
+    ''' the leave-manual sequence. The handler never reads e, which is why Nothing is passed.
     ''' </summary>
     Private Sub frmTastierino_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        cmdMan_Click(Me, Nothing)
+        If rdbMan.IsChecked Then cmdMan_Click(Me, Nothing)
     End Sub
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
@@ -373,7 +373,7 @@ Class frmTastierino
         If Not LavorazioneShared.Machine.Connected OrElse Not rdbMan.IsChecked Then Exit Sub
         ' Str always writes a period as the decimal separator and a space before non-negative
         ' numbers, whatever the current culture.
-        Dim _string As String = "G0 X" & Str(-LavorazioneShared.Machine.ZeroPezzo.X + 1) & "F4000" & vbCr
+        Dim _string As String = "G0 X" & Str(-LavorazioneShared.Machine.ZeroPezzo.X + 1) & " F" & (4000 * MoltiplicatoreVelocità).ToString & vbCr
         TxBuff = New StringBuilder(200)
         FunzioniMacchina.CallTxCnc(_string, TxBuff)
     End Sub
@@ -514,7 +514,7 @@ Class frmTastierino
 
         ' The last character of the reply is dropped before parsing, and the rest is trimmed so
         ' padding never reaches the hex conversion.
-        _F = Strings.Left(TxBuff.ToString, TxBuff.Length - 1).Trim
+        _F = Strings.Left(TxBuff.ToString, Math.Max(TxBuff.Length - 1, 0)).Trim
 
         ' An empty reply is read as 0, so every bit tests False.
         If _F = "" Then _F = 0
