@@ -546,7 +546,10 @@ Module FunzioniGeneriche
             Try
                 Dim processo As String = "WEBCAM"
                 For Each p In Process.GetProcesses
-                    If p.ProcessName.ToString.ToUpper.Contains(processo) Then p.Kill()
+                    Try
+                        If p.ProcessName.ToString.ToUpper.Contains(processo) Then p.Kill()
+                    Catch ex As Exception
+                    End Try
                 Next
             Catch ex As Exception
             End Try
@@ -581,8 +584,10 @@ Module FunzioniGeneriche
         ServerSMTP = DatiMail(1)
         PasswordMail = DatiMail(2)
         SSLSIoNo = DatiMail(3)
+        Dim mail As Net.Mail.MailMessage = Nothing
+        Dim cliente As Net.Mail.SmtpClient = Nothing
         Try
-            Dim mail As New Net.Mail.MailMessage
+            mail = New Net.Mail.MailMessage
             mail.IsBodyHtml = False
             mail.From = New Net.Mail.MailAddress(Da)
             InviaA = InviaA.Trim
@@ -600,7 +605,7 @@ Module FunzioniGeneriche
 
             mail.Body = Corpo
 
-            Dim cliente As New Net.Mail.SmtpClient(ServerSMTP)
+            cliente = New Net.Mail.SmtpClient(ServerSMTP)
             cliente.Credentials = New Net.NetworkCredential(Da, PasswordMail)
 
             If SSLSIoNo = "S" Then
@@ -615,6 +620,9 @@ Module FunzioniGeneriche
             Return 1
         Catch ex As Exception
             Return 0
+        Finally
+            If cliente IsNot Nothing Then cliente.Dispose()
+            If mail IsNot Nothing Then mail.Dispose()
         End Try
 
     End Function
