@@ -372,7 +372,10 @@ Partial Public Class MainWindow
             ' minimized.
             For Each proc In Process.GetProcesses()
                 If proc.ProcessName.ToString.ToUpper.Contains(pname) Then
-                    proc.Kill()
+                    Try
+                        proc.Kill()
+                    Catch exKill As Exception
+                    End Try
                 End If
             Next
             Process.Start(My.Application.Info.DirectoryPath + "\cam\webcam.exe", "MINIMIZED")

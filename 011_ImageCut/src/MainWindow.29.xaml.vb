@@ -124,7 +124,7 @@ Partial Public Class MainWindow
 
             myProcess = Process.Start(My.Application.Info.DirectoryPath + "\cam\webcam.exe")
 
-            Do Until myProcess.MainWindowHandle <> 0
+            Do Until myProcess.HasExited OrElse myProcess.MainWindowHandle <> 0
                 DoEvents(Dispatcher)
             Loop
 
