@@ -292,6 +292,7 @@ Public Class V000
         T.Width = Me.Width
         T.Height = Me.Height
         T.Position = Me.Position
+        T.LargeVG = Me.LargeVG
         T.PathGeo.Clear()
         T.Distances.Clear()
         Dim DistanzaComplessiva As Double
