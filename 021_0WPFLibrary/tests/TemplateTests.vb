@@ -25,6 +25,13 @@ Public Class TemplateTests
     End Sub
 
     <Fact>
+    Public Sub CornerCloneKeepsLargeVG()
+        Dim c As New C999("C012", 2, New List(Of Double) From {2, 3}, 10, 0, 4, 6)
+        c.LargeVG = True
+        Assert.True(c.Clone().LargeVG)
+    End Sub
+
+    <Fact>
     Public Sub PartialSettingReadsTheSettingsFile()
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
         File.WriteAllText(path, "<Root><Settings><Language>Italiano</Language><UM>inch</UM><ConvertFactor>25.4</ConvertFactor>" &
