@@ -74,7 +74,7 @@ Partial Public Class MainWindow
 
 
         PFig1 = New PathFigure
-        PFig1.IsClosed = True
+        PFig1.IsClosed = False
         PFig1.StartPoint = New Point(MatOffsetX + width, MatOffsetY + LGap)
         PFig1.Segments.Add(New LineSegment(New Point(MatOffsetX + width, MatOffsetY), True))
         PFig1.Segments.Add(New LineSegment(New Point(MatOffsetX, MatOffsetY), True))
@@ -172,7 +172,7 @@ Partial Public Class MainWindow
                 ' The aperture index is the layer number minus 1, so each selected element needs
                 ' at least that many apertures.
                 myObj.Apertures.Item(Microsoft.VisualBasic.Right(sender.name, 1) - 1).UtensileCode = SceltaTool.ChosenCode
-                If TypeOf (myObj.ObjTemplate) Is Testo = True AndAlso SelectedPassElements.Item(0).Apertures.Count > 1 Then
+                If TypeOf (myObj.ObjTemplate) Is Testo = True AndAlso myObj.Apertures.Count > 1 Then
                     myObj.Apertures.Item(0).UtensileCode = SceltaTool.ChosenCode
                     myObj.Apertures.Item(1).UtensileCode = SceltaTool.ChosenCode
                 End If
