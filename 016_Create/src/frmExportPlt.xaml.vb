@@ -99,8 +99,13 @@ Partial Public Class frmExportPlt
             carica(Lista(0))
             lbl1.Content = Lista(0).Replace(basepath & "\", "").ToUpper.Replace(".PLT", "")
             DoEvents(Dispatcher)
-            If Not Directory.Exists(PathSettings & "\PLTExport\" & pps2) Then Directory.CreateDirectory(PathSettings & "\PLTExport\" & pps2)
-            SaveToPng(Me, PathSettings & "\PLTExport\" & pps2 & "\" & pps2 & "_1.png")
+            If Not chkUniqueFolder.IsChecked = True Then
+                If Not Directory.Exists(PathSettings & "\PLTExport\" & pps2) Then Directory.CreateDirectory(PathSettings & "\PLTExport\" & pps2)
+                SaveToPng(Me, PathSettings & "\PLTExport\" & pps2 & "\1.png")
+            Else
+                If Not Directory.Exists(PathSettings & "\PLTExport\") Then Directory.CreateDirectory(PathSettings & "\PLTExport\")
+                SaveToPng(Me, PathSettings & "\PLTExport\" & pps2.Replace("\", "_") & "_1.png")
+            End If
             canvasPrev.Children.Clear()
             canvasprev2.Children.Clear()
             DoEvents(Dispatcher)
@@ -204,9 +209,12 @@ Partial Public Class frmExportPlt
             If trovato Then
 
                 ' The last file is drawn alone; its number continues from the current value of
-                ' int.
+                ' int, or restarts at 1 when its subfolder differs from the last saved pair.
                 Dim chUltimo() As String = Lista(Lista.Count - 1).Split("\")
                 Dim strPath As String = chUltimo(chUltimo.Count - 2)
+                If primochar <> strPath And primochar <> "" Then
+                    int = 1
+                End If
 
                 If Not chkUniqueFolder.IsChecked = True Then
                     If Not Directory.Exists(PathSettings & "\PLTExport\" & strPath) Then Directory.CreateDirectory(PathSettings & "\PLTExport\" & strPath)
@@ -311,10 +319,10 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PU") Then
 
                 inode = InStr(Testo, " ")
-                ' Each PD line must have a space between X and Y, or InStr returns 0 and Mid
-                ' gets a negative length. Example "PU100 200;": inode = 6, Mid from char 3 gives
-                ' "100 " and Val stops at the space, so X = 100; the Y slice drops the last
-                ' character, giving "200". A bare PU with no space keeps the last coordinates.
+                If inode = 0 Then inode = InStr(Testo, ",")
+                ' X and Y are separated by a space or a comma. Example "PU100 200;": inode = 6,
+                ' Mid from char 3 gives "100 " and Val stops at the space, so X = 100; the Y slice
+                ' drops the last character, giving "200". A bare PU or PD keeps the last coordinates.
                 If inode > 0 Then
                     X = Val(Mid(Testo, 3, inode - 2))
                     Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
@@ -337,8 +345,11 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PD") Then
 
                 inode = InStr(Testo, " ")
-                X = Val(Mid(Testo, 3, inode - 2))
-                Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                If inode = 0 Then inode = InStr(Testo, ",")
+                If inode > 0 Then
+                    X = Val(Mid(Testo, 3, inode - 2))
+                    Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                End If
                 xpr = X * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 ypr = Y * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 ' A PD to the same point as the previous one is skipped, so no zero-length
@@ -450,6 +461,7 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PU") Then
 
                 inode = InStr(Testo, " ")
+                If inode = 0 Then inode = InStr(Testo, ",")
                 If inode > 0 Then
                     X = Val(Mid(Testo, 3, inode - 2))
                     Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
@@ -471,8 +483,11 @@ Partial Public Class frmExportPlt
             If Testo.StartsWith("PD") Then
 
                 inode = InStr(Testo, " ")
-                X = Val(Mid(Testo, 3, inode - 2))
-                Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                If inode = 0 Then inode = InStr(Testo, ",")
+                If inode > 0 Then
+                    X = Val(Mid(Testo, 3, inode - 2))
+                    Y = Val(Mid(Testo, inode + 1, Testo.Length - inode - 1))
+                End If
                 xpr = X * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 ypr = Y * 25.4 / (1000 + CDbl(VariabiliGlobali.VSettings.RatioPLTUI))
                 If xpr = xPiccolo And ypr = yPiccolo Then
