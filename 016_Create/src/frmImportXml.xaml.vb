@@ -737,15 +737,19 @@ Partial Public Class frmImportXml
 
             End Try
 
-            Dim d As New DirectoryInfo(txtFilesPath.Text)
-            Dim Files As FileInfo() = d.GetFiles()
-            Dim file As FileInfo
-            lbxFiles.Items.Clear()
-            For Each file In Files
-                If file.Extension.ToUpper = ".VXML" Then
-                    lbxFiles.Items.Add(file.Name)
-                End If
-            Next
+            Try
+                Dim d As New DirectoryInfo(txtFilesPath.Text)
+                Dim Files As FileInfo() = d.GetFiles()
+                Dim file As FileInfo
+                lbxFiles.Items.Clear()
+                For Each file In Files
+                    If file.Extension.ToUpper = ".VXML" Then
+                        lbxFiles.Items.Add(file.Name)
+                    End If
+                Next
+            Catch ex As Exception
+                lbxFiles.Items.Clear()
+            End Try
         End If
 
     End Sub
@@ -791,18 +795,21 @@ Partial Public Class frmImportXml
 
 
     ''' <summary>
-    ''' The file is moved into a fixed folder, not deleted. The list entry is removed only after
-    ''' File.Move returns.
+    ''' The file is moved into the deleted folder of the settings (the one cmdDeleted lists), not
+    ''' deleted; with none set, or when that folder is the one shown, into a fixed folder. The list
+    ''' entry is removed only after File.Move returns.
     ''' </summary>
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs) Handles mnuDelete.Click
         If lbxFiles.SelectedItem Is Nothing Then Return
 
         If MsgBox(MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-            If Directory.Exists("C:\Temp\aa\removed") = False Then
-                Directory.CreateDirectory("C:\Temp\aa\removed")
+            Dim removedPath As String = VSettings.VXMLDeletedDefaultPath
+            If removedPath = "" OrElse String.Equals(removedPath.TrimEnd("\"c), txtFilesPath.Text.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase) Then removedPath = "C:\Temp\aa\removed"
+            If Directory.Exists(removedPath) = False Then
+                Directory.CreateDirectory(removedPath)
             End If
-            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
-            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
+            File.Delete(removedPath & "\" & lbxFiles.SelectedItem)
+            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, removedPath & "\" & lbxFiles.SelectedItem)
 
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
             lbxFiles.SelectedIndex = -1
