@@ -349,7 +349,7 @@ Public Class frmPrintXml
         End If
         ' "/" and ":" from the current date and time are replaced so the time stamp can be part of
         ' a file name; its exact form depends on the culture.
-        Dim SaveDir As String = PathSettings & "\SavedMat\" & txtTitle.Text & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
+        Dim SaveDir As String = PathSettings & "\SavedMat\" & String.Join("_", txtTitle.Text.Split(IO.Path.GetInvalidFileNameChars())) & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
 
         ' The buttons are hidden so they do not appear in the exported image, and they are shown
         ' again afterwards.
