@@ -109,7 +109,7 @@ Public Class frmPrint
             ds.ReadXml(path)
             'APERTURE
             Try
-                txtNotes.Text = ds.Tables("Passepartout").Rows(0)("notes")
+                txtNotes.Text = ds.Tables("Passepartout").Rows(0)("notes").ToString
                 txtW.Text = Val(ds.Tables("Passepartout").Rows(0)("width").ToString.Replace(",", "."))
                 txtH.Text = Val(ds.Tables("Passepartout").Rows(0)("Height").ToString.Replace(",", "."))
             Catch ex As Exception
@@ -298,7 +298,7 @@ Public Class frmPrint
         If Not Directory.Exists(VariabiliGlobali.PathSettings & "\SavedMat") Then
             Directory.CreateDirectory(VariabiliGlobali.PathSettings & "\SavedMat")
         End If
-        Dim fra As String = VariabiliGlobali.PathSettings + "\SavedMat\" + txtTitle.Text + Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
+        Dim fra As String = VariabiliGlobali.PathSettings + "\SavedMat\" + String.Join("_", txtTitle.Text.Split(IO.Path.GetInvalidFileNameChars())) + Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
 
         cmdClose.Visibility = Visibility.Hidden
         cmdFitPrint.Visibility = Visibility.Hidden
