@@ -18,12 +18,12 @@ Partial Public Class MainWindow
             If SelectedPassElements.Count = 1 Then
                 If SelectedPassElements.Item(0).TemplateCode.ToUpper = "TESTO" Then
 
-                    ' The undo step is recorded before anything changes. UNDO stays False during
-                    ' the rebuild and is set True once it ends.
-                    addStepToUndoRedoList(True)
-                    UNDO = False
                     If EnableTextChanged = True Then
                         If SelectedTest IsNot Nothing Then
+                            ' The undo step is recorded before anything changes. UNDO stays False
+                            ' during the rebuild and is set True once it ends.
+                            addStepToUndoRedoList(True)
+                            UNDO = False
 
                             ' An empty text box is filled with the default text, so the rebuilt
                             ' text is never empty.
@@ -149,11 +149,11 @@ Partial Public Class MainWindow
                 Dim NewSelectedElement As New List(Of UIElement)
                 For Each passel As PassElement In SelectedPassElements
                     If passel.TemplateCode.ToUpper = "TESTO" Then
-                        addStepToUndoRedoList(True)
-                        UNDO = False
                         If EnableTextChanged = False Then Exit Sub
                         Dim MySelectedTest As _0_WPFLibrary.Testo = passel.ObjTemplate
                         If MySelectedTest Is Nothing Then Exit Sub
+                        addStepToUndoRedoList(True)
+                        UNDO = False
                         If txtText.Text = "" Then txtText.Text = "ABC123"
                         Dim pos As Point
                         pos = MySelectedTest.Position
