@@ -9,6 +9,8 @@ Imports System.Windows.Shapes
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
+    Private NewPassCancelled As Boolean
+
     Private Sub MenuItem2_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemSaveAs.Click
         ' A new Vkey is created on every save, so a key removed after startup is detected here.
         Dongle = New Vkey
@@ -16,9 +18,9 @@ Partial Public Class MainWindow
         Dim fu As Microsoft.Win32.SaveFileDialog = New Microsoft.Win32.SaveFileDialog
         fu.Filter = "Passepartout files (.vds)|*.vds"
         If MyPassP.Path <> "" Then
-            ' Doubled backslashes in the stored path are collapsed before it is given to the
-            ' dialog.
-            fu.FileName = MyPassP.Path.Replace("\\", "\")
+            ' Doubled backslashes in the stored path, except a leading network prefix, are
+            ' collapsed before it is given to the dialog.
+            fu.FileName = If(MyPassP.Path.StartsWith("\\"), "\", "") & MyPassP.Path.Replace("\\", "\")
         Else
             fu.InitialDirectory = VSettings.DefaultPasspartoutPath & "\"
         End If
@@ -76,20 +78,21 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub menuItem4_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemNew.Click
+        NewPassCancelled = True
         Dim a As Integer
         a = MsgBox(MLingua(79, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
         ' MsgBox returns 2 for Cancel, 6 for Yes and 7 for No. Cancel skips every reset step,
         ' including the focus steps at the end.
         If Not a = 2 Then
-            ' The undo history is reset after the prompt, so it is kept if the user cancels,
-            ' including when the FU2 import handlers call this method.
-            ListForUndoRedo.Clear()
-            ActualUndoStep = -1000
-            ' Settings are reloaded from settings.xml on every No or Yes, so the toggles and
-            ' borders below show the saved defaults, not the last session's state.
-            Dim tmp As String = (PathSettings & "\settings\settings.xml")
-            VSettings = New VStudioClass.Setting(tmp)
             If a = 7 Then
+                ' The undo history is reset only once the design is really cleared, so it is kept on
+                ' every cancel, including when the FU2 import handlers call this method.
+                ListForUndoRedo.Clear()
+                ActualUndoStep = -1000
+                ' Settings are reloaded from settings.xml on every No or saved Yes, so the toggles and
+                ' borders below show the saved defaults, not the last session's state.
+                Dim tmp As String = (PathSettings & "\settings\settings.xml")
+                VSettings = New VStudioClass.Setting(tmp)
                 CanvasPP.Children.Clear()
                 MyPassP.PassElements.Clear()
                 MyPassP.Path = ""
@@ -147,17 +150,26 @@ Partial Public Class MainWindow
                     writesucc = fu.ShowDialog()
                     If writesucc Then
                         Salva(fu.FileName)
+                    Else
+                        Exit Sub
                     End If
                 Else
                     If MsgBox(MLingua(78, "Sure to save and overwrite the file?"), MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes Then
                         Salva(MyPassP.Path)
+                    Else
+                        Exit Sub
                     End If
                 End If
+                ' Reset as for No above, now that the design is saved.
+                ListForUndoRedo.Clear()
+                ActualUndoStep = -1000
+                VSettings = New VStudioClass.Setting(PathSettings & "\settings\settings.xml")
                 CanvasPP.Children.Clear()
                 MyPassP.PassElements.Clear()
                 MyPassP.isBox = False
                 MyPassP.isFloat = False
                 MyPassP.Floats.Clear()
+                cboDefMatSize.Items.Clear()
                 cboDefMatSize.Text = "Standard Sizes"
                 MyPassP.Path = ""
                 For Each i As DefaultSizes In DefaultMatSizes
@@ -196,6 +208,7 @@ Partial Public Class MainWindow
             End If
             ' Runs after both No and Yes. The dispatcher is pumped between the focus calls, and
             ' the width box ends up with focus.
+            NewPassCancelled = False
             DoEvents(Dispatcher)
             updMatW.Focus()
             DoEvents(Dispatcher)
@@ -238,9 +251,10 @@ Partial Public Class MainWindow
         ' The <> "" test also handles Nothing, because VB compares a Nothing string as equal to
         ' "".
         If a.FileToLoad IsNot Nothing And a.FileToLoad <> "" Then
-            ' This handler returns no result, so the file below is loaded whatever the user
-            ' answers to the save prompt.
+            ' This handler returns no result, so its outcome is read from NewPassCancelled
+            ' before the file below is loaded.
             menuItem4_Click(Me, Nothing)
+            If NewPassCancelled Then Exit Sub
             LeggiFU2(a.FileToLoad)
         End If
     End Sub
@@ -253,6 +267,7 @@ Partial Public Class MainWindow
 
         ' Clears the current design and offers to save it before the batch starts.
         menuItem4_Click(Me, Nothing)
+        If NewPassCancelled Then Exit Sub
         DoEvents(Dispatcher)
         Me.Cursor = Cursors.Wait
         DoEvents(Dispatcher)
