@@ -23,14 +23,16 @@ Partial Public Class MainWindow
             File.Delete(Nomefile)
             File.AppendAllText(Nomefile, """*DIRITTO""" + vbNewLine)
             File.AppendAllText(Nomefile, """RIGHE_INDICI=29""" + vbNewLine)
-            ' With any unit other than inch or mm, only a message is shown, no unit line is
-            ' written, and the rest of the file still follows.
+            ' With any unit other than inch or mm, a message is shown, the partial file is
+            ' removed, and nothing more is written.
             If VariabiliGlobali.VSettings.UM = "inch" Then
                 File.AppendAllText(Nomefile, """POLLICI""" + vbNewLine)
             ElseIf VariabiliGlobali.VSettings.UM = "mm" Then
                 File.AppendAllText(Nomefile, """MILLIMETRI""" + vbNewLine)
             Else
                 MsgBox("Measure Unit Cm not allowed saving FU2 file", MsgBoxStyle.Exclamation)
+                File.Delete(Nomefile)
+                Exit Sub
             End If
 
 
@@ -304,7 +306,7 @@ skipadd:        Illustrator = False
             ' closes, so a figure closed by an SP line keeps the pen it was drawn with.
             If s.StartsWith("SP") Then
                 sp = i
-                i = CType(Mid(s, 3).Replace(";", ""), Integer)
+                i = CType(Val(Mid(s, 3).Replace(";", "")), Integer)
                 If i = 0 Then
                     i = sp
                 End If
