@@ -169,6 +169,7 @@ Partial Public Class MainWindow
                 ' This runs only when the current job already has elements.
                 If VariabiliGlobali.MyPassP.PassElements.Count > 0 Then
                     Me.menuItem4_Click(Me, Nothing)
+                    If NewPassCancelled Then Exit Sub
                 End If
                 XMLImport(barcode.fileName)
 
@@ -430,6 +431,7 @@ Partial Public Class MainWindow
         If openDlg.FileToLoad <> "" Then
             If VariabiliGlobali.MyPassP.PassElements.Count > 0 Then
                 Me.menuItem4_Click(Me, Nothing)
+                If NewPassCancelled Then Exit Sub
             End If
             XMLImport(openDlg.FileToLoad)
 
