@@ -84,6 +84,7 @@ Partial Public Class MainWindow
                         NewFigure = New PathFigure
                         NewFigure.IsClosed = False
                         NewFigure.StartPoint = New Point(ConvertUM(myNewDxf.Um, ent.PolyLine.Vertex(0).X) + leftcorrection, ConvertUM(myNewDxf.Um, ent.PolyLine.Vertex(0).Y) + topcorrection)
+                        divisore = 0
                         For l As Integer = 1 To ent.PolyLine.Vertex.Count - 1
                             Dim di As Double = Distanza(ent.PolyLine.Vertex(l), ent.PolyLine.Vertex(l - 1))
                             ' Polyline vertices closer than 0.1 mm (converted) to the previous one
@@ -107,6 +108,7 @@ Partial Public Class MainWindow
                         NewFigure = New PathFigure
                         NewFigure.IsClosed = False
                         NewFigure.StartPoint = New Point(ConvertUM(myNewDxf.Um, ent.LwPolyLine.Vertex(0).X) + leftcorrection, ConvertUM(myNewDxf.Um, ent.LwPolyLine.Vertex(0).Y) + topcorrection)
+                        divisoreLw = 0
                         For l As Integer = 1 To ent.LwPolyLine.Vertex.Count - 1
                             Dim di As Double = Distanza(ent.LwPolyLine.Vertex(l), ent.LwPolyLine.Vertex(l - 1))
                             ' Same thinning rule as POLYLINE, with its own running sum in
@@ -311,7 +313,7 @@ Partial Public Class MainWindow
                     UNDO = False
                     If VSettings.ReferencedLayer = "Top" Then
                         'Distribuzione Verticale Basata su estremo superiore
-                        totlength = MultiSelectBound(False).Height
+                        totlength = MultiSelectBoundReal(False).Height
                         For Each ui As UIElement In selectedElements
                             totalwidth += Format(YRealTop(DrGr(ui).Bounds.Height - PEN_SIZE, CanvasPP, MyPassP.Height), VSettings.FormatString)
                         Next
