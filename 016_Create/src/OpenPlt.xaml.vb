@@ -570,7 +570,7 @@ Partial Public Class OpenPlt
     Private Sub lbxPreferites_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) _
         Handles lbxPreferites.KeyDown
         If e.Key = Key.Enter Then
-            FileToLoad = txtFilesPath.Text & "\" & lbxFiles.SelectedItem
+            FileToLoad = lbxPreferites.SelectedItem
             Me.Close()
         End If
     End Sub
@@ -827,9 +827,10 @@ Partial Public Class OpenPlt
             Next
 
 
+        ElseIf TypeOf (ODGChild) Is Drawing AndAlso Not TypeOf (ODGChild) Is DrawingGroup Then
+            ' Image, glyph and video drawings carry no cut geometry and are skipped.
         Else
-            ' Anything other than a GeometryDrawing is handled as a group through its late-bound
-            ' children.
+            ' Any other node is handled as a group through its late-bound children.
             For Each ODGChild1 In ODGChild.children
                 If Not DisegnaCliPartSVG(ODGChild1, mode, CF) Then
                     'Fine
