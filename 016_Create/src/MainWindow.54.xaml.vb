@@ -274,9 +274,10 @@ Partial Public Class MainWindow
                 DeselectAll()
                 DoEvents(Me.Dispatcher)
             End If
+        ElseIf TypeOf ODGChild Is System.Windows.Media.Drawing AndAlso Not TypeOf ODGChild Is System.Windows.Media.DrawingGroup Then
+            ' Image, glyph and video drawings carry no cut geometry and are skipped.
         Else
-            ' Anything that is not a GeometryDrawing is treated as a group and must expose
-            ' Children.
+            ' Any other node is treated as a group and must expose Children.
             For Each OD As Object In ODGChild.children
                 If Not Me.Disegna(OD, mode, CF, LayerGroup, _possiblenames) Then
                     Return False
