@@ -191,11 +191,11 @@ Public Class KeypadWindow
     End Sub
 
     ''' <summary>
-    ''' Runs the MAN toggle before the window goes. The handler never reads e, so Nothing is
-    ''' accepted.
+    ''' Runs the MAN toggle before the window goes when manual mode is on, so manual mode is left.
+    ''' The handler never reads e, so Nothing is accepted.
     ''' </summary>
     Private Sub frmTastierino_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        cmdMan_Click(Me, Nothing)
+        If rdbMan.IsChecked Then cmdMan_Click(Me, Nothing)
     End Sub
 
     ''' <summary>
@@ -234,8 +234,11 @@ Public Class KeypadWindow
 
             ' Inverse of the load mapping. Position 10 gives 100 and 0 gives -99. Position 5 gives
             ' CInt(0.5) = 0, because CInt rounds halves to even.
-            CallTxCnc("&30," & CInt((sldSpeedControl.Value * 199 / 10) - 99) & Chr(13), New System.Text.StringBuilder(200))
-            GestioneChange = True
+            Try
+                CallTxCnc("&30," & CInt((sldSpeedControl.Value * 199 / 10) - 99) & Chr(13), New System.Text.StringBuilder(200))
+            Finally
+                GestioneChange = True
+            End Try
         End If
     End Sub
 
@@ -302,8 +305,8 @@ Public Class KeypadWindow
     Private Sub cmdLeft_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles cmdLeft.PreviewMouseLeftButtonDown
         If Not (Not rdbMan.IsChecked() Or Not Machine.Connected) Then
             ' The target is one unit inside the negative side of the part zero: ZeroPezzo.X = 50
-            ' gives "G0 X-49F4000". Str puts a leading space before non-negative numbers.
-            CallTxCnc("G0 X" & Str(-Machine.ZeroPezzo.X + 1) & "F4000" & Chr(13), New System.Text.StringBuilder(200))
+            ' gives "G0 X-49 F...". Str puts a leading space before non-negative numbers.
+            CallTxCnc("G0 X" & Str(-Machine.ZeroPezzo.X + 1) & " F" & (4000 * MoltiplicatoreVelocità).ToString & Chr(13), New System.Text.StringBuilder(200))
         End If
     End Sub
 

@@ -33,10 +33,11 @@ Partial Public Class frmCutting
         End If
         ' These buttons pass the layer's text at index 0. The "_2" buttons use index 1.
         Argomenti = LayerGetObject("TXTL", NumeroTxt, 0).text
-        Dim pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
-        ' Blocks the UI thread until the material database program closes, so accessories are
-        ' reloaded only after its edits are saved.
-        pro.WaitForExit()
+        Using pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
+            ' Blocks the UI thread until the material database program closes, so accessories are
+            ' reloaded only after its edits are saved.
+            pro.WaitForExit()
+        End Using
         LavorazioneShared.SetAccessories()
         SegnalaIncongruenzaAccessories()
     End Sub
@@ -62,8 +63,9 @@ Partial Public Class frmCutting
         End If
         ' Same flow as the buttons without a suffix, but reads the layer text at index 1.
         Argomenti = LayerGetObject("TXTL", NumeroTxt, 1).text
-        Dim pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
-        pro.WaitForExit()
+        Using pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
+            pro.WaitForExit()
+        End Using
         LavorazioneShared.SetAccessories()
         SegnalaIncongruenzaAccessories()
     End Sub
@@ -128,8 +130,11 @@ Partial Public Class frmCutting
             ' 100. CInt rounds halves to even, so 5 gives 0. The command ends with a carriage
             ' return.
             Stringa = "&30," & (CInt(((((Me.sldSpeedControl.Value) * (199)) / (10)) - (99)))).ToString & Chr(13)
-            LavorazioneShared.CallTxcnc(Stringa, Sb)
-            GestioneChange = True
+            Try
+                LavorazioneShared.CallTxcnc(Stringa, Sb)
+            Finally
+                GestioneChange = True
+            End Try
         End If
     End Sub
     Private Sub SettaNumeroBloccaggio(PosX As Double, posY As Double, NumeroBloccaggio As String, tag As Integer, Lato As String)
