@@ -2213,13 +2213,13 @@ ErrHandler:
     ''' 
     Public Function LeggiVersFWEstesa() As String
         ' Returns the "%99" reply up to its "$". When PlcRetVal is nonzero, or for plugin
-        ' controllers, the result is Nothing. A reply without "$" makes Substring throw.
+        ' controllers, or for a reply without "$", the result is Nothing.
         Dim risp As New System.Text.StringBuilder(200)
         Dim RitVal As String, Posp As String, retval As String
 
         If LavorazioneShared.ControlloBy <> VStudioClass.EnumClass.PLCBYCODE.DorvoNix Then
             LavorazioneShared.OutCommand("%99", False)
-            If LavorazioneShared.PlcRetVal = 0 Then
+            If LavorazioneShared.PlcRetVal = 0 AndAlso InStr(LavorazioneShared.PlcResponse.ToString(), "$") <> 0 Then
                 Posp = InStr(LavorazioneShared.PlcResponse.ToString(), "$")
                 ' InStr is 1-based, so Posp - 1 is the number of characters before the "$".
                 RitVal = LavorazioneShared.PlcResponse.ToString.Substring(0, Posp - 1)
