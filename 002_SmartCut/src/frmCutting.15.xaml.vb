@@ -69,8 +69,8 @@ Partial Public Class frmCutting
             End If
             '------------------------------------------------------------------
             If Linea.StartsWith("SP") Then
-                ' "SP0" leaves ToolNumber as it was. Before any other SP, ToolNumber stays 0.
-                If Mid(Linea, 3).Replace(";", "") = "0" Then
+                ' "SP0" or "SP;" leaves ToolNumber as it was. Before any other SP, ToolNumber stays 0.
+                If Val(Mid(Linea, 3).Replace(";", "")) = 0 Then
                 Else
                     ToolNumber = CInt(Mid(Linea, 3).Replace(";", ""))
                 End If

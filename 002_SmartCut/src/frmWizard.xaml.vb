@@ -1180,7 +1180,7 @@ Public Class frmWizard
                 RigaLetta = LineInput(NFile).Trim
             End If
             If RigaLetta.StartsWith("SP") Then
-                LineID = CInt(Mid(RigaLetta, 3).Replace(";", ""))
+                LineID = CInt(Val(Mid(RigaLetta, 3).Replace(";", "")))
             End If
             ' A figure is committed only when a line other than PD follows it.
             If Not RigaLetta.StartsWith("PD") And IsAperto = True Then
