@@ -217,7 +217,7 @@ Partial Public Class frmCutting
         End Try
 
         Cursor = Input.Cursors.Arrow
-        VxmlFile = LavorazioneShared.VSettings.VXMLDefaultPAth & "\LifeSaver\" & Lifesaverwin.OrderCode & ".vxml"
+        VxmlFile = LavorazioneShared.VSettings.VXMLDefaultPAth & "\LifeSaver\" & CInt(Lifesaverwin.OrderCode) & ".vxml"
         If Not File.Exists(VxmlFile) Then
             MsgBox(SharedLingua.MLingua(135, "File not found"), MsgBoxStyle.Exclamation)
             Exit Sub
@@ -238,15 +238,16 @@ Partial Public Class frmCutting
         ' Basic authentication carries base64 of "id:password" encoded as ASCII.
         Dim myAuthInfo As String = Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes(LCid & ":" & LCpwd))
 
-        Dim client = New WebClient
-        client.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
-        client.Headers(HttpRequestHeader.Authorization) =
-            String.Format("Basic {0}", myAuthInfo)
+        Using client = New WebClient
+            client.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
+            client.Headers(HttpRequestHeader.Authorization) =
+                String.Format("Basic {0}", myAuthInfo)
 
-        Dim vxmlUrl As String = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
+            Dim vxmlUrl As String = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
 
-        ' The download is synchronous. Failures throw to the caller, which reports them.
-        client.DownloadFile(vxmlUrl, vxmlDirectory)
+            ' The download is synchronous. Failures throw to the caller, which reports them.
+            client.DownloadFile(vxmlUrl, vxmlDirectory)
+        End Using
     End Sub
 #End Region
 

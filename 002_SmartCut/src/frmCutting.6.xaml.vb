@@ -136,7 +136,7 @@ Partial Public Class frmCutting
             End Try
 
             Me.Cursor = Cursors.Arrow
-            Dim strFileName As String = VSettings.VXMLDefaultPAth & "\LifeSaver\" & frm.OrderCode & ".vxml"
+            Dim strFileName As String = VSettings.VXMLDefaultPAth & "\LifeSaver\" & CInt(frm.OrderCode) & ".vxml"
             If Not IO.File.Exists(strFileName) Then
                 MsgBox(MLingua(135, "File not found"), MsgBoxStyle.Exclamation)
                 Exit Sub
@@ -155,16 +155,17 @@ Partial Public Class frmCutting
         Dim password As String = "<password>"
 
         Dim encoded As String = System.Convert.ToBase64String(System.Text.ASCIIEncoding.ASCII.GetBytes(username + ":" + password))
-        Dim WC As New System.Net.WebClient()
-        WC.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
-        WC.Headers(Net.HttpRequestHeader.Authorization) = String.Format("Basic {0}", encoded)
+        Using WC As New System.Net.WebClient()
+            WC.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
+            WC.Headers(Net.HttpRequestHeader.Authorization) = String.Format("Basic {0}", encoded)
 
-        Dim sURL As String
+            Dim sURL As String
 
-        'URL del web 
-        sURL = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
+            'URL del web 
+            sURL = "https://orders.example/MatCutterAPI/api/SelnovelCutMat/" & framingOrderId
 
-        WC.DownloadFile(sURL, path)
+            WC.DownloadFile(sURL, path)
+        End Using
     End Sub
 
     Private Sub LoadVXML(ByVal FileName As String, ByVal Stations As String)
