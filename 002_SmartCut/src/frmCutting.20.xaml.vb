@@ -367,10 +367,11 @@ Partial Public Class frmCutting
                 Next
             End If
 
+        ElseIf TypeOf ODGChild Is System.Windows.Media.Drawing AndAlso Not TypeOf ODGChild Is System.Windows.Media.DrawingGroup Then
+            ' Image, glyph and video drawings carry no cut geometry and are skipped.
         Else
 
-            ' Anything that is not a GeometryDrawing is treated as a container, and its children
-            ' are read late-bound. An object without a children member fails at run time.
+            ' Any other node is treated as a container, and its children are read late-bound.
             For Each ODGChild2 As Object In ODGChild.children
 
                 ' The first False from a child stops the whole walk.
