@@ -148,7 +148,7 @@ Partial Public Class ImportXmlWindow
                 TempSufix = "\"
             Loop
             ActualPath = SelectedPath
-            txtFilesPath.Text = SelectedPath.Replace("\\", "\")
+            txtFilesPath.Text = If(SelectedPath.StartsWith("\\"), "\", "") & SelectedPath.Replace("\\", "\")
             Dim dirInfo As New DirectoryInfo(SelectedPath)
             Try
                 Dim files As FileInfo() = dirInfo.GetFiles
@@ -659,14 +659,18 @@ Partial Public Class ImportXmlWindow
             Catch ex As Exception
             End Try
 
-            Dim dirInfo As New DirectoryInfo(txtFilesPath.Text)
-            Dim files As FileInfo() = dirInfo.GetFiles()
-            lbxFiles.Items.Clear()
-            For Each dr As FileInfo In files
-                If dr.Extension.ToUpper = ".VXML" Then
-                    lbxFiles.Items.Add(dr.Name)
-                End If
-            Next
+            Try
+                Dim dirInfo As New DirectoryInfo(txtFilesPath.Text)
+                Dim files As FileInfo() = dirInfo.GetFiles()
+                lbxFiles.Items.Clear()
+                For Each dr As FileInfo In files
+                    If dr.Extension.ToUpper = ".VXML" Then
+                        lbxFiles.Items.Add(dr.Name)
+                    End If
+                Next
+            Catch ex As Exception
+                lbxFiles.Items.Clear()
+            End Try
         End If
 
 
@@ -706,16 +710,19 @@ Partial Public Class ImportXmlWindow
     End Sub
 
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs) Handles mnuDelete.Click
-        ' The file is moved to a fixed folder rather than deleted.
+        ' The file is moved into the deleted folder of the settings (the one cmdDeleted lists), not
+        ' deleted; with none set, or when that folder is the one shown, into a fixed folder.
         If lbxFiles.SelectedItem Is Nothing Then Return
         If MsgBox(Lingua.MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), vbQuestion + vbYesNo) = vbYes Then
 
-            If Not Directory.Exists("C:\Temp\aa\removed") Then
-                Directory.CreateDirectory("C:\Temp\aa\removed")
+            Dim removedPath As String = VSettings.VXMLDeletedDefaultPath
+            If removedPath = "" OrElse String.Equals(removedPath.TrimEnd("\"c), txtFilesPath.Text.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase) Then removedPath = "C:\Temp\aa\removed"
+            If Not Directory.Exists(removedPath) Then
+                Directory.CreateDirectory(removedPath)
             End If
 
-            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
-            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
+            File.Delete(removedPath & "\" & lbxFiles.SelectedItem)
+            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, removedPath & "\" & lbxFiles.SelectedItem)
 
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
             lbxFiles.SelectedIndex = -1
