@@ -313,7 +313,7 @@ Public Class frmPrintXml
         End If
         ' "/" and ":" from the current time are replaced because Windows file names cannot contain
         ' them.
-        Dim strPath As String = VariabiliGlobali.PathSettings & "\SavedMat\" & txtTitle.Text & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
+        Dim strPath As String = VariabiliGlobali.PathSettings & "\SavedMat\" & String.Join("_", txtTitle.Text.Split(IO.Path.GetInvalidFileNameChars())) & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
         ' The buttons are hidden only while the window is rendered, so they don't appear in the
         ' image.
         cmdClose.Visibility = Windows.Visibility.Hidden
