@@ -206,10 +206,6 @@ Partial Public Class MainWindow
 
     Private Sub mnuItemNew_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemNew.Click
         Dim returnValue As Integer = MsgBox(Lingua.MLingua(5, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
-        If returnValue <> vbCancel Then
-            ListForUndoRedo.Clear()
-            ActualUndoStep = -1000
-        End If
         ' Cancel leaves the current drawing untouched. No discards it without saving.
         If returnValue = vbCancel Then
             Exit Sub
@@ -270,15 +266,20 @@ Partial Public Class MainWindow
                                 saveFileD1.FileName = saveFileD1.FileName & ".VDS"
                             End If
                             Salva(saveFileD1.FileName)
+                        Else
+                            Exit Sub
                         End If
                     Else
                         If MsgBox(Lingua.MLingua(7, "Sure to save and overwrite the file?"), vbYesNo + vbQuestion) = vbYes Then
                             Salva(MyPassP.Path)
+                        Else
+                            Exit Sub
                         End If
                     End If
                 End If
             End If
-            ' This reset runs whether or not a save took place above.
+            ' This reset runs after the save above, or without one when the dongle or licence
+            ' message was shown; a cancelled save dialog or overwrite prompt exits before it.
             CanvasPP.Children.Clear()
             MyPassP.PassElements.Clear()
             MyPassP.Path = ""
@@ -313,6 +314,9 @@ Partial Public Class MainWindow
 
 
         End If
+        ' Reached only when the design was cleared, so every cancel keeps the undo history.
+        ListForUndoRedo.Clear()
+        ActualUndoStep = -1000
     End Sub
     Private Sub mnuItemRecent_Click(sender As Object, e As RoutedEventArgs) Handles mnuItemRecent.Click
         Dim rec As New RecentFilesWindow()
@@ -428,9 +432,9 @@ Partial Public Class MainWindow
 
         Dim saveFileD1 As New Microsoft.Win32.SaveFileDialog()
         If MyPassP.Path <> "" Then
-            ' Doubled backslashes in the stored path are collapsed before the path is offered as
-            ' the default name.
-            saveFileD1.FileName = MyPassP.Path.Replace("\\", "\")
+            ' Doubled backslashes in the stored path, except a leading network prefix, are
+            ' collapsed before the path is offered as the default name.
+            saveFileD1.FileName = If(MyPassP.Path.StartsWith("\\"), "\", "") & MyPassP.Path.Replace("\\", "\")
         Else
             saveFileD1.InitialDirectory = VSettings.DefaultPasspartoutPath & "\"
         End If
