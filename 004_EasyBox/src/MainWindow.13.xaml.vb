@@ -448,8 +448,10 @@ Partial Public Class MainWindow
         ofd.InitialDirectory = VSettings.VXMLDefaultPAth
         ofd.ShowDialog()
         If ofd.FileName <> "" And ofd.FileName.ToUpper.EndsWith(".VXML") Then
-            ' A non-empty design is cleared through New before the import adds its elements.
+            ' A non-empty design is cleared through New before the import adds its elements. New
+            ' cancelled keeps the design, and then nothing is imported.
             If MyPassP.PassElements.Count > 0 Then mnuItemNew_Click(Me, Nothing)
+            If MyPassP.PassElements.Count > 0 Then Exit Sub
 
             XMLImport(ofd.FileName)
 
@@ -568,6 +570,7 @@ Partial Public Class MainWindow
             If df.fileName.ToUpper.EndsWith("VXML") Then
 
                 If MyPassP.PassElements.Count > 0 Then mnuItemNew_Click(Me, Nothing)
+                If MyPassP.PassElements.Count > 0 Then Exit Sub
 
                 XMLImport(df.fileName)
 
