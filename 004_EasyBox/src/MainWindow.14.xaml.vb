@@ -321,7 +321,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Merges the selected paths when OKperUnioneTracciati allows it. Layer, cut type, tool and
     ''' cutting group of every new element come from the first aperture of the first selected
-    ''' element.
+    ''' element, and its CutIndex from that element.
     ''' </summary>
     Private Sub cmdUnione_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdUnione.Click
         If OKperUnioneTracciati() = True Then
@@ -385,8 +385,10 @@ Partial Public Class MainWindow
 
                 Dim myVect As New _0_WPFLibrary.V000(New List(Of PathGeometry)(New PathGeometry() {mySerie}))
                 Dim newElement As New PassElement(myVect, listIntForLayer, listCutTypeForLayer, listUtensileForLayer)
+                newElement.CutIndex = tempList(0).CutIndex
                 For Each singleApertura As Apertura In newElement.Apertures
                     singleApertura.CuttingGroup = cuttingGroup
+                    singleApertura.CutIndex = tempList(0).CutIndex
                 Next
 
                 VariabiliGlobali.MyPassP.PassElements.Add(newElement)
