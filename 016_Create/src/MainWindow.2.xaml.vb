@@ -252,6 +252,7 @@ Partial Public Class MainWindow
                     ' extension that matches none of the checks does nothing.
                     If args(1).ToUpper.EndsWith(".VDS") And File.Exists(args(1)) Then
                         menuItem4_Click(Me, Nothing)
+                        If NewPassCancelled Then Exit Sub
                         carica(args(1))
                         SetZindex()
                         AggiornaInterfaccia()
@@ -259,6 +260,7 @@ Partial Public Class MainWindow
 
                     If args(1).ToUpper.EndsWith(".VXML") And File.Exists(args(1)) Then
                         menuItem4_Click(Me, Nothing)
+                        If NewPassCancelled Then Exit Sub
                         XMLImport(args(1))
                         SetZindex()
                         AggiornaInterfaccia()
