@@ -45,7 +45,7 @@ Partial Public Class MainWindow
         Dim PointNumber As Integer = 3
         ' A fan is found only when the last canvas child is a Path whose first adorner is a
         ' FanAdorner. The rebuilt fan is added last below, so the next call can find it again.
-        If CanvasPP.Children(CanvasPP.Children.Count - 1).GetType().Name = "Path" AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1))(0).GetType().Name = "FanAdorner" Then
+        If CanvasPP.Children(CanvasPP.Children.Count - 1).GetType().Name = "Path" AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1)) IsNot Nothing AndAlso alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1))(0).GetType().Name = "FanAdorner" Then
             Dim myfanAdorner As Create.adorners.FanAdorner = CType(alayer.GetAdorners(CanvasPP.Children(CanvasPP.Children.Count - 1))(0), Create.adorners.FanAdorner)
             ' Fan points are read in real units before CalcolaCanvasSize, because XReal and YReal
             ' depend on the canvas and mat size, which change.
