@@ -29,12 +29,11 @@ Partial Public Class MachineModel
         ' order. If the file has no such element, the result is an empty list. The file is read
         ' here, once, after any structure update.
         Dim XMLEnum = From tdet In XDocument.Load(Percorso).Descendants("MachineModels")
-        ' Val and CBool/CInt/CLng/CDbl treat the same text differently. Val always reads '.' as
+        ' Val and CBool/CInt/CLng treat the same text differently. Val always reads '.' as
         ' the decimal point, stops at the first character it cannot use and gives 0 for text that
         ' is not a number, so Val("12,5") is 12. The C-conversions follow the current culture and
-        ' throw on text they cannot convert, so under a culture that uses a decimal comma
-        ' CDbl("12,5") is 12.5. Keep each field's converter as it is, or files written for one
-        ' form will be misread.
+        ' throw on text they cannot convert. The decimal fields read with Double.Parse use '.' as
+        ' Val does, whatever the culture, because the writers store them that way.
         Return (From tdet In XMLEnum
                 Select New MachineModel With {.Model = tdet.Element("Model").Value,
                                                 .Dimensione = getSize(tdet.Element("Dimensione").Value),
@@ -50,7 +49,7 @@ Partial Public Class MachineModel
                                               .FixedTool = tdet.Element("FixedTool").Value,
                                               .TastieraABordo = CBool(tdet.Element("TastieraABordo").Value),
                                               .VisualizzareTastieraSoftware = CBool(tdet.Element("VisualizzareTastieraSoftware").Value),
-                                              .ExtraCorsaDestra = CDbl(tdet.Element("ExtraCorsaDestra").Value),
+                                              .ExtraCorsaDestra = Double.Parse(tdet.Element("ExtraCorsaDestra").Value, System.Globalization.CultureInfo.InvariantCulture),
                                               .PLCModel = CInt(tdet.Element("PLCModel").Value),
                                               .ABBASSA_TESTA = CInt(tdet.Element("ABBASSA_TESTA").Value),
                                               .ABBASSA_LAMA = CInt(tdet.Element("ABBASSA_LAMA").Value),
@@ -86,7 +85,7 @@ Partial Public Class MachineModel
                                               .LimiteVelocitàG1_Misto = CLng(tdet.Element("LimiteVelocitàG1_Misto").Value),
                                               .LimiteVelocitàG1_Obliqui = CLng(tdet.Element("LimiteVelocitàG1_Obliqui").Value),
                                               .XY_HeadChangePosition = getPoint(tdet.Element("XY_HeadChangePosition").Value),
-                                              .Z_HeadChangePosition = CDbl(tdet.Element("Z_HeadChangePosition").Value),
+                                              .Z_HeadChangePosition = Double.Parse(tdet.Element("Z_HeadChangePosition").Value, System.Globalization.CultureInfo.InvariantCulture),
                                               .XY_BladeChangePosition = getPoint(tdet.Element("XY_BladeChangePosition").Value),
                                               .ZeroPezzo = getPoint(tdet.Element("ZeroPezzo").Value),
                                               .X_ZeroPezzoDX = Val(tdet.Element("X_ZeroPezzoDX").Value),
@@ -127,7 +126,7 @@ Partial Public Class MachineModel
                                               .TaTaSuRoxy = CBool(tdet.Element("TaTaSuRoxy").Value),
                                               .Caricatore = CBool(tdet.Element("Caricatore").Value),
                                               .RaggioMinValue = Val(tdet.Element("RaggioMinValue").Value),
-                                              .ExtraCorsaSuperiore = CDbl(tdet.Element("ExtraCorsaSuperiore").Value),
+                                              .ExtraCorsaSuperiore = Double.Parse(tdet.Element("ExtraCorsaSuperiore").Value, System.Globalization.CultureInfo.InvariantCulture),
                                               .PLCBy = CInt(tdet.Element("PLCBy").Value),
                                               .Tastatore = CBool(tdet.Element("Tastatore").Value),
                                               .PomelloneMotorizzato = CBool(tdet.Element("PomelloneMotorizzato").Value),
@@ -155,7 +154,7 @@ Partial Public Class MachineModel
                                               .At12Vertical = tdet.Element("At12Vertical").Value,
                                               .At54Oblique = tdet.Element("At54Oblique").Value,
                                               .At12Oblique = tdet.Element("At12Oblique").Value,
-                                              .CenterParkPositionOffset = CDbl(tdet.Element("CenterParkPositionOffset").Value),
+                                              .CenterParkPositionOffset = Double.Parse(tdet.Element("CenterParkPositionOffset").Value, System.Globalization.CultureInfo.InvariantCulture),
                                               .TipoBloccaggi = tdet.Element("TipoBloccaggi").Value
                                               }).ToList()
     End Function

@@ -55,7 +55,7 @@ Partial Public Class MachineModel
                     .FixedTool = tdet.Element("FixedTool").Value,
                     .TastieraABordo = tdet.Element("TastieraABordo").Value,
                     .VisualizzareTastieraSoftware = tdet.Element("VisualizzareTastieraSoftware").Value,
-                    .ExtraCorsaDestra = tdet.Element("ExtraCorsaDestra").Value,
+                    .ExtraCorsaDestra = Double.Parse(tdet.Element("ExtraCorsaDestra").Value, System.Globalization.CultureInfo.InvariantCulture),
                     .PLCModel = CType(tdet.Element("PLCModel").Value, EnumClass.PLC),
                     .ABBASSA_TESTA = tdet.Element("ABBASSA_TESTA").Value,
                     .ABBASSA_LAMA = tdet.Element("ABBASSA_LAMA").Value,
@@ -91,7 +91,7 @@ Partial Public Class MachineModel
                     .LimiteVelocitàG1_Misto = tdet.Element("LimiteVelocitàG1_Misto").Value,
                     .LimiteVelocitàG1_Obliqui = tdet.Element("LimiteVelocitàG1_Obliqui").Value,
                     .XY_HeadChangePosition = getPoint(tdet.Element("XY_HeadChangePosition").Value),
-                    .Z_HeadChangePosition = tdet.Element("Z_HeadChangePosition").Value,
+                    .Z_HeadChangePosition = Double.Parse(tdet.Element("Z_HeadChangePosition").Value, System.Globalization.CultureInfo.InvariantCulture),
                     .XY_BladeChangePosition = getPoint(tdet.Element("XY_BladeChangePosition").Value),
                     .ZeroPezzo = getPoint(tdet.Element("ZeroPezzo").Value),
                     .X_ZeroPezzoDX = Val(tdet.Element("X_ZeroPezzoDX").Value),
@@ -132,7 +132,7 @@ Partial Public Class MachineModel
                     .TaTaSuRoxy = tdet.Element("TaTaSuRoxy").Value,
                     .Caricatore = tdet.Element("Caricatore").Value,
                     .RaggioMinValue = Val(tdet.Element("RaggioMinValue").Value),
-                    .ExtraCorsaSuperiore = tdet.Element("ExtraCorsaSuperiore").Value,
+                    .ExtraCorsaSuperiore = Double.Parse(tdet.Element("ExtraCorsaSuperiore").Value, System.Globalization.CultureInfo.InvariantCulture),
                     .PLCBy = CType(tdet.Element("PLCBy").Value, EnumClass.PLCBYCODE),
                     .Tastatore = tdet.Element("Tastatore").Value,
                     .PomelloneMotorizzato = tdet.Element("PomelloneMotorizzato").Value,
@@ -160,15 +160,16 @@ Partial Public Class MachineModel
                     .At12Vertical = tdet.Element("At12Vertical").Value,
                     .At54Oblique = tdet.Element("At54Oblique").Value,
                     .At12Oblique = tdet.Element("At12Oblique").Value,
-                    .CenterParkPositionOffset = tdet.Element("CenterParkPositionOffset").Value,
+                    .CenterParkPositionOffset = Double.Parse(tdet.Element("CenterParkPositionOffset").Value, System.Globalization.CultureInfo.InvariantCulture),
                     .TipoBloccaggi = tdet.Element("TipoBloccaggi").Value}).ToList
         Catch ex As Exception
-            ' Execution continues after the message. The list stays empty, so the list(0) read
-            ' that follows throws.
+            ' After the message the original exception is passed on to the caller.
             MsgBox("New Machine : " & ex.Message, MsgBoxStyle.Critical)
+            Throw
         End Try
         ' At least one machine must be marked Selected. If several are marked, only the first in
         ' document order is used and the others are ignored.
+        If list.Count = 0 Then Throw New InvalidOperationException("New Machine : no machine marked Selected in machinemodels.xml")
         Dim newmachine As MachineModel = list(0)
         'prima versione visual studio non memorizza la macchina con l'offset della telecamera, ne la corse della macchina ... array
         Me.Model = newmachine.Model
@@ -352,8 +353,8 @@ Partial Public Class MachineModel
         Me.At12Vertical = newmachine.At12Vertical
         Me.At54Oblique = newmachine.At54Oblique
         Me.At12Oblique = newmachine.At12Oblique
-        ' Assigned by implicit conversion, so a blank CenterParkPositionOffset element throws
-        ' instead of giving 0.
+        ' Read with Double.Parse, so a blank CenterParkPositionOffset element throws instead of
+        ' giving 0.
         Me.CenterParkPositionOffset = newmachine.CenterParkPositionOffset
     End Sub
 
