@@ -43,6 +43,31 @@ Public Class CadImportTests
     End Sub
 
     <Fact>
+    Public Sub DxfWithoutLayerTableTakesEachBlockAndUprightEllipse()
+        Fixture.AppSettings()
+        Using f As New Fixture
+            Dim p = f.PathOf("blocks.dxf")
+            File.WriteAllText(p, Dxf("0", "SECTION", "2", "BLOCKS",
+                "0", "BLOCK", "100", "AcDbBlockBegin", "2", "A", "8", "0",
+                "0", "LINE", "8", "0", "10", "0", "20", "0", "11", "10", "21", "0", "0", "ENDBLK",
+                "0", "BLOCK", "100", "AcDbBlockBegin", "2", "B", "8", "0",
+                "0", "LINE", "8", "0", "10", "50", "20", "50", "11", "60", "21", "50", "0", "ENDBLK", "0", "ENDSEC",
+                "0", "SECTION", "2", "ENTITIES",
+                "0", "ELLIPSE", "8", "0", "10", "50", "20", "50", "11", "0", "21", "20", "40", "0.5", "41", "0", "42", "6.283185",
+                "0", "INSERT", "8", "0", "2", "A", "0", "INSERT", "8", "0", "2", "C",
+                "0", "ENDSEC", "0", "EOF"))
+            Dim d As New DXFDocument(p)
+            Assert.Empty(d.Layers)
+            ' Block A holds one line only; the unknown block C adds nothing.
+            Assert.Equal(New Point(10, 0), d.Entities.Single(Function(e) e.EntitieType = "LINE").Line.EndPoint)
+            ' Major axis 40 upright, minor 20.
+            Dim el = d.Entities.Single(Function(e) e.EntitieType = "ELLIPSE").Ellipse.Points
+            Assert.Equal(40.0, el.Max(Function(q) q.Y) - el.Min(Function(q) q.Y), 1)
+            Assert.Equal(20.0, el.Max(Function(q) q.X) - el.Min(Function(q) q.X), 1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Cf2ReadsMainSegmentsArcsAndSubs()
         Using f As New Fixture
             Dim p = f.PathOf("die.cf2")
@@ -81,6 +106,20 @@ Public Class CadImportTests
             Assert.Null(el.Attribute("style"))
             Assert.Equal("M1.5 .5L2 -3", el.Attribute("d").Value)
             Assert.Empty(XDocument.Load(outPath).Descendants().Where(Function(e) e.Name.LocalName = "style"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SvgInlineStyleWinsAndRepeatedRulesMerge()
+        Using f As New Fixture
+            Dim p = f.PathOf("in2.svg")
+            File.WriteAllText(p, "<svg xmlns=""http://www.w3.org/2000/svg""><style>.a{fill:red} .a{stroke:green;opacity:0.5} .a{fill:red}</style>" &
+                "<path class=""a"" style=""fill:blue"" d=""M1-2-3-4""/></svg>")
+            Dim el = XDocument.Load(SanitizeSVGClass.SanitizeSvg(p)).Descendants().Single(Function(e) e.Name.LocalName = "path")
+            Assert.Equal("blue", el.Attribute("fill").Value)
+            Assert.Equal("green", el.Attribute("stroke").Value)
+            Assert.Equal("0.5", el.Attribute("opacity").Value)
+            Assert.Equal("M1 -2 -3 -4", el.Attribute("d").Value)
         End Using
     End Sub
 End Class

@@ -47,6 +47,25 @@ Public Class CorrectionsTests
     End Sub
 
     <Fact>
+    Public Sub MaterialCorrectionsFileIsMadeWithoutOldFiles()
+        Using f As New Fixture(True)
+            Dim p = f.PathOf("MatdbCorrections.xml")
+            ' First run, no legacy cuttingparameter.xml: only the built-in ghost entry, and the file is made.
+            Assert.All(MatDBCorrections.LoadFromFile(p), Sub(c) Assert.Equal("GHOST_MATERIAL", c.MatCode))
+            Assert.True(File.Exists(p))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ToolCorrectionsSaveUnnamedRows()
+        Using f As New Fixture
+            Dim p = f.PathOf("toolcorrections.xml")
+            ToolCorrections.WriteToXml(p, {New ToolCorrections With {.CorrectionStart = 0.5}}.ToList())
+            Assert.Equal(0.5, ToolCorrections.LoadFromFile(p).Single().CorrectionStart)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ToolCorrectionsAreBuiltFromOldToolsThenSaved()
         Using f As New Fixture(True)
             OldFiles(f)

@@ -35,6 +35,24 @@ Public Class MachineModelTests
     End Sub
 
     <Fact>
+    Public Sub DecimalDistancesReadAlikeInACommaCulture()
+        Dim c = Threading.Thread.CurrentThread.CurrentCulture
+        Using f As New Fixture
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+                Dim p = f.Write("machinemodels.xml", Fixture.Doc("MachineModels",
+                    "Model=Maximus 80|Selected=True|Stations=1|HeadsNumber=1|Tool_Head=T90GREY|ExtraCorsaDestra= 12.5|Z_HeadChangePosition=2.5"))
+                Dim m = MachineModel.GetMachineList(p).Single()
+                Assert.Equal(12.5, m.ExtraCorsaDestra)
+                Assert.Equal(2.5, m.Z_HeadChangePosition)
+                Assert.Equal(12.5, MachineModel.Check(p).Single().ExtraCorsaDestra)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = c
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListWriteKeepsCalibration()
         Using f As New Fixture
             Dim p = f.Write("machinemodels.xml", Machines())

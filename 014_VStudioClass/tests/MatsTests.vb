@@ -16,9 +16,11 @@ Public Class MatsTests
             Assert.Equal(1.4, m2.Thickness)
             m2.Preferite = False
             m2.Thickness = 2.5
+            m2.BladeCode = "L50"
             Mat.SaveMat(p, m2)
             Assert.Equal("M1", Mat.LoadFromFile(p, True).Single().MatCode)
             Assert.Equal(2.5, Mat.LoadFromFile(p, "M2").Thickness)
+            Assert.Equal("L50", Mat.LoadFromFile(p, "M2").BladeCode)
             Dim n As New Mat With {.MatCode = "M3", .Brand = "B", .Description = "New", .Color = "Red", .Note = "", .Thickness = 3, .BladeCode = ""}
             Mat.InsertNewMat(p, n)
             Assert.Equal("New", Mat.LoadFromFile(p, "M3").Description)

@@ -23,6 +23,14 @@ Public Class OptionPagesTests
     End Sub
 
     <Fact>
+    Public Sub CropMarkPageAddsTheOnlyMissingThickMatShot()
+        Using f As New Fixture
+            Dim p = f.Write("CropMark.xml", Fixture.Doc("Settings", CropMark & "|SVGDefaultPath=s|MMShotYThickMat=0|Delay=1|DelayFoto=0.2|FastDetection=N|ReversedColor=N"))
+            Assert.Equal(20.0, New CropMarkSettings(p).MMShotXThickMat)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EasyBoxAndImageCutPagesConvertToolCodesAndSave()
         Using f As New Fixture
             Dim pe = f.Write("EBSettings.xml", Fixture.Doc("Settings", EB & Tools8))

@@ -33,6 +33,16 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub DisabledDefaultLeavesAnEnabledToolDefault()
+        Using f As New Fixture
+            Dim p = f.Write("tools.xml", Fixture.Doc("Tools",
+                "ToolCode=T45RED|Enabled=False|" & Campi.Replace("IsDefault=False", "IsDefault=True"),
+                "ToolCode=T90GREY|Enabled=True|" & Campi))
+            Assert.True(Tools.LoadToolsFromFile(p).Single(Function(t) t.ToolCode = "T90GREY").IsDefault)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UnknownToolGivesNothing()
         Using f As New Fixture
             Assert.Null(Tools.LoadToolFromFile(ToolsFile(f), "TNOTHERE"))
