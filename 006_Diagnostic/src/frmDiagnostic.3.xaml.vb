@@ -16,7 +16,7 @@ Partial Public Class frmDiagnostic
 
     ''' <summary>
     ''' Returns the reply text before the first "$". Returns Nothing when the status check skips the
-    ''' command or PlcRetVal is not 0, and the reply must contain a "$".
+    ''' command, PlcRetVal is not 0 or the reply holds no "$".
     ''' </summary>
     Public Function LeggiVersFWEstesa() As String
 
@@ -26,7 +26,7 @@ Partial Public Class frmDiagnostic
 
             SendCommand("%99")
 
-            If PlcRetVal = 0 Then
+            If PlcRetVal = 0 AndAlso InStr(PlcResponse.ToString(), "$") <> 0 Then
 
                 Dim A As String
                 A = InStr(PlcResponse.ToString(), "$", CompareMethod.Text)
