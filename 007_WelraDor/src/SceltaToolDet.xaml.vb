@@ -172,9 +172,8 @@ Public Class SceltaToolDet
     Private Sub lstDet_MouseDoubleClick(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles lstDet.MouseDoubleClick
         If lstDet.Items.Count > 0 AndAlso lstDet.SelectedIndex <> -1 Then
             ChosenCode = lstTool.SelectedItem.tag & "-" & lstDet.SelectedItem.tag
-            ' Keeps the text after the first colon up to any next one, e.g. "A12   :   Clamp"
-            ' gives "Clamp".
-            Description = lstDet.SelectedItem.text.ToString.Split(":")(1).Trim
+            ' Keeps the text after the first colon, e.g. "A12   :   Clamp" gives "Clamp".
+            Description = lstDet.SelectedItem.text.ToString.Split(New Char() {":"c}, 2)(1).Trim
             Me.Close()
         End If
     End Sub
@@ -193,7 +192,7 @@ Public Class SceltaToolDet
             Me.Close()
         Else
             ChosenCode = lstTool.SelectedItem.tag & "-" & lstDet.SelectedItem.tag
-            Description = lstDet.SelectedItem.text.ToString.Split(":")(1).Trim
+            Description = lstDet.SelectedItem.text.ToString.Split(New Char() {":"c}, 2)(1).Trim
             Me.Close()
         End If
 
