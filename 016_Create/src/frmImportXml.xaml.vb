@@ -174,7 +174,7 @@ Partial Public Class frmImportXml
 
         Loop
         ActualPath = _SelectedPath
-        txtFilesPath.Text = _SelectedPath.Replace("\\", "\")
+        txtFilesPath.Text = If(_SelectedPath.StartsWith("\\"), "\", "") & _SelectedPath.Replace("\\", "\")
         Dim d As New DirectoryInfo(_SelectedPath)
         Dim Files As FileInfo()
         Try
