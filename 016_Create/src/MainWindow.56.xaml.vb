@@ -160,6 +160,7 @@ Partial Public Class MainWindow
         Next
         If MyPassP.PassElements.Count > 0 Then
             menuItem4_Click(Me, Nothing)
+            If NewPassCancelled Then Exit Sub
         End If
         UNDO = False
         addStepToUndoRedoList(True)

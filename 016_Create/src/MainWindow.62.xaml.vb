@@ -230,6 +230,7 @@ Partial Public Class MainWindow
         ' menuItem4_Click runs before the import only when the canvas already holds passes.
         If MyPassP.PassElements.Count > 0 Then
             menuItem4_Click(Me, Nothing)
+            If NewPassCancelled Then Exit Sub
         End If
 
         XMLImport(sFile)
