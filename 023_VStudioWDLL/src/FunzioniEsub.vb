@@ -64,6 +64,7 @@ Public Class FunzioniESub
 
         w = (w - XLeft) / 2
         h = (h - YTop) / 2
+        If w = 0 Or h = 0 Then Return False
         CenterX = XLeft + w
         CenterY = YTop + h
 
