@@ -63,8 +63,9 @@ Partial Public Class SceltaTool
                         sp.Children.Add(tb)
                         lstTool.Items.Add(sp)
                         ' OldTool must be set before showing; if it is Nothing this throws and the
-                        ' Catch reports it. The last matching tool becomes the selection.
-                        If OldTool.Contains(tStr.ToolCode) Then lstTool.SelectedItem = sp
+                        ' Catch reports it. The tool whose code starts OldTool, alone or before a space
+                        ' or "-" (a tooltip "code desc" or "code-accessory"), becomes the selection.
+                        If (OldTool & " ").StartsWith(tStr.ToolCode & " ") OrElse OldTool.StartsWith(tStr.ToolCode & "-") Then lstTool.SelectedItem = sp
                     End If
                 ElseIf tStr.Enabled AndAlso (TipoDiTaglio = "" Or (TipoDiTaglio = "*" And tStr.TypesOfCut <> "") Or ShowAlways.Contains(tStr.ToolCode)) Then
                     Dim sp As New StackPanel
@@ -81,7 +82,7 @@ Partial Public Class SceltaTool
                     sp.Children.Add(tb)
                     lstTool.Items.Add(sp)
 
-                    If OldTool.Contains(tStr.ToolCode) Then lstTool.SelectedItem = sp
+                    If (OldTool & " ").StartsWith(tStr.ToolCode & " ") OrElse OldTool.StartsWith(tStr.ToolCode & "-") Then lstTool.SelectedItem = sp
                 End If
       Next
       If lstTool.Items.Count = 0 Then
@@ -192,7 +193,7 @@ Partial Public Class SceltaTool
         If lstDet.Items.Count > 0 And lstDet.SelectedIndex <> -1 Then
             ChosenCode = lstTool.SelectedItem.tag & "-" & lstDet.SelectedItem.tag
             ' Returns the text after the first colon of "code   :   description", trimmed.
-            Description = lstDet.SelectedItem.text.ToString.Split(":")(1).Trim
+            Description = lstDet.SelectedItem.text.ToString.Split(New Char() {":"c}, 2)(1).Trim
             Close()
         End If
     End Sub
@@ -208,7 +209,7 @@ Partial Public Class SceltaTool
             Close()
         Else
             ChosenCode = lstTool.SelectedItem.tag & "-" & lstDet.SelectedItem.tag
-            Description = lstDet.SelectedItem.text.ToString.Split(":")(1).Trim
+            Description = lstDet.SelectedItem.text.ToString.Split(New Char() {":"c}, 2)(1).Trim
             Close()
         End If
     End Sub
