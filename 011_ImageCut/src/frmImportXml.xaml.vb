@@ -662,14 +662,18 @@ Partial Public Class frmImportXml
         Catch ex As Exception
         End Try
 
-        Dim ddir As New DirectoryInfo(txtFilesPath.Text)
-        Dim Files() As FileInfo = ddir.GetFiles
-        lbxFiles.Items.Clear()
-        For Each f In Files
-            If f.Extension.ToUpper = ".VXML" Then
-                lbxFiles.Items.Add(f.Name)
-            End If
-        Next
+        Try
+            Dim ddir As New DirectoryInfo(txtFilesPath.Text)
+            Dim Files() As FileInfo = ddir.GetFiles
+            lbxFiles.Items.Clear()
+            For Each f In Files
+                If f.Extension.ToUpper = ".VXML" Then
+                    lbxFiles.Items.Add(f.Name)
+                End If
+            Next
+        Catch ex As Exception
+            lbxFiles.Items.Clear()
+        End Try
     End Sub
     Private Sub txtFind_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles txtFind.KeyDown
         If e.Key = Windows.Input.Key.Enter Then
@@ -711,18 +715,21 @@ Partial Public Class frmImportXml
 
     End Sub
     ''' <summary>
-    ''' The file is moved, not deleted, into a fixed folder. A file of the same name already in that
-    ''' folder is replaced.
+    ''' The file is moved, not deleted, into the deleted folder of the settings (the one cmdDeleted
+    ''' lists); with none set, or when that folder is the one shown, into a fixed folder. A file of
+    ''' the same name already in that folder is replaced.
     ''' </summary>
     Private Sub mnuDelete_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuDelete.Click
         If lbxFiles.SelectedItem Is Nothing Then Return
         If MsgBox(VStudioClass.SharedLingua.MLingua(124, "Sicuri di voleri eliminare il file selezioanto dal PC?"), vbQuestion + vbYesNo) = vbYes Then
 
-            If Not Directory.Exists("C:\Temp\aa\removed") Then
-                Directory.CreateDirectory("C:\Temp\aa\removed")
+            Dim removedPath As String = VSettings.VXMLDeletedDefaultPath
+            If removedPath = "" OrElse String.Equals(removedPath.TrimEnd("\"c), txtFilesPath.Text.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase) Then removedPath = "C:\Temp\aa\removed"
+            If Not Directory.Exists(removedPath) Then
+                Directory.CreateDirectory(removedPath)
             End If
-            File.Delete("C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
-            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, "C:\Temp\aa\removed\" & lbxFiles.SelectedItem)
+            File.Delete(removedPath & "\" & lbxFiles.SelectedItem)
+            File.Move(txtFilesPath.Text & "\" & lbxFiles.SelectedItem, removedPath & "\" & lbxFiles.SelectedItem)
             lbxFiles.Items.RemoveAt(lbxFiles.SelectedIndex)
             lbxFiles.SelectedIndex = -1
         End If
