@@ -338,9 +338,9 @@ Public Class frmPrintXml
             System.IO.Directory.CreateDirectory(VStudioWDLL.LavorazioneShared.PathSettings & "\SavedMat")
         End If
 
-        ' "/" and ":" from the timestamp are replaced because Windows file names cannot contain
-        ' them.
-        path = VStudioWDLL.LavorazioneShared.PathSettings & "\SavedMat\" & txtTitle.Text & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
+        ' "/" and ":" from the timestamp, and every character not allowed in a file name from the
+        ' title, are replaced because Windows file names cannot contain them.
+        path = VStudioWDLL.LavorazioneShared.PathSettings & "\SavedMat\" & String.Join("_", txtTitle.Text.Split(System.IO.Path.GetInvalidFileNameChars())) & Now.ToString.Replace("/", "-").ToString.Replace(":", "_") & ".png"
 
         ' The buttons are hidden so they do not appear in the exported picture.
         Me.cmdClose.Visibility = Windows.Visibility.Hidden
