@@ -42,11 +42,6 @@ Partial Public Class MainWindow
             risp = MsgBox(VStudioClass.SharedLingua.MLingua(5, "Save the current passepartout?"), MsgBoxStyle.YesNoCancel)
             If risp = MsgBoxResult.Cancel Then Return
         End If
-        ListForUndoRedo.Clear()
-        ' Undo history is cleared after the prompt, so it is kept if the user cancels.
-        ' The same -1000 value is set by addStepToUndoRedoList when it resets the step.
-        ActualUndoStep = -1000
-        DirectCast(MyPassP, Passepartout).FaceDownCut = False
         ' No branch (7): discard the current mat and load the default size without saving.
         If risp = 7 Then
             CanvasPP.Children.Clear()
@@ -75,7 +70,8 @@ Partial Public Class MainWindow
             CalcolaCanvasSize()
             dopNamePass.Content = ""
         End If
-        ' Yes branch (6): try to save, then reset the mat whether or not the save happened.
+        ' Yes branch (6): save, then reset the mat; without a dongle or licence it is reset unsaved.
+        ' A cancelled save dialog or a declined overwrite leaves the mat as it is.
         If risp = 6 Then
             Dongle = New Vkey
             If Dongle.NoKeyFound Then
@@ -91,11 +87,13 @@ Partial Public Class MainWindow
                     ' becomes "a.VDS".
                     If Not mysaveFile.FileName.ToUpper.EndsWith(".VDS") Then mysaveFile.FileName &= ".VDS"
                     Call Salva(mysaveFile.FileName)
+                Else
+                    Exit Sub
                 End If
             Else
                 Dim vbyes As New MsgBoxResult
                 vbyes = MsgBox(VStudioClass.SharedLingua.MLingua(7, "Sure to save and overwrite the file?"), vbQuestion + vbYesNo + vbDefaultButton1)
-                If vbyes = vbYes Then Call Salva(DirectCast(MyPassP, Passepartout).Path)
+                If vbyes = vbYes Then Call Salva(DirectCast(MyPassP, Passepartout).Path) Else Exit Sub
             End If
 
             listaPosTeoricheCrocini.Clear()
@@ -120,6 +118,11 @@ Partial Public Class MainWindow
             dopNamePass.Content = ""
 
         End If
+        ListForUndoRedo.Clear()
+        ' Undo history is cleared only once the mat was reset, so it is kept on every cancel.
+        ' The same -1000 value is set by addStepToUndoRedoList when it resets the step.
+        ActualUndoStep = -1000
+        DirectCast(MyPassP, Passepartout).FaceDownCut = False
         AttivaLetturaBordi(True, False)
         AggiornaInterfaccia()
     End Sub
