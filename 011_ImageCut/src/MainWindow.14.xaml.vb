@@ -151,8 +151,10 @@ Partial Public Class MainWindow
                 'Se la passepartout è già errata allora non chiedo di salvare
                 If MyPassP.PassElements.Count > 0 Then
                     ' The current design is cleared through the New handler only when it has
-                    ' elements, so an empty design is loaded over directly.
+                    ' elements, so an empty design is loaded over directly. If New was cancelled,
+                    ' nothing is loaded.
                     mnuItemNew_Click(Me, Nothing)
+                    If MyPassP.PassElements.Count > 0 Then Exit Sub
                 End If
 
                 XMLImport(frmRecenti.chosenFile) ' apre il file XML e lo importa nella passepartout
@@ -238,6 +240,7 @@ Partial Public Class MainWindow
                             'Se la passepartout è già errata allora non chiedo di salvare
                             If MyPassP.PassElements.Count > 0 Then
                                 mnuItemNew_Click(Me, Nothing)
+                                If MyPassP.PassElements.Count > 0 Then Exit Sub
                             End If
 
                             XMLImport(recentFileList(0)) ' apre il file XML e lo importa nella passepartout

@@ -61,8 +61,10 @@ Partial Public Class MainWindow
         browser.ShowDialog()
         If browser.FileToLoad <> "" Then MyFile.FileName = browser.FileToLoad
         If MyFile.FileName <> "" And MyFile.FileName.ToUpper.EndsWith(".VXML") Then
-            ' The current job is cleared only when it holds elements.
+            ' The current job is cleared only when it holds elements. If New was cancelled, the job
+            ' keeps its elements and nothing is imported.
             If MyPassP.PassElements.Count > 0 Then mnuItemNew_Click(Me, Nothing)
+            If MyPassP.PassElements.Count > 0 Then Exit Sub
             XMLImport(MyFile.FileName)
             If UltimoImportOk And LavorazioneShared.VSettings.VXMLAutoDeleteFile And LavorazioneShared.VSettings.VXMLDeletedDefaultPath <> "" Then
                 ' File.Move throws if the target exists, so an existing archive copy leaves the

@@ -199,9 +199,11 @@ Partial Public Class MainWindow
             End If
             If BC.fileName.ToUpper.EndsWith("VXML") Then
                 ' Any current design is cleared before the import so the imported elements don't
-                ' mix with it.
+                ' mix with it. If New was cancelled, the design keeps its elements and nothing is
+                ' imported.
                 If MyPassP.PassElements.Count > 0 Then
                     mnuItemNew_Click(Me, Nothing)
+                    If MyPassP.PassElements.Count > 0 Then Exit Sub
                 End If
                 XMLImport(BC.fileName)
                 If UltimoImportOk And LavorazioneShared.VSettings.VXMLAutoDeleteFile And Not LavorazioneShared.VSettings.VXMLDeletedDefaultPath = "" Then
