@@ -245,7 +245,7 @@ Partial Public Class MainWindow
         VSettings = New Setting(PathSettings & "\settings\settings.xml")
         ICSetting = New ICSettings(PathSettings & "\settings\ICsettings.xml")
         tmrResize = New DispatcherTimer
-        tmrResize.Interval = New TimeSpan(500)
+        tmrResize.Interval = TimeSpan.FromMilliseconds(500)
         AddHandler tmrResize.Tick, AddressOf timerTick
     End Sub
 
