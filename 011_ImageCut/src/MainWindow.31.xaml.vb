@@ -93,7 +93,7 @@ Partial Public Class MainWindow
                         PathFig.IsClosed = False
                         PathFig.StartPoint = New Point(ConvertUM(dxf.Um, ent.PolyLine.Vertex(0).X) + shiftx, ConvertUM(dxf.Um, ent.PolyLine.Vertex(0).Y) + shifty)
                         Dim dist As Double
-                        Dim DistMem As Double
+                        Dim DistMem As Double = 0
                         For j = 1 To ent.PolyLine.Vertex.Count - 1
                             dist = Distanza(ent.PolyLine.Vertex(j), ent.PolyLine.Vertex(j - 1))
                             ' A vertex closer than 0.1 mm to the previous one is skipped until the
@@ -114,7 +114,7 @@ Partial Public Class MainWindow
                         PathFig.IsClosed = False
                         PathFig.StartPoint = New Point(ConvertUM(dxf.Um, ent.LwPolyLine.Vertex(0).X) + shiftx, ConvertUM(dxf.Um, ent.LwPolyLine.Vertex(0).Y) + shifty)
                         Dim dist As Double
-                        Dim DistMem As Double
+                        Dim DistMem As Double = 0
                         For j = 1 To ent.LwPolyLine.Vertex.Count - 1
                             dist = Distanza(ent.LwPolyLine.Vertex(j), ent.LwPolyLine.Vertex(j - 1))
                             ' Same thinning as POLYLINE, but skipped length may reach 1 mm before
