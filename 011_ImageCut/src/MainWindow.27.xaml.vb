@@ -259,9 +259,11 @@ Partial Public Class MainWindow
 
                 Dim fakegeob As V000 = New V000(New List(Of PathGeometry) From {myGeo})
                 Dim finto As PassElement = New PassElement(fakegeob, lstLayer, lstCuttype, UtensileStr, True, Nothing)
+                finto.CutIndex = listascatole(0).CutIndex
 
                 For Each ap As Apertura In finto.Apertures
                     ap.CuttingGroup = CuttingGroup
+                    ap.CutIndex = listascatole(0).CutIndex
                 Next
 
                 CType(MyPassP, Passepartout).PassElements.Add(finto)
