@@ -208,10 +208,9 @@ Partial Public Class MainWindow
             End If
 
             If stringaClipArt.StartsWith("SP") Then
-                If Mid(stringaClipArt, 3).Replace(";", "") = "0" Then
+                If Val(Mid(stringaClipArt, 3).Replace(";", "")) = 0 Then
                 Else
-                    ' SP0 leaves newCut unchanged, so figures keep the last non-zero pen.
-                    ' Non-numeric text after SP makes the conversion throw.
+                    ' SP0 or SP; leaves newCut unchanged, so figures keep the last non-zero pen.
                     newCut = Mid(stringaClipArt, 3).Replace(";", "")
                 End If
             End If

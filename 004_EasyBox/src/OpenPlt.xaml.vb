@@ -322,7 +322,7 @@ Public Class OpenPlt
 
                 If DxfLine.StartsWith("SP") Then
                     ' For example, "SP3;" gives 3. The code is kept until the next SP line.
-                    SPCode = CInt(Mid(DxfLine, 3).Replace(";", ""))
+                    SPCode = CInt(Val(Mid(DxfLine, 3).Replace(";", "")))
                 End If
 
                 'Punto di inizio disegno
