@@ -129,7 +129,7 @@ Partial Public Class MainWindow
             ' default tool below. The code is read after the flush above, so a figure closed by
             ' an SP line keeps the code it was drawn with.
             If linea.StartsWith("SP") Then
-                If Mid(linea, 3).Replace(";", "") = "0" Then
+                If Val(Mid(linea, 3).Replace(";", "")) = 0 Then
 
                 Else
                     SPCode = Mid(linea, 3).Replace(";", "")
@@ -282,7 +282,7 @@ Partial Public Class MainWindow
                 linea = LineInput(Channel).Trim
 
                 If linea.StartsWith("SP") Then
-                    If Mid(linea, 3).Replace(";", "") = "0" Then
+                    If Val(Mid(linea, 3).Replace(";", "")) = 0 Then
 
                     Else
                         SPCode = Mid(linea, 3).Replace(";", "")

@@ -319,8 +319,8 @@ Public Class OpenPlt
                 End If
 
                 If Riga.StartsWith("SP") Then
-                    ' "SP2;" gives 2. The text after SP must be numeric.
-                    CodeSP = Mid(Riga, 3).Replace(";", "")
+                    ' "SP2;" gives 2, and "SP;" gives 0.
+                    CodeSP = CInt(Val(Mid(Riga, 3).Replace(";", "")))
                 End If
 
                 If Riga.StartsWith("PU") Then
