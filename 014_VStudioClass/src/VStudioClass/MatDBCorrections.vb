@@ -596,24 +596,23 @@ Public Class MatDBCorrections
     End Sub
 
     ''' <summary>
-    ''' Reads the schema and then the data from the same file, and returns the first table, or an
-    ''' empty one when the file holds no records.
+    ''' Reads the schema and then the data from the same file, and returns the first table. It
+    ''' assumes the file yields at least one table.
     ''' </summary>
     Public Shared Function GetDataTable(ByVal NomeFile As String) As DataTable
         Dim dsTemp As New DataSet()
         dsTemp.ReadXmlSchema(NomeFile)
         dsTemp.ReadXml(NomeFile)
-        If dsTemp.Tables.Count = 0 Then Return New DataTable("MatDbCorrections")
         Return dsTemp.Tables(0)
     End Function
     ''' <summary>
-    ''' A copy of the table is added, so a table that already belongs to another DataSet, such as
-    ''' the one returned by GetDataTable, can be saved. The table name becomes the row element name
-    ''' and must be "MatDbCorrections" for LoadFromFile to see the rows.
+    ''' Tables.Add throws if dt already belongs to another DataSet, so the table passed in must not
+    ''' be part of one. The table name becomes the row element name and must be "MatDbCorrections"
+    ''' for LoadFromFile to see the rows.
     ''' </summary>
     Public Shared Sub WriteDataTable(ByVal NomeFile As String, ByVal dt As DataTable)
         Dim ds As New DataSet()
-        ds.Tables.Add(dt.Copy())
+        ds.Tables.Add(dt)
         ds.WriteXml(NomeFile)
     End Sub
 
