@@ -15,8 +15,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Walks an imported drawing tree. A GeometryDrawing becomes cut paths, other leaf drawings are
     ''' skipped, and any other node is treated as a container whose children are handled
-    ''' recursively. A False result from a child
-    ''' stops the walk.
+    ''' recursively. A False result from a child stops the walk.
     ''' </summary>
     Private Function DisegnaCliPartSVG(ODGchild As Object, mode As Integer, CF As Double, United As Boolean) As Boolean
         If TypeOf (ODGchild) Is GeometryDrawing Then
