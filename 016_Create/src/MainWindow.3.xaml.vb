@@ -77,25 +77,17 @@ Partial Public Class MainWindow
             ' highlighting and the parameter display.
             If style.Opacity = 0.99 Then
                 If SelectedPassElements(0).ObjTemplate.WithParameters Then
-                    Dim A As New OuterGlowBitmapEffect
-                    A.GlowColor = FunzioniGrafiche.Hex2RGB("#FFB3CA27")
-                    A.GlowSize = 2.9
                     If txtC1.Visibility = Visibility.Visible Then
                         UpdActiveCorner.Text = 1
                     Else
                         UpdActiveCorner.Text = 4
                     End If
-                    ImgC1.Opacity = If(txtC1.Visibility = Visibility.Visible, 1, 0.6)
-                    ImgC2.Opacity = 0.6
-                    ImgC3.Opacity = 0.6
-                    ImgC4.Opacity = If(txtC1.Visibility = Visibility.Visible, 0.6, 1)
-                    txtC1.BitmapEffect = If(txtC1.Visibility = Visibility.Visible, A, Nothing)
-                    txtC2.BitmapEffect = Nothing
-                    txtC3.BitmapEffect = Nothing
-                    txtC4.BitmapEffect = If(txtC1.Visibility = Visibility.Visible, Nothing, A)
+                    ' The corner's own button highlights the active corner and shows the parameters.
+                    UpdActiveCorner_ButtonClick(UpdActiveCorner, Nothing)
+                Else
+                    ' This runs whenever the opacity matches, even for templates without parameters.
+                    Parameters(SelectedPassElements(0))
                 End If
-                ' This runs whenever the opacity matches, even for templates without parameters.
-                Parameters(SelectedPassElements(0))
             End If
         End If
 
