@@ -232,8 +232,7 @@ Public Class M012
     ''' <summary>
     ''' Redraw rebuilds the geometry, and the layer count comes from PathGeo.Count. WithParameters,
     ''' Cuttable, LargeVG and UseSeXSeY are not copied, so the clone has the defaults. Redraw keeps
-    ''' the list it is given, so m.Distances ends up as this instance's list rather than the copy
-    ''' built below.
+    ''' the list it is given, so m.Distances is given the copy built below.
     ''' </summary>
     Public Function clone() As M012
         Dim m As New M012
@@ -252,10 +251,10 @@ Public Class M012
             m.Distances.Add(dt)
         Next
         Dim s As Double
-        For Each dt As Double In Distances
-            s = s + dt
+        For k As Integer = 0 To PathGeo.Count - 2
+            If k < Distances.Count Then s = s + Distances(k)
         Next
-        m.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
+        m.Redraw(Width, Height, PathGeo.Count, m.Distances, P1, P2, P3, P4, P5, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
         Return m
     End Function
 
