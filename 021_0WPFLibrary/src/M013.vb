@@ -214,15 +214,14 @@ Public Class M013
         _Distances = DistancesVal
         ' With P4 > 0 the tab overhangs the top, so Position is raised to the tab's top edge.
         If P4 > 0 Then
-            Position = New Point(Ox - sumD, y1 - sumD)
+            Position = New Point(Ox - sumD - OffsetOriginPosition.Width, y1 - sumD)
         Else
-            Position = New Point(Ox - sumD, Oy - sumD)
+            Position = New Point(Ox - sumD - OffsetOriginPosition.Width, Oy - sumD)
         End If
     End Sub
     ''' <summary>
     ''' Redraw rebuilds the geometry, and the layer count comes from PathGeo.Count. The four flags
-    ''' are not copied, and m.Distances ends up as this instance's list rather than the copy built
-    ''' below.
+    ''' are copied, and m.Distances ends up as the copy built below.
     ''' </summary>
     Public Function clone() As M013
         Dim m As New M013
@@ -233,6 +232,10 @@ Public Class M013
         m.P2 = P2
         m.P3 = P3
         m.P4 = P4
+        m.Cuttable = Cuttable
+        m.LargeVG = LargeVG
+        m.WithParameters = WithParameters
+        m.UseSeXSeY = UseSeXSeY
         m.PathGeo.Clear()
         m.Distances.Clear()
 
@@ -240,10 +243,10 @@ Public Class M013
             m.Distances.Add(dt)
         Next
         Dim s As Double
-        For Each dt As Double In Distances
-            s = s + dt
+        For k As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            s = s + Distances(k)
         Next
-        m.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
+        m.Redraw(Width, Height, PathGeo.Count, m.Distances, P1, P2, P3, P4, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
         Return m
     End Function
 
