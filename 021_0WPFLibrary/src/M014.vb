@@ -222,8 +222,7 @@ Public Class M014
     End Sub
     ''' <summary>
     ''' Redraw rebuilds the geometry, and the layer count comes from PathGeo.Count. The four flags
-    ''' are not copied, and m.Distances ends up as this instance's list rather than the copy built
-    ''' below.
+    ''' are copied, and m.Distances ends up as the copy built below.
     ''' </summary>
     Public Function clone() As M014
         Dim m As New M014
@@ -234,6 +233,10 @@ Public Class M014
         m.P2 = P2
         m.P3 = P3
         m.P4 = P4
+        m.WithParameters = WithParameters
+        m.Cuttable = Cuttable
+        m.LargeVG = LargeVG
+        m.UseSeXSeY = UseSeXSeY
         m.PathGeo.Clear()
         m.Distances.Clear()
 
@@ -241,10 +244,10 @@ Public Class M014
             m.Distances.Add(dt)
         Next
         Dim s As Double
-        For Each dt As Double In Distances
-            s = s + dt
+        For k As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            s = s + Distances(k)
         Next
-        m.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
+        m.Redraw(Width, Height, PathGeo.Count, m.Distances, P1, P2, P3, P4, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)
         Return m
     End Function
 
