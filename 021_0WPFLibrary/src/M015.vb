@@ -361,13 +361,12 @@ Public Class M015
             retM.Distances.Add(d)
         Next
         Dim s As Double
-        For Each d As Double In Distances
-            s += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            s += Distances(i)
         Next
-        ' Adding the sum of Distances undoes the shift that Redraw put on Position. This gives
-        ' back the original Ox and Oy only when Distances has no more entries than there are
-        ' layers.
-        retM.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, P6, Position.X + s, Position.Y + s)
+        ' Adding the first PathGeo.Count distances, as Redraw's offset sums them, undoes the shift
+        ' that Redraw put on Position and gives back the original Ox and Oy.
+        retM.Redraw(Width, Height, PathGeo.Count, retM.Distances, P1, P2, P3, P4, P5, P6, Position.X + s, Position.Y + s)
         Return retM
     End Function
 
