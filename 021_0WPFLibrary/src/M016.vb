@@ -1,5 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Media
+Imports System.Runtime.Serialization
 
 ''' <summary>
 ''' Builds NLayer closed outlines around a W by H rectangle. Each layer is pushed outward by the
@@ -78,8 +79,14 @@ Public Class M016
     Private _height As Double
     Private _Position As System.Windows.Point
 
+    <NonSerialized()> _
     Private _PathGeo As New List(Of PathGeometry)
     Private _Distances As New List(Of Double)
+
+    <OnDeserialized()> _
+    Private Sub RestorePathGeo(ByVal context As StreamingContext)
+        _PathGeo = New List(Of PathGeometry)
+    End Sub
 
     Private _WithParameters As Boolean
     Private _Cuttable As Boolean
@@ -363,13 +370,12 @@ Public Class M016
             retM.Distances.Add(d)
         Next
         Dim s As Double
-        For Each d As Double In Distances
-            s += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            s += Distances(i)
         Next
-        ' Adding the sum of Distances undoes the shift that Redraw put on Position. This gives
-        ' back the original Ox and Oy only when Distances has no more entries than there are
-        ' layers.
-        retM.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, P6, Position.X + s, Position.Y + s)
+        ' Adding the first PathGeo.Count distances, as Redraw's offset sums them, undoes the shift
+        ' that Redraw put on Position and gives back the original Ox and Oy.
+        retM.Redraw(Width, Height, PathGeo.Count, retM.Distances, P1, P2, P3, P4, P5, P6, Position.X + s, Position.Y + s)
         Return retM
     End Function
 
