@@ -433,9 +433,9 @@ Public Class M017
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the geometry instead of copying it. Adding the sum of all distances back to
-    ''' Position gives the original origin only when Distances has no more entries than there are
-    ''' layers. With 2 layers and {3, 5}, Position.X + 8 = Ox.
+    ''' Rebuilds the geometry instead of copying it. Adding back the first PathGeo.Count distances,
+    ''' as Redraw's offset sums them, gives the original origin. With 2 layers and {3, 5},
+    ''' Position.X + 8 = Ox.
     ''' </summary>
     Function clone() As M017
         Dim Risp As New M017
@@ -450,13 +450,13 @@ Public Class M017
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For Each dist In Distances
-            TotalGap += dist
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            TotalGap += Distances(i)
         Next
         Risp.Redraw(Width,
                     Height,
                     PathGeo.Count,
-                    Distances,
+                    Risp.Distances,
                     P1,
                     P2,
                     P3,
