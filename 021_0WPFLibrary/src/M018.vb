@@ -283,9 +283,9 @@ Public Class M018
             End If
             PathGeo.Add(Geoi)
             Try
-                ' A list shorter than NLayer, or no list at all, is swallowed here, and the
+                ' A list shorter than NLayer - 1, or no list at all, is swallowed here, and the
                 ' missing steps count as zero.
-                Distance += DistancesVal.Item(i)
+                If i < NLayer - 1 Then Distance += DistancesVal.Item(i)
             Catch ex As Exception
 
             End Try
@@ -293,8 +293,8 @@ Public Class M018
 
         _Distances = DistancesVal
         Dim x, y As Double
-        ' Distance now also includes the entry at index NLayer-1, if present. Example: Ox = 0,
-        ' Distances {5, 10}, NLayer 2, P3 = 2, P4 = 3 gives x = -20.
+        ' Distance is now the outermost layer's, without the entry at index NLayer-1. Example: Ox
+        ' = 0, Distances {5, 10}, NLayer 2, P3 = 2, P4 = 3 gives x = -10.
         x = Ox - Distance - P3 - P4
         y = Oy - Distance - P3 - P4
         _Position = New Point(x, y)
@@ -320,6 +320,10 @@ Public Class M018
         Comp.P6 = Me.P6
         Comp.P7 = Me.P7
         Comp.P8 = Me.P8
+        Comp.WithParameters = Me.WithParameters
+        Comp.Cuttable = Me.Cuttable
+        Comp.LargeVG = Me.LargeVG
+        Comp.UseSeXSeY = Me.UseSeXSeY
 
         Comp.PathGeo.Clear()
         Comp.Distances.Clear()
@@ -327,13 +331,13 @@ Public Class M018
             Comp.Distances.Add(dist)
         Next
         Dim Distance As Double
-        For Each dist As Double In Me.Distances
-            Distance += dist
+        For i As Integer = 0 To Me.PathGeo.Count - 2
+            If i < Me.Distances.Count Then Distance += Me.Distances(i)
         Next
         ' Adding the summed distances and P3 + P4 to Position undoes the offset Redraw applied:
-        ' -20 + 15 + 5 = 0 with the numbers above. Because Redraw stores the list it is given, the
-        ' copy ends up sharing this instance's Distances list.
-        Comp.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.P8, Me.Position.X + Distance + OffsetOriginPosition.Width, Me.Position.Y + Distance + OffsetOriginPosition.Height)
+        ' -10 + 5 + 5 = 0 with the numbers above. Redraw stores the list it is given, so the copy
+        ' is given its own Distances list.
+        Comp.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Comp.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.P6, Me.P7, Me.P8, Me.Position.X + Distance + OffsetOriginPosition.Width, Me.Position.Y + Distance + OffsetOriginPosition.Height)
         '//====================================================
 
         Return Comp
