@@ -194,7 +194,7 @@
     ''' <summary>
     ''' Rebuilds all geometry from scratch. An NLayer of zero or less leaves PathGeo empty and puts
     ''' Position at (Ox - P1 - P2, Oy - P1 - P2). Entry i of DistancesVal is the gap between layer i
-    ''' and layer i + 1, so the last entry moves only Position and no drawn figure.
+    ''' and layer i + 1, so the entry at NLayer - 1 moves neither Position nor a drawn figure.
     ''' </summary>
     Public Sub Redraw(ByVal W As Double, ByVal H As Double, ByVal NLayer As Integer, ByVal DistancesVal As List(Of Double), ByVal p1val#, ByVal p2val#, ByVal p3val#, ByVal p4val#, ByVal p5val#, ByVal p6val#, Optional ByVal Ox# = 0, Optional ByVal Oy# = 0)
 
@@ -243,8 +243,8 @@
             Dim currpathgeo As New Windows.Media.PathGeometry
             currpathgeo.Figures.Add(curpathfig)
 
-            ' Only the outermost layer gets corners and strips. At this point curr still excludes
-            ' this layer's own distance, which is added after the figures are built.
+            ' Only the outermost layer gets corners and strips. At this point curr excludes this
+            ' layer's own distance, which is never added.
             If i = NLayer - 1 Then
 
                 ' The corner band lies P1 outside the last outline and is P2 wide. x1/y1 are on
@@ -694,7 +694,7 @@
             ' A missing entry in DistancesVal, or a missing list, ends up here. curr then stays
             ' the same, and the next layer is drawn on top of this one.
             Try
-                curr += DistancesVal(i)
+                If i < NLayer - 1 Then curr += DistancesVal(i)
             Catch ex As Exception
             End Try
 
@@ -705,8 +705,8 @@
         _Distances = DistancesVal
 
         ' Position is offset from the origin by all applied distances plus P1 + P2. With Ox = 0,
-        ' distances 5 and 5, P1 = 2 and P2 = 3, Position.X is -15. The corner pieces' outer edge
-        ' is at -10, because the last distance is added only after they are drawn.
+        ' two layers, distances 5 and 5, P1 = 2 and P2 = 3, Position.X is -10, the corner pieces'
+        ' outer edge.
         _Position = New Windows.Point(Ox - curr - P1 - P2, Oy - curr - P1 - P2)
 
     End Sub
@@ -714,7 +714,7 @@
     ''' <summary>
     ''' Builds the copy by redrawing rather than by copying geometries. The layer count comes from
     ''' PathGeo.Count. The origin is recovered by undoing the Position formula: Ox = Position.X +
-    ''' sum of Distances + P1 + P2.
+    ''' sum of the first PathGeo.Count - 1 Distances + P1 + P2.
     ''' </summary>
     Public Function clone() As M019
 
@@ -732,6 +732,11 @@
         M.P5 = P5
         M.P6 = P6
 
+        M.WithParameters = WithParameters
+        M.Cuttable = Cuttable
+        M.LargeVG = LargeVG
+        M.UseSeXSeY = UseSeXSeY
+
         M.PathGeo.Clear()
         M.Distances.Clear()
 
@@ -739,15 +744,14 @@
             M.Distances.Add(dis)
         Next
 
-        ' This sums the whole list, while Redraw's curr sums only the first NLayer entries. The
-        ' recovered origin therefore matches only when Distances has no more entries than there
-        ' are layers.
+        ' This sums only the first NLayer - 1 entries, as Redraw's curr does, so the recovered
+        ' origin matches the original's.
         Dim GlobalDist As Double
-        For Each dis In Distances
-            GlobalDist += dis
+        For i As Integer = 0 To Math.Min(Distances.Count, PathGeo.Count - 1) - 1
+            GlobalDist += Distances(i)
         Next
 
-        M.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, P6, Position.X + GlobalDist + OffsetOriginPosition.Width, Position.Y + GlobalDist + OffsetOriginPosition.Height)
+        M.Redraw(Width, Height, PathGeo.Count, M.Distances, P1, P2, P3, P4, P5, P6, Position.X + GlobalDist + OffsetOriginPosition.Width, Position.Y + GlobalDist + OffsetOriginPosition.Height)
 
         Return M
 
