@@ -212,20 +212,23 @@ Public Class M020
             NewItem.P1 = .P1
             NewItem.P2 = .P2
             NewItem.P3 = .P3
+            NewItem.Cuttable = .Cuttable
+            NewItem.WithParameters = .WithParameters
+            NewItem.LargeVG = .LargeVG
+            NewItem.UseSeXSeY = .UseSeXSeY
             NewItem.PathGeo.Clear()
             NewItem.Distances.Clear()
             Dim som As Double
             For Each s As Double In .Distances
                 NewItem.Distances.Add(s)
             Next
-            For Each s As Double In .Distances
-                som += s
+            For i As Integer = 0 To Math.Min(.PathGeo.Count, .Distances.Count) - 1
+                som += .Distances(i)
             Next
 
-            ' The origin is recovered by adding the summed distances back to Position. This
-            ' matches the source only when Distances has no more entries than there are layers.
-            ' The layer count comes from PathGeo.Count.
-            NewItem.Redraw(.Width, .Height, .PathGeo.Count, .Distances, P1, P2, P3, .Position.X + som + OffsetOriginPosition.Width, .Position.Y + som + OffsetOriginPosition.Height)
+            ' The origin is recovered by adding back the first PathGeo.Count distances, as
+            ' Redraw's Offset sums them. The layer count comes from PathGeo.Count.
+            NewItem.Redraw(.Width, .Height, .PathGeo.Count, NewItem.Distances, P1, P2, P3, .Position.X + som + OffsetOriginPosition.Width, .Position.Y + som + OffsetOriginPosition.Height)
 
         End With
         Return NewItem
