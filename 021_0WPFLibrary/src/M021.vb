@@ -339,6 +339,10 @@ Public Class M021
             NewItem.P7 = .P7
             NewItem.P8 = .P8
             NewItem.P9 = .P9
+            NewItem.WithParameters = .WithParameters
+            NewItem.Cuttable = .Cuttable
+            NewItem.LargeVG = .LargeVG
+            NewItem.UseSeXSeY = .UseSeXSeY
 
             NewItem.PathGeo.Clear()
             NewItem.Distances.Clear()
@@ -346,13 +350,13 @@ Public Class M021
             For Each s As Double In .Distances
                 NewItem.Distances.Add(s)
             Next
-            For Each s As Double In .Distances
-                som += s
+            For i As Integer = 0 To Math.Min(.PathGeo.Count - 1, .Distances.Count) - 1
+                som += .Distances(i)
             Next
 
-            ' Adding the summed distances and OffsetOriginPosition to Position gives back Ox and
-            ' Oy when Distances has no more than NLayer - 1 entries.
-            NewItem.Redraw(.Width, .Height, .PathGeo.Count, .Distances, P1, P2, P3, P4, P5, P6, P7, P8, P9, .Position.X + som + OffsetOriginPosition.Width, .Position.Y + som + OffsetOriginPosition.Height)
+            ' Adding the first NLayer - 1 distances, the Offset of the last layer, and
+            ' OffsetOriginPosition to Position gives back Ox and Oy.
+            NewItem.Redraw(.Width, .Height, .PathGeo.Count, NewItem.Distances, P1, P2, P3, P4, P5, P6, P7, P8, P9, .Position.X + som + OffsetOriginPosition.Width, .Position.Y + som + OffsetOriginPosition.Height)
 
         End With
         Return NewItem
