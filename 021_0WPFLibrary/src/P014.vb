@@ -154,8 +154,8 @@ Public Class P014
 
         PathGeo.Clear()
 
-        ' Layer i is inset by the sum of the first i distances, since a grows only after the layer
-        ' is built.
+        ' Layer i is grown outward by the sum of the first i distances, as in C000, since a grows
+        ' only after the layer is built.
         For indxLayer As Integer = 0 To NLayer - 1
             'CREA GEOMETRIA PIEDI
 
@@ -178,8 +178,8 @@ Public Class P014
             _fig.StartPoint = New Point(0, 0)
             x = 0
             y = 0
-            _fig.Segments.Add(New LineSegment(New Point(0, -H + 2 * a), True))
-            _fig.Segments.Add(New LineSegment(New Point(-W + 2 * a, -H + 2 * a), True))
+            _fig.Segments.Add(New LineSegment(New Point(0, -H - 2 * a), True))
+            _fig.Segments.Add(New LineSegment(New Point(-W - 2 * a, -H - 2 * a), True))
             If C4 IsNot Nothing Then
                 Dim AltPiede = (H + 2 * a) - (_GeoPiede.Bounds.Height - Sporgenza.Height) + C4.OffsetBoundsStartPoint.Height
                 y = CType(_fig.Segments(_fig.Segments.Count - 1), LineSegment).Point.Y
@@ -208,7 +208,7 @@ Public Class P014
             _fig.Segments.Add(New LineSegment(New Point(_fig.StartPoint.X, _fig.StartPoint.Y), True))
             Try
                 ' If DistancesVal has fewer entries than NLayer, or is Nothing, the error is
-                ' swallowed and the remaining layers keep the last inset.
+                ' swallowed and the remaining layers keep the last offset.
                 a += DistancesVal(indxLayer)
             Catch ex As Exception
 
@@ -221,14 +221,14 @@ Public Class P014
         Next
 
         For indxLayer As Integer = NLayer - 1 To 0 Step -1
-            ' Centres each layer inside the first, outermost one and rounds to s.FormatString;
-            ' e.g. outer width 100, layer width 80 and Ox 0 give x = 10. Only bound sizes are
-            ' read, so moving layers never changes this result.
+            ' Centres each layer on the first, innermost one and rounds to s.FormatString; e.g.
+            ' inner width 100, layer width 120 and Ox 0 give x = -10. Only bound sizes are read,
+            ' so moving layers never changes this result.
             Dim _x As Double = CDbl(Format(Ox + (PathGeo(0).Bounds.Width - PathGeo(indxLayer).Bounds.Width) / 2, s.FormatString))
             Dim _y As Double = CDbl(Format(Oy + (PathGeo(0).Bounds.Height - PathGeo(indxLayer).Bounds.Height) / 2, s.FormatString))
             PathGeo(indxLayer) = TrasformGeo.MoveToXY(PathGeo(indxLayer), _x, _y)
             If indxLayer = NLayer - 1 Then
-                ' Position records the innermost layer's offset, not the outermost one's.
+                ' Position records the outermost layer's offset, not the innermost one's.
                 _Position = New Point(_x, _y)
             End If
         Next
@@ -242,6 +242,8 @@ Public Class P014
         If C4 IsNot Nothing Then P014.C4 = C4.Clone
 
         P014.WithParameters = WithParameters
+        P014.Cuttable = Cuttable
+        P014.LargeVG = LargeVG
 
         P014.Width = Me.Width
         P014.Height = Me.Height
@@ -253,12 +255,12 @@ Public Class P014
         Next
 
         Dim _Sum As Double
-        For Each elem As Double In Me.Distances
-            _Sum += elem
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Me.Distances.Count) - 1
+            _Sum += Me.Distances(i)
         Next
-        ' The origin is Position moved by the sum of all distances; e.g. Position (10, 10) with
-        ' distances 2 and 3 gives (15, 15).
-        P014.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + _Sum, Position.Y + _Sum)
+        ' The origin is Position moved by the distances the drawn layers used (all but the last);
+        ' e.g. Position (10, 10) with three layers and distances 2 and 3 gives (15, 15).
+        P014.Redraw(Width, Height, PathGeo.Count, P014.Distances, Position.X + _Sum, Position.Y + _Sum)
         Return P014
     End Function
 
