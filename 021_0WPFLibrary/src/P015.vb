@@ -2,8 +2,8 @@ Imports System.Windows
 Imports System.Windows.Media
 
 ''' <summary>
-''' Profile made of NLayer nested outlines, each inset by the cumulative layer distance, with an
-''' optional corner taken from C4.
+''' Profile made of NLayer nested outlines, each grown outward by the cumulative layer distance,
+''' with an optional corner taken from C4.
 ''' </summary>
 <Serializable()>
 Public Class P015
@@ -114,10 +114,10 @@ Public Class P015
 
         PathGeo.Clear()
 
-        ' Layer i is inset on every side by diff, the sum of DistancesVal(0) to (i - 1), so before
-        ' any corner its box is (W - 2*diff) by (H - 2*diff). For W = 100, H = 50 and distances
-        ' {5, 5, 5}, the layers are 100x50, 90x40 and 80x30, and the last distance never shapes a
-        ' layer.
+        ' Layer i is grown on every side by diff, the sum of DistancesVal(0) to (i - 1), as in C000,
+        ' so before any corner its box is (W + 2*diff) by (H + 2*diff). For W = 100, H = 50 and
+        ' distances {5, 5, 5}, the layers are 100x50, 110x60 and 120x70, and the last distance never
+        ' shapes a layer.
         For i As Integer = 0 To NLayer - 1
 
             If C4 IsNot Nothing Then
@@ -138,8 +138,8 @@ Public Class P015
             Dim OldXa As Double = 0
             Dim Bhr As Double
 
-            pf.Segments.Add(New LineSegment(New Point(0, -H + 2 * diff), True))
-            pf.Segments.Add(New LineSegment(New Point(-W + 2 * diff, -H + 2 * diff), True))
+            pf.Segments.Add(New LineSegment(New Point(0, -H - 2 * diff), True))
+            pf.Segments.Add(New LineSegment(New Point(-W - 2 * diff, -H - 2 * diff), True))
 
             If C4 IsNot Nothing Then
                 ' The vertical side is shortened by the corner's height net of its projection and
@@ -172,7 +172,7 @@ Public Class P015
             pf.Segments.Add(New LineSegment(New Point(pf.StartPoint.X, pf.StartPoint.Y), True))
 
             ' A missing or short distance list is tolerated. diff then stops growing and later
-            ' layers repeat the last inset.
+            ' layers repeat the last offset.
             Try
                 diff += DistancesVal(i)
             Catch ex As Exception
@@ -184,15 +184,15 @@ Public Class P015
             PathGeo.Add(geomF)
         Next
 
-        ' Each layer is centred on layer 0's bounds: offset = Ox + (outer width - layer width) /
-        ' 2, for example Ox + 10 for 100 against 80. Format rounds with the settings format, and
+        ' Each layer is centred on layer 0's bounds: offset = Ox + (layer 0 width - layer width) /
+        ' 2, for example Ox - 10 for 100 against 120. Format rounds with the settings format, and
         ' the text is converted back to Double.
         For i As Integer = NLayer - 1 To 0 Step -1
             Dim offsetX As Double = Format(Ox + ((PathGeo(0).Bounds.Width - PathGeo(i).Bounds.Width) / 2), ps.FormatString)
             Dim offsetY As Double = Format(Oy + ((PathGeo(0).Bounds.Height - PathGeo(i).Bounds.Height) / 2), ps.FormatString)
             PathGeo(i) = TrasformGeo.MoveToXY(PathGeo(i), offsetX, offsetY)
 
-            ' Position records the innermost layer's offset.
+            ' Position records the outermost layer's offset.
             If i = NLayer - 1 Then _Position = New Point(offsetX, offsetY)
         Next
 
@@ -200,7 +200,8 @@ Public Class P015
     End Sub
     ''' <summary>
     ''' Rebuilds the geometry through Redraw from the stored size and distances instead of copying
-    ''' PathGeo. The new origin is Position shifted by the sum of all distances.
+    ''' PathGeo. The new origin is Position shifted by the distances the drawn layers used (all but
+    ''' the last).
     ''' </summary>
     Public Function clone() As P015
         Dim Z As New P015
@@ -218,19 +219,19 @@ Public Class P015
         Next
 
         Dim SumX As Double
-        For Each va As Double In Distances
-            SumX += va
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
+            SumX += Distances(i)
         Next
 
 
-        Z.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + SumX, Position.Y + SumX)
+        Z.Redraw(Width, Height, PathGeo.Count, Z.Distances, Position.X + SumX, Position.Y + SumX)
 
         Return Z
     End Function
     ''' <summary>
     ''' Outer box minus innermost box, plus the corner projection, rounded to three decimals. For
-    ''' example, outer 100x50, inner 80x30 and projection 4x6 give 24x26. Abs and Max with zero keep
-    ''' both values non-negative, which Size requires.
+    ''' example, outer 120x70, inner 100x50 and projection 4x6 give 24x26. Abs and Max with zero
+    ''' keep both values non-negative, which Size requires.
     ''' </summary>
     Public Function OffsetGlobalInternalSize() As Size
         Dim SizeC1 As New Size(0, 0)
