@@ -161,9 +161,11 @@ Public Class S006
         _Distances = DistancesVal
 
         ' With outer layers, the position is taken from the outermost layer: X of vertex 0 and Y
-        ' of vertex 5. With only the base, it is the drawing origin.
+        ' of vertex 5. With only the base, it is the base's top-left.
         If NewPoints.Count > 0 Then
             _Position = New Point(NewPoints(0).X, NewPoints(5).Y)
+        ElseIf PathGeo.Count > 0 Then
+            _Position = PathGeo(0).Bounds.TopLeft
         Else
             _Position = New Point(Ox, Oy)
         End If
@@ -174,6 +176,7 @@ Public Class S006
         NewForma.Width = Width
         NewForma.Height = Height
         NewForma.Position = Position
+        NewForma.LargeVG = LargeVG
         NewForma.PathGeo.Clear()
         NewForma.Distances.Clear()
 
@@ -181,7 +184,7 @@ Public Class S006
             NewForma.Distances.Add(geo)
         Next
 
-        NewForma.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        NewForma.Redraw(Width, Height, PathGeo.Count, NewForma.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
 
         Return NewForma
     End Function
