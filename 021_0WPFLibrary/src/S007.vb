@@ -187,9 +187,11 @@ Public Class S007
         _Distances = DistancesVal
 
         ' With outer layers, Position uses X of vertex 0 and Y of vertex 7 of the outermost layer.
-        ' With only the base, it is (Ox, Oy).
+        ' With only the base, it is the base's top-left.
         If NewPoints.Count > 0 Then
             _Position = New Point(NewPoints(0).X, NewPoints(7).Y)
+        ElseIf PathGeo.Count > 0 Then
+            _Position = PathGeo(0).Bounds.TopLeft
         Else
             _Position = New Point(Ox, Oy)
         End If
@@ -200,6 +202,7 @@ Public Class S007
         NewForma.Width = Width
         NewForma.Height = Height
         NewForma.Position = Position
+        NewForma.LargeVG = LargeVG
         NewForma.PathGeo.Clear()
         NewForma.Distances.Clear()
 
@@ -209,7 +212,7 @@ Public Class S007
 
         ' Redraws the copy with as many layers as this shape has, at Position plus
         ' OffsetOriginPosition. That function is evaluated once per coordinate.
-        NewForma.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        NewForma.Redraw(Width, Height, PathGeo.Count, NewForma.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
 
         Return NewForma
     End Function
