@@ -186,6 +186,7 @@ Public Class S008
         NewForma.Width = Width
         NewForma.Height = Height
         NewForma.Position = Position
+        NewForma.LargeVG = LargeVG
         NewForma.PathGeo.Clear()
         NewForma.Distances.Clear()
 
@@ -194,13 +195,13 @@ Public Class S008
             NewForma.Distances.Add(geo)
         Next
 
-        ' Adding the full sum back undoes the subtraction in Redraw. The copy is drawn at the same
-        ' origin when every distance was applied.
-        For Each geo As Double In Distances()
-            tmp += geo
+        ' Adding back the first NLayer distances, the ones Redraw subtracted, draws the copy at the
+        ' same origin.
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            tmp += Distances(i)
         Next
 
-        NewForma.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + tmp, Position.Y + tmp)
+        NewForma.Redraw(Width, Height, PathGeo.Count, NewForma.Distances, Position.X + tmp, Position.Y + tmp)
 
         Return NewForma
     End Function
