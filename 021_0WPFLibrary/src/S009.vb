@@ -216,9 +216,9 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the summed distances restores the last origin when the list had
-		''' no more entries than layers. Only Width, Height and Position are carried over; LargeVG
-		''' and the other flags keep the values set in New().
+		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
+		''' restores the last origin. Only Width, Height, Position and LargeVG are carried over;
+		''' the other flags keep the values set in New().
 		''' </summary>
 		Public Function clone() As S009
 
@@ -233,11 +233,12 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For Each dist As Double In Distances
-				TotalDim += dist
+			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+				TotalDim += Distances(i)
 			Next
 
-			Res.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + TotalDim, Position.Y + TotalDim)
+			Res.LargeVG = Me.LargeVG
+			Res.Redraw(Width, Height, PathGeo.Count, Res.Distances, Position.X + TotalDim, Position.Y + TotalDim)
 
 			Return Res
 		End Function
