@@ -315,8 +315,8 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the summed distances restores the original origin when the list
-		''' had no more entries than layers. Only Width, Height, Position and LargeVG are carried
+		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
+		''' restores the original origin. Only Width, Height, Position and LargeVG are carried
 		''' over.
 		''' </summary>
 		Public Function clone() As S010
@@ -331,11 +331,11 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For Each dist As Double In Distances
-				TotalDim += dist
+			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+				TotalDim += Distances(i)
 			Next
 			Res.LargeVG = Me.LargeVG
-			Res.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + TotalDim, Position.Y + TotalDim)
+			Res.Redraw(Width, Height, PathGeo.Count, Res.Distances, Position.X + TotalDim, Position.Y + TotalDim)
 
 			Return Res
 		End Function
