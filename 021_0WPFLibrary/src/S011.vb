@@ -160,6 +160,7 @@ Public Class S011
         Z.Width = Width
         Z.Height = Height
         Z.Position = Position
+        Z.LargeVG = LargeVG
         Z.PathGeo.Clear()
         Z.Distances.Clear()
 
@@ -172,7 +173,7 @@ Public Class S011
             SumX += va
         Next
 
-        Z.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        Z.Redraw(Width, Height, PathGeo.Count, Z.Distances, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
 
         Return Z
     End Function
