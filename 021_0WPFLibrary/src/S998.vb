@@ -196,10 +196,10 @@ Imports System.IO.Packaging.PackUriHelper
 
 				Dim Pf As PathFigure = New PathFigure
 				' The start point moves up and left by the offset, the top-right corner moves up
-				' and right, and the bottom vertex moves down and left.
+				' and right, and the bottom vertex moves down and right.
 				Pf.StartPoint = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
 				'Diagonale
-				Pf.Segments.Add(New LineSegment(New Point(Ox + W - CurrentOffset, Oy + H + CurrentOffset), True))
+				Pf.Segments.Add(New LineSegment(New Point(Ox + W + CurrentOffset, Oy + H + CurrentOffset), True))
 				'Lato verticale destro
 				Pf.Segments.Add(New LineSegment(New Point(Ox + W + CurrentOffset, Oy - CurrentOffset), True))
 				'Lato orizz superiore
@@ -229,8 +229,8 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the summed distances restores the last origin when the list had
-		''' no more entries than layers. Example: (5, 5) with {2, 3} gives (10, 10).
+		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
+		''' restores the last origin. Example: two layers, (5, 5) with {2, 3} gives (10, 10).
 		''' </summary>
 		Public Function clone() As S998
 			' Only Width, Height, Position and LargeVG are carried over; the other flags keep the
@@ -246,12 +246,12 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For Each dist As Double In Distances
-				TotalDim += dist
+			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+				TotalDim += Distances(i)
 			Next
 
 			Res.LargeVG = Me.LargeVG
-			Res.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + TotalDim, Position.Y + TotalDim)
+			Res.Redraw(Width, Height, PathGeo.Count, Res.Distances, Position.X + TotalDim, Position.Y + TotalDim)
 
 			Return Res
 		End Function
