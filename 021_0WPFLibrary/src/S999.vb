@@ -231,9 +231,9 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Adding the summed distances to Position gives back the origin used by the last Redraw.
-		''' This holds as long as the list had no more entries than layers, so every distance was
-		''' read. Example: Position (5, 5) with {2, 3} redraws at (10, 10).
+		''' Adding the first NLayer distances, the ones Redraw read, to Position gives back the
+		''' origin used by the last Redraw. Example: two layers, Position (5, 5) with {2, 3}
+		''' redraws at (10, 10).
 		''' </summary>
 		Public Function clone() As S999
 
@@ -250,14 +250,14 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For Each dist As Double In Distances
-				TotalDim += dist
+			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+				TotalDim += Distances(i)
 			Next
 
 			Res.LargeVG = Me.LargeVG
 			' The layer count comes from PathGeo.Count, so the copy has as many layers as this
 			' instance currently holds.
-			Res.Redraw(Width, Height, PathGeo.Count, Distances, Position.X + TotalDim, Position.Y + TotalDim)
+			Res.Redraw(Width, Height, PathGeo.Count, Res.Distances, Position.X + TotalDim, Position.Y + TotalDim)
 
 			Return Res
 		End Function
