@@ -457,6 +457,9 @@ Public Class Testo
         T.FontFamily = Me.FontFamily
         T.InternalMode = Me.InternalMode
         T.Cuttable = Me.Cuttable
+        T.WithParameters = Me.WithParameters
+        T.LargeVG = Me.LargeVG
+        T.UseSeXSeY = Me.UseSeXSeY
         Return (T)
     End Function
 
