@@ -67,13 +67,13 @@ Public Module Varie
     Dim v3 As New Vector(d.X - c.X, d.Y - c.Y)
     Dim vXpos As New Vector(1, 0)
     Dim enso As Boolean
-    enso = IIf((a.X - c.X) * (b.Y - c.Y) - (a.Y - c.Y) * (b.X - c.X) > 0, False, True)
+    enso = IIf((b.X - a.X) * (d.Y - b.Y) - (b.Y - a.Y) * (d.X - b.X) > 0, False, True)
 
     Dim ThetaEnd As Double = Vector.AngleBetween(vXpos, v1)
     Dim ThetaBegin As Double = Vector.AngleBetween(vXpos, v3)
 
     ' AngleBetween returns -180..180, so ThetaBegin is shifted a full turn to make the sweep from
-    ' ThetaEnd run in the turning sense of a to b.
+    ' ThetaEnd run in the turning sense of a, b, d.
     If enso = True Then
       If ThetaBegin > ThetaEnd Then
         ThetaBegin -= 360

@@ -48,6 +48,16 @@ Public Class VarieTests
     End Sub
 
     <Fact>
+    Public Sub ArcThroughThreePointsPassesTheMiddlePastASemicircle()
+        ' 0, 160 and 120 degrees on a circle of radius 10: the arc runs 240 degrees the falling
+        ' way, and the middle point lies 200 degrees along it from the first.
+        Dim c As New Point(0, 0)
+        Dim pts = Varie.GeneraPuntiArcoPerTrePunti(Varie.getPointAtAngle(c, 10, 0), Varie.getPointAtAngle(c, 10, 160), Varie.getPointAtAngle(c, 10, 120), 7)
+        Near(Varie.getPointAtAngle(c, 10, 160), pts(5))
+        Near(Varie.getPointAtAngle(c, 10, 120), pts(6))
+    End Sub
+
+    <Fact>
     Public Sub EllipsPointSpacesPointsByAngle()
         Dim pts = Varie.EllipsPoint(20, 10, 4)
         Assert.Equal(4, pts.Count)
