@@ -275,10 +275,9 @@ Public Class X025
         _Distances = DistancesVal
 
 
-        ' NLayer must be at least 1, otherwise PathGeo is empty and this index throws. Y is Oy
-        ' minus the sum of the first NLayer distances, including the last one, which no outline
-        ' uses.
-        _Position = New Point(PathGeo(PathGeo.Count - 1).Bounds.Left, Oy - TotalDistance1)
+        ' NLayer must be at least 1, otherwise PathGeo is empty and this index throws. Position
+        ' is the top-left of the outermost outline, as the host sets it after a draw.
+        _Position = PathGeo(PathGeo.Count - 1).Bounds.TopLeft
 
     End Sub
 
@@ -306,16 +305,14 @@ Public Class X025
         Next
 
         Dim TotalDistance As Double
-
-        For Each i In Distances
-            TotalDistance += i
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
+            TotalDistance += Distances(i)
         Next
 
-
-        ' Position.Y plus the distance sum gives back the original Oy when Distances holds NLayer
-        ' values. For example, Oy 10 with {2, 3} gives Position.Y 5, and 5 + 5 = 10. Redraw
-        ' converts P9 to Integer again.
-        Clone.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, P4, P5, P6, P7, P8, P9, Position.X + TotalDistance, Position.Y + TotalDistance)
+        ' Position is the outermost top-left, which the host moves with the shape. X adds the
+        ' offset's width, its gap to Ox, as the host rebuild does. Y adds the rise P2 and the
+        ' distances the outermost outline used. Redraw converts P9 to Integer again.
+        Clone.Redraw(Width, Height, PathGeo.Count, Clone.Distances, P1, P2, P3, P4, P5, P6, P7, P8, P9, Position.X + OffsetOriginPosition().Width, Position.Y + P2 + TotalDistance)
 
         Return Clone
     End Function
@@ -346,7 +343,7 @@ Public Class X025
             ' height therefore adds that rise to the total distance.
             Return New Size(PointCentral.X - PathGeo(PathGeo.Count - 1).Bounds.Left, P2 + TotalDistance1)
         Else
-            Return New Size(Format(PathGeo(0).Bounds.Left - PathGeo(PathGeo.Count - 1).Bounds.Left, ""), "0.000")
+            Return New Size(Format(PathGeo(0).Bounds.Left - PathGeo(PathGeo.Count - 1).Bounds.Left, "0.000"), P2 + TotalDistance1)
         End If
 
 
@@ -640,7 +637,7 @@ Public Class X026
         _Distances = DistancesVal
 
 
-        ' Unlike X025, Position is the top-left of the outermost outline. NLayer must be at least
+        ' As in X025, Position is the top-left of the outermost outline. NLayer must be at least
         ' 1, or this index throws.
         _Position = New Point(PathGeo(PathGeo.Count - 1).Bounds.Left, PathGeo(PathGeo.Count - 1).Bounds.Top)
 
@@ -669,7 +666,7 @@ Public Class X026
         ' Position is the outermost top-left and the offset is its gap to the base top-left.
         ' Adding them restores the base top-left when the outlines lie up and to the left of the
         ' base, e.g. (8, 7) + (2, 3) = (10, 10).
-        Clone.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + OffsetOriginPosition().Width, Position.Y + OffsetOriginPosition.Height)
+        Clone.Redraw(Width, Height, PathGeo.Count, Clone.Distances, P1, P2, Position.X + OffsetOriginPosition().Width, Position.Y + OffsetOriginPosition.Height)
 
         Return Clone
     End Function
