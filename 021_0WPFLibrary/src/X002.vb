@@ -236,18 +236,22 @@ Imports System.Windows.Media.Animation
         newX.P1 = Me.P1
         newX.P2 = Me.P2
         newX.P3 = Me.P3
+        newX.WithParameters = Me.WithParameters
+        newX.Cuttable = Me.Cuttable
+        newX.LargeVG = Me.LargeVG
+        newX.UseSeXSeY = Me.UseSeXSeY
         newX.PathGeo.Clear()
         newX.Distances.Clear()
         Dim inpos As Double
         For Each d As Double In Me.Distances
             newX.Distances.Add(d)
         Next
-        For Each d As Double In Me.Distances
-            inpos = inpos + d
+        For i As Integer = 0 To Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            inpos = inpos + Me.Distances(i)
         Next
-        ' Adding the distance total back to Position recovers the original origin when Distances
-        ' has one entry per layer. For example, Distances {5, 10} gives Position -15 and origin 0.
-        newX.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + inpos, Me.Position.Y + inpos)
+        ' Adding back the distances Redraw took, one per layer, recovers the original origin. For
+        ' example, Distances {5, 10} gives Position -15 and origin 0.
+        newX.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newX.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + inpos, Me.Position.Y + inpos)
         Return newX
     End Function
 
