@@ -204,8 +204,7 @@ Public Class X004
         Next
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
-        ' Clone adds the sum of all Distances back to find Ox and Oy, which matches only if no
-        ' entry past index NLayer - 1 is nonzero.
+        ' Clone adds the same NLayer distances back to find Ox and Oy.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
 
     End Sub
@@ -218,6 +217,10 @@ Public Class X004
 
         copy.Position = Position
         copy.P1 = P1
+        copy.WithParameters = WithParameters
+        copy.Cuttable = Cuttable
+        copy.LargeVG = LargeVG
+        copy.UseSeXSeY = UseSeXSeY
 
         copy.PathGeo.Clear()
         copy.Distances.Clear()
@@ -225,10 +228,10 @@ Public Class X004
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For Each d As Double In Distances
-            spess += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            spess += Distances(i)
         Next
-        copy.Redraw(Width, Height, PathGeo.Count, Distances, P1, Position.X + spess, Position.Y + spess)
+        copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, Position.X + spess, Position.Y + spess)
 
         Return copy
     End Function
