@@ -216,8 +216,7 @@ Public Class X005
         Next
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
-        ' Clone adds the sum of all Distances back, so entries past index NLayer - 1 must be zero
-        ' to land on the same origin.
+        ' Clone adds the same NLayer distances back to land on the same origin.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
 
     End Sub
@@ -230,6 +229,10 @@ Public Class X005
 
         copy.Position = Position
         copy.P1 = P1
+        copy.Cuttable = Cuttable
+        copy.WithParameters = WithParameters
+        copy.LargeVG = LargeVG
+        copy.UseSeXSeY = UseSeXSeY
 
         copy.PathGeo.Clear()
         copy.Distances.Clear()
@@ -237,10 +240,10 @@ Public Class X005
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For Each d As Double In Distances
-            spess += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            spess += Distances(i)
         Next
-        copy.Redraw(Width, Height, PathGeo.Count, Distances, P1, Position.X + spess, Position.Y + spess)
+        copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, Position.X + spess, Position.Y + spess)
 
         Return copy
     End Function
