@@ -206,7 +206,7 @@ Public Class X006
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
         ' Offset by the full sum, including the distance after the last drawn layer; clone relies
-        ' on adding the sum of all Distances back.
+        ' on adding the same NLayer distances back.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
     End Sub
 
@@ -220,6 +220,10 @@ Public Class X006
         copy.P1 = P1
         copy.P2 = P2
         copy.P3 = P3
+        copy.WithParameters = WithParameters
+        copy.Cuttable = Cuttable
+        copy.LargeVG = LargeVG
+        copy.UseSeXSeY = UseSeXSeY
 
 
         copy.PathGeo.Clear()
@@ -228,12 +232,10 @@ Public Class X006
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For Each d As Double In Distances
-            spess += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            spess += Distances(i)
         Next
-        ' The recovered origin matches only if Distances holds no nonzero entry past index
-        ' PathGeo.Count - 1.
-        copy.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, Position.X + spess, Position.Y + spess)
+        copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, P2, P3, Position.X + spess, Position.Y + spess)
 
         Return copy
     End Function
