@@ -242,8 +242,8 @@ Public Class X007
 
     ''' <summary>
     ''' Rebuilds the layers from the stored parameters rather than copying geometry. The layer count
-    ''' comes from PathGeo.Count, and the origin is Position moved by the total of Distances on both
-    ''' axes.
+    ''' comes from PathGeo.Count, and the origin is Position moved on both axes by the total of the
+    ''' distances used for the outermost layer.
     ''' </summary>
     Public Function clone() As X007
         Dim X_007Clone As New X007
@@ -253,6 +253,10 @@ Public Class X007
         X_007Clone.P1 = P1
         X_007Clone.P2 = P2
         X_007Clone.P3 = P3
+        X_007Clone.WithParameters = WithParameters
+        X_007Clone.Cuttable = Cuttable
+        X_007Clone.LargeVG = LargeVG
+        X_007Clone.UseSeXSeY = UseSeXSeY
         X_007Clone.PathGeo.Clear()
         'clono la lista
         X_007Clone.Distances.Clear()
@@ -260,10 +264,10 @@ Public Class X007
             X_007Clone.Distances.Add(d)
         Next
         Dim sommaD As Double
-        For Each d In Distances
-            sommaD = sommaD + d
+        For k As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
+            sommaD = sommaD + Distances(k)
         Next
-        X_007Clone.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, Position.X + sommaD, Position.Y + sommaD)
+        X_007Clone.Redraw(Width, Height, PathGeo.Count, X_007Clone.Distances, P1, P2, P3, Position.X + sommaD, Position.Y + sommaD)
         Return X_007Clone
     End Function
 
