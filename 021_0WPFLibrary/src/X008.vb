@@ -178,7 +178,7 @@ Public Class X008
         Dim a0, a1 As New Windows.Vector
         Dim v As New Windows.Vector(1, 0)
         PathGeo.Clear()
-        Dim Px, Py, xc, yc As Double
+        Dim Px, Py, xc, yc, Pe As Double
         For i As Integer = 0 To NLayer - 1
 
             ' yc is the distance from the centre up to this layer's top edge, which sits sommaY
@@ -195,7 +195,9 @@ Public Class X008
             Px = Windows.Vector.AngleBetween(v, a0)
             ' Py splits the angle between the two crossings into 99 steps, so j = 0 to 99 yields
             ' 100 arc points stepping from Px by -Py.
-            Py = Math.Abs(Math.Abs(Windows.Vector.AngleBetween(v, a1) - Px) / 99)
+            Pe = Windows.Vector.AngleBetween(v, a1)
+            If Pe > Px Then Pe -= 360
+            Py = Math.Abs(Math.Abs(Pe - Px) / 99)
 
             Dim GG As New Windows.Media.PathFigure
             ' Rectangle corners move out by sommaY on every side. The figure runs top-left,
@@ -222,9 +224,9 @@ Public Class X008
 
         ' The caller's list is stored as is, not copied.
         _Distances = DistancesVal
-        ' sommaY here includes every distance read, the last one too, so clone adding the total of
-        ' Distances gets back Ox and Oy when the list has NLayer items. Example: origin (0, 0)
-        ' with Distances {5, 5} gives Position (-10, -10).
+        ' sommaY here includes every distance read, the last one too, so clone adding the same
+        ' NLayer distances back gets Ox and Oy. Example: origin (0, 0) with Distances {5, 5} gives
+        ' Position (-10, -10).
         _Position = New Windows.Point(Ox - sommaY, Oy - sommaY)
     End Sub
 
@@ -247,10 +249,10 @@ Public Class X008
             X_008Clone.Distances.Add(d)
         Next
         Dim sommaD As Double
-        For Each d In Distances
-            sommaD = sommaD + d
+        For k As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            sommaD = sommaD + Distances(k)
         Next
-        X_008Clone.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, Position.X + sommaD, Position.Y + sommaD)
+        X_008Clone.Redraw(Width, Height, PathGeo.Count, X_008Clone.Distances, P1, P2, P3, Position.X + sommaD, Position.Y + sommaD)
         Return X_008Clone
     End Function
 
