@@ -224,7 +224,7 @@ Public Class X009
         ' The origin passed is Position moved back by the gap between the outermost and first
         ' layers' top-left corners. When the outer layer reaches further up and left, that is the
         ' first layer's top-left.
-        X009Clone.Redraw(Width, Height, PathGeo.Count, Distances, P1, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        X009Clone.Redraw(Width, Height, PathGeo.Count, X009Clone.Distances, P1, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
         Return X009Clone
     End Function
 
