@@ -292,9 +292,9 @@ Public Class X012
 
 
     ''' <summary>
-    ''' The copy is rebuilt through Redraw from the stored parameters. Its origin is Position
-    ''' shifted on both axes by the sum of all distances. For example, Position (10, 20) with
-    ''' Distances {5, 8} gives origin (23, 33).
+    ''' The copy is rebuilt through Redraw from the stored parameters. It is first drawn at
+    ''' origin (0, 0) and then drawn again at the origin that makes its Position equal this one's.
+    ''' An object with no layers copies only its stored values.
     ''' </summary>
     Public Function clone() As X012
         Dim res As New X012
@@ -310,12 +310,10 @@ Public Class X012
             res.Distances.Add(d)
         Next
 
-        Dim DistancesTot As Double = 0
-        For Each dp As Double In Me.Distances
-            DistancesTot += dp
-        Next
-
-        res.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.Position.X + DistancesTot, Me.Position.Y + DistancesTot)
+        If Me.PathGeo.Count > 0 Then
+            res.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, res.Distances, Me.P1, 0, 0)
+            res.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, res.Distances, Me.P1, Me.Position.X - res.Position.X, Me.Position.Y - res.Position.Y)
+        End If
         Return res
 
     End Function
