@@ -165,7 +165,7 @@ Public Class X013
         ' Position is the last layer's top-left, and OffsetOriginPosition adds the distance from
         ' there to layer 0's center. The clone's origin is therefore layer 0's center, rounded to
         ' three decimals.
-        res.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + OffsetOriginPosition.Width, Me.Position.Y + OffsetOriginPosition.Height)
+        res.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, res.Distances, Me.P1, Me.P2, Me.Position.X + OffsetOriginPosition.Width, Me.Position.Y + OffsetOriginPosition.Height)
         Return res
 
     End Function
