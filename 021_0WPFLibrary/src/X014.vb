@@ -205,12 +205,12 @@ Imports System.Windows.Media
 
         'Calcolo Offset posizione origine
         Dim Offset As Double = 0
-        For Each d As Double In Me.Distances
-            Offset += d
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            Offset += Me.Distances(i)
         Next
 
         'Ridisegno pathgeo
-        newI14.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + Offset + Me.OffsetOriginPosition.Width, Me.Position.Y + Offset + Me.OffsetOriginPosition.Height)
+        newI14.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newI14.Distances, Me.P1, Me.P2, Me.Position.X + Offset, Me.Position.Y + Offset)
 
         Return newI14
     End Function
