@@ -231,7 +231,7 @@ Public Class X015
 
         Me.OffsetOriginPosition()
         'Ridisegno pathgeo
-        newI15.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + Me.OffsetOriginPosition.Width, Me.Position.Y + Me.OffsetOriginPosition.Height)
+        newI15.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newI15.Distances, Me.P1, Me.P2, Me.Position.X + Me.PathGeo(0).Figures(0).StartPoint.X - Me.PathGeo(Me.PathGeo.Count - 1).Bounds.Left, Me.Position.Y + Me.PathGeo(0).Figures(0).StartPoint.Y - Me.PathGeo(Me.PathGeo.Count - 1).Bounds.Top)
 
         Return newI15
     End Function
