@@ -223,20 +223,18 @@ Imports System.Windows.Media
         newI16.Position = Me.Position
         newI16.P1 = Me.P1
         newI16.P2 = Me.P2
+        newI16.WithParameters = Me.WithParameters
+        newI16.Cuttable = Me.Cuttable
+        newI16.LargeVG = Me.LargeVG
+        newI16.UseSeXSeY = Me.UseSeXSeY
         newI16.PathGeo.Clear()
         newI16.Distances.Clear()
         For Each d As Double In Me.Distances
             newI16.Distances.Add(d)
         Next
 
-        'Calcolo Offset posizione origine
-        Dim Offset As Double = 0
-        For Each d As Double In Me.Distances
-            Offset += d
-        Next
-
         'Ridisegno pathgeo
-        newI16.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + Offset + Me.OffsetOriginPosition.Width, Me.Position.Y + Offset + Me.OffsetOriginPosition.Height)
+        newI16.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newI16.Distances, Me.P1, Me.P2, Me.Position.X + Me.OffsetOriginPosition.Width, Me.Position.Y + Me.OffsetOriginPosition.Height)
 
         Return newI16
     End Function
