@@ -183,8 +183,8 @@ Imports System.Windows.Media
     End Sub
 
     ''' <summary>
-    ''' The layer count comes from PathGeo.Count. Redraw then replaces X.Distances with this
-    ''' instance's list, so the copy and the source share one Distances list. WithParameters,
+    ''' The layer count comes from PathGeo.Count. Redraw is given the copy's own Distances list,
+    ''' so the copy and the source do not share one Distances list. WithParameters,
     ''' Cuttable, LargeVG and UseSeXSeY keep their defaults in the copy.
     ''' </summary>
     Public Function clone() As X017
@@ -198,16 +198,16 @@ Imports System.Windows.Media
         X.P2 = P2
         X.PathGeo.Clear()
         X.Distances.Clear()
-        Dim O As Double
 
         For Each s In Distances
             X.Distances.Add(s)
         Next
-        For Each s In Distances
-            O += s
+        Dim O As Double
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            O += Distances(i)
         Next
 
-        X.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + O + Me.OffsetOriginPosition().Width, Position.Y + O + Me.OffsetOriginPosition().Height)
+        X.Redraw(Width, Height, PathGeo.Count, X.Distances, P1, P2, Position.X + O + P2, Position.Y + O + P2)
 
         Return X
     End Function
