@@ -175,18 +175,18 @@ Public Class X018
         a.P2 = Me.P2
         a.PathGeo.Clear()
         a.Distances.Clear()
-        Dim Total As Double
         For Each D As Double In Me.Distances
             a.Distances.Add(D)
         Next
-        For Each D As Double In Me.Distances
-            Total += D
+        Dim Total As Double
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            Total += Me.Distances(i)
         Next
 
-        ' With Position as Redraw set it and every spacing used, this origin comes to the old Ox
-        ' plus the summed spacings. For example, Ox 10, spacings 2 and 3, and P2 1 give Position.X
-        ' 4 and an origin of 4 + 5 + 6 = 15.
-        a.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.Position.X + Total + Me.OffsetOriginPosition.Width, Me.Position.Y + Total + Me.OffsetOriginPosition.Height)
+        ' Adding back the first NLayer spacings, the ones Redraw subtracted, and P2 gives the old
+        ' Ox. For example, Ox 10, two layers, spacings 2 and 3, and P2 1 give Position.X 4 and an
+        ' origin of 4 + 5 + 1 = 10.
+        a.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, a.Distances, Me.P1, Me.P2, Me.Position.X + Total + Me.P2, Me.Position.Y + Total + Me.P2)
 
 
         Return a
