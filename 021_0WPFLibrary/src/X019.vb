@@ -178,12 +178,12 @@ Imports System.Windows.Media
         ' Keeps the caller's list itself, not a copy, so later edits to that list change Distances
         ' and the offsets below.
         _Distances = DistancesVal
-        _Position = New Windows.Point(Ox - current - P2, Oy - current - P2)
+        _Position = New Windows.Point(Ox - current, Oy - current)
     End Sub
 
     ''' <summary>
-    ''' The layer count comes from PathGeo.Count. Redraw replaces X.Distances with this instance's
-    ''' list, so the copy and the source share one list. WithParameters, Cuttable, LargeVG and
+    ''' The layer count comes from PathGeo.Count. Redraw is given the copy's own Distances list,
+    ''' so the copy and the source do not share one list. WithParameters, Cuttable, LargeVG and
     ''' UseSeXSeY keep their defaults.
     ''' </summary>
     Public Function clone() As X019
@@ -197,16 +197,12 @@ Imports System.Windows.Media
         X.P2 = P2
         X.PathGeo.Clear()
         X.Distances.Clear()
-        Dim O As Double
 
         For Each s In Distances
             X.Distances.Add(s)
         Next
-        For Each s In Distances
-            O += s
-        Next
 
-        X.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + O + Me.OffsetOriginPosition().Width, Position.Y + O + Me.OffsetOriginPosition().Height)
+        X.Redraw(Width, Height, PathGeo.Count, X.Distances, P1, P2, Position.X + Me.OffsetOriginPosition().Width, Position.Y + Me.OffsetOriginPosition().Height)
 
         Return X
     End Function
