@@ -182,8 +182,8 @@ Public Class X023
 
     End Sub
     ''' <summary>
-    ''' Adding the summed distances back to Position recovers the Ox and Oy that produced it, as
-    ''' long as every distance was consumed.
+    ''' Adding back to Position the first NLayer distances, the ones Redraw subtracted, recovers
+    ''' the Ox and Oy that produced it.
     ''' </summary>
     Public Function clone() As X023
         Dim X As New X023
@@ -199,12 +199,12 @@ Public Class X023
         For Each item As Double In Me.Distances
             X.Distances.Add(item)
         Next
-        For Each item As Double In Me.Distances
-            OffsetGlobale += item
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            OffsetGlobale += Me.Distances(i)
         Next
         ' The layer count is taken from the existing geometry, and Redraw builds new
         ' PathGeometry objects for the copy.
-        X.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + OffsetGlobale, Me.Position.Y + OffsetGlobale)
+        X.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, X.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + OffsetGlobale, Me.Position.Y + OffsetGlobale)
 
         Return X
 
@@ -430,8 +430,8 @@ Public Class X024
 
     End Sub
     ''' <summary>
-    ''' As in X023.clone, adding the summed distances back to Position recovers the original
-    ''' origin when every distance was consumed.
+    ''' As in X023.clone, adding the first NLayer distances back to Position recovers the
+    ''' original origin.
     ''' </summary>
     Public Function clone() As X024
         Dim X As New X024
@@ -449,10 +449,10 @@ Public Class X024
         For Each item As Double In Me.Distances
             X.Distances.Add(item)
         Next
-        For Each item As Double In Me.Distances
-            OffsetGlobale += item
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            OffsetGlobale += Me.Distances(i)
         Next
-        X.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.Position.X + OffsetGlobale, Me.Position.Y + OffsetGlobale)
+        X.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, X.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.Position.X + OffsetGlobale, Me.Position.Y + OffsetGlobale)
 
         Return X
 
