@@ -283,7 +283,7 @@ Public Class X022
         ' Position is the last layer's top-left and OffsetOriginPosition() the distance from there
         ' to the centre of layer 0, so the sum is that centre. E.g. Position (-5, -5) plus (55,
         ' 35) gives (50, 30).
-        Temp.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, Position.X + OffsetOriginPosition().Width, Position.Y + OffsetOriginPosition().Height)
+        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, Position.X + OffsetOriginPosition().Width, Position.Y + OffsetOriginPosition().Height)
         Return Temp
     End Function
 
