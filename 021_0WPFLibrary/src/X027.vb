@@ -194,7 +194,7 @@ Public Class X027
     OffsetOriginPosition()
     ' Position plus OffsetOriginPosition gives back layer 0's center, rounded to three decimals,
     ' as the Ox, Oy that Redraw expects. PathGeo must not be empty.
-    xlin.Redraw(Width, Height, PathGeo.Count, Distances, P1, Position.X + OffsetOriginPosition.Width, _
+    xlin.Redraw(Width, Height, PathGeo.Count, xlin.Distances, P1, Position.X + OffsetOriginPosition.Width, _
                 Position.Y + OffsetOriginPosition.Height)
 
     Return xlin
