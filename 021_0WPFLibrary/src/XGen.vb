@@ -237,7 +237,10 @@ Public Class X010
 
                 angoloiniziale = Vector.AngleBetween(VectorOrigine, aCenter2)
                 If angoloiniziale < 0 Then angoloiniziale = 360 + angoloiniziale
-                anglestep = Math.Abs(Math.Abs(Vector.AngleBetween(VectorOrigine, bCenter2) - angoloiniziale) / 99)
+                Dim angolofinale As Double = Vector.AngleBetween(VectorOrigine, bCenter2)
+                If angolofinale < 0 Then angolofinale = 360 + angolofinale
+                If angolofinale < angoloiniziale Then angolofinale = angolofinale + 360
+                anglestep = (angolofinale - angoloiniziale) / 99
 
                 If P2 > 0 Then
                     For i = 0 To 99
@@ -326,7 +329,7 @@ Public Class X010
         ' Position is the top-left of the outermost layer; adding OffsetOriginPosition gives the
         ' top-left of layer 0, which matches the source origin only when its layer 0 bounds began
         ' at its own Ox, Oy.
-        NewProfile.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
+        NewProfile.Redraw(Width, Height, PathGeo.Count, NewProfile.Distances, P1, P2, P3, Position.X + OffsetOriginPosition.Width, Position.Y + OffsetOriginPosition.Height)
 
         Return NewProfile
 
@@ -623,13 +626,13 @@ Public Class X011
 
         Dim rag As Double = 0
 
-        For Each d As Double In Distances
-            rag += d
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            rag += Distances(i)
         Next
 
-        ' Position is Ox and Oy minus every distance Redraw added, so adding the full sum recovers
-        ' the origin; this holds only while Distances has no more entries than PathGeo.Count.
-        NewProfile.Redraw(Width, Height, PathGeo.Count, Distances, P1, P2, P3, Position.X + rag, Position.Y + rag)
+        ' Position is Ox and Oy minus every distance Redraw added, the first PathGeo.Count ones,
+        ' so adding those back recovers the origin.
+        NewProfile.Redraw(Width, Height, PathGeo.Count, NewProfile.Distances, P1, P2, P3, Position.X + rag, Position.Y + rag)
 
         Return NewProfile
 
