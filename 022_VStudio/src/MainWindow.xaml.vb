@@ -348,20 +348,23 @@ Partial Public Class MainWindow
         requestObj.Method = WebRequestMethods.Ftp.DownloadFile
         requestObj.Credentials = New NetworkCredential(ftpusr, ftppsw)
 
-        Dim responseObj As FtpWebResponse = DirectCast(requestObj.GetResponse(), FtpWebResponse)
+        Using responseObj As FtpWebResponse = DirectCast(requestObj.GetResponse(), FtpWebResponse)
 
-        Dim responseStream As Stream = responseObj.GetResponseStream()
+            Using responseStream As Stream = responseObj.GetResponseStream()
 
-        Dim localFileStream As New FileStream(di, FileMode.Create)
-        responseStream.CopyTo(localFileStream)
+                Using localFileStream As New FileStream(di, FileMode.Create)
+                    responseStream.CopyTo(localFileStream)
 
-        responseStream.Close()
-        responseStream.Dispose()
-        responseObj.Close()
+                    responseStream.Close()
+                    responseStream.Dispose()
+                    responseObj.Close()
 
-        localFileStream.Flush()
-        localFileStream.Close()
-        localFileStream.Dispose()
+                    localFileStream.Flush()
+                    localFileStream.Close()
+                    localFileStream.Dispose()
+                End Using
+            End Using
+        End Using
 
         System.GC.Collect()
     End Sub
