@@ -676,10 +676,10 @@ Public Class PassElement
             Apertures(i).GeoDraw.Geometry = PathGeometryToRealCoord(Apertures(i).GeoDrawVideo.Geometry, MyPassp.MyCanvas, MyPassp.Width, MyPassp.Height)
             'Ruotare i modelli
             CType(ObjTemplate, _0_WPFLibrary.V000).PathGeo(i) = Apertures(i).GeoDraw.Geometry.Clone
-            Dim v As Double = CType(ObjTemplate, _0_WPFLibrary.V000).Width
-            CType(ObjTemplate, _0_WPFLibrary.V000).Width = CType(ObjTemplate, _0_WPFLibrary.V000).Height
-            CType(ObjTemplate, _0_WPFLibrary.V000).Height = v
         Next
+        Dim v As Double = CType(ObjTemplate, _0_WPFLibrary.V000).Width
+        CType(ObjTemplate, _0_WPFLibrary.V000).Width = CType(ObjTemplate, _0_WPFLibrary.V000).Height
+        CType(ObjTemplate, _0_WPFLibrary.V000).Height = v
         UpdatePositionAndBounds()
     End Sub
 
@@ -910,8 +910,8 @@ Public Class PassElement
                 Dim p2 As New Point(Math.Round(Millimetri(f2.StartPoint.X), 1), Math.Round(Millimetri(f2.StartPoint.Y), 1))
                 If Not (p1.Equals(p2)) Then Return False
                 For k As Integer = 0 To CType(pel.Apertures(i).GeoDraw.Geometry, PathGeometry).Figures(j).Segments.Count - 1
-                    p1 = New Point(Math.Round(CType(f1.Segments(k), LineSegment).Point.X, 1), Math.Round(CType(f1.Segments(k), LineSegment).Point.Y, 1))
-                    p2 = New Point(Math.Round(CType(f2.Segments(k), LineSegment).Point.X, 1), Math.Round(CType(f2.Segments(k), LineSegment).Point.Y, 1))
+                    p1 = New Point(Math.Round(Millimetri(CType(f1.Segments(k), LineSegment).Point.X), 1), Math.Round(Millimetri(CType(f1.Segments(k), LineSegment).Point.Y), 1))
+                    p2 = New Point(Math.Round(Millimetri(CType(f2.Segments(k), LineSegment).Point.X), 1), Math.Round(Millimetri(CType(f2.Segments(k), LineSegment).Point.Y), 1))
                     If Not (p1.Equals(p2)) Then Return False
                 Next
             Next
