@@ -206,6 +206,7 @@ FineCicloAuto:
                                 End If
                                 OutCommand(Chr(30), False)
                             Catch ex As Exception
+                                Throw
 
                             End Try
                         End If
