@@ -136,10 +136,11 @@ Partial Public Class Lavorazione
         If Machine.Pause OrElse Not Machine.Connected Then Exit Sub
         If Machine.PLCBy = PLCBYCODE.HMACHINE Then
 
-            ' This polls the PLC every 100 ms. The loop ends only when a message of type 6
-            ' arrives.
+            ' This polls the PLC every 100 ms. The loop ends when a message of type 6
+            ' arrives or the machine disconnects; a stop ends it through OutCommand's exception.
             Do
                 CallDoEvents()
+                If Not Machine.Connected Then Exit Do
                 OutCommand("~", False)
 
                 If PlcResponse.ToString.ToUpper.Contains("M<") Then
