@@ -96,10 +96,9 @@ Partial Public Class Lavorazione
             Fd = True
         End If
 
-        ' The base adjustment is looked up with the layer's own face orientation. The Side
-        ' override above only changes Fd, which steers the correction rows and the thickness terms
-        ' below.
-        CorrezionePartenza20 = MDBCFinder(Matcode, ToolCodeBase(Ute), cutType, IIf(LayerFaceDown(L), "FaceDOWN", "FaceUP"), Utility.GetAccessoryCodeByToolCode(Ute)).StartAdjustment
+        ' The Side override above steers the base adjustment, the correction rows and the
+        ' thickness terms below.
+        CorrezionePartenza20 = MDBCFinder(Matcode, ToolCodeBase(Ute), cutType, IIf(Fd, "FaceDOWN", "FaceUP"), Utility.GetAccessoryCodeByToolCode(Ute)).StartAdjustment
         Dim c As Tools = GetToolByCode(ToolCodeBase(Ute))
         Dim t As ToolCorrections
         ' Every matching row adds to the result, so duplicate rows for the same tool, cut type and
@@ -318,9 +317,9 @@ Partial Public Class Lavorazione
                     End If
                 Case EnumClass.TypeOfCut.grove
                     If LayerFaceDown(Layer) Then
-                        CorrezionePunta1 = u.ToolCorrectionEndBevelSide * SpessoreCartone(MatCode(Layer)) / 100
-                    Else
                         CorrezionePunta1 = u.ToolCorrectionEnd * SpessoreCartone(MatCode(Layer)) / 100
+                    Else
+                        CorrezionePunta1 = u.ToolCorrectionEndBevelSide * SpessoreCartone(MatCode(Layer)) / 100
                     End If
                 Case EnumClass.TypeOfCut.Rettilineo
             End Select
