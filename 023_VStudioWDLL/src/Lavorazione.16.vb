@@ -32,7 +32,7 @@ Partial Public Class Lavorazione
 
         '_____________________________CORRECTIONS________________________________________
 
-        Dim cr As Double = MDBCFinder(Matcode, ToolCodeBase(Ute), cutType, IIf(LayerFaceDown(L, -100), "FaceDOWN", "FaceUP"), GetAccessoryCodeByToolCode(Ute)).EndAdjustment
+        Dim cr As Double = MDBCFinder(Matcode, ToolCodeBase(Ute), cutType, IIf(FaceDown, "FaceDOWN", "FaceUP"), GetAccessoryCodeByToolCode(Ute)).EndAdjustment
 
         Dim UteT As VStudioClass.Tools = GetToolByCode(ToolCodeBase(Ute))
         For Each TC As ToolCorrections In ListaToolsCorrections
