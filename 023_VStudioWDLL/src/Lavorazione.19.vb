@@ -319,8 +319,8 @@ Partial Public Class Lavorazione
         Dim listaToRemove As New List(Of LineGeometry)
 
         ' Without trimming, lines on the far board edge are dropped: horizontals at the board
-        ' height and verticals at the board width. LNest.txt, as "width-height", replaces the size
-        ' when it exists.
+        ' height and verticals at the board width. LNest.txt (RNest.txt on the right station), as
+        ' "width-height", replaces the size when it exists.
         If (isMultipla(Stazioni.Sinistra) Or isNesting(Stazioni.Sinistra)) AndAlso stazione = Stazioni.Sinistra AndAlso _RifiloSX = False Then
             Dim xFExc, yFExc As Double
 
@@ -350,9 +350,9 @@ Partial Public Class Lavorazione
             ' it to two decimals before it is stored as a Double.
             xFExc = Format(Machine.X_ZeroPezzoDX - _MatSizeDX.Width, "0.00")
             yFExc = _MatSizeDX.Height
-            If isNesting(Stazioni.Sinistra) And File.Exists(PathSettings & "\DimNesting\LNest.txt") Then
+            If isNesting(Stazioni.Destra) And File.Exists(PathSettings & "\DimNesting\RNest.txt") Then
                 Dim as400cl() As String
-                as400cl = Split(File.ReadAllText(PathSettings & "\DimNesting\LNest.txt"), "-")
+                as400cl = Split(File.ReadAllText(PathSettings & "\DimNesting\RNest.txt"), "-")
 
                 xFExc = Format(Machine.X_ZeroPezzoDX - as400cl(0), "0.00")
                 yFExc = as400cl(1)
