@@ -232,8 +232,8 @@ Partial Public Class Lavorazione
             Dim fwdX As Double = Format(CDbl(Machine.X_ZeroPezzoDX) - _MatSizeDX.Width, "0.00")
             Dim fwdY As Double = _MatSizeDX.Height
 
-            If isNesting(EnumClass.Stazioni.SX) AndAlso IO.File.Exists(PathSettings & "\DimNesting\LNest.txt") Then
-                Dim ListaD = Split(IO.File.ReadAllText(PathSettings & "\DimNesting\LNest.txt"), "-")
+            If isNesting(EnumClass.Stazioni.DX) AndAlso IO.File.Exists(PathSettings & "\DimNesting\RNest.txt") Then
+                Dim ListaD = Split(IO.File.ReadAllText(PathSettings & "\DimNesting\RNest.txt"), "-")
                 fwdX = Format(CDbl(Machine.X_ZeroPezzoDX) - CDbl(ListaD(0)), "0.00")
                 fwdY = ListaD(1)
             End If
