@@ -21,16 +21,17 @@ Partial Public Class Lavorazione
         'Vuol dire che si faranno avanti solo gli utensili che non c'erano in precedenza
         If Not WriteFileIso Then
             ' Matching heads are collected first and removed afterwards, because removing inside
-            ' the indexed loop would shift later entries. The comparison is by list position, not
-            ' by head number. An entry that throws while being compared is kept and shown again.
+            ' the indexed loop would shift later entries. The comparison is by head number, not
+            ' by list position. An entry that throws while being compared is kept and shown again.
             Dim conf As List(Of HeadConfig) = New List(Of HeadConfig)
             For i = 0 To hConf.HeadsConfiguration.Count - 1
                 Try
-                    If LastHeadsConfig.HeadsConfiguration.Count > i Then
-                        If hConf.HeadsConfiguration(i).IsEquivalent(LastHeadsConfig.HeadsConfiguration(i)) Then
+                    For Each oldHead As HeadConfig In LastHeadsConfig.HeadsConfiguration
+                        If oldHead.HeadNumber = hConf.HeadsConfiguration(i).HeadNumber AndAlso hConf.HeadsConfiguration(i).IsEquivalent(oldHead) Then
                             conf.Add(hConf.HeadsConfiguration(i))
+                            Exit For
                         End If
-                    End If
+                    Next
                 Catch ex As Exception
                 End Try
             Next
@@ -83,13 +84,14 @@ Partial Public Class Lavorazione
                 DisattivaTangenza()
                 G0Z(Machine.Z_HeadChangePosition)
             End If
+            Dim alertProf As Boolean = False
             For Each H As HeadConfig In hConf.HeadsConfiguration 'variante x mostrare l'alert_prof anche per teste virtuali
                 Dim Tool As Tools = GetToolByCode(H.ToolCode)
                 ' In VB, And binds tighter than Or, so this reads as (blade knob set and blade
                 ' alert) or (head knob set and head alert). -1000 marks a knob position as not
-                ' set. Each head overwrites the visibility, so the last head in the list decides
-                ' it.
-                If (H.BladeKnobPosition <> -1000) And (Tool.BladeAdjustMessage AndAlso Tool.AlertProfondità) Or (H.HeadKnobPosition <> -1000) And (Not Tool.IgnoreHeadDepthMessage AndAlso Tool.AlertProfondità) Then
+                ' set. Once any head needs the alert, it stays visible for the later heads.
+                If alertProf OrElse ((H.BladeKnobPosition <> -1000) And (Tool.BladeAdjustMessage AndAlso Tool.AlertProfondità) Or (H.HeadKnobPosition <> -1000) And (Not Tool.IgnoreHeadDepthMessage AndAlso Tool.AlertProfondità)) Then
+                    alertProf = True
                     msgLav.grdAlertProf_V = Visibility.Visible
                 Else
                     msgLav.grdAlertProf_V = Visibility.Collapsed
@@ -123,9 +125,11 @@ Partial Public Class Lavorazione
                     DisattivaTangenza()
                     G0Z(Machine.Z_HeadChangePosition)
                 End If
+                Dim alertProf As Boolean = False
                 For Each H As HeadConfig In hConf.HeadsConfiguration 'variante x mostrare l'alert_prof anche per teste virtuali
                     Dim Tool As Tools = GetToolByCode(H.ToolCode)
-                    If (H.BladeKnobPosition <> -1000) And (Tool.BladeAdjustMessage AndAlso Tool.AlertProfondità) Or (H.HeadKnobPosition <> -1000) And (Not Tool.IgnoreHeadDepthMessage AndAlso Tool.AlertProfondità) Then
+                    If alertProf OrElse ((H.BladeKnobPosition <> -1000) And (Tool.BladeAdjustMessage AndAlso Tool.AlertProfondità) Or (H.HeadKnobPosition <> -1000) And (Not Tool.IgnoreHeadDepthMessage AndAlso Tool.AlertProfondità)) Then
+                        alertProf = True
                         RaiseEvent SetObjVisibility(Me, "grdAlertProf", Visibility.Visible)
                     Else
                         RaiseEvent SetObjVisibility(Me, "grdAlertProf", Visibility.Collapsed)
