@@ -671,8 +671,8 @@ Partial Public Class Lavorazione
                                                                         'Controllo Deflessioni
                                                                         Dim ToolOffX As Double = GetToolByCode(AperturaToCut.UtensileCode).OffsetX
                                                                         Dim ToolOffY As Double = GetToolByCode(AperturaToCut.UtensileCode).OffsetY
-                                                                        Dim RCorr As Double
-                                                                        Dim CCorr As Double
+                                                                        Dim RCorr As Double = 0
+                                                                        Dim CCorr As Double = 0
 
                                                                         If GetToolByCode(AperturaToCut.UtensileCode).Bilama Then
                                                                             If Direzione(PathLavorazione(i1).StartPoint, PathLavorazione(i1).EndPoint) = 0 Then
@@ -840,11 +840,11 @@ Partial Public Class Lavorazione
                                                                         'Controllo Deflessioni
                                                                         Dim ToolOffX As Double = GetToolByCode(AperturaToCut.UtensileCode).OffsetX
                                                                         Dim ToolOffY As Double = GetToolByCode(AperturaToCut.UtensileCode).OffsetY
-                                                                        Dim RCorr As Double
-                                                                        Dim CCorr As Double
+                                                                        Dim RCorr As Double = 0
+                                                                        Dim CCorr As Double = 0
 
                                                                         If GetToolByCode(AperturaToCut.UtensileCode).Bilama Then
-                                                                            If Direzione(PathLavorazione(i1).StartPoint, PathLavorazione(i1).EndPoint) <> 0 Then
+                                                                            If Direzione(PathLavorazione(i1).StartPoint, PathLavorazione(i1).EndPoint) = 0 Then
                                                                                 ToolOffX = GetToolByCode(AperturaToCut.UtensileCode).OffsetX_Blade2
                                                                                 ToolOffY = GetToolByCode(AperturaToCut.UtensileCode).OffsetY_Blade2
                                                                             End If
@@ -1004,11 +1004,11 @@ Partial Public Class Lavorazione
                             If ListaTagliEsterni.Count > 0 Then
                                 CurToolConf = MachinePreset.ConfigurazioneTool(TestaPerEsterna(Stazioni.Undefined))
                                 If CurToolConf IsNot Nothing Then
-                                    Dim CurToolStationX As Integer = CurToolConf.HeadNumber
+                                    FirstToolStationX1 = CurToolConf.HeadNumber
                                 Else
                                     CurHeadsConf = WorkingConfigurations.Find(Function(p) p.HeadsConfigCode = CuttingCounter)
                                     If CurHeadsConf IsNot Nothing Then
-                                        Dim CurToolStationX As Integer = CurHeadsConf.ConfigurazioneTool(TestaPerEsterna(Stazioni.Undefined)).HeadNumber
+                                        FirstToolStationX1 = CurHeadsConf.ConfigurazioneTool(TestaPerEsterna(Stazioni.Undefined)).HeadNumber
                                     End If
                                 End If
                                 ' The counter advances once per step that produced outer segments,
@@ -1116,9 +1116,9 @@ Partial Public Class Lavorazione
                                     Dim BordoAssiX As Double = IIf(Machine.ZeroPezzo.X < 0, -1, -Machine.ZeroPezzo.X + 1)
                                     Dim BordoAssiY As Double = IIf(Machine.ZeroPezzo.Y < 0, -1, -Machine.ZeroPezzo.Y + 1)
 
-                                    ' FirstToolStationX1 is assigned only in the 'P' block, so
-                                    ' here it holds that block's last value, or -1 when that block
-                                    ' has not run.
+                                    ' FirstToolStationX1 holds the head found for the outer tool
+                                    ' in the lookup above, or its previous value (-1 before any
+                                    ' lookup succeeded) when none was found.
                                     If FirstToolStationX1 = 2 Then
                                         BordoAssiX -= Machine.OffsetTesta2.X
                                         BordoAssiY -= Machine.OffsetTesta2.Y
