@@ -212,9 +212,9 @@ Partial Public Class Lavorazione
             End If
         End If
 
-        '- se lastfig controllo se prevap e' una perforazione assistita e BilamaMobile Then
-        If toReturn = EnumClass.PerforatingCutStates.LastFig Then
-            ' Only checked while the result is still LastFig. It compares the start of this
+        '- se firstfig controllo se prevap e' una perforazione assistita e BilamaMobile Then
+        If toReturn = EnumClass.PerforatingCutStates.FirstFig Then
+            ' Only checked while the result is still FirstFig. It compares the start of this
             ' opening's first figure with the end of the previous opening's last line segment,
             ' using the same inclusive limit of 20.
             If Not previousAp Is Nothing Then
