@@ -167,7 +167,7 @@ Partial Public Class Lavorazione
         '        REM == coordinate in G1)
         '        REM ===========================================================
 
-        Offset = New System.Windows.Point(Ut.OffsetX_Blade2, Ut.OffsetY_Blade2)
+        Offset = New System.Windows.Point(Ut.OffsetX, Ut.OffsetY)
 
         If Ut.Bilama Then
             ' Twin-blade cuts must run at direction 0 (blade 2 offsets) or 270 (blade 1 offsets).
