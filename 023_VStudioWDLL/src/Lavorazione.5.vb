@@ -47,8 +47,8 @@ Partial Public Class Lavorazione
         If File.Exists(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\@94.dat") Then
             Dim righe() As String = File.ReadAllLines(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\@94.dat")
             ' The angle is read from the second line, parsed with the current culture. A file with
-            ' fewer than two lines throws.
-            ANG_CONT_TRATTO = CDbl(righe(1))
+            ' fewer than two lines keeps the angle set above.
+            If righe.Length > 1 Then ANG_CONT_TRATTO = CDbl(righe(1))
         End If
 
         ' The figure is converted in place, so the caller's PathFigure is changed too. Every
@@ -152,7 +152,7 @@ Partial Public Class Lavorazione
                 opf = _0_WPFLibrary.Varie.OutLine(New PathGeometry With {.Figures = New PathFigureCollection({opf.Clone})}, offset).Figures(0).Clone
 
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If
@@ -734,8 +734,8 @@ Partial Public Class Lavorazione
                 End If
 
                 For i = 0 To pgr.Count - 1
-                    pgr(i).StartPoint = New Point(ConvertToMm(PassToCut.Width) - pgr(i).StartPoint.X, pgr(i).StartPoint.Y)
-                    pgr(i).EndPoint = New Point(ConvertToMm(PassToCut.Width) - pgr(i).EndPoint.X, pgr(i).EndPoint.Y)
+                    pgr(i).StartPoint = New Point(ConvertToMm(PassToCut.Width) - (pgr(i).StartPoint.X - t.OffsetX) + t.OffsetX, pgr(i).StartPoint.Y)
+                    pgr(i).EndPoint = New Point(ConvertToMm(PassToCut.Width) - (pgr(i).EndPoint.X - t.OffsetX) + t.OffsetX, pgr(i).EndPoint.Y)
                 Next
 
             End If
