@@ -79,7 +79,7 @@ Partial Public Class Lavorazione
 
                 ' EmptyLayer still holds the previous layer's result here, because it is only
                 ' reset further down.
-                If EmptyLayer Or TuttiPassVuoti() Or (StazioneAttiva = Stazioni.LEFT And CutOnlyL = "None (OutsideCut)" And (LayerIdx = lay Or Not Stacked)) Or (StazioneAttiva = Stazioni.RIGHT And CutOnlyR = "None (OutsideCut)" And LayerIdx = lay Or Not Stacked) Then
+                If EmptyLayer Or TuttiPassVuoti() Or (StazioneAttiva = Stazioni.LEFT And CutOnlyL = "None (OutsideCut)" And (LayerIdx = lay Or Not Stacked)) Or (StazioneAttiva = Stazioni.RIGHT And CutOnlyR = "None (OutsideCut)" And (LayerIdx = lay Or Not Stacked)) Then
                     InizioLavorazioneLayer(LayerToCut)
                 End If
 
@@ -259,14 +259,16 @@ Partial Public Class Lavorazione
                     OutCommand(GetToolByCode(head.ToolCode).ComandoSpegnimento, False)
                 End If
             Next
-            ' The whole left or right pass list is counted once per nesting level, and the event
-            ' reports the same amount that is added.
-            If StazioneAttiva = Stazioni.LEFT Then
-                RaiseEvent AggiornaContaPezzi(Me, ListaPassLeft.Count)
-                ContaPezziSX += ListaPassLeft.Count
-            Else
-                RaiseEvent AggiornaContaPezzi(Me, ListaPassRight.Count)
-                ContaPezziDX += ListaPassRight.Count
+            ' The whole left or right pass list is counted once, after the last nesting level, and
+            ' the event reports the same amount that is added.
+            If CodNesting = 0 Then
+                If StazioneAttiva = Stazioni.LEFT Then
+                    RaiseEvent AggiornaContaPezzi(Me, ListaPassLeft.Count)
+                    ContaPezziSX += ListaPassLeft.Count
+                Else
+                    RaiseEvent AggiornaContaPezzi(Me, ListaPassRight.Count)
+                    ContaPezziDX += ListaPassRight.Count
+                End If
             End If
 
         Next
