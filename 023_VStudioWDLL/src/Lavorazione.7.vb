@@ -108,9 +108,9 @@ Partial Public Class Lavorazione
 
                 LayerToCut = ListaLayerDaLavorare.Item(idxLayerDaLavorare)
                 ' The start message is written only after a layer that cut something, when every
-                ' pass is empty, or on an outside-cut-only station. For the left station that last
+                ' pass is empty, or on an outside-cut-only station. For either station that last
                 ' case also needs the first layer of the loop or a non-stacked job.
-                If LayerVuoto = True Or TuttiPassVuoti() = True Or (StazioneAttiva = VStudioClass.EnumClass.Stazioni.Left And CutOnlyL = "None (OutsideCut)" And (idxLayerDaLavorare = StartIdxLayerDaLavorare Or Stacked() = False)) Or (StazioneAttiva = VStudioClass.EnumClass.Stazioni.RIght And CutOnlyR = "None (OutsideCut)" And idxLayerDaLavorare = StartIdxLayerDaLavorare Or Stacked = False) Then
+                If LayerVuoto = True Or TuttiPassVuoti() = True Or (StazioneAttiva = VStudioClass.EnumClass.Stazioni.Left And CutOnlyL = "None (OutsideCut)" And (idxLayerDaLavorare = StartIdxLayerDaLavorare Or Stacked() = False)) Or (StazioneAttiva = VStudioClass.EnumClass.Stazioni.RIght And CutOnlyR = "None (OutsideCut)" And (idxLayerDaLavorare = StartIdxLayerDaLavorare Or Stacked() = False)) Then
                     InizioLavorazioneLayer(LayerToCut)
                 End If ' messaggio lavorazione
 
