@@ -136,10 +136,10 @@ Partial Public Class Lavorazione
 
 
         If System.IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\@94.dat") Then
-            ' The file must hold at least two lines; with fewer, reading the second line throws.
+            ' The file must hold at least one line; the second line, when present, sets angolo1.
             Dim valueAngle = File.ReadAllLines(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\@94.dat")
             angolo = valueAngle(0)
-            angolo1 = valueAngle(1)
+            If valueAngle.Length > 1 Then angolo1 = valueAngle(1)
         End If
 
         ' Box jobs with a through-cut type get the angle and a positive exit rotation. Every other
