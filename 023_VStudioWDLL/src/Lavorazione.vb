@@ -54,6 +54,8 @@ Partial Public Class Lavorazione
     Private NextAperturaToCut As Apertura
     Private PreviousAperturaToCut As Apertura
     Private _PausaFF As Boolean
+    Private Shared UltimoIdIstante As DateTime = DateTime.MinValue
+    Private Shared ReadOnly UltimoIdLock As New Object
 #End Region
 
 #Region "Costruttore"
@@ -71,7 +73,13 @@ Partial Public Class Lavorazione
         CutOnlyL = "All"
         CutOnlyR = "All"
         'Imposto l'Id programma (Gg+Mm+AAAA+Ora+Mm+Sec)
-        ID = (Now.Day & Now.Month & Now.Year & Now.Hour & Now.Minute & Now.Second).ToString
+        Dim adesso As DateTime = Now
+        adesso = adesso.AddTicks(-(adesso.Ticks Mod TimeSpan.TicksPerSecond))
+        SyncLock UltimoIdLock
+            If adesso <= UltimoIdIstante Then adesso = UltimoIdIstante.AddSeconds(1)
+            UltimoIdIstante = adesso
+        End SyncLock
+        ID = adesso.ToString("ddMMyyyyHHmmss", System.Globalization.CultureInfo.InvariantCulture)
         'Carico la lista delle correzioni
         MatDBCorrectionsList = VStudioClass.MatDBCorrections.LoadFromFile(PathSettings & "\settings\MatdbCorrections.xml")
     End Sub
