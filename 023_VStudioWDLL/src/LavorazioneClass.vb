@@ -278,12 +278,11 @@ Partial Public Class Lavorazione
                                     If Machine.Tool_Head(j - 1).Contains(ToolCodeBase(ToolCode)) And h2.HeadType = "I" Then
                                         For k As Integer = 0 To free.Count - 1
                                             If Machine.Tool_Head(free(k) - 1).Contains(h2.ToolCode) Then
-                                                h2.HeadNumber = k
+                                                h2.HeadNumber = free(k)
                                                 WorkingConfigurations(0).HeadsConfiguration.Add(h2.clone)
                                                 WorkingConfigurations(0).HeadsConfiguration.Remove(h2)
-                                                Dim _Hc As HeadConfig = _lastconfig.ConfigurazioneTesta(k, True)
-                                                _lastconfig.HeadsConfiguration.Add(_Hc.clone)
-                                                _lastconfig.HeadsConfiguration.Remove(_Hc)
+                                                Dim _Hc As HeadConfig = _lastconfig.ConfigurazioneTesta(j, False)
+                                                If Not _Hc Is Nothing Then _Hc.HeadNumber = free(k)
 
                                                 'Bug #1817 In caso di riposizionamento ricalcolare la lunghezza utensile
                                                 Dim _tool As Tools = GetToolByCode(ToolCode)
@@ -300,11 +299,14 @@ Partial Public Class Lavorazione
                                                                                                       _tool.ToolDescription, PosHeadKnob, PosBladeKnob, _ExternalAutocicle))
                                                 _exists = True
                                                 CheckPDA = False
+                                                Exit For
                                             End If
                                         Next
                                     End If
                                 End If
+                                If _exists Then Exit For
                             Next
+                            If _exists Then Exit For
                         Next
                     End If
                 End If
@@ -365,7 +367,7 @@ Partial Public Class Lavorazione
                                         If Machine.Tool_Head(j - 1).Contains(ToolCodeBase(ToolCode)) And h2.HeadType = "I" Then
                                             For k As Integer = 0 To free.Count - 1
                                                 If Machine.Tool_Head(free(k) - 1).Contains(h2.ToolCode) Then
-                                                    h2.HeadNumber = k
+                                                    h2.HeadNumber = free(k)
                                                     _lastconfig.HeadsConfiguration.Add(h2.clone)
                                                     _lastconfig.HeadsConfiguration.Remove(h2)
 
@@ -384,13 +386,16 @@ Partial Public Class Lavorazione
                                                     WorkingConfigurations(WorkingConfigurations.Count - 1).HeadsConfiguration.Add(New HeadConfig(j, "I", _tool.ToolColor, ToolCode, ToolCodeBase(ToolCode), VStudioClass.Utility.GetAccessoryCodeByToolCode(ToolCode), _
                                                                                                                                _tool.ToolDescription, PosHeadKnob, PosBladeKnob, _ExternalAutocicle))
                                                     CheckPDA = False
+                                                    Exit For
                                                 End If
                                             Next
                                         End If
                                     End If
+                                    If Not CheckPDA Then Exit For
                                 Next
 
 
+                                If Not CheckPDA Then Exit For
                             Next
                         End If
                     End If
@@ -480,7 +485,7 @@ Partial Public Class Lavorazione
                         PosHeadKnob = -1000
                     End If
 
-                    If Not _tool.BladeAdjustMessage Then
+                    If Not _tool.BladeAdjustMessage Or Machine.PomelloRegolazione = VStudioClass.EnumClass.TipoPomello.Motore Then
                         PosBladeKnob = -1000
                     End If
 
