@@ -233,9 +233,12 @@ Public Class SystemInfo
         Dim ns As New XmlSerializerNamespaces()
         ' File.Create replaces any file already at this path.
         Dim stream As FileStream = File.Create(path)
-        ' A UTF8Encoding built with no arguments writes no byte order mark.
-        xSerializer.Serialize(New StreamWriter(stream, New System.Text.UTF8Encoding()), Me, ns)
-        stream.Close()
+        Try
+            ' A UTF8Encoding built with no arguments writes no byte order mark.
+            xSerializer.Serialize(New StreamWriter(stream, New System.Text.UTF8Encoding()), Me, ns)
+        Finally
+            stream.Close()
+        End Try
     End Sub
 
 End Class
