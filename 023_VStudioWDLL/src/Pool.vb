@@ -326,7 +326,7 @@ Public Class Pool
         'Scrivo il numero di pool se richiesto
         If matStylus Then
             Dim Lay As Integer
-            If WpNew.PassElements.Count = 0 Then
+            If WpNew.PassElements.Count = 0 OrElse WpNew.PassElements(0).Apertures.Count = 0 Then
                 Lay = 1
             Else
                 ' The label takes the layer of the first opening of the first element.
