@@ -159,6 +159,11 @@ Public Class WPassepartout
         Catch ex As Exception
             MyPassP.isBox = False
         End Try
+        Try
+            MyPassP.CodNesting = OldSaved.Tables("Passepartout").Rows(0).Item("CodNesting")
+        Catch ex As Exception
+
+        End Try
 
         Try
             MyPassP.FaceDownCut = CBool(OldSaved.Tables("Passepartout").Rows(0).Item("FaceDownCut"))
