@@ -91,7 +91,14 @@ Public Class EsposizioneCamera
                 ' enumeration order wins when several devices share a name.
                 If LeggiNome(Monika(0)) = NomeTelecamera Then
                     Dim ID_IBaseFilter As Guid = IID_IBaseFilter
-                    Monika(0).BindToObject(Nothing, Nothing, ID_IBaseFilter, Filtro)
+                    Try
+                        Monika(0).BindToObject(Nothing, Nothing, ID_IBaseFilter, Filtro)
+                    Catch
+                        Marshal.ReleaseComObject(Monika(0))
+                        Marshal.ReleaseComObject(enumCatDev)
+                        Marshal.ReleaseComObject(dev)
+                        Throw
+                    End Try
                     ' Controllo stays Nothing if the filter has no camera control, while Filtro is
                     ' still held until Chiudi.
                     Controllo = TryCast(Filtro, IAMCameraControl)
