@@ -266,8 +266,10 @@ Public Class frmMainR
                     Dim bmp2 As New Bitmap(ResY, ResX)
                     Dim g As Graphics = Graphics.FromImage(bmp2)
                     g.DrawImage(bmp, 0, 0, bmp2.Width + 1, bmp2.Height + 1)
+                    g.Dispose()
                     bmp.Dispose()
                     bmp2.Save(My.Application.Info.DirectoryPath + "\click.bmp")
+                    bmp2.Dispose()
 
                 End If
                 ' riabilita la cattura da locale e da speech con control-cattura; 
@@ -335,6 +337,7 @@ Public Class frmMainR
         Try
             Dim ssss As String
 
+            MessaggioRicevuto = ""
             Dim srw As StreamReadWriteToString = New StreamReadWriteToString(pipeserverloc)
             srw.WriteString("SelnoVel")
             ssss = srw.ReadString()
@@ -449,26 +452,27 @@ Public Class frmMainR
     Public Sub PipeMessageToServer(ByVal ServerName As String, ByVal mess As String)
         Try
 
-            Dim pipeClient As New NamedPipeClientStream(".", ServerName, PipeDirection.InOut, _
-                                                        PipeOptions.None, System.Security.Principal.TokenImpersonationLevel.Impersonation)
+            Using pipeClient As New NamedPipeClientStream(".", ServerName, PipeDirection.InOut, _
+                                                        PipeOptions.None, System.Security.Principal.TokenImpersonationLevel.Identification)
 
-            Try
-                pipeClient.Connect(1000)
-
-            Catch
                 Try
-                    pipeClient.Connect(4000)
+                    pipeClient.Connect(1000)
 
-                Catch ex As Exception
-                    Exit Sub
+                Catch
+                    Try
+                        pipeClient.Connect(4000)
+
+                    Catch ex As Exception
+                        Exit Sub
+
+                    End Try
 
                 End Try
+                If pipeClient.IsConnected = False Then Exit Sub
+                Dim srw As New StreamReadWriteToString(pipeClient)
 
-            End Try
-            If pipeClient.IsConnected = False Then Exit Sub
-            Dim srw As New StreamReadWriteToString(pipeClient)
-
-            If srw.ReadString() = "SelnoVel" Then srw.WriteString(mess)
+                If srw.ReadString() = "SelnoVel" Then srw.WriteString(mess)
+            End Using
         Catch exx As Exception
             MsgBox(exx.Message)
         End Try
@@ -500,6 +504,8 @@ Public Class frmMainR
 
     Private Sub Reconnect()
         Me.Controls.Remove(dynamicDotNetTwain1)
+        dynamicDotNetTwain1.CloseSource()
+        dynamicDotNetTwain1.Dispose()
         dynamicDotNetTwain1 = New Dynamsoft.DotNet.TWAIN.DynamicDotNetTwain()
         dynamicDotNetTwain1.AnnotationFillColor = System.Drawing.Color.Black
         dynamicDotNetTwain1.AnnotationPen = Nothing
