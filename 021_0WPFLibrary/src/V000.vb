@@ -292,7 +292,12 @@ Public Class V000
         T.Width = Me.Width
         T.Height = Me.Height
         T.Position = Me.Position
+        T.InitialWidth = Me.InitialWidth
+        T.InitialHeight = Me.InitialHeight
+        T.WithParameters = Me.WithParameters
+        T.Cuttable = Me.Cuttable
         T.LargeVG = Me.LargeVG
+        T.UseSeXSeY = Me.UseSeXSeY
         T.PathGeo.Clear()
         T.Distances.Clear()
         Dim DistanzaComplessiva As Double
@@ -313,7 +318,8 @@ Public Class V000
     ''' <summary>
     ''' Returns 1 for a single vertical segment, 2 for a single horizontal one, and 0 for anything
     ''' else. Coordinates are rounded to 4 decimals, so smaller differences count as equal, and a
-    ''' zero-length segment returns 1. The first segment must exist and be a LineSegment.
+    ''' zero-length segment returns 1. A figure with no segments returns -1, which Redraw leaves
+    ''' as it is; otherwise the first segment must be a LineSegment.
     ''' </summary>
     Private Function islineaOrtogonale() As Integer
         If PathGeo.Count > 1 Then
@@ -322,6 +328,8 @@ Public Class V000
             Return 0
         ElseIf PathGeo(0).Figures(0).Segments.Count > 1 Then
             Return 0
+        ElseIf PathGeo(0).Figures(0).Segments.Count = 0 Then
+            Return -1
         ElseIf Math.Round(PathGeo(0).Figures(0).StartPoint.X, 4) <> Math.Round(CType(PathGeo(0).Figures(0).Segments(0), LineSegment).Point.X, 4) And Math.Round(PathGeo(0).Figures(0).StartPoint.Y, 4) <> Math.Round(CType(PathGeo(0).Figures(0).Segments(0), LineSegment).Point.Y, 4) Then
             Return 0
         ElseIf Math.Round(PathGeo(0).Figures(0).StartPoint.X, 4) = Math.Round(CType(PathGeo(0).Figures(0).Segments(0), LineSegment).Point.X, 4) Then
