@@ -314,6 +314,7 @@ Public Class TrasformGeo
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x, S.Point.Y + 2 * (y1 - S.Point.y))
                     If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).RotationAngle = -CType(S, ArcSegment).RotationAngle
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x, S.Point1.y + 2 * (y1 - S.Point1.y))
@@ -430,6 +431,7 @@ Public Class TrasformGeo
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x, S.Point.Y + 2 * (bnds - S.Point.y))
                     If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).RotationAngle = -CType(S, ArcSegment).RotationAngle
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x, S.Point1.y + 2 * (bnds - S.Point1.y))
@@ -449,6 +451,7 @@ Public Class TrasformGeo
                 If TypeOf S Is LineSegment Or TypeOf S Is ArcSegment Then
                     S.Point = New Point(S.point.x + 2 * (bnds - S.Point.x), S.Point.y)
                     If TypeOf S Is ArcSegment Then CType(S, ArcSegment).SweepDirection = If(CType(S, ArcSegment).SweepDirection = SweepDirection.Clockwise, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
+                    If TypeOf S Is ArcSegment Then CType(S, ArcSegment).RotationAngle = -CType(S, ArcSegment).RotationAngle
                 End If
                 If TypeOf S Is BezierSegment Then
                     S.Point1 = New Point(S.point1.x + 2 * (bnds - S.Point1.x), S.Point1.y)
