@@ -256,9 +256,9 @@ Public Class FunzioniESub
 
         Dim lato1, lato2 As Double
 
-        ' At ±45° the denominator cos² − sin² is zero, so this branch keeps the general formula
-        ' from dividing by it.
-        If Math.Abs(tmpangle) = 45 Then
+        ' At ±45° and ±135° the denominator cos² − sin² is zero, so this branch keeps the general
+        ' formula from dividing by it.
+        If Math.Abs(tmpangle) = 45 OrElse Math.Abs(tmpangle) = 135 Then
             lato1 = aw * (Math.Sqrt(2) / ratio)
             lato2 = aw * Math.Sqrt(2) - lato1
         Else
