@@ -95,6 +95,13 @@ Public Class HeadsConfig
     Public Property HeadsConfiguration As New List(Of HeadConfig)
     Public Property HeadsConfigCode As Integer
 
+    Private Shared cachedSerializer As XmlSerializer
+
+    Private Shared Function SharedSerializer(ovr As XmlAttributeOverrides) As XmlSerializer
+        If cachedSerializer Is Nothing Then cachedSerializer = New XmlSerializer(GetType(HeadsConfig), ovr)
+        Return cachedSerializer
+    End Function
+
     Public Sub New()
         HeadsConfiguration = New List(Of HeadConfig)
     End Sub
@@ -107,7 +114,7 @@ Public Class HeadsConfig
         attrs.XmlRoot = xRoot
         Dim [overrides] As New XmlAttributeOverrides()
         [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = New XmlSerializer(Me.GetType(), [overrides])
+        Dim ser As XmlSerializer = SharedSerializer([overrides])
         Dim namespaces As New XmlSerializerNamespaces()
 
         ' BaseDirectory ends in a backslash, so the last one is dropped before the name is added
@@ -128,7 +135,7 @@ Public Class HeadsConfig
         attrs.XmlRoot = xRoot
         Dim [overrides] As New XmlAttributeOverrides()
         [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = New XmlSerializer(Me.GetType(), [overrides])
+        Dim ser As XmlSerializer = SharedSerializer([overrides])
         Dim namespaces As New XmlSerializerNamespaces()
 
         Dim fs As FileStream = System.IO.File.Create(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\" & filename)
@@ -148,13 +155,13 @@ Public Class HeadsConfig
         attrs.XmlRoot = xRoot
         Dim [overrides] As New XmlAttributeOverrides()
         [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = New XmlSerializer(hc.GetType(), [overrides])
+        Dim ser As XmlSerializer = SharedSerializer([overrides])
         Dim namespaces As New XmlSerializerNamespaces()
 
         Dim filename As String = AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\machinepreset.xml"
         Dim fs As FileStream
         If System.IO.File.Exists(filename) Then
-            fs = System.IO.File.Open(filename, FileMode.Open)
+            fs = System.IO.File.Open(filename, FileMode.Open, FileAccess.Read, FileShare.Read)
             Try
                 hc = ser.Deserialize(fs)
             Finally
