@@ -358,20 +358,20 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
             g.Distances.Add(k)
         Next
         Dim DistancesTotal As Double
-        For Each k As Double In _Distances
-            DistancesTotal = DistancesTotal + k
+        For k As Integer = 0 To Math.Min(PathGeo.Count, _Distances.Count) - 1
+            DistancesTotal = DistancesTotal + _Distances(k)
         Next
 
 
         ' Works out an origin from Position. Horizontally this adds back j, the last layer's
-        ' accumulated spacing. In the second Position branch the y returns to Oy
-        ' exactly: with Oy = 50, DistancesTotal = 5, P3 = 2, P2 = 4, Position.Y is 29 and 29 +
-        ' 5 + 16 = 50.
+        ' accumulated spacing. DistancesTotal sums the first NLayer spacings, as Redraw does, so
+        ' in the second Position branch the y returns to Oy exactly: with Oy = 50,
+        ' DistancesTotal = 5, P3 = 2, P2 = 4, Position.Y is 29 and 29 + 15 + 2 + 4 = 50.
         Dim LastOffset As Double
         For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
             LastOffset = LastOffset + _Distances(kk)
         Next
-        Dim OriginY As Double = Position.Y + DistancesTotal + OffsetOriginPosition.Height
+        Dim OriginY As Double = Position.Y + 3 * DistancesTotal + P3 + P2
         If P6 > P2 + DistancesTotal Then
             OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
         End If
@@ -767,8 +767,8 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
             g.Distances.Add(k)
         Next
         Dim DistancesTotal As Double
-        For Each k As Double In _Distances
-            DistancesTotal = DistancesTotal + k
+        For k As Integer = 0 To Math.Min(PathGeo.Count, _Distances.Count) - 1
+            DistancesTotal = DistancesTotal + _Distances(k)
         Next
         ' Origin recovery is the same as in M010.clone; the layer count comes from
         ' PathGeo.Count.
@@ -776,7 +776,7 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
             LastOffset = LastOffset + _Distances(kk)
         Next
-        Dim OriginY As Double = Position.Y + DistancesTotal + OffsetOriginPosition.Height
+        Dim OriginY As Double = Position.Y + 3 * DistancesTotal + P3 + P2
         If P6 > P2 + DistancesTotal Then
             OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
         End If

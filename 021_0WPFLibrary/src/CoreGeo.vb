@@ -177,10 +177,10 @@ Imports System.Windows.Media.Media3D
         ' This keeps the caller's list itself, not a copy, so later edits to that list change what
         ' OffsetOriginPosition and OffsetGlobalInternalSize return.
         _Distances = DistancesVal
-        ' distance now also holds DistancesVal(NLayer - 1), which no drawn layer uses. The
-        ' position also steps out by P2. With {5, 8, 2} and P2 = 3, the position is (Ox - 18, Oy -
-        ' 18).
-        _Position = New Point(Ox - distance - P2, Oy - distance - P2)
+        ' distance now also holds DistancesVal(NLayer - 1), which no drawn layer uses. The notches
+        ' point inward, so P2 does not move the position. With {5, 8, 2} the position is
+        ' (Ox - 15, Oy - 15).
+        _Position = New Point(Ox - distance, Oy - distance)
     End Sub
 
     ''' <summary>
@@ -199,12 +199,12 @@ Imports System.Windows.Media.Media3D
         For Each pDistance In Distances
             KOpening.Distances.Add(pDistance)
         Next
-        For Each pDistance In Distances
-            distance += pDistance
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            distance += Distances(i)
         Next
         ' The layer count is not stored, so it comes from PathGeo.Count. The new origin is
-        ' Position moved back by the sum of Distances plus P2.
-        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance + P2, Position.Y + distance + P2)
+        ' Position moved back by the first NLayer distances, the ones Redraw summed.
+        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance, Position.Y + distance)
         Return KOpening
     End Function
 
@@ -406,8 +406,9 @@ End Class
         ' This keeps the caller's list itself, so later edits to it change the offsets reported
         ' below.
         _Distances = DistancesVal
-        ' The position steps out by the full distance sum, including the last entry, plus P2.
-        _Position = New Point(Ox - distance - P2, Oy - distance - P2)
+        ' The position steps out by the full distance sum, including the last entry. The recesses
+        ' point inward, so P2 does not move it.
+        _Position = New Point(Ox - distance, Oy - distance)
     End Sub
 
     Public Function clone() As X021
@@ -423,11 +424,11 @@ End Class
         For Each pDistance In Distances
             KOpening.Distances.Add(pDistance)
         Next
-        For Each pDistance In Distances
-            distance += pDistance
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            distance += Distances(i)
         Next
         ' The layer count comes from PathGeo.Count, because it is not stored anywhere else.
-        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance + P2, Position.Y + distance + P2)
+        KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance, Position.Y + distance)
         Return KOpening
     End Function
 

@@ -170,6 +170,7 @@ Public Class S003
         _clone.Width = Width
         _clone.Height = Height
         _clone.Position = Position
+        _clone.LargeVG = LargeVG
         _clone.PathGeo.Clear()
         _clone.Distances.Clear()
         Dim SumDistance As Double
@@ -365,6 +366,8 @@ Public Class S004
             ' X comes from the innermost layer's first point and Y from its index 3 point. In the
             ' outer layer, index 3 is the vertex at Oy - H / 2.
             _Position = New Point(PiList(0).X, PiList(3).Y)
+        ElseIf PathGeo.Count > 0 Then
+            _Position = PathGeo(0).Bounds.TopLeft
         Else
             _Position = New Point(Ox, Oy)
         End If
@@ -375,6 +378,7 @@ Public Class S004
         _clone.Width = Width
         _clone.Height = Height
         _clone.Position = Position
+        _clone.LargeVG = LargeVG
         _clone.PathGeo.Clear()
         _clone.Distances.Clear()
         For Each myd In Distances
@@ -588,6 +592,8 @@ Public Class S005
             ' X comes from the innermost layer's first point and Y from its index 4 point. In the
             ' outer layer, index 4 is the 234-degree vertex.
             _Position = New Point(PiList(0).X, PiList(4).Y)
+        ElseIf PathGeo.Count > 0 Then
+            _Position = PathGeo(0).Bounds.TopLeft
         Else
             _Position = New Point(Ox, Oy)
         End If
@@ -598,6 +604,7 @@ Public Class S005
         _clone.Width = Width
         _clone.Height = Height
         _clone.Position = Position
+        _clone.LargeVG = LargeVG
         _clone.PathGeo.Clear()
         _clone.Distances.Clear()
         For Each myd In Distances

@@ -222,8 +222,8 @@ Public Class M004
     End Sub
     ''' <summary>
     ''' Redraws a copy at the same origin. Adding the distance sum and OffsetOriginPosition to
-    ''' Position undoes the shift Redraw applied. This holds while Distances has no more entries
-    ''' than there are layers.
+    ''' Position undoes the shift Redraw applied; like Redraw, the sum takes the first NLayer
+    ''' distances only.
     ''' </summary>
     Public Function clone() As M004
         Dim Temp As M004 = New M004
@@ -241,8 +241,8 @@ Public Class M004
         For Each Item As Double In Distances
             Temp.Distances.Add(Item)
         Next
-        For Each Item As Double In Distances
-            SumOffMain += Item
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            SumOffMain += Distances(i)
         Next
 
 

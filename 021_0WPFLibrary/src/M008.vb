@@ -196,13 +196,13 @@ Public Class M008
             ris.Distances.Add(item)
         Next
         Dim sumx As Double
-        For Each item In Me.Distances
-            sumx += item
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            sumx += Me.Distances(i)
         Next
         ' The layer count comes from PathGeo.Count, so an instance that was never drawn clones
-        ' with no layers. When Distances has exactly NLayer values and Width and Height are at
-        ' least P1, this recovers the original origin. For example, Ox = 0 with o = 15 gives
-        ' Position.X = −15, and −15 + 15 + 0 = 0.
+        ' with no layers. Only the first NLayer distances are summed, as in Redraw. When Width and
+        ' Height are at least P1, this recovers the original origin. For example, Ox = 0 with o =
+        ' 15 gives Position.X = −15, and −15 + 15 + 0 = 0.
         ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris
     End Function
@@ -417,11 +417,11 @@ Public Class M009
             ris.Distances.Add(item)
         Next
         Dim sumx As Double
-        For Each item In Me.Distances
-            sumx += item
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            sumx += Me.Distances(i)
         Next
-        ' This recovers the original origin when Distances has exactly NLayer values and Width and
-        ' Height are at least P1. The layer count comes from PathGeo.Count.
+        ' Only the first NLayer distances are summed, as in Redraw. This recovers the original
+        ' origin when Width and Height are at least P1. The layer count comes from PathGeo.Count.
         ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris
     End Function

@@ -340,16 +340,15 @@ Public Class M001 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For Each d1 As Double In Me.Distances
-            ddx += d1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            ddx += Me.Distances(i)
         Next
         ' Adding the summed distances and OffsetOriginPosition to Position gives back the
         ' origin of the last Redraw. With Distances {5, 5}, W = 100, P1 = 40, P2 = 20, P3 = 10
         ' and origin (0, 0), Position is (−10, −40) and the new origin is (−10 + 10 + 0, −40 +
-        ' 10 + 30) = (0, 0). This holds only while Distances has no more entries than PathGeo
-        ' has layers, because Redraw sums just the first NLayer. The layer count is taken from
-        ' PathGeo.Count.
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        ' 10 + 30) = (0, 0). Only the first NLayer distances are summed, as in Redraw, and the
+        ' copy is given its own list. The layer count is taken from PathGeo.Count.
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 
@@ -721,10 +720,10 @@ Public Class M002 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For Each d1 As Double In Me.Distances
-            ddx += d1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            ddx += Me.Distances(i)
         Next
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 
@@ -1094,10 +1093,10 @@ Public Class M003 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For Each d1 As Double In Me.Distances
-            ddx += d1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+            ddx += Me.Distances(i)
         Next
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, Me.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 

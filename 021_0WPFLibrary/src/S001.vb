@@ -160,8 +160,8 @@ Public Class S001
     End Sub
 
     ''' <summary>
-    ''' The origin is recovered as Position plus all distances, which is exact only when Distances
-    ''' has no more entries than PathGeo has layers. LargeVG is the only flag carried over.
+    ''' The origin is recovered as Position plus the first NLayer distances, the ones Redraw
+    ''' subtracted, and the copy gets its own list. LargeVG is the only flag carried over.
     ''' </summary>
     Function clone() As S001
         Dim Risp As New S001
@@ -175,15 +175,15 @@ Public Class S001
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For Each dist In Distances
-            TotalGap += dist
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            TotalGap += Distances(i)
         Next
         Risp.LargeVG = LargeVG
 
         Risp.Redraw(Width,
                     Height,
                     PathGeo.Count,
-                    Distances,
+                    Risp.Distances,
                     Position.X + TotalGap,
                     Position.Y + TotalGap)
 

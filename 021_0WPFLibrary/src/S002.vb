@@ -168,8 +168,8 @@ Public Class S002
     End Sub
 
     ''' <summary>
-    ''' The origin is recovered as Position plus all distances, which is exact only when Distances
-    ''' has no more entries than there are layers.
+    ''' The origin is recovered as Position plus the first NLayer distances, the ones Redraw
+    ''' subtracted, and the copy gets its own list.
     ''' </summary>
     Function clone() As S002
         Dim Risp As New S002
@@ -182,14 +182,14 @@ Public Class S002
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For Each dist In Distances
-            TotalGap += dist
+        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+            TotalGap += Distances(i)
         Next
         Risp.LargeVG = LargeVG
         Risp.Redraw(Width,
                     Height,
                     PathGeo.Count,
-                    Distances,
+                    Risp.Distances,
                     Position.X + TotalGap,
                     Position.Y + TotalGap)
 
