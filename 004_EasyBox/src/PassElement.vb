@@ -647,9 +647,9 @@ Public Class PassElement
 
     ''' <summary>
     ''' Passes are equal when they have the same rotation angle, the same number of apertures, and
-    ''' matching figure points. Start points are compared in millimetres rounded to 0.1; segment
-    ''' points are rounded to one decimal. Mirroring, tools and cut types are not compared. Every
-    ''' segment must be a LineSegment, or the cast throws.
+    ''' matching figure points. Start and segment points are compared in millimetres rounded to 0.1.
+    ''' Mirroring, tools and cut types are not compared. Every segment must be a LineSegment, or the
+    ''' cast throws.
     ''' </summary>
     Public Function IsEqual(pel As PassElement) As Boolean
         If pel.RotationAngle <> _RotationAngle Then Return False
@@ -664,8 +664,8 @@ Public Class PassElement
                 Dim SP As New Point(Math.Round(Millimetri(Second.StartPoint.X), 1), Math.Round(Millimetri(Second.StartPoint.Y), 1))
                 If FP.Equals(SP) = False Then Return False
                 For cd As Integer = 0 To First.Segments.Count - 1
-                    FP = New Point(Math.Round(CType(First.Segments(cd), LineSegment).Point.X, 1), Math.Round(CType(First.Segments(cd), LineSegment).Point.Y, 1))
-                    SP = New Point(Math.Round(CType(Second.Segments(cd), LineSegment).Point.X, 1), Math.Round(CType(Second.Segments(cd), LineSegment).Point.Y, 1))
+                    FP = New Point(Math.Round(Millimetri(CType(First.Segments(cd), LineSegment).Point.X), 1), Math.Round(Millimetri(CType(First.Segments(cd), LineSegment).Point.Y), 1))
+                    SP = New Point(Math.Round(Millimetri(CType(Second.Segments(cd), LineSegment).Point.X), 1), Math.Round(Millimetri(CType(Second.Segments(cd), LineSegment).Point.Y), 1))
                     If FP.Equals(SP) = False Then Return False
                 Next
             Next
