@@ -179,7 +179,7 @@ Module FunzioniGrafiche
             angle = (180 - Math.Abs(angle)) / CostantiGlobali.RADIANTE
         End If
         Dim lato1, lato2 As Double
-        If Math.Abs(tmpangle) = 45 Then
+        If Math.Abs(tmpangle) = 45 OrElse Math.Abs(tmpangle) = 135 Then
             lato1 = aw * (Math.Sqrt(2) / ratio)
             lato2 = aw * Math.Sqrt(2) - lato1
         Else
