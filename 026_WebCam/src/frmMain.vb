@@ -294,6 +294,7 @@ Public Class frmMain
                     ' The source is drawn one pixel wider and taller than output, so the last row
                     ' and column spill past its edge.
                     g.DrawImage(input, 0, 0, output.Width + 1, output.Height + 1)
+                    g.Dispose()
                     ' The Bitmap loaded from a file keeps that file locked until disposed. It must
                     ' be released before output.Save overwrites the same path.
                     input.Dispose()
@@ -302,6 +303,7 @@ Public Class frmMain
                     Using f As IO.FileStream = IO.File.Create(My.Application.Info.DirectoryPath & "\click.bmp")
                         output.Save(f, Imaging.ImageFormat.Png)
                     End Using
+                    output.Dispose()
                 End If
 
                 ' "GO" is sent for every capture not started by the button (pipe requests pass Me
@@ -381,6 +383,7 @@ Public Class frmMain
     End Sub
     Private Sub ProcessMessage(pipeserverloc As NamedPipeServerStream)
         Try
+            MessaggioRicevuto = ""
             Dim sr As New StreamReadWriteToString(pipeserverloc)
             ' Handshake order: the server sends "SelnoVel" first and then reads exactly one string.
             ' PipeMessageToServer does the mirror image as a client. Both sides must keep this
@@ -514,28 +517,29 @@ Public Class frmMain
     End Sub
     Sub PipeMessageToServer(ByVal ServerName As String, ByVal mess As String)
         Try
-            Dim pipeClient As New NamedPipeClientStream(".", ServerName, PipeDirection.InOut, _
-                                                   PipeOptions.None, System.Security.Principal.TokenImpersonationLevel.Impersonation)
-            Try
-                ' The first connect waits 1000 ms, then one retry waits 4000 ms. If both fail, the
-                ' message is dropped silently.
-                pipeClient.Connect(1000)
-            Catch
+            Using pipeClient As New NamedPipeClientStream(".", ServerName, PipeDirection.InOut, _
+                                                   PipeOptions.None, System.Security.Principal.TokenImpersonationLevel.Identification)
                 Try
-                    pipeClient.Connect(4000)
-                Catch ex As Exception
-                    Exit Sub
-                End Try
+                    ' The first connect waits 1000 ms, then one retry waits 4000 ms. If both fail, the
+                    ' message is dropped silently.
+                    pipeClient.Connect(1000)
+                Catch
+                    Try
+                        pipeClient.Connect(4000)
+                    Catch ex As Exception
+                        Exit Sub
+                    End Try
 
-            End Try
-            If pipeClient.IsConnected = False Then
-                Exit Sub
-            End If
-            Dim sr As StreamReadWriteToString = New StreamReadWriteToString(pipeClient)
-            ' The message is written only after the server's handshake token arrives.
-            If sr.ReadString = "SelnoVel" Then
-                sr.WriteString(mess)
-            End If
+                End Try
+                If pipeClient.IsConnected = False Then
+                    Exit Sub
+                End If
+                Dim sr As StreamReadWriteToString = New StreamReadWriteToString(pipeClient)
+                ' The message is written only after the server's handshake token arrives.
+                If sr.ReadString = "SelnoVel" Then
+                    sr.WriteString(mess)
+                End If
+            End Using
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -566,6 +570,8 @@ Public Class frmMain
     ''' </summary>
     Private Sub Reconnect()
         Me.Controls.Remove(Me.dynamicDotNetTwain1)
+        Me.dynamicDotNetTwain1.CloseSource()
+        Me.dynamicDotNetTwain1.Dispose()
 
         Me.dynamicDotNetTwain1 = New DynamicDotNetTwain
         Me.dynamicDotNetTwain1.AnnotationFillColor = System.Drawing.Color.Black

@@ -37,7 +37,8 @@ Public Class PipeCommandTests
     End Sub
 
     ' Sends one command to PipeServerCAM and returns what the program then writes to the pipe named rispostaA.
-    Private Function Invia(comando As String, rispostaA As String) As String
+    ' With primaVuoto, a client first connects to PipeServerCAM and leaves at once, sending nothing.
+    Private Function Invia(comando As String, rispostaA As String, Optional primaVuoto As Boolean = False) As String
         Dim risposta As String = Nothing
         Dim server As New Thread(Sub()
                                      Using s As New NamedPipeServerStream(rispostaA, PipeDirection.InOut, -1)
@@ -49,6 +50,13 @@ Public Class PipeCommandTests
                                  End Sub)
         server.IsBackground = True
         server.Start()
+        If primaVuoto Then
+            Using vuoto As New NamedPipeClientStream(".", "PipeServerCAM", PipeDirection.InOut)
+                vuoto.Connect(60000)
+            End Using
+            ' The program listens again only once it has handled that connection.
+            Thread.Sleep(2000)
+        End If
         Using client As New NamedPipeClientStream(".", "PipeServerCAM", PipeDirection.InOut)
             client.Connect(60000)
             Dim rw As New StreamReadWriteToString(client)
@@ -73,5 +81,12 @@ Public Class PipeCommandTests
         End Using
         ' Without a sender field the answer goes to 011's pipe, then to 002's.
         Assert.Equal("CAMISSTARTED", Invia("TESTCAMISSTARTED", "PipeServerSC"))
+    End Sub
+
+    <Fact>
+    Public Sub AClientThatSendsNothingRepeatsNoEarlierCommand()
+        Assert.Equal("CAMISSTARTED", Invia("TESTCAMISSTARTED;PipeServerTestCam", "PipeServerTestCam"))
+        ' The first answer after the empty connection is the capture's, not a second CAMISSTARTED.
+        Assert.Equal("GO", Invia("CAPTURE; 1280; 960;PipeServerTestCam", "PipeServerTestCam", True))
     End Sub
 End Class
