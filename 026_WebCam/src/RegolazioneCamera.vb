@@ -97,7 +97,14 @@ Public Class RegolazioneCamera
             While enumCatDev.Next(1, Monika, IntPtr.Zero) = 0
                 If LeggiNome(Monika(0)) = NomeTelecamera Then
                     Dim ID_IBaseFilter As Guid = IID_IBaseFilter
-                    Monika(0).BindToObject(Nothing, Nothing, ID_IBaseFilter, Filtro)
+                    Try
+                        Monika(0).BindToObject(Nothing, Nothing, ID_IBaseFilter, Filtro)
+                    Catch
+                        Marshal.ReleaseComObject(Monika(0))
+                        Marshal.ReleaseComObject(enumCatDev)
+                        Marshal.ReleaseComObject(dev)
+                        Throw
+                    End Try
                     If Tipo = TipoRegolazione.Esposizione Then
                         ControlloCamera = TryCast(Filtro, IAMCameraControl)
                     Else
