@@ -718,20 +718,21 @@ Module Utility
     Sub PipeMessageToServer(pipe As String, mess As String)
         Try
 
-            Dim pipeClient As New System.IO.Pipes.NamedPipeClientStream(".", pipe,
+            Using pipeClient As New System.IO.Pipes.NamedPipeClientStream(".", pipe,
                                                     System.IO.Pipes.PipeDirection.InOut,
                                                     System.IO.Pipes.PipeOptions.None,
                                                     Security.Principal.TokenImpersonationLevel.Impersonation)
-            ' Connect(500) throws TimeoutException when no server answers; the Catch below takes
-            ' it.
-            pipeClient.Connect(500)   'Connect the pipe
-            If Not pipeClient.IsConnected Then
-                Exit Sub
-            End If
-            Dim piper As New StreamReadWriteToString(pipeClient)
-            If piper.ReadString() = "SelnoVel" Then
-                piper.WriteString(mess)
-            End If
+                ' Connect(500) throws TimeoutException when no server answers; the Catch below takes
+                ' it.
+                pipeClient.Connect(500)   'Connect the pipe
+                If Not pipeClient.IsConnected Then
+                    Exit Sub
+                End If
+                Dim piper As New StreamReadWriteToString(pipeClient)
+                If piper.ReadString() = "SelnoVel" Then
+                    piper.WriteString(mess)
+                End If
+            End Using
         Catch ex As Exception
             Try
                 Throw New CNCException(20000, "PIPE Emergency :" & ex.Message, "")

@@ -450,33 +450,34 @@ Partial Public Class MainWindow
 
     Public Sub PipeMessageToServer(PServer As String, mess As String)
         Try
-            Dim PipeClient As New NamedPipeClientStream(".", PServer, PipeDirection.InOut, PipeOptions.None, Security.Principal.TokenImpersonationLevel.Impersonation)
-            If PServer = "PipeServerCAM" Then dbgCam("new client done, mess=" + mess)
-            Try
-                PipeClient.Connect(1000)
-            Catch ex As Exception
+            Using PipeClient As New NamedPipeClientStream(".", PServer, PipeDirection.InOut, PipeOptions.None, Security.Principal.TokenImpersonationLevel.Impersonation)
+                If PServer = "PipeServerCAM" Then dbgCam("new client done, mess=" + mess)
                 Try
-                    PipeClient.Connect(4000)
-                Catch ex1 As Exception
-                    If PServer = "PipeServerCAM" Then
-                        dbgCam("connecting timeout")
-                        Exit Sub
-                    End If
+                    PipeClient.Connect(1000)
+                Catch ex As Exception
+                    Try
+                        PipeClient.Connect(4000)
+                    Catch ex1 As Exception
+                        If PServer = "PipeServerCAM" Then
+                            dbgCam("connecting timeout")
+                            Exit Sub
+                        End If
+                    End Try
                 End Try
-            End Try
-            If PServer = "PipeServerCAM" Then dbgCam("connect terminate")
-            If PipeClient.IsConnected = False Then
-                If PServer = "PipeServerCAM" Then dbgCam("NOT connected")
-                Exit Sub
-            Else
-                If PServer = "PipeServerCAM" Then dbgCam("connected")
-            End If
-            Dim ssss As New StreamReadWriteToString(PipeClient)
+                If PServer = "PipeServerCAM" Then dbgCam("connect terminate")
+                If PipeClient.IsConnected = False Then
+                    If PServer = "PipeServerCAM" Then dbgCam("NOT connected")
+                    Exit Sub
+                Else
+                    If PServer = "PipeServerCAM" Then dbgCam("connected")
+                End If
+                Dim ssss As New StreamReadWriteToString(PipeClient)
 
-            If ssss.ReadString = "SelnoVel" Then
-                ssss.WriteString(mess)
-                If PServer = "PipeServerCAM" Then dbgCam("WriteString done")
-            End If
+                If ssss.ReadString = "SelnoVel" Then
+                    ssss.WriteString(mess)
+                    If PServer = "PipeServerCAM" Then dbgCam("WriteString done")
+                End If
+            End Using
 
         Catch ex As Exception
             If PServer = "PipeServerCAM" Then dbgCam("Exception " + ex.Message)
