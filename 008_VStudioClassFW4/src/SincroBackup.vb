@@ -455,16 +455,19 @@ Public Class SincroBackup
         ftpRequest.KeepAlive = False
         ftpRequest.Method = WebRequestMethods.Ftp.DownloadFile
         ftpRequest.Credentials = New NetworkCredential(USER, PASS)
-        Dim ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
-        Dim ftpStream As IO.Stream = ftpResponse.GetResponseStream()
-        Dim localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
-        ftpStream.CopyTo(localFileStream)
-        ftpStream.Close()
-        ftpStream.Dispose()
-        ftpResponse.Close()
-        localFileStream.Flush()
-        localFileStream.Close()
-        localFileStream.Dispose()
+        Using ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
+            Using ftpStream As IO.Stream = ftpResponse.GetResponseStream()
+                Using localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
+                    ftpStream.CopyTo(localFileStream)
+                    ftpStream.Close()
+                    ftpStream.Dispose()
+                    ftpResponse.Close()
+                    localFileStream.Flush()
+                    localFileStream.Close()
+                    localFileStream.Dispose()
+                End Using
+            End Using
+        End Using
         GC.Collect()
     End Sub
 
@@ -480,16 +483,19 @@ Public Class SincroBackup
             ftpRequest.KeepAlive = False
             ftpRequest.Method = WebRequestMethods.Ftp.DownloadFile
             ftpRequest.Credentials = New NetworkCredential(USER, PASS)
-            Dim ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
-            Dim ftpStream As IO.Stream = ftpResponse.GetResponseStream()
-            Dim localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
-            ftpStream.CopyTo(localFileStream)
-            ftpStream.Close()
-            ftpStream.Dispose()
-            ftpResponse.Close()
-            localFileStream.Flush()
-            localFileStream.Close()
-            localFileStream.Dispose()
+            Using ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
+                Using ftpStream As IO.Stream = ftpResponse.GetResponseStream()
+                    Using localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
+                        ftpStream.CopyTo(localFileStream)
+                        ftpStream.Close()
+                        ftpStream.Dispose()
+                        ftpResponse.Close()
+                        localFileStream.Flush()
+                        localFileStream.Close()
+                        localFileStream.Dispose()
+                    End Using
+                End Using
+            End Using
             GC.Collect()
 
             If IO.File.Exists(Percorso) Then
@@ -860,16 +866,19 @@ Public Class SincroBackup
         ftpRequest.KeepAlive = False
         ftpRequest.Method = WebRequestMethods.Ftp.DownloadFile
         ftpRequest.Credentials = New NetworkCredential(USER, PASS)
-        Dim ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
-        Dim ftpStream As IO.Stream = ftpResponse.GetResponseStream()
-        Dim localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
-        ftpStream.CopyTo(localFileStream)
-        ftpStream.Close()
-        ftpStream.Dispose()
-        ftpResponse.Close()
-        localFileStream.Flush()
-        localFileStream.Close()
-        localFileStream.Dispose()
+        Using ftpResponse As FtpWebResponse = ftpRequest.GetResponse()
+            Using ftpStream As IO.Stream = ftpResponse.GetResponseStream()
+                Using localFileStream As IO.FileStream = New IO.FileStream(Percorso, IO.FileMode.Create)
+                    ftpStream.CopyTo(localFileStream)
+                    ftpStream.Close()
+                    ftpStream.Dispose()
+                    ftpResponse.Close()
+                    localFileStream.Flush()
+                    localFileStream.Close()
+                    localFileStream.Dispose()
+                End Using
+            End Using
+        End Using
         GC.Collect()
     End Sub
 
