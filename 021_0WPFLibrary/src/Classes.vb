@@ -315,9 +315,9 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
             End If
             Me.PathGeo.Add(mylinegeometry1)
             ' Same tolerance as the summing loop: a missing spacing leaves j unchanged for the
-            ' remaining layers.
+            ' remaining layers. j stops at the outermost layer's offset.
             Try
-                j = j + DistancesVal(i)
+                If i < NLayer - 1 Then j = j + DistancesVal(i)
             Catch ex As Exception
 
             End Try
@@ -325,13 +325,13 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         ' This stores the caller's list object itself, so later changes to that list show up
         ' in Distances and in the offset functions.
         Me.Distances = DistancesVal
-        ' With a tall band (P6 > P2 + DistancesTotal), Position is the frame's outer top-left
-        ' corner. Otherwise its y is Oy - 3 * DistancesTotal - P3 - P2. OffsetOriginPosition
-        ' uses the same test, so the two must change together.
-        If P6 > P2 + DistancesTotal Then
+        ' When the band's top lies above the last opening's (P6 > P2 + 4 * DistancesTotal - 2 *
+        ' j), Position is the frame's outer top-left corner. Otherwise its y is that opening's
+        ' top, Oy - 2 * DistancesTotal - j - P3 - P2. clone uses the same test.
+        If P6 > P2 + 4 * DistancesTotal - 2 * j Then
             Me.Position = New Point(InnerlL, TopY)
         Else
-            Me.Position = New Point(InnerlL, Oy - 3 * DistancesTotal - P3 - P2)
+            Me.Position = New Point(InnerlL, Oy - 2 * DistancesTotal - j - P3 - P2)
         End If
 
     End Sub
@@ -366,13 +366,13 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         ' Works out an origin from Position. Horizontally this adds back j, the last layer's
         ' accumulated spacing. DistancesTotal sums the first NLayer spacings, as Redraw does, so
         ' in the second Position branch the y returns to Oy exactly: with Oy = 50,
-        ' DistancesTotal = 5, P3 = 2, P2 = 4, Position.Y is 29 and 29 + 15 + 2 + 4 = 50.
+        ' DistancesTotal = 5, j = 5, P3 = 2, P2 = 4, Position.Y is 29 and 29 + 15 + 2 + 4 = 50.
         Dim LastOffset As Double
         For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
             LastOffset = LastOffset + _Distances(kk)
         Next
-        Dim OriginY As Double = Position.Y + 3 * DistancesTotal + P3 + P2
-        If P6 > P2 + DistancesTotal Then
+        Dim OriginY As Double = Position.Y + 2 * DistancesTotal + LastOffset + P3 + P2
+        If P6 > P2 + 4 * DistancesTotal - 2 * LastOffset Then
             OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
         End If
         g.Redraw(Width, Height, PathGeo.Count, g.Distances, P1,
@@ -384,10 +384,10 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
     End Function
 
     ''' <summary>
-    ''' Offset from Position to the origin the clone redraws at, using the same P6 &gt; P2 +
-    ''' DistancesTotal test as Redraw. Example for the second branch: DistancesTotal = 5, P3 =
-    ''' 2, P2 = 4 gives a height of 16. The width of P5 + P6 leaves out the layer spacing; clone
-    ''' adds that back itself.
+    ''' Offset from Position to the origin the clone redraws at, using the P6 &gt; P2 +
+    ''' DistancesTotal test, which is Redraw's while no distance is set. Example for the second
+    ''' branch: DistancesTotal = 5, P3 = 2, P2 = 4 gives a height of 16. The width of P5 + P6
+    ''' leaves out the layer spacing; clone adds that back itself.
     ''' </summary>
     Public Function OffsetOriginPosition() As Windows.Size
         Dim H As Double
@@ -734,17 +734,17 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
             PathGeo.Add(mylinegeometry1)
 
             Try
-                j = j + DistancesVal(i)
+                If i < NLayer - 1 Then j = j + DistancesVal(i)
             Catch ex As Exception
 
             End Try
         Next
         ' Keeps the caller's list object, not a copy.
         Me.Distances = DistancesVal
-        If P6 > P2 + DistancesTotal Then
+        If P6 > P2 + 4 * DistancesTotal - 2 * j Then
             Me.Position = New Point(InnerlL, TopY)
         Else
-            Me.Position = New Point(InnerlL, Oy - 3 * DistancesTotal - P3 - P2)
+            Me.Position = New Point(InnerlL, Oy - 2 * DistancesTotal - j - P3 - P2)
         End If
     End Sub
 
@@ -776,8 +776,8 @@ ByVal pp2 As Double, ByVal pp3 As Double, ByVal pp4 As Double, ByVal pp5 As Doub
         For kk As Integer = 0 To Math.Min(PathGeo.Count - 1, _Distances.Count) - 1
             LastOffset = LastOffset + _Distances(kk)
         Next
-        Dim OriginY As Double = Position.Y + 3 * DistancesTotal + P3 + P2
-        If P6 > P2 + DistancesTotal Then
+        Dim OriginY As Double = Position.Y + 2 * DistancesTotal + LastOffset + P3 + P2
+        If P6 > P2 + 4 * DistancesTotal - 2 * LastOffset Then
             OriginY = Position.Y + 2 * LastOffset + P3 + P2 / 2 + P6 / 2
         End If
         g.Redraw(Width, Height, PathGeo.Count, g.Distances, P1,

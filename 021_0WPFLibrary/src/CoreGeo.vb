@@ -167,19 +167,19 @@ Imports System.Windows.Media.Media3D
                 geo.Figures.Add(FigureLayer)
             End If
             PathGeo.Add(geo)
-            ' A list shorter than NLayer, or Nothing, raises no error here. The exception is
+            ' A list shorter than NLayer - 1, or Nothing, raises no error here. The exception is
             ' swallowed, and the remaining layers keep the last offset reached.
             Try
-                distance += DistancesVal(i)
+                If i < NLayer - 1 Then distance += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         ' This keeps the caller's list itself, not a copy, so later edits to that list change what
         ' OffsetOriginPosition and OffsetGlobalInternalSize return.
         _Distances = DistancesVal
-        ' distance now also holds DistancesVal(NLayer - 1), which no drawn layer uses. The notches
-        ' point inward, so P2 does not move the position. With {5, 8, 2} the position is
-        ' (Ox - 15, Oy - 15).
+        ' distance holds only the offsets the outermost layer used, not DistancesVal(NLayer - 1).
+        ' The notches point inward, so P2 does not move the position. With {5, 8, 2} and three
+        ' layers the position is (Ox - 13, Oy - 13).
         _Position = New Point(Ox - distance, Oy - distance)
     End Sub
 
@@ -199,11 +199,11 @@ Imports System.Windows.Media.Media3D
         For Each pDistance In Distances
             KOpening.Distances.Add(pDistance)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             distance += Distances(i)
         Next
         ' The layer count is not stored, so it comes from PathGeo.Count. The new origin is
-        ' Position moved back by the first NLayer distances, the ones Redraw summed.
+        ' Position moved back by the first NLayer - 1 distances, the ones Redraw summed.
         KOpening.Redraw(Width, Height, PathGeo.Count, KOpening.Distances, P1, P2, Position.X + distance, Position.Y + distance)
         Return KOpening
     End Function
@@ -211,7 +211,7 @@ Imports System.Windows.Media.Media3D
     ' offset of the orgin position viewing position
     Function OffsetOriginPosition() As Size
         ' This sums every entry of Distances. It matches the offset Redraw ended with only when
-        ' the list had at least NLayer entries and no more.
+        ' the list had at most NLayer - 1 entries.
         Dim distance = 0.0
         For Each pDistance In Distances
             distance += pDistance
@@ -396,18 +396,18 @@ End Class
                 geo.Figures.Add(FigureLayer)
             End If
             PathGeo.Add(geo)
-            ' A list shorter than NLayer, or Nothing, is swallowed here, and the remaining layers
-            ' keep the last offset.
+            ' A list shorter than NLayer - 1, or Nothing, is swallowed here, and the remaining
+            ' layers keep the last offset.
             Try
-                distance += DistancesVal(i)
+                If i < NLayer - 1 Then distance += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         ' This keeps the caller's list itself, so later edits to it change the offsets reported
         ' below.
         _Distances = DistancesVal
-        ' The position steps out by the full distance sum, including the last entry. The recesses
-        ' point inward, so P2 does not move it.
+        ' The position steps out by the distances the outermost layer used, not the last entry.
+        ' The recesses point inward, so P2 does not move it.
         _Position = New Point(Ox - distance, Oy - distance)
     End Sub
 
@@ -424,7 +424,7 @@ End Class
         For Each pDistance In Distances
             KOpening.Distances.Add(pDistance)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             distance += Distances(i)
         Next
         ' The layer count comes from PathGeo.Count, because it is not stored anywhere else.
@@ -435,7 +435,7 @@ End Class
     ' offset of the orgin position viewing position
     Function OffsetOriginPosition() As Size
         ' This sums every entry of Distances. It equals Redraw's final offset only when the list
-        ' had exactly NLayer entries.
+        ' had at most NLayer - 1 entries.
         Dim distance = 0.0
         For Each pDistance In Distances
             distance += pDistance

@@ -200,9 +200,9 @@ Public Class M004
             PathGeo.Add(PathGeometry)
 
             Try
-                ' A list shorter than NLayer, or Nothing, raises here and the exception is
+                ' A list shorter than NLayer - 1, or Nothing, raises here and the exception is
                 ' swallowed, so missing distances count as zero.
-                SumOffsetTD += DistancesVal(i)
+                If i < NLayer - 1 Then SumOffsetTD += DistancesVal(i)
             Catch ex As Exception
 
             End Try
@@ -210,8 +210,8 @@ Public Class M004
         Next
         ' Keeps the caller's list itself, not a copy.
         _Distances = DistancesVal
-        ' SumOffsetTD now holds the first NLayer distances, one more than the outermost rectangle
-        ' used. Position is the top-left of the bounding box. When the tab is wider, the box moves
+        ' SumOffsetTD now holds the first NLayer - 1 distances, the outermost rectangle's offset.
+        ' Position is the top-left of the bounding box. When the tab is wider, the box moves
         ' left by half the excess. Width 100, sum 5 and P1 120 give 110 < 120, so X = Ox - 5 - 5.
         If (Width + SumOffsetTD + SumOffsetTD > P1) Then
             Position = New Windows.Point(Ox - SumOffsetTD, Oy - SumOffsetTD - P2 - P3)
@@ -222,8 +222,9 @@ Public Class M004
     End Sub
     ''' <summary>
     ''' Redraws a copy at the same origin. Adding the distance sum and OffsetOriginPosition to
-    ''' Position undoes the shift Redraw applied; like Redraw, the sum takes the first NLayer
-    ''' distances only.
+    ''' Position undoes the shift Redraw applied; like Redraw, the sum takes the first NLayer - 1
+    ''' distances only. On X the tab's overhang (P1 - Width) / 2 is added instead when larger,
+    ''' since OffsetOriginPosition sums every distance.
     ''' </summary>
     Public Function clone() As M004
         Dim Temp As M004 = New M004
@@ -241,14 +242,14 @@ Public Class M004
         For Each Item As Double In Distances
             Temp.Distances.Add(Item)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             SumOffMain += Distances(i)
         Next
 
 
 
 
-        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
+        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, Position.X + Math.Max(SumOffMain, (P1 - Width) / 2), Position.Y + SumOffMain + OffsetOriginPosition().Height)
         Return Temp
     End Function
 

@@ -219,9 +219,9 @@ Public Class M005
             PathGeo.Add(PathGeometry)
 
             Try
-                ' A list shorter than NLayer, or Nothing, raises here and the exception is
+                ' A list shorter than NLayer - 1, or Nothing, raises here and the exception is
                 ' swallowed, so missing distances count as zero.
-                SumOffsetTD += DistancesVal(i)
+                If i < NLayer - 1 Then SumOffsetTD += DistancesVal(i)
             Catch ex As Exception
 
             End Try
@@ -229,8 +229,8 @@ Public Class M005
         Next
         ' Keeps the caller's list itself, not a copy.
         _Distances = DistancesVal
-        ' SumOffsetTD now holds the first NLayer distances, one more than the outermost rectangle
-        ' used. Position is the top-left of the bounding box, moved left by half of any tab
+        ' SumOffsetTD now holds the first NLayer - 1 distances, the outermost rectangle's offset.
+        ' Position is the top-left of the bounding box, moved left by half of any tab
         ' excess. Width 100, sum 5 and P1 120 give X = Ox - 10.
         If (Width + SumOffsetTD + SumOffsetTD > P1) Then
             Position = New Windows.Point(Ox - SumOffsetTD, Oy - SumOffsetTD - P2 - P3)
@@ -241,8 +241,9 @@ Public Class M005
     End Sub
     ''' <summary>
     ''' Redraws a copy at the same origin. Adding the distance sum and OffsetOriginPosition to
-    ''' Position undoes the shift Redraw applied. This holds while Distances has no more entries
-    ''' than there are layers.
+    ''' Position undoes the shift Redraw applied; like Redraw, the sum takes the first NLayer - 1
+    ''' distances only. On X the tab's overhang (P1 - Width) / 2 is added instead when larger,
+    ''' since OffsetOriginPosition sums every distance.
     ''' </summary>
     Public Function clone() As M005
         Dim Temp As M005 = New M005
@@ -264,12 +265,12 @@ Public Class M005
         For Each Item As Double In Distances
             Temp.Distances.Add(Item)
         Next
-        For Each Item As Double In Distances
-            SumOffMain += Item
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
+            SumOffMain += Distances(i)
         Next
 
 
-        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, P5, Position.X + SumOffMain + OffsetOriginPosition().Width, Position.Y + SumOffMain + OffsetOriginPosition().Height)
+        Temp.Redraw(Width, Height, PathGeo.Count, Temp.Distances, P1, P2, P3, P4, P5, Position.X + Math.Max(SumOffMain, (P1 - Width) / 2), Position.Y + SumOffMain + OffsetOriginPosition().Height)
         Return Temp
     End Function
 

@@ -168,19 +168,18 @@ Public Class M008
 
             End If
             PathGeo.Add(pg)
-            ' If DistancesVal is Nothing or shorter than NLayer, the exception is swallowed and o
-            ' stops growing. Any further layers are then drawn on top of the last spaced one.
+            ' If DistancesVal is Nothing or shorter than NLayer − 1, the exception is swallowed and
+            ' o stops growing. Any further layers are then drawn on top of the last spaced one.
             Try
-                o += DistancesVal(i)
+                If i < NLayer - 1 Then o += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         ' This stores the caller's list itself, not a copy, so later changes to that list show
         ' through Distances.
         _Distances = DistancesVal
-        ' By now o also includes Distances(NLayer − 1), which no drawn layer used. Position
-        ' therefore lies one more spacing outside the outermost layer's lower-left bounding
-        ' corner.
+        ' By now o is the outermost layer's offset, the first NLayer − 1 distances, so Position
+        ' is that layer's top-left bounding corner.
         _Position = New Windows.Point(Ox - o, Oy - P1 - o)
     End Sub
     Public Function clone() As M008
@@ -196,13 +195,13 @@ Public Class M008
             ris.Distances.Add(item)
         Next
         Dim sumx As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             sumx += Me.Distances(i)
         Next
         ' The layer count comes from PathGeo.Count, so an instance that was never drawn clones
-        ' with no layers. Only the first NLayer distances are summed, as in Redraw. When Width and
-        ' Height are at least P1, this recovers the original origin. For example, Ox = 0 with o =
-        ' 15 gives Position.X = −15, and −15 + 15 + 0 = 0.
+        ' with no layers. Only the first NLayer − 1 distances are summed, as in Redraw. When Width
+        ' and Height are at least P1, this recovers the original origin. For example, Ox = 0 with
+        ' o = 15 gives Position.X = −15, and −15 + 15 + 0 = 0.
         ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris
     End Function
@@ -390,18 +389,17 @@ Public Class M009
                 pg.Figures.Add(go)
             End If
             PathGeo.Add(pg)
-            ' If DistancesVal is Nothing or shorter than NLayer, the exception is swallowed and o
-            ' stops growing. Any further layers are then drawn on top of the last spaced one.
+            ' If DistancesVal is Nothing or shorter than NLayer − 1, the exception is swallowed and
+            ' o stops growing. Any further layers are then drawn on top of the last spaced one.
             Try
-                o += DistancesVal(i)
+                If i < NLayer - 1 Then o += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         ' This stores the caller's list itself, not a copy.
         _Distances = DistancesVal
-        ' By now o also includes Distances(NLayer − 1), which no drawn layer used. Position
-        ' therefore lies one more spacing outside the outermost layer's lower-left bounding
-        ' corner.
+        ' By now o is the outermost layer's offset, the first NLayer − 1 distances, so Position
+        ' is that layer's top-left bounding corner.
         _Position = New Windows.Point(Ox - o, Oy - P1 - o)
     End Sub
     Public Function clone() As M009
@@ -417,10 +415,10 @@ Public Class M009
             ris.Distances.Add(item)
         Next
         Dim sumx As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             sumx += Me.Distances(i)
         Next
-        ' Only the first NLayer distances are summed, as in Redraw. This recovers the original
+        ' Only the first NLayer − 1 distances are summed, as in Redraw. This recovers the original
         ' origin when Width and Height are at least P1. The layer count comes from PathGeo.Count.
         ris.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, ris.Distances, Me.P1, Me.P2, Me.Position.X + sumx + Me.OffsetOriginPosition.Width, Me.Position.Y + sumx + Me.OffsetOriginPosition.Height)
         Return ris

@@ -160,9 +160,9 @@ Public Class M014
         Dim i As Double = 0
         PathGeo.Clear()
         Dim x1, y1, sumD, xa2, ya2 As Double
-        ' sumD sums the first NLayer entries, counting missing ones as 0. It includes
-        ' DistancesVal(NLayer-1), which no drawn layer uses.
-        For k As Integer = 0 To NLayer - 1
+        ' sumD sums the first NLayer-1 entries, the outermost layer's offset, counting missing
+        ' ones as 0. DistancesVal(NLayer-1) moves no drawn layer.
+        For k As Integer = 0 To NLayer - 2
             Try
                 sumD += DistancesVal(k)
             Catch ex As Exception
@@ -244,7 +244,7 @@ Public Class M014
             m.Distances.Add(dt)
         Next
         Dim s As Double
-        For k As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For k As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             s = s + Distances(k)
         Next
         m.Redraw(Width, Height, PathGeo.Count, m.Distances, P1, P2, P3, P4, Position.X + s + OffsetOriginPosition.Width, Position.Y + s + OffsetOriginPosition.Height)

@@ -333,10 +333,10 @@ Public Class M016
 
             PathGeo.Add(pg)
 
-            ' If DistancesVal has fewer than NLayer entries or is Nothing, the exception is
+            ' If DistancesVal has fewer than NLayer - 1 entries or is Nothing, the exception is
             ' swallowed and offset stops growing, so the remaining layers repeat the last outline.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
 
             End Try
@@ -347,8 +347,8 @@ Public Class M016
         ' list show here.
         _Distances = DistancesVal
 
-        ' offset also includes the distance after the last layer. For example, Distances {5, 10}
-        ' with two layers draws at offsets 0 and 5 and leaves Position at (Ox - 15, Oy - 15).
+        ' offset is the outermost layer's. For example, Distances {5, 10} with two layers draws at
+        ' offsets 0 and 5 and leaves Position at (Ox - 5, Oy - 5).
         _Position = New System.Windows.Point(Ox - offset, Oy - offset)
 
     End Sub
@@ -370,11 +370,11 @@ Public Class M016
             retM.Distances.Add(d)
         Next
         Dim s As Double
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             s += Distances(i)
         Next
-        ' Adding the first PathGeo.Count distances, as Redraw's offset sums them, undoes the shift
-        ' that Redraw put on Position and gives back the original Ox and Oy.
+        ' Adding the first PathGeo.Count - 1 distances, as Redraw's offset sums them, undoes the
+        ' shift that Redraw put on Position and gives back the original Ox and Oy.
         retM.Redraw(Width, Height, PathGeo.Count, retM.Distances, P1, P2, P3, P4, P5, P6, Position.X + s, Position.Y + s)
         Return retM
     End Function

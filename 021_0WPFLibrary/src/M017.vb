@@ -417,25 +417,25 @@ Public Class M017
                 End If
             End If
             PathGeo.Add(vPG)
-            ' A list shorter than NLayer raises here. The error is swallowed, offset stops
+            ' A list shorter than NLayer - 1 raises here. The error is swallowed, offset stops
             ' growing, and the remaining layers fall on the last one.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
 
             End Try
         Next
         ' Keeps the caller's list object, not a copy.
         _Distances = DistancesVal
-        ' offset now also includes the distance after the last drawn layer. Example: NLayer 2 and
-        ' distances {3, 5} draw layers at offsets 0 and 3, but Position becomes (Ox - 8, Oy - 8).
+        ' offset is now the last drawn layer's. Example: NLayer 2 and distances {3, 5} draw layers
+        ' at offsets 0 and 3, and Position becomes (Ox - 3, Oy - 3).
         _Position = New Point(Ox - offset, Oy - offset)
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the geometry instead of copying it. Adding back the first PathGeo.Count distances,
-    ''' as Redraw's offset sums them, gives the original origin. With 2 layers and {3, 5},
-    ''' Position.X + 8 = Ox.
+    ''' Rebuilds the geometry instead of copying it. Adding back the first PathGeo.Count - 1
+    ''' distances, as Redraw's offset sums them, gives the original origin. With 2 layers and {3,
+    ''' 5}, Position.X + 3 = Ox.
     ''' </summary>
     Function clone() As M017
         Dim Risp As New M017
@@ -450,7 +450,7 @@ Public Class M017
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             TotalGap += Distances(i)
         Next
         Risp.Redraw(Width,

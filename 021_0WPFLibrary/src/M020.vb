@@ -192,14 +192,14 @@ Public Class M020
             ' A missing distance entry leaves Offset unchanged, so any layers beyond the list
             ' repeat the last offset.
             Try
-                Offset += DistancesVal(i)
+                If i < NLayer - 1 Then Offset += DistancesVal(i)
             Catch ex As Exception
 
             End Try
         Next
         _Distances = DistancesVal
-        ' Offset here already includes the distance after the last drawn layer. Example: NLayer 2,
-        ' Distances {2, 3} and Ox 10 give Position.X 5.
+        ' Offset here is the last drawn layer's. Example: NLayer 2, Distances {2, 3} and Ox 10 give
+        ' Position.X 8.
         _Position = New Point(Ox - Offset, Oy - Offset)
     End Sub
 
@@ -222,11 +222,11 @@ Public Class M020
             For Each s As Double In .Distances
                 NewItem.Distances.Add(s)
             Next
-            For i As Integer = 0 To Math.Min(.PathGeo.Count, .Distances.Count) - 1
+            For i As Integer = 0 To Math.Min(.PathGeo.Count - 1, .Distances.Count) - 1
                 som += .Distances(i)
             Next
 
-            ' The origin is recovered by adding back the first PathGeo.Count distances, as
+            ' The origin is recovered by adding back the first PathGeo.Count - 1 distances, as
             ' Redraw's Offset sums them. The layer count comes from PathGeo.Count.
             NewItem.Redraw(.Width, .Height, .PathGeo.Count, NewItem.Distances, P1, P2, P3, .Position.X + som + OffsetOriginPosition.Width, .Position.Y + som + OffsetOriginPosition.Height)
 

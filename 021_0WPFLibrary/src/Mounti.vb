@@ -296,9 +296,9 @@ Public Class M001 ' Cut
             Try
                 ' Each distance is added after its layer is drawn, so layer 0 is the bare W ×
                 ' H rectangle and layer i grows by the sum of the first i distances. A list
-                ' shorter than NLayer, or Nothing, throws here and the exception is swallowed,
-                ' so missing entries count as zero.
-                dx += DistancesVal(i)
+                ' shorter than NLayer − 1, or Nothing, throws here and the exception is
+                ' swallowed, so missing entries count as zero.
+                If i < NLayer - 1 Then dx += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
@@ -307,10 +307,10 @@ Public Class M001 ' Cut
         ' stored too, and those three then throw.
         Me._Distances = DistancesVal
 
-        ' After the loop dx also holds the outermost layer's own distance, so Position lies
-        ' that much outside the drawn outer rectangle and above the cut. When P1 is at least W
-        ' + 2·dx, the left edge moves to the cut's left edge, Ox + (W − P1)/2. With W = 100,
-        ' dx = 10 and P1 = 140 that is Ox − 20.
+        ' After the loop dx is the outermost layer's own offset, so Position is the top-left
+        ' of the drawn outer rectangle and the cut. When P1 is at least W + 2·dx, the left
+        ' edge moves to the cut's left edge, Ox + (W − P1)/2. With W = 100, dx = 10 and P1 =
+        ' 140 that is Ox − 20.
         If Me.Width + dx + dx > Me.P1 Then
             Me._Position = New Point(Ox - dx, Oy - dx - Me.P2 - Me.P3)
         Else
@@ -340,15 +340,17 @@ Public Class M001 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             ddx += Me.Distances(i)
         Next
-        ' Adding the summed distances and OffsetOriginPosition to Position gives back the
-        ' origin of the last Redraw. With Distances {5, 5}, W = 100, P1 = 40, P2 = 20, P3 = 10
-        ' and origin (0, 0), Position is (−10, −40) and the new origin is (−10 + 10 + 0, −40 +
-        ' 10 + 30) = (0, 0). Only the first NLayer distances are summed, as in Redraw, and the
-        ' copy is given its own list. The layer count is taken from PathGeo.Count.
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        ' Adding the summed distances to Position gives back the origin of the last Redraw: on
+        ' Y with OffsetOriginPosition.Height, on X with the cut's overhang (P1 − W)/2 when that
+        ' is larger, since OffsetOriginPosition.Width sums every distance. With two layers,
+        ' Distances {5, 5}, W = 100, P1 = 40, P2 = 20, P3 = 10 and origin (0, 0), Position is
+        ' (−5, −35) and the new origin is (−5 + 5, −35 + 5 + 30) = (0, 0). Only the first
+        ' NLayer − 1 distances are summed, as in Redraw; the copy gets its own list and
+        ' PathGeo.Count layers.
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + Math.Max(ddx, (Me.P1 - Me.Width) / 2), Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 
@@ -358,7 +360,7 @@ Public Class M001 ' Cut
     ''' <returns>The 0 Shift of the global Object</returns>
     Public Function OffsetOriginPosition() As Size
         ' Returns the shift from Position to the Redraw origin, leaving out the summed
-        ' distances; callers add that sum on both axes, as clone does. Width is half of how
+        ' distances; callers add that sum on both axes, as clone does on Y. Width is half of how
         ' far P1 exceeds W + 2·dx, else 0. Height is P2 + P3, and a negative P2 + P3 makes
         ' Size throw ArgumentException.
         Dim dx As Double
@@ -683,7 +685,7 @@ Public Class M002 ' Cut
             Me._PathGeo.Add(pg)
             Try
                 ' Missing or Nothing entries are swallowed and count as zero, as in M001.
-                dx += DistancesVal(i)
+                If i < NLayer - 1 Then dx += DistancesVal(i)
             Catch ex As Exception
             End Try
 
@@ -720,10 +722,10 @@ Public Class M002 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             ddx += Me.Distances(i)
         Next
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + Math.Max(ddx, (Me.P1 - Me.Width) / 2), Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 
@@ -1058,7 +1060,7 @@ Public Class M003 ' Cut
             Me._PathGeo.Add(pg)
             Try
                 ' Missing or Nothing entries are swallowed and count as zero, as in M001.
-                dx += DistancesVal(i)
+                If i < NLayer - 1 Then dx += DistancesVal(i)
             Catch ex As Exception
             End Try
 
@@ -1093,10 +1095,10 @@ Public Class M003 ' Cut
             newM.Distances.Add(d1)
         Next
         Dim ddx As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             ddx += Me.Distances(i)
         Next
-        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + ddx + OffsetOriginPosition.Width, Me.Position.Y + ddx + OffsetOriginPosition.Height)
+        newM.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newM.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + Math.Max(ddx, (Me.P1 - Me.Width) / 2), Me.Position.Y + ddx + OffsetOriginPosition.Height)
         Return newM
     End Function
 

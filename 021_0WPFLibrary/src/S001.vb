@@ -145,22 +145,21 @@ Public Class S001
 
 
             PathGeo.Add(vPG)
-            ' A list shorter than NLayer raises here. The error is swallowed, so later layers
+            ' A list shorter than NLayer - 1 raises here. The error is swallowed, so later layers
             ' coincide with the last one.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
 
             End Try
         Next
         _Distances = DistancesVal
-        ' offset includes the distance after the last layer, so Position lies one distance further
-        ' out than the outermost drawn rectangle when enough distances are given.
+        ' offset is the outermost drawn rectangle's, so Position is that rectangle's top-left.
         _Position = New Point(Ox - offset, Oy - offset)
     End Sub
 
     ''' <summary>
-    ''' The origin is recovered as Position plus the first NLayer distances, the ones Redraw
+    ''' The origin is recovered as Position plus the first NLayer - 1 distances, the ones Redraw
     ''' subtracted, and the copy gets its own list. LargeVG is the only flag carried over.
     ''' </summary>
     Function clone() As S001
@@ -175,7 +174,7 @@ Public Class S001
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             TotalGap += Distances(i)
         Next
         Risp.LargeVG = LargeVG

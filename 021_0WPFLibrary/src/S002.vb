@@ -153,22 +153,21 @@ Public Class S002
             vPG.Figures.Add(Fig)
 
             PathGeo.Add(vPG)
-            ' A list shorter than NLayer raises here. The error is swallowed, so later layers
+            ' A list shorter than NLayer - 1 raises here. The error is swallowed, so later layers
             ' repeat the last ellipse.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
 
             End Try
         Next
         _Distances = DistancesVal
-        ' This is the top-left corner of the bounding box one distance beyond the outermost
-        ' ellipse, when enough distances are given.
+        ' This is the top-left corner of the outermost ellipse's bounding box.
         _Position = New Point(Ox - offset, Oy - offset)
     End Sub
 
     ''' <summary>
-    ''' The origin is recovered as Position plus the first NLayer distances, the ones Redraw
+    ''' The origin is recovered as Position plus the first NLayer - 1 distances, the ones Redraw
     ''' subtracted, and the copy gets its own list.
     ''' </summary>
     Function clone() As S002
@@ -182,7 +181,7 @@ Public Class S002
             Risp.Distances.Add(el)
         Next
         Dim TotalGap As Double
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             TotalGap += Distances(i)
         Next
         Risp.LargeVG = LargeVG

@@ -167,7 +167,7 @@ Public Class S008
             PathGeo.Add(geo)
             ' An absent entry is swallowed, leaving Radianti unchanged for the remaining layers.
             Try
-                Radianti += DistancesVal(n)
+                If n < NLayer - 1 Then Radianti += DistancesVal(n)
             Catch ex As Exception
 
             End Try
@@ -176,8 +176,8 @@ Public Class S008
         '*********************************************************************
 
         _Distances = DistancesVal
-        ' Radianti now holds every applied distance. For example, Ox = 10 with {2, 3} gives X = 5,
-        ' and clone adds the same sum back.
+        ' Radianti now holds the outermost layer's offset. For example, Ox = 10 with two layers and
+        ' {2, 3} gives X = 8, and clone adds the same sum back.
         _Position = New Point(Ox - Radianti, Oy - Radianti)
     End Sub
 
@@ -195,9 +195,9 @@ Public Class S008
             NewForma.Distances.Add(geo)
         Next
 
-        ' Adding back the first NLayer distances, the ones Redraw subtracted, draws the copy at the
-        ' same origin.
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        ' Adding back the first NLayer - 1 distances, the ones Redraw subtracted, draws the copy at
+        ' the same origin.
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             tmp += Distances(i)
         Next
 

@@ -199,15 +199,15 @@ Imports System.IO.Packaging.PackUriHelper
 
 				PathGeo.Add(PG)
 
-				' A list shorter than NLayer, or Nothing, is swallowed here, and later layers
+				' A list shorter than NLayer - 1, or Nothing, is swallowed here, and later layers
 				' reuse the last offset.
 				Try
-					CurrentOffset += DistancesVal.Item(Itr)
+					If Itr < NLayer - 1 Then CurrentOffset += DistancesVal.Item(Itr)
 				Catch ex As Exception
 				End Try
 
 			Next
-			' Position subtracts every distance read, including the one after the last layer. The
+			' Position subtracts the outermost layer's offset, not the distance after it. The
 			' caller's list instance is kept.
 			_Distances = DistancesVal
 			'----- la position è rispetto al top left
@@ -216,7 +216,7 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
+		''' Redraw at Position plus the first NLayer - 1 distances, the ones Redraw subtracted,
 		''' restores the last origin. Only Width, Height, Position and LargeVG are carried over;
 		''' the other flags keep the values set in New().
 		''' </summary>
@@ -233,7 +233,7 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+			For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
 				TotalDim += Distances(i)
 			Next
 

@@ -299,15 +299,15 @@ Imports System.IO.Packaging.PackUriHelper
 				' A missing entry or a Nothing list is swallowed, and later layers reuse the last
 				' offset.
 				Try
-					CurrentOffset += DistancesVal.Item(Itr)
+					If Itr < NLayer - 1 Then CurrentOffset += DistancesVal.Item(Itr)
 
 				Catch ex As Exception
 
 				End Try
 
 			Next
-			' Position subtracts every distance read, including the one after the last layer. The
-			' list is kept by reference.
+			' Position subtracts the outermost layer's offset, not the distance after it. The list
+			' is kept by reference.
 			_Distances = DistancesVal
 			'----- la position è rispetto al top left
 			_Position = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
@@ -315,7 +315,7 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
+		''' Redraw at Position plus the first NLayer - 1 distances, the ones Redraw subtracted,
 		''' restores the original origin. Only Width, Height, Position and LargeVG are carried
 		''' over.
 		''' </summary>
@@ -331,7 +331,7 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+			For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
 				TotalDim += Distances(i)
 			Next
 			Res.LargeVG = Me.LargeVG

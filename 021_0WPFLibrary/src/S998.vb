@@ -211,17 +211,17 @@ Imports System.IO.Packaging.PackUriHelper
 				PathGeo.Add(PG)
 
 
-				' A list shorter than NLayer, or Nothing, is swallowed here. The offset stops
+				' A list shorter than NLayer - 1, or Nothing, is swallowed here. The offset stops
 				' growing and the later layers repeat the last drawn offset.
 				Try
-					CurrentOffset += DistancesVal.Item(Itr)
+					If Itr < NLayer - 1 Then CurrentOffset += DistancesVal.Item(Itr)
 				Catch ex As Exception
 				End Try
 
 			Next
-			' Position subtracts every distance read, including the one after the last layer.
-			' Example: origin (10, 10) with {2, 3} gives Position (5, 5). The caller's list
-			' instance is kept.
+			' Position subtracts the outermost layer's offset, not the distance after it.
+			' Example: two layers, origin (10, 10) with {2, 3} gives Position (8, 8). The
+			' caller's list instance is kept.
 			_Distances = DistancesVal
 			'----- la position è rispetto al top left
 			_Position = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
@@ -229,8 +229,8 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Redraw at Position plus the first NLayer distances, the ones Redraw subtracted,
-		''' restores the last origin. Example: two layers, (5, 5) with {2, 3} gives (10, 10).
+		''' Redraw at Position plus the first NLayer - 1 distances, the ones Redraw subtracted,
+		''' restores the last origin. Example: two layers, (8, 8) with {2, 3} gives (10, 10).
 		''' </summary>
 		Public Function clone() As S998
 			' Only Width, Height, Position and LargeVG are carried over; the other flags keep the
@@ -246,7 +246,7 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+			For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
 				TotalDim += Distances(i)
 			Next
 

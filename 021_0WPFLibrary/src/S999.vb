@@ -213,17 +213,17 @@ Imports System.IO.Packaging.PackUriHelper
 
 				PathGeo.Add(PG)
 
-				' If the list is shorter than NLayer or is Nothing, the exception is swallowed.
+				' If the list is shorter than NLayer - 1 or is Nothing, the exception is swallowed.
 				' The offset then stops growing and the later layers repeat the last drawn offset.
 				Try
-					CurrentOffset += DistancesVal.Item(Itr)
+					If Itr < NLayer - 1 Then CurrentOffset += DistancesVal.Item(Itr)
 				Catch ex As Exception
 				End Try
 
 			Next
-			' Position subtracts every distance that was read, including the one after the last
-			' layer. Example: two layers, Distances {2, 3}, origin (10, 10) draws offsets 0 and 2
-			' and gives Position (5, 5). The caller's list instance is kept, not a copy.
+			' Position subtracts the outermost layer's offset, not the distance after it.
+			' Example: two layers, Distances {2, 3}, origin (10, 10) draws offsets 0 and 2
+			' and gives Position (8, 8). The caller's list instance is kept, not a copy.
 			_Distances = DistancesVal
 			'----- la position è rispetto al top left
 			_Position = New Point(Ox - CurrentOffset, Oy - CurrentOffset)
@@ -231,8 +231,8 @@ Imports System.IO.Packaging.PackUriHelper
 		End Sub
 
 		''' <summary>
-		''' Adding the first NLayer distances, the ones Redraw read, to Position gives back the
-		''' origin used by the last Redraw. Example: two layers, Position (5, 5) with {2, 3}
+		''' Adding the first NLayer - 1 distances, the ones Redraw read, to Position gives back the
+		''' origin used by the last Redraw. Example: two layers, Position (8, 8) with {2, 3}
 		''' redraws at (10, 10).
 		''' </summary>
 		Public Function clone() As S999
@@ -250,7 +250,7 @@ Imports System.IO.Packaging.PackUriHelper
 			Next
 
 			Dim TotalDim As Double
-			For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+			For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
 				TotalDim += Distances(i)
 			Next
 

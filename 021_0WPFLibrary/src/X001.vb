@@ -210,15 +210,15 @@ Imports System.Windows.Media.Animation
             ' An index past the end of the list, or a Nothing list, is caught and ignored. The
             ' offset stays unchanged, so the next layer repeats the previous outline.
             Try
-                incrementoangolo2 = incrementoangolo2 + (DistancesVal(c))
+                If c < NLayer - 1 Then incrementoangolo2 = incrementoangolo2 + (DistancesVal(c))
             Catch ex As Exception
 
             End Try
         Next
         ' This keeps the caller's list itself, not a copy.
         Me._Distances = DistancesVal
-        ' The total includes the distance added after the last drawn layer, so Position lies one
-        ' step beyond the outermost outline.
+        ' The total holds only the distances the outermost outline used, so Position is the
+        ' top-left of its bounds.
         Me._Position = New Point(Ox - incrementoangolo2, Oy - incrementoangolo2)
     End Sub
     Public Function clone() As X001
@@ -239,11 +239,12 @@ Imports System.Windows.Media.Animation
         For Each d As Double In Me.Distances
             newX.Distances.Add(d)
         Next
-        For i As Integer = 0 To Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             inpos = inpos + Me.Distances(i)
         Next
-        ' Adding back the distances Redraw took, one per layer, recovers the original origin. For
-        ' example, Distances {5, 10} gives Position -15 and origin 0.
+        ' Adding back the distances Redraw took, the ones the outermost layer used, recovers the
+        ' original origin. For example, two layers with Distances {5, 10} give Position -5 and
+        ' origin 0.
         newX.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newX.Distances, Me.P1, Me.P2, Me.P3, Me.Position.X + inpos, Me.Position.Y + inpos)
         Return newX
     End Function

@@ -135,7 +135,7 @@ Public Class X004
 
     ''' <summary>
     ''' Rebuilds every layer; the distance added after layer K1 sets the offset of layer K1 + 1, so
-    ''' DistancesVal(NLayer - 1) moves only Position.
+    ''' DistancesVal(NLayer - 1) moves neither a layer nor Position.
     ''' </summary>
     Public Sub Redraw(W As Double, H As Double, NLayer As Integer, DistancesVal As List(Of Double), p1val As Double, Optional Ox As Double = 0, Optional Oy As Double = 0)
 
@@ -197,14 +197,14 @@ Public Class X004
             ' A missing entry or a null DistancesVal is skipped, so the next layer repeats this
             ' outline.
             Try
-                spessoreTotale += DistancesVal(K1)
+                If K1 < NLayer - 1 Then spessoreTotale += DistancesVal(K1)
             Catch ex As Exception
 
             End Try
         Next
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
-        ' Clone adds the same NLayer distances back to find Ox and Oy.
+        ' Clone adds the same NLayer - 1 distances back to find Ox and Oy.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
 
     End Sub
@@ -228,7 +228,7 @@ Public Class X004
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             spess += Distances(i)
         Next
         copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, Position.X + spess, Position.Y + spess)

@@ -209,14 +209,14 @@ Public Class X005
             ' A missing entry or a null DistancesVal is skipped, so the next layer repeats this
             ' outline.
             Try
-                spessoreTotale += DistancesVal(K1)
+                If K1 < NLayer - 1 Then spessoreTotale += DistancesVal(K1)
             Catch ex As Exception
 
             End Try
         Next
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
-        ' Clone adds the same NLayer distances back to land on the same origin.
+        ' Clone adds the same NLayer - 1 distances back to land on the same origin.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
 
     End Sub
@@ -240,7 +240,7 @@ Public Class X005
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             spess += Distances(i)
         Next
         copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, Position.X + spess, Position.Y + spess)

@@ -198,15 +198,15 @@ Public Class X006
             ' A missing entry or a null DistancesVal is skipped, so the next layer repeats this
             ' outline.
             Try
-                spessoreTotale += DistancesVal(K1)
+                If K1 < NLayer - 1 Then spessoreTotale += DistancesVal(K1)
             Catch ex As Exception
 
             End Try
         Next
         ' Keeps the caller's list, not a copy.
         _Distances = DistancesVal
-        ' Offset by the full sum, including the distance after the last drawn layer; clone relies
-        ' on adding the same NLayer distances back.
+        ' Offset by the distances the outermost layer used, the first NLayer - 1; clone relies on
+        ' adding the same distances back.
         _Position = New Point(Ox - spessoreTotale, Oy - spessoreTotale)
     End Sub
 
@@ -232,7 +232,7 @@ Public Class X006
         For Each d As Double In Distances
             copy.Distances.Add(d)
         Next
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             spess += Distances(i)
         Next
         copy.Redraw(Width, Height, PathGeo.Count, copy.Distances, P1, P2, P3, Position.X + spess, Position.Y + spess)

@@ -216,7 +216,7 @@ Public Class X008
             ' A missing or short DistancesVal is skipped silently, so sommaY stops growing and
             ' later layers repeat the last offset.
             Try
-                sommaY += DistancesVal.Item(i)
+                If i < NLayer - 1 Then sommaY += DistancesVal.Item(i)
             Catch ex As Exception
 
             End Try
@@ -224,9 +224,9 @@ Public Class X008
 
         ' The caller's list is stored as is, not copied.
         _Distances = DistancesVal
-        ' sommaY here includes every distance read, the last one too, so clone adding the same
-        ' NLayer distances back gets Ox and Oy. Example: origin (0, 0) with Distances {5, 5} gives
-        ' Position (-10, -10).
+        ' sommaY here holds only the distances the outermost layer used, so clone adding the same
+        ' NLayer - 1 distances back gets Ox and Oy. Example: origin (0, 0), two layers and
+        ' Distances {5, 5} give Position (-5, -5).
         _Position = New Windows.Point(Ox - sommaY, Oy - sommaY)
     End Sub
 
@@ -249,7 +249,7 @@ Public Class X008
             X_008Clone.Distances.Add(d)
         Next
         Dim sommaD As Double
-        For k As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For k As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             sommaD = sommaD + Distances(k)
         Next
         X_008Clone.Redraw(Width, Height, PathGeo.Count, X_008Clone.Distances, P1, P2, P3, Position.X + sommaD, Position.Y + sommaD)

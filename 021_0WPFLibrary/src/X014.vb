@@ -180,12 +180,12 @@ Imports System.Windows.Media
             PathGeo.Add(myPathGeometry)
             ' A missing entry in DistancesVal is swallowed and counts as a step of zero.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         _Distances = DistancesVal
-        ' Position lies up and left of (Ox, Oy) by the sum of the first NLayer distances.
+        ' Position lies up and left of (Ox, Oy) by the sum of the first NLayer - 1 distances.
         _Position = New Point(Ox - offset, Oy - offset)
     End Sub
 
@@ -205,7 +205,7 @@ Imports System.Windows.Media
 
         'Calcolo Offset posizione origine
         Dim Offset As Double = 0
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             Offset += Me.Distances(i)
         Next
 

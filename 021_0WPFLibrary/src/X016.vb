@@ -196,17 +196,17 @@ Imports System.Windows.Media
             End If
             PathGeo.Add(myPathGeometry)
             ' offset grows only after a layer is drawn, so layer i sits at the sum of the first i
-            ' distances. A missing entry, from a list shorter than NLayer or from Nothing, is
+            ' distances. A missing entry, from a list shorter than NLayer - 1 or from Nothing, is
             ' swallowed and counts as a step of zero.
             Try
-                offset += DistancesVal(i)
+                If i < NLayer - 1 Then offset += DistancesVal(i)
             Catch ex As Exception
             End Try
         Next
         ' The caller's list itself is kept, not a copy.
         _Distances = DistancesVal
         ' Position lies P2 beyond offset, where the notches bulge out. Here offset is the sum of
-        ' the first NLayer distances.
+        ' the first NLayer - 1 distances, the ones the outermost layer used.
         _Position = New Point(Ox - offset - P2, Oy - offset - P2)
     End Sub
 
@@ -233,8 +233,14 @@ Imports System.Windows.Media
             newI16.Distances.Add(d)
         Next
 
+        'Calcolo Offset posizione origine
+        Dim Offset As Double = 0
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
+            Offset += Me.Distances(i)
+        Next
+
         'Ridisegno pathgeo
-        newI16.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newI16.Distances, Me.P1, Me.P2, Me.Position.X + Me.OffsetOriginPosition.Width, Me.Position.Y + Me.OffsetOriginPosition.Height)
+        newI16.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, newI16.Distances, Me.P1, Me.P2, Me.Position.X + Offset + Me.P2, Me.Position.Y + Offset + Me.P2)
 
         Return newI16
     End Function

@@ -168,7 +168,7 @@ Imports System.Windows.Media
             ' A missing distance entry throws here and is swallowed, so current stays put and the
             ' next layer lands on the same offset as this one.
             Try
-                current += DistancesVal.Item(i)
+                If i < NLayer - 1 Then current += DistancesVal.Item(i)
             Catch ex As Exception
 
             End Try
@@ -177,8 +177,8 @@ Imports System.Windows.Media
         ' Keeps the caller's list itself, not a copy, so later edits to that list change Distances
         ' and the offset methods below.
         _Distances = DistancesVal
-        ' Uses the total of every entry, including one past the outermost layer. With Ox 0,
-        ' distances {5,5,5}, three layers and P2 2, current ends at 15 and Position is (-17, -17).
+        ' Uses only the entries the outermost layer used. With Ox 0, distances {5,5,5}, three
+        ' layers and P2 2, current ends at 10 and Position is (-12, -12).
         _Position = New Windows.Point(Ox - current - P2, Oy - current - P2)
     End Sub
 
@@ -203,7 +203,7 @@ Imports System.Windows.Media
             X.Distances.Add(s)
         Next
         Dim O As Double
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             O += Distances(i)
         Next
 
@@ -214,8 +214,8 @@ Imports System.Windows.Media
 
 
     ''' <summary>
-    ''' Total spacing plus P2, the same amount Redraw subtracts from Ox and Oy for Position. For
-    ''' {5,5,5} with P2 2 this gives 17.
+    ''' Total spacing plus P2, the amount Redraw subtracts from Ox and Oy for Position when the
+    ''' list holds one entry per layer after the first. For {5,5,5} with P2 2 this gives 17.
     ''' </summary>
     Public Function OffsetOriginPosition() As Windows.Size
         Dim c As Double

@@ -151,7 +151,7 @@ Public Class X018
             ' A missing or short spacing list raises here and is swallowed, so layers past its end
             ' get no further offset.
             Try
-                TotalDistance += DistancesVal(i)
+                If i < NLayer - 1 Then TotalDistance += DistancesVal(i)
             Catch ex As Exception
 
             End Try
@@ -161,9 +161,9 @@ Public Class X018
         ' offsets reported below.
         _Distances = DistancesVal
 
-        ' TotalDistance now also holds the spacing after the outer layer, so Position lies that
-        ' far plus P2 beyond the outer layer's start corner. For example, Ox 10, spacings 2 and 3,
-        ' and P2 1 start the outer layer at 8 and put Position.X at 4.
+        ' TotalDistance holds only the spacings the outer layer used, so Position lies P2 beyond
+        ' the outer layer's start corner. For example, Ox 10, two layers, spacings 2 and 3, and P2
+        ' 1 start the outer layer at 8 and put Position.X at 7.
         _Position = New Windows.Point(Ox - TotalDistance - P2, Oy - TotalDistance - P2)
     End Sub
     Function clone() As X018
@@ -179,13 +179,13 @@ Public Class X018
             a.Distances.Add(D)
         Next
         Dim Total As Double
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             Total += Me.Distances(i)
         Next
 
-        ' Adding back the first NLayer spacings, the ones Redraw subtracted, and P2 gives the old
-        ' Ox. For example, Ox 10, two layers, spacings 2 and 3, and P2 1 give Position.X 4 and an
-        ' origin of 4 + 5 + 1 = 10.
+        ' Adding back the first NLayer - 1 spacings, the ones Redraw subtracted, and P2 gives the
+        ' old Ox. For example, Ox 10, two layers, spacings 2 and 3, and P2 1 give Position.X 7 and
+        ' an origin of 7 + 2 + 1 = 10.
         a.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, a.Distances, Me.P1, Me.P2, Me.Position.X + Total + Me.P2, Me.Position.Y + Total + Me.P2)
 
 
@@ -196,7 +196,8 @@ Public Class X018
         For Each D As Double In Me.Distances
             Total += D
         Next
-        ' This is the distance from the drawing origin back to Position, e.g. 2 + 3 + 1 = 6.
+        ' This is the distance from the drawing origin back to Position when the list holds one
+        ' spacing per layer after the first, e.g. 2 + 3 + 1 = 6 for three layers.
         Return New Windows.Size(Total + Me.P2, Total + Me.P2)
     End Function
     Function OffsetGlobalInternalSize() As Windows.Size

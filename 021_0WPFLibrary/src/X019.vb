@@ -169,7 +169,7 @@ Imports System.Windows.Media
             ' A missing distance entry throws here and is swallowed, so current stays put and the
             ' next layer is drawn at the same offset.
             Try
-                current += DistancesVal.Item(i)
+                If i < NLayer - 1 Then current += DistancesVal.Item(i)
             Catch ex As Exception
 
             End Try
@@ -201,8 +201,12 @@ Imports System.Windows.Media
         For Each s In Distances
             X.Distances.Add(s)
         Next
+        Dim O As Double
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
+            O += Distances(i)
+        Next
 
-        X.Redraw(Width, Height, PathGeo.Count, X.Distances, P1, P2, Position.X + Me.OffsetOriginPosition().Width, Position.Y + Me.OffsetOriginPosition().Height)
+        X.Redraw(Width, Height, PathGeo.Count, X.Distances, P1, P2, Position.X + O, Position.Y + O)
 
         Return X
     End Function

@@ -165,25 +165,24 @@ Public Class X023
             Dim pathgeometry As New Media.PathGeometry
             pathgeometry.Figures.Add(pf)
             Me.PathGeo.Add(pathgeometry)
-            ' If DistancesVal has fewer than NLayer entries, or is Nothing, the exception is
+            ' If DistancesVal has fewer than NLayer - 1 entries, or is Nothing, the exception is
             ' swallowed and Offset stays put, so the remaining layers repeat the last outline.
             Try
-                Offset += DistancesVal(j)
+                If j < NLayer - 1 Then Offset += DistancesVal(j)
             Catch ex As Exception
             End Try
         Next
         ' The caller's list is kept by reference, so later changes to it show through
         ' Distances.
         Me._Distances = DistancesVal
-        ' Offset now includes the distance after the last drawn layer. With distances 2 and 3
-        ' and two layers, the layers sit at offsets 0 and 2 while Position is (Ox − 5, Oy −
-        ' 5).
+        ' Offset holds only the distances the outermost layer used. With distances 2 and 3 and
+        ' two layers, the layers sit at offsets 0 and 2 and Position is (Ox − 2, Oy − 2).
         Me._Position = New Point(Ox - Offset, Oy - Offset)
 
     End Sub
     ''' <summary>
-    ''' Adding back to Position the first NLayer distances, the ones Redraw subtracted, recovers
-    ''' the Ox and Oy that produced it.
+    ''' Adding back to Position the first NLayer - 1 distances, the ones Redraw subtracted,
+    ''' recovers the Ox and Oy that produced it.
     ''' </summary>
     Public Function clone() As X023
         Dim X As New X023
@@ -199,7 +198,7 @@ Public Class X023
         For Each item As Double In Me.Distances
             X.Distances.Add(item)
         Next
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             OffsetGlobale += Me.Distances(i)
         Next
         ' The layer count is taken from the existing geometry, and Redraw builds new
@@ -421,7 +420,7 @@ Public Class X024
             pathgeometry.Figures.Add(pf)
             Me.PathGeo.Add(pathgeometry)
             Try
-                Offset += DistancesVal(j)
+                If j < NLayer - 1 Then Offset += DistancesVal(j)
             Catch ex As Exception
             End Try
         Next
@@ -430,7 +429,7 @@ Public Class X024
 
     End Sub
     ''' <summary>
-    ''' As in X023.clone, adding the first NLayer distances back to Position recovers the
+    ''' As in X023.clone, adding the first NLayer - 1 distances back to Position recovers the
     ''' original origin.
     ''' </summary>
     Public Function clone() As X024
@@ -449,7 +448,7 @@ Public Class X024
         For Each item As Double In Me.Distances
             X.Distances.Add(item)
         Next
-        For i As Integer = 0 To Math.Min(Me.PathGeo.Count, Me.Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(Me.PathGeo.Count - 1, Me.Distances.Count) - 1
             OffsetGlobale += Me.Distances(i)
         Next
         X.Redraw(Me.Width, Me.Height, Me.PathGeo.Count, X.Distances, Me.P1, Me.P2, Me.P3, Me.P4, Me.P5, Me.Position.X + OffsetGlobale, Me.Position.Y + OffsetGlobale)

@@ -591,7 +591,7 @@ Public Class X011
             ' A missing entry is swallowed and the offset stops growing: Distances {2} with NLayer
             ' 3 gives offsets 0, 2, 2.
             Try
-                RaggioComulatoTotale += DistancesVal(count)
+                If count < NLayer - 1 Then RaggioComulatoTotale += DistancesVal(count)
             Catch ex As Exception
 
             End Try
@@ -601,8 +601,8 @@ Public Class X011
         ' Keeps the caller's list itself, not a copy, so later changes to that list show here.
         _Distances = DistancesVal
 
-        ' Subtracts the whole running total, including the distance added after the last layer, so
-        ' it can lie outside the outermost drawn layer; clone depends on this exact formula.
+        ' Subtracts only the distances the outermost layer used, so Position is its top-left;
+        ' clone depends on this exact formula.
         _Position = New Point(Ox - RaggioComulatoTotale, Oy - RaggioComulatoTotale)
 
     End Sub
@@ -626,12 +626,12 @@ Public Class X011
 
         Dim rag As Double = 0
 
-        For i As Integer = 0 To Math.Min(PathGeo.Count, Distances.Count) - 1
+        For i As Integer = 0 To Math.Min(PathGeo.Count - 1, Distances.Count) - 1
             rag += Distances(i)
         Next
 
-        ' Position is Ox and Oy minus every distance Redraw added, the first PathGeo.Count ones,
-        ' so adding those back recovers the origin.
+        ' Position is Ox and Oy minus the distances Redraw subtracted, the first PathGeo.Count - 1
+        ' ones, so adding those back recovers the origin.
         NewProfile.Redraw(Width, Height, PathGeo.Count, NewProfile.Distances, P1, P2, P3, Position.X + rag, Position.Y + rag)
 
         Return NewProfile
