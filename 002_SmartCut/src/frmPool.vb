@@ -772,9 +772,10 @@ Public Class frmPool
         For Each LocalRow As DataRow In PoolTable.Rows
             If CBool(LocalRow.Item("Selected")) = True Then
                 Dim loPass As New WPassepartout(PathSettings & "\POOL\" & LocalRow.Item("VDSName"))
-                If loPass.PassElements.Count = 0 Then
+                If loPass.PassElements.Count = 0 OrElse loPass.PassElements(0).Apertures.Count = 0 Then
                     ' JobPool must be built as Job & "-" & Layer. cmdPreview matches it back to
-                    ' pool rows in exactly that form. A pass with no elements counts as layer 1.
+                    ' pool rows in exactly that form. A pass with no elements, or whose first element has
+                    ' no openings, counts as layer 1.
                     loPass.JobPool = LocalRow.Item("Job") & "-1"
                 Else
                     loPass.JobPool = LocalRow.Item("Job") & "-" & loPass.PassElements(0).Apertures(0).Layer
@@ -856,7 +857,7 @@ Public Class frmPool
         For Each LocalRow As DataRow In PoolTable.Rows
             If CBool(LocalRow.Item("Selected")) = True Then
                 Dim loPass As New WPassepartout(PathSettings & "\POOL\" & LocalRow.Item("VDSName"))
-                If loPass.PassElements.Count = 0 Then
+                If loPass.PassElements.Count = 0 OrElse loPass.PassElements(0).Apertures.Count = 0 Then
                     loPass.JobPool = LocalRow.Item("Job") & "-1"
                 Else
                     loPass.JobPool = LocalRow.Item("Job") & "-" & loPass.PassElements(0).Apertures(0).Layer
