@@ -97,8 +97,18 @@ Public Class HeadsConfig
 
     Private Shared cachedSerializer As XmlSerializer
 
-    Private Shared Function SharedSerializer(ovr As XmlAttributeOverrides) As XmlSerializer
-        If cachedSerializer Is Nothing Then cachedSerializer = New XmlSerializer(GetType(HeadsConfig), ovr)
+    ''' <summary>
+    ''' ReadXML and both WriteXML use this one serializer, built on first use with an empty root
+    ''' override, so a saved file reads back.
+    ''' </summary>
+    Private Shared Function SharedSerializer() As XmlSerializer
+        If cachedSerializer Is Nothing Then
+            Dim attrs As New XmlAttributes()
+            attrs.XmlRoot = New XmlRootAttribute()
+            Dim [overrides] As New XmlAttributeOverrides()
+            [overrides].Add(GetType(HeadsConfig), attrs)
+            cachedSerializer = New XmlSerializer(GetType(HeadsConfig), [overrides])
+        End If
         Return cachedSerializer
     End Function
 
@@ -107,14 +117,7 @@ Public Class HeadsConfig
     End Sub
 
     Public Sub WriteXML()
-        ' ReadXML builds the same root override. The read and write serializers must stay
-        ' configured alike, or a saved file won't read back.
-        Dim xRoot As New XmlRootAttribute()
-        Dim attrs As New XmlAttributes()
-        attrs.XmlRoot = xRoot
-        Dim [overrides] As New XmlAttributeOverrides()
-        [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = SharedSerializer([overrides])
+        Dim ser As XmlSerializer = SharedSerializer()
         Dim namespaces As New XmlSerializerNamespaces()
 
         ' BaseDirectory ends in a backslash, so the last one is dropped before the name is added
@@ -130,12 +133,7 @@ Public Class HeadsConfig
     ''' This is the same as WriteXML() but with a file name relative to the program folder.
     ''' </summary>
     Public Sub WriteXML(filename As String)
-        Dim xRoot As New XmlRootAttribute()
-        Dim attrs As New XmlAttributes()
-        attrs.XmlRoot = xRoot
-        Dim [overrides] As New XmlAttributeOverrides()
-        [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = SharedSerializer([overrides])
+        Dim ser As XmlSerializer = SharedSerializer()
         Dim namespaces As New XmlSerializerNamespaces()
 
         Dim fs As FileStream = System.IO.File.Create(AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\" & filename)
@@ -150,12 +148,7 @@ Public Class HeadsConfig
     Shared Function ReadXML() As HeadsConfig
         Dim hc As New HeadsConfig
 
-        Dim xRoot As New XmlRootAttribute()
-        Dim attrs As New XmlAttributes()
-        attrs.XmlRoot = xRoot
-        Dim [overrides] As New XmlAttributeOverrides()
-        [overrides].Add(GetType(HeadsConfig), attrs)
-        Dim ser As XmlSerializer = SharedSerializer([overrides])
+        Dim ser As XmlSerializer = SharedSerializer()
         Dim namespaces As New XmlSerializerNamespaces()
 
         Dim filename As String = AppDomain.CurrentDomain.BaseDirectory.Remove(AppDomain.CurrentDomain.BaseDirectory.LastIndexOf("\"), 1) & "\machinepreset.xml"
