@@ -136,24 +136,18 @@ Partial Public Class Lavorazione
         If ((Not accessorio Is Nothing) AndAlso (Not accessorio.Radius = 0)) And Not FiguraNonChiusa(opf) And Not ServerMode Then
             Dim offset As Double
 
-            Try
-
-                Select Case ap.CutType
-                    Case 0, 6, LIMITE_VELOCITA_LINEARE
-                        ' The tool compensation is half of Radius plus RadiusOffset. Radius 2 with
-                        ' RadiusOffset 0.4 gives -1.2, inward for types 0, 6 and the linear-speed
-                        ' type and outward for type 13. Other types keep 0.
-                        offset = -((accessorio.Radius / 2) + (accessorio.RadiusOffset / 2))
-                    Case 13 '160912 il crimping lo faccio con l'offset utensile
-                        offset = (accessorio.Radius / 2) + (accessorio.RadiusOffset / 2)
-                End Select
+            Select Case ap.CutType
+                Case 0, 6, LIMITE_VELOCITA_LINEARE
+                    ' The tool compensation is half of Radius plus RadiusOffset. Radius 2 with
+                    ' RadiusOffset 0.4 gives -1.2, inward for types 0, 6 and the linear-speed
+                    ' type and outward for type 13. Other types keep 0.
+                    offset = -((accessorio.Radius / 2) + (accessorio.RadiusOffset / 2))
+                Case 13 '160912 il crimping lo faccio con l'offset utensile
+                    offset = (accessorio.Radius / 2) + (accessorio.RadiusOffset / 2)
+            End Select
 
 
-                opf = _0_WPFLibrary.Varie.OutLine(New PathGeometry With {.Figures = New PathFigureCollection({opf.Clone})}, offset).Figures(0).Clone
-
-            Catch ex As Exception
-                Throw
-            End Try
+            opf = _0_WPFLibrary.Varie.OutLine(New PathGeometry With {.Figures = New PathFigureCollection({opf.Clone})}, offset).Figures(0).Clone
 
         End If
         If Not ServerMode Then
