@@ -34,22 +34,19 @@ namespace dorvoNix
 
             /// <summary>
             /// Logs, parses and forwards one program line. Returns 0 on success, or the error code
-            /// left in num by the failing step. Risposta ends as "$" when the line is accepted.
+            /// left in retVal by the failing step. Risposta ends as "$" when the line is accepted.
             /// </summary>
             public static uint inTxCnc(string Comando, ref StringBuilder Risposta, string nCmd)
             {
-                bool flag = false;
-                uint num = 0;
-                uint num2 = 0;
-                uint num3 = 0;
+                uint retVal = 0;
                 Risposta.Clear();
-                bool flag2 = false;
+                bool proceed = false;
                 // An empty Comando throws here. Lines starting with '*' are only logged and
                 // acknowledged, and are never sent.
                 if (Comando[0] == '*')
                 {
                     beldenoISOClass.ReportCmd("### " + Comando + " ###", true);
-                    flag2 = false;
+                    proceed = false;
                     Risposta.Append("$");
                     Comando = "";
                 }
@@ -57,7 +54,7 @@ namespace dorvoNix
                 {
                     beldenoISOClass.ReportCmd("### " + Comando + " ###", true);
                     Comando = beldenoISOClass.sb_Trim(Comando);
-                    flag2 = true;
+                    proceed = true;
                     // Only a false result from ListRemove aborts the line. An exception from it is
                     // swallowed and parsing goes on.
                     try
@@ -65,26 +62,26 @@ namespace dorvoNix
                         beldenoISOClass.ReportCmd("ListRemove 1", true);
                         if (!ListRemove())
                         {
-                            num = 0x80000000;
+                            retVal = 0x80000000;
                             // Each failure point sets a distinct fError value (1 to 9) so the
                             // failing step can be told apart.
                             beldenoISOClass.fError = 1;
-                            return num;
+                            return retVal;
                         }
                     }
                     catch
                     {
                     }
-                    if (flag2)
+                    if (proceed)
                     {
-                        string str;
+                        string s2write;
                         // ParseCmd may rewrite Comando. Its reply text stays in Risposta if
                         // parsing fails.
-                        flag2 = ParseCmd(ref Comando, out str);
+                        proceed = ParseCmd(ref Comando, out s2write);
                         Risposta.Clear();
-                        Risposta.Append(str);
+                        Risposta.Append(s2write);
                     }
-                    if (flag2)
+                    if (proceed)
                     {
                         // Linear moves are buffered only when speed mode is unavailable or a biarc
                         // label is set. Otherwise the buffer is flushed and the command goes out
@@ -92,56 +89,56 @@ namespace dorvoNix
                         if (fG01 && (!beldenoISOClass.canSpeedMode() || beldenoISOClass.fLabelBiarc))
                         {
                             fG01 = false;
-                            bool flag3 = false;
-                            bool flag4 = false;
+                            bool isLongMove = false;
+                            bool overMaxPoint = false;
                             // The XY distance from the last buffered point decides whether this
                             // move is a long jump.
-                            double num4 = Distanza((float)posX, (float)posY, (float)beldenoISOClass.last_g0_posX, (float)beldenoISOClass.last_g0_posY);
-                            flag3 = num4 > beldenoISOClass.m_dSogliaG1;
-                            dista_old = num4;
+                            double dist = Distanza((float)posX, (float)posY, (float)beldenoISOClass.last_g0_posX, (float)beldenoISOClass.last_g0_posY);
+                            isLongMove = dist > beldenoISOClass.m_dSogliaG1;
+                            dista_old = dist;
                             // An m_MaxPoint of zero or less disables the point limit. The flush
                             // happens once the count goes past the limit.
                             if ((beldenoISOClass.m_MaxPoint > 0) && (beldenoISOClass.fCountPoint > beldenoISOClass.m_MaxPoint))
                             {
-                                flag4 = true;
+                                overMaxPoint = true;
                                 beldenoISOClass.ReportCmd("Break MaxPoint", true);
                             }
                             // The buffer is flushed before the new point is added, so the point
                             // starts a fresh buffer.
-                            if ((flag3 || flag4) && beldenoISOClass.GetWork(beldenoISOClass.h1))
+                            if ((isLongMove || overMaxPoint) && beldenoISOClass.GetWork(beldenoISOClass.h1))
                             {
-                                if (!InterIso_gestioneSvuotamentoBuffer(ref num))
+                                if (!InterIso_gestioneSvuotamentoBuffer(ref retVal))
                                 {
                                     beldenoISOClass.fError = 2;
-                                    return num;
+                                    return retVal;
                                 }
                                 fAddPoint = true;
                                 beldenoISOClass.fCountPoint = 0;
-                                flag4 = false;
+                                overMaxPoint = false;
                             }
-                            if (!InterIso_gestioneAggiuntaPunto(ref num))
+                            if (!InterIso_gestioneAggiuntaPunto(ref retVal))
                             {
                                 beldenoISOClass.fError = 3;
-                                return num;
+                                return retVal;
                             }
                             // Later distances are measured from this point.
                             beldenoISOClass.last_g0_posX = posX;
                             beldenoISOClass.last_g0_posY = posY;
                             // For a long jump, the far point is flushed on its own and then added
                             // again, so it also starts the next buffer.
-                            if (flag3 && beldenoISOClass.GetWork(beldenoISOClass.h1))
+                            if (isLongMove && beldenoISOClass.GetWork(beldenoISOClass.h1))
                             {
-                                if (!InterIso_gestioneSvuotamentoBuffer(ref num))
+                                if (!InterIso_gestioneSvuotamentoBuffer(ref retVal))
                                 {
                                     beldenoISOClass.fError = 4;
-                                    return num;
+                                    return retVal;
                                 }
                                 fAddPoint = true;
                                 beldenoISOClass.fCountPoint = 0;
-                                if (!InterIso_gestioneAggiuntaPunto(ref num))
+                                if (!InterIso_gestioneAggiuntaPunto(ref retVal))
                                 {
                                     beldenoISOClass.fError = 5;
-                                    return num;
+                                    return retVal;
                                 }
                             }
                         }
@@ -149,10 +146,10 @@ namespace dorvoNix
                         {
                             if (beldenoISOClass.GetWork(beldenoISOClass.h1))
                             {
-                                if (!InterIso_gestioneSvuotamentoBuffer(ref num))
+                                if (!InterIso_gestioneSvuotamentoBuffer(ref retVal))
                                 {
                                     beldenoISOClass.fError = 6;
-                                    return num;
+                                    return retVal;
                                 }
                                 fAddPoint = true;
                                 beldenoISOClass.fCountPoint = 0;
@@ -161,41 +158,41 @@ namespace dorvoNix
                             // acknowledged.
                             if (Comando != "")
                             {
-                                bool flag6;
+                                bool boolRet;
                                 // The main command goes first, then the follow-ups in order. The
                                 // count is cleared only after all of them are sent, so on failure
                                 // it stays set.
                                 if (multicommand > 0)
                                 {
                                     beldenoISOClass.ReportCmd("spedisci 1", true);
-                                    flag6 = InterIso_spedisciComando(Comando, ref num);
-                                    if (!flag6)
+                                    boolRet = InterIso_spedisciComando(Comando, ref retVal);
+                                    if (!boolRet)
                                     {
                                         beldenoISOClass.fError = 7;
-                                        return num;
+                                        return retVal;
                                     }
                                     for (int i = 0; i < multicommand; i++)
                                     {
                                         beldenoISOClass.ReportCmd("spedisci 1+" + i.ToString(), true);
-                                        flag6 = InterIso_spedisciComando(mCommand[i], ref num);
-                                        if (!flag6)
+                                        boolRet = InterIso_spedisciComando(mCommand[i], ref retVal);
+                                        if (!boolRet)
                                         {
                                             beldenoISOClass.fError = 8;
-                                            return num;
+                                            return retVal;
                                         }
                                     }
                                     multicommand = 0;
                                 }
                                 else
                                 {
-                                    flag6 = true;
+                                    boolRet = true;
                                     beldenoISOClass.ReportCmd("spedisci 2", true);
-                                    flag6 = InterIso_spedisciComando(Comando, ref num);
+                                    boolRet = InterIso_spedisciComando(Comando, ref retVal);
                                 }
-                                if (!flag6)
+                                if (!boolRet)
                                 {
                                     beldenoISOClass.fError = 9;
-                                    return num;
+                                    return retVal;
                                 }
                             }
                         }
@@ -204,7 +201,7 @@ namespace dorvoNix
                         Risposta.Append("$");
                     }
                 }
-                return num;
+                return retVal;
             }
         }
 }
