@@ -15,30 +15,30 @@ namespace dorvoNix
         /// </summary>
         public static bool G0G1(ref string Comando, long g)
         {
-            bool flag = false;
-            bool flag2 = false;
-            string str = "G" + g.ToString("00");
-            float num = 0f;
-            string str2 = "";
+            bool rewritten = false;
+            bool g0FeedChange = false;
+            string output = "G" + g.ToString("00");
+            float value = 0f;
+            string pointText = "";
             // A new F value first flushes the biarc queue, so segments already queued keep the old
             // speed. Only then is the new speed set. Example: F3000 gives lastVel 3.0, doubled to
             // 6.0, then capped by the smaller of Vmax[0] and Vmax[1].
-            if (ip_ConvRigaASCII_NUM(out num, Comando, "F") == 1)
+            if (ip_ConvRigaASCII_NUM(out value, Comando, "F") == 1)
             {
-                lastVel = num / 1000f;
+                lastVel = value / 1000f;
                 // lastVelRot is F*2000 with a floor of 1000000, so F3000 gives 6000000 and F100
                 // gives 1000000.
-                lastVelRot = num * 1000f * 2f;
-                double num5 = lastVel * 2.0;
+                lastVelRot = value * 1000f * 2f;
+                double cappedVel = lastVel * 2.0;
                 for (short i = 0; i < 2; i = (short) (i + 1))
                 {
-                    double num4 = beldenoISOClass.Vmax[i];
-                    if (num5 > num4)
+                    double vmax = beldenoISOClass.Vmax[i];
+                    if (cappedVel > vmax)
                     {
-                        num5 = num4;
+                        cappedVel = vmax;
                     }
                 }
-                lastVel = num5;
+                lastVel = cappedVel;
                 // Floor of 0.1 keeps the emitted feed above zero even for F0.
                 if (lastVel < 0.1)
                 {
@@ -48,58 +48,58 @@ namespace dorvoNix
                 {
                     lastVelRot = 1000000.0;
                 }
-                uint num3 = 0;
-                InterIso_gestioneSvuotamentoBuffer(ref num3);
+                uint result = 0;
+                InterIso_gestioneSvuotamentoBuffer(ref result);
                 fAddPoint = true;
                 InterIso.BIARC_SetVeloc(lastVel);
                 // Remembers that a G00 carried a feed change, so the F word is emitted with it or
                 // sent on its own below.
-                flag2 = g == 0L;
+                g0FeedChange = g == 0L;
             }
-            if (ip_ConvRigaASCII_NUM(out num, Comando, "X") == 1)
+            if (ip_ConvRigaASCII_NUM(out value, Comando, "X") == 1)
             {
-                posX = beldenoISOClass.TOPRECISION(num);
+                posX = beldenoISOClass.TOPRECISION(value);
                 fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                 if (fG01)
                 {
                     // ToString uses nDecOut and Replace turns it into nDecIn, so the machine text
                     // uses its own decimal separator while the report text keeps fDEC formatting.
-                    str = str + " X" + posX.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
-                    // str2 collects "X;Y" plus a newline for ReportPoint. Lines with only one of X
+                    output = output + " X" + posX.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                    // pointText collects "X;Y" plus a newline for ReportPoint. Lines with only one of X
                     // or Y give a partial record.
-                    str2 = str2 + posX.ToString(beldenoISOClass.fDEC) + ";";
-                    flag = true;
+                    pointText = pointText + posX.ToString(beldenoISOClass.fDEC) + ";";
+                    rewritten = true;
                 }
             }
-            if (ip_ConvRigaASCII_NUM(out num, Comando, "Y") == 1)
+            if (ip_ConvRigaASCII_NUM(out value, Comando, "Y") == 1)
             {
-                posY = beldenoISOClass.TOPRECISION(num);
+                posY = beldenoISOClass.TOPRECISION(value);
                 fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                 if (fG01)
                 {
-                    str = str + " Y" + posY.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
-                    str2 = str2 + posY.ToString(beldenoISOClass.fDEC);
-                    str2 = str2 + Environment.NewLine;
-                    flag = true;
+                    output = output + " Y" + posY.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                    pointText = pointText + posY.ToString(beldenoISOClass.fDEC);
+                    pointText = pointText + Environment.NewLine;
+                    rewritten = true;
                 }
             }
-            if (ip_ConvRigaASCII_NUM(out num, Comando, "Z") == 1)
+            if (ip_ConvRigaASCII_NUM(out value, Comando, "Z") == 1)
             {
-                posZ = beldenoISOClass.TOPRECISION(num);
+                posZ = beldenoISOClass.TOPRECISION(value);
                 fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                 if (fG01)
                 {
                     // With fTesta 1, Z is written as W, and only when checkFresaPark() agrees.
-                    // With any other fTesta value, no Z word is written but flag is still set.
+                    // With any other fTesta value, no Z word is written but rewritten is still set.
                     if (beldenoISOClass.fTesta == 0)
                     {
-                        str = str + " Z" + posZ.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                        output = output + " Z" + posZ.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                     }
                     else if ((beldenoISOClass.fTesta == 1) && beldenoISOClass.checkFresaPark())
                     {
-                        str = str + " W" + posZ.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                        output = output + " W" + posZ.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                     }
-                    flag = true;
+                    rewritten = true;
                 }
                 fG01 = false;
                 // A G00 with Z clears lastVel, so the F and A words are skipped for this line
@@ -109,78 +109,78 @@ namespace dorvoNix
                     lastVel = 0.0;
                 }
             }
-            if (ip_ConvRigaASCII_NUM(out num, Comando, "W") == 1)
+            if (ip_ConvRigaASCII_NUM(out value, Comando, "W") == 1)
             {
-                posW = beldenoISOClass.TOPRECISION(num);
+                posW = beldenoISOClass.TOPRECISION(value);
                 fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                 if (fG01)
                 {
-                    str = str + " W" + posW.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
-                    flag = true;
+                    output = output + " W" + posW.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                    rewritten = true;
                 }
                 fG01 = false;
             }
             // C is stored only when fSistema is set and is never written to the output.
-            if (beldenoISOClass.fSistema && (ip_ConvRigaASCII_NUM(out num, Comando, "C") == 1))
+            if (beldenoISOClass.fSistema && (ip_ConvRigaASCII_NUM(out value, Comando, "C") == 1))
             {
-                posC = beldenoISOClass.TOPRECISION(num);
+                posC = beldenoISOClass.TOPRECISION(value);
             }
             if (beldenoISOClass.fFresa)
             {
-                if (ip_ConvRigaASCII_NUM(out num, Comando, "U") == 1)
+                if (ip_ConvRigaASCII_NUM(out value, Comando, "U") == 1)
                 {
-                    posU = beldenoISOClass.TOPRECISION(num);
+                    posU = beldenoISOClass.TOPRECISION(value);
                     fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                     if (fG01)
                     {
-                        str = str + " U" + posU.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
-                        flag = true;
+                        output = output + " U" + posU.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                        rewritten = true;
                     }
                 }
-                if (ip_ConvRigaASCII_NUM(out num, Comando, "V") == 1)
+                if (ip_ConvRigaASCII_NUM(out value, Comando, "V") == 1)
                 {
-                    posV = beldenoISOClass.TOPRECISION(num);
+                    posV = beldenoISOClass.TOPRECISION(value);
                     fG01 = beldenoISOClass.GetWork(beldenoISOClass.h1);
                     if (fG01)
                     {
                         if (beldenoISOClass.fTesta == 0)
                         {
-                            str = str + " V" + posV.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                            output = output + " V" + posV.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                         }
                         else if (beldenoISOClass.fTesta == 1)
                         {
                             // With fTesta 1 the V value is written under the U letter.
-                            str = str + " U" + posV.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                            output = output + " U" + posV.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                         }
-                        flag = true;
+                        rewritten = true;
                     }
                 }
             }
-            if (flag)
+            if (rewritten)
             {
                 // lastVel is 0 after a rapid Z, and nothing is appended then. X or Y must be
                 // present in the source line itself, not merely known from earlier.
-                if ((lastVel > 0.0) && ((ip_ConvRigaASCII_NUM(out num, Comando, "X") == 1) || (ip_ConvRigaASCII_NUM(out num, Comando, "Y") == 1)))
+                if ((lastVel > 0.0) && ((ip_ConvRigaASCII_NUM(out value, Comando, "X") == 1) || (ip_ConvRigaASCII_NUM(out value, Comando, "Y") == 1)))
                 {
                     // Planar distance from the last G00 end point, not from the previous move.
                     // Example: from (0,0) to (6,8) it is 10.
-                    double num2 = Math.Sqrt(((posX - beldenoISOClass.last_g0_posX) * (posX - beldenoISOClass.last_g0_posX)) + ((posY - beldenoISOClass.last_g0_posY) * (posY - beldenoISOClass.last_g0_posY)));
+                    double dist = Math.Sqrt(((posX - beldenoISOClass.last_g0_posX) * (posX - beldenoISOClass.last_g0_posX)) + ((posY - beldenoISOClass.last_g0_posY) * (posY - beldenoISOClass.last_g0_posY)));
                     // F is emitted for every G01, for a G00 shorter than 10, or for a G00 that
                     // just received a new feed. A G00 of 10 or more without a feed change gets no
                     // F.
-                    if (((g != 0L) || (num2 < 10.0)) | flag2)
+                    if (((g != 0L) || (dist < 10.0)) | g0FeedChange)
                     {
-                        flag2 = false;
-                        str = str + " F" + lastVel.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                        g0FeedChange = false;
+                        output = output + " F" + lastVel.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                     }
                     if (g == 0L)
                     {
-                        flag2 = false;
+                        g0FeedChange = false;
                         // The A word carries the rapid travel distance just computed.
-                        str = str + " A" + num2.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                        output = output + " A" + dist.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                     }
                 }
-                Comando = str;
+                Comando = output;
                 // A G00 becomes the new reference point for distances and for seeding the biarc
                 // queue on its next addition.
                 if (g == 0L)
@@ -195,15 +195,15 @@ namespace dorvoNix
                     beldenoISOClass.fCountPoint = beldenoISOClass.fCountPoint + 1;
                 }
             }
-            else if (flag2)
+            else if (g0FeedChange)
             {
                 // Feed change with no axis word: send just the F command so the new speed still
                 // reaches the machine.
-                flag = true;
+                rewritten = true;
                 Comando = "F" + lastVel.ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
             }
-            beldenoISOClass.ReportPoint(str2);
-            return flag;
+            beldenoISOClass.ReportPoint(pointText);
+            return rewritten;
         }
 
         /// <summary>
@@ -215,12 +215,12 @@ namespace dorvoNix
         {
             var1 = 0f;
             var2 = 0f;
-            short num = -1;
+            short retVal = -1;
             int index = str.IndexOf(key);
             if (index >= 0)
             {
                 StringBuilder builder = new StringBuilder();
-                short num3 = 0;
+                short digits = 0;
                 // Skips spaces after the key. The bound stops one short of the end, so a key
                 // followed only by spaces reads no digits.
                 for (index += key.Length; (index < (str.Length - 1)) && (' ' == str[index]); index++)
@@ -231,26 +231,26 @@ namespace dorvoNix
                     builder.Append(str[index++]);
                     // A number longer than IP_MAX_STR_ISO characters returns 0 with the values
                     // left at 0.
-                    if ((num3 = (short) (num3 + 1)) > beldenoISOClass.IP_MAX_STR_ISO)
+                    if ((digits = (short) (digits + 1)) > beldenoISOClass.IP_MAX_STR_ISO)
                     {
                         return 0;
                     }
                 }
-                if (num3 > 0)
+                if (digits > 0)
                 {
                     float.TryParse(Convert.ToString(builder).Split(new char[] { ',' })[0].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out var1);
                     if (Convert.ToString(builder).IndexOf(',') >= 0)
                     {
                         float.TryParse(Convert.ToString(builder).Split(new char[] { ',' })[1].Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut), out var2);
                     }
-                    num = 1;
+                    retVal = 1;
                 }
                 else
                 {
-                    num = 0;
+                    retVal = 0;
                 }
             }
-            return num;
+            return retVal;
         }
 
         /// <summary>
@@ -262,37 +262,37 @@ namespace dorvoNix
         public static short ip_ConvRigaASCII_NUM(out float var, string str, string key)
         {
             var = 0f;
-            short num = -1;
+            short retVal = -1;
             int index = str.IndexOf(key);
             if (index >= 0)
             {
                 StringBuilder builder = new StringBuilder();
-                short num3 = 0;
+                short digits = 0;
                 for (index += key.Length; (index < (str.Length - 1)) && (' ' == str[index]); index++)
                 {
                 }
                 while ((str.Length > index) && (str.Substring(index, 1).IndexOfAny(".+-1234567890".ToCharArray()) >= 0))
                 {
                     builder.Append(str[index++]);
-                    if ((num3 = (short) (num3 + 1)) > beldenoISOClass.IP_MAX_STR_ISO)
+                    if ((digits = (short) (digits + 1)) > beldenoISOClass.IP_MAX_STR_ISO)
                     {
                         return 0;
                     }
                 }
-                if (num3 > 0)
+                if (digits > 0)
                 {
                     // Converts the machine decimal separator to the one float.TryParse expects in
                     // the current culture.
                     builder.Replace(beldenoISOClass.nDecIn, beldenoISOClass.nDecOut);
                     float.TryParse(Convert.ToString(builder), out var);
-                    num = 1;
+                    retVal = 1;
                 }
                 else
                 {
-                    num = 0;
+                    retVal = 0;
                 }
             }
-            return num;
+            return retVal;
         }
 
         /// <summary>
@@ -303,43 +303,42 @@ namespace dorvoNix
         /// </summary>
         public static short ip_ConvRigaASCII_MAT(out float var, string str, string key)
         {
-            int num;
-            int num2;
-            short num4 = -1;
+            int firstClose;
+            int secondClose;
+            short retVal = -1;
             var = 0f;
-            string str2 = str;
-            int startIndex = str2.IndexOf(key);
+            int startIndex = str.IndexOf(key);
             if (startIndex < 0)
             {
-                return num4;
+                return retVal;
             }
             startIndex += key.Length;
-            startIndex = str2.IndexOf("[", startIndex);
+            startIndex = str.IndexOf("[", startIndex);
             if (startIndex < 0)
             {
-                return num4;
+                return retVal;
             }
             startIndex++;
-            if ((num = str2.IndexOf("]", startIndex)) < 0)
+            if ((firstClose = str.IndexOf("]", startIndex)) < 0)
             {
-                return num4;
+                return retVal;
             }
-            float.TryParse(str2.Substring(startIndex, num - startIndex), out var);
-            startIndex = num + 1;
-            startIndex = str2.IndexOf("[", startIndex);
+            float.TryParse(str.Substring(startIndex, firstClose - startIndex), out var);
+            startIndex = firstClose + 1;
+            startIndex = str.IndexOf("[", startIndex);
             if (startIndex < 0)
             {
-                return num4;
+                return retVal;
             }
             startIndex++;
-            if ((num2 = str2.IndexOf("]", startIndex)) < 0)
+            if ((secondClose = str.IndexOf("]", startIndex)) < 0)
             {
-                return num4;
+                return retVal;
             }
-            float.TryParse(str2.Substring(startIndex, num2 - startIndex), out float num5);
-            if (num5 != 2f)
+            float.TryParse(str.Substring(startIndex, secondClose - startIndex), out float secondValue);
+            if (secondValue != 2f)
             {
-                return num4;
+                return retVal;
             }
             if (((var >= 0f) && (var <= 590f)) || ((var >= 991f) && (var <= 999f)))
             {
@@ -352,9 +351,9 @@ namespace dorvoNix
             if ((var >= 600f) && (var <= 990f))
             {
                 var += 100f;
-                num4 = 1;
+                retVal = 1;
             }
-            return num4;
+            return retVal;
         }
 
         /// <summary>
@@ -390,58 +389,58 @@ namespace dorvoNix
 
         /// <summary>
         /// BIARC_GetBiarcString fills up to two null-terminated ASCII buffers of 100 bytes. Its
-        /// return value is the count to send and must not exceed 2, the size of strArray. A buffer
+        /// return value is the count to send and must not exceed 2, the size of segments. A buffer
         /// with no terminator is read over all 100 bytes.
         /// </summary>
         public static unsafe bool InterIso_scaricaBiarco(ref uint Result)
         {
             StringBuilder builder = new StringBuilder();
-            string[] strArray = new string[2];
-            byte[] numArray = new byte[100];
-            byte[] numArray2 = new byte[100];
-            int num;
-            fixed (byte* numRef = numArray)
+            string[] segments = new string[2];
+            byte[] buffer1 = new byte[100];
+            byte[] buffer2 = new byte[100];
+            int count;
+            fixed (byte* ptr1 = buffer1)
             {
-                fixed (byte* numRef2 = numArray2)
+                fixed (byte* ptr2 = buffer2)
                 {
-                    num = InterIso.BIARC_GetBiarcString(numRef, numRef2);
+                    count = InterIso.BIARC_GetBiarcString(ptr1, ptr2);
                 }
             }
-            if (num > 0)
+            if (count > 0)
             {
                 builder.Clear();
-                for (int i = 0; i < numArray.Length; i++)
+                for (int i = 0; i < buffer1.Length; i++)
                 {
-                    if (numArray[i] == 0)
+                    if (buffer1[i] == 0)
                     {
                         break;
                     }
-                    builder.Append(Convert.ToChar(numArray[i]));
+                    builder.Append(Convert.ToChar(buffer1[i]));
                 }
-                strArray[0] = Convert.ToString(builder);
+                segments[0] = Convert.ToString(builder);
                 // Each G01 produced by the fitter is counted, even if sending it fails later.
-                if (strArray[0].Contains("G01"))
+                if (segments[0].Contains("G01"))
                 {
                     beldenoISOClass.fCountG1Biarc++;
                 }
                 builder.Clear();
-                for (int j = 0; j < numArray2.Length; j++)
+                for (int j = 0; j < buffer2.Length; j++)
                 {
-                    if (numArray2[j] == 0)
+                    if (buffer2[j] == 0)
                     {
                         break;
                     }
-                    builder.Append(Convert.ToChar(numArray2[j]));
+                    builder.Append(Convert.ToChar(buffer2[j]));
                 }
-                strArray[1] = Convert.ToString(builder);
-                if (strArray[1].Contains("G01"))
+                segments[1] = Convert.ToString(builder);
+                if (segments[1].Contains("G01"))
                 {
                     beldenoISOClass.fCountG1Biarc++;
                 }
-                for (short k = 0; k < num; k = (short) (k + 1))
+                for (short k = 0; k < count; k = (short) (k + 1))
                 {
                     beldenoISOClass.ReportCmd("spedisci 3 " + k.ToString(), true);
-                    if (!InterIso_spedisciComando(strArray[k], ref Result))
+                    if (!InterIso_spedisciComando(segments[k], ref Result))
                     {
                         return false;
                     }
@@ -457,92 +456,91 @@ namespace dorvoNix
         /// </summary>
         public static bool InterIso_gestioneAggiuntaPunto(ref uint Result)
         {
-            bool flag;
-            bool fTangenzialitaOn;
+            bool retry;
+            bool sendOk;
             Result = 0;
             if (InterIso.BIARC_IsEmpty() && fAddPoint)
             {
                 fAddPoint = false;
-                flag = false;
-                fTangenzialitaOn = true;
+                retry = false;
+                sendOk = true;
                 do
                 {
-                    // Return code 2 means the same point must be offered again with the flag set.
-                    // The loop therefore repeats only while flag is true and every send succeeded.
+                    // Return code 2 means the same point must be offered again with retry set.
+                    // The loop therefore repeats only while retry is true and every send succeeded.
                     // Any other code, including one not listed, ends the loop after one pass.
-                    switch (InterIso.BIARC_AddPoint(beldenoISOClass.last_g0_posX, beldenoISOClass.last_g0_posY, flag))
+                    switch (InterIso.BIARC_AddPoint(beldenoISOClass.last_g0_posX, beldenoISOClass.last_g0_posY, retry))
                     {
                         case 0:
                             continue;
 
                         case 1:
-                            fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
+                            sendOk = InterIso_scaricaBiarco(ref Result);
                             continue;
 
                         case 2:
-                            fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
-                            flag = true;
+                            sendOk = InterIso_scaricaBiarco(ref Result);
+                            retry = true;
                             continue;
 
                         case 3:
-                            flag = false;
+                            retry = false;
                             continue;
 
                         case 4:
-                            fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
-                            flag = false;
+                            sendOk = InterIso_scaricaBiarco(ref Result);
+                            retry = false;
                             continue;
 
                         case 5:
-                            fTangenzialitaOn = InterIso_gestioneSvuotamentoBuffer(ref Result);
-                            flag = false;
+                            sendOk = InterIso_gestioneSvuotamentoBuffer(ref Result);
+                            retry = false;
                             continue;
                     }
                 }
-                while (flag & fTangenzialitaOn);
-                if (!fTangenzialitaOn)
+                while (retry & sendOk);
+                if (!sendOk)
                 {
-                    return fTangenzialitaOn;
+                    return sendOk;
                 }
             }
-            flag = false;
-            fTangenzialitaOn = true;
+            retry = false;
+            sendOk = true;
             do
             {
-                switch (InterIso.BIARC_AddPoint(posX, posY, flag))
+                switch (InterIso.BIARC_AddPoint(posX, posY, retry))
                 {
                     case 0:
                         continue;
 
                     case 1:
-                        fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
+                        sendOk = InterIso_scaricaBiarco(ref Result);
                         continue;
 
                     case 2:
-                        fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
-                        flag = true;
+                        sendOk = InterIso_scaricaBiarco(ref Result);
+                        retry = true;
                         continue;
 
                     case 3:
-                        flag = false;
+                        retry = false;
                         continue;
 
                     case 4:
-                        fTangenzialitaOn = InterIso_scaricaBiarco(ref Result);
-                        flag = false;
+                        sendOk = InterIso_scaricaBiarco(ref Result);
+                        retry = false;
                         continue;
 
                     case 5:
-                        fTangenzialitaOn = InterIso_gestioneSvuotamentoBuffer(ref Result);
-                        flag = false;
+                        sendOk = InterIso_gestioneSvuotamentoBuffer(ref Result);
+                        retry = false;
                         continue;
                 }
             }
-            while (flag & fTangenzialitaOn);
-            // Tangency is reapplied from the global setting after each point. The local variable
-            // of the same name only carries the send result.
+            while (retry & sendOk);
+            // Tangency is reapplied from the global setting after each point.
             InterIso.BIARC_SetTangenza(beldenoISOClass.fTangenzialitaOn);
-            return fTangenzialitaOn;
+            return sendOk;
         }
 
         /// <summary>
@@ -552,10 +550,10 @@ namespace dorvoNix
         /// </summary>
         public static bool InterIso_gestioneSvuotamentoBuffer(ref uint Result)
         {
-            bool flag;
+            bool lastSendOk;
             Result = 0;
-            bool flag2 = true;
-            bool flag3 = true;
+            bool draining = true;
+            bool sendOk = true;
             do
             {
                 switch (InterIso.BIARC_EmptyQueue())
@@ -564,32 +562,32 @@ namespace dorvoNix
                         continue;
 
                     case 1:
-                        flag3 = InterIso_scaricaBiarco(ref Result);
+                        sendOk = InterIso_scaricaBiarco(ref Result);
                         continue;
 
                     case 2:
-                        flag3 = InterIso_scaricaBiarco(ref Result);
+                        sendOk = InterIso_scaricaBiarco(ref Result);
                         continue;
 
                     case 3:
                         continue;
 
                     case 4:
-                        flag3 = InterIso_scaricaBiarco(ref Result);
+                        sendOk = InterIso_scaricaBiarco(ref Result);
                         continue;
 
                     case 6:
-                        flag2 = false;
+                        draining = false;
                         continue;
 
                     case 7:
-                        flag3 = InterIso_scaricaBiarco(ref Result);
-                        flag2 = false;
+                        sendOk = InterIso_scaricaBiarco(ref Result);
+                        draining = false;
                         continue;
                 }
             }
-            while (flag2 & (flag = flag3));
-            return flag;
+            while (draining & (lastSendOk = sendOk));
+            return lastSendOk;
         }
 
         public static bool ListInsert(ref string cmd)
@@ -623,60 +621,58 @@ namespace dorvoNix
         /// </summary>
         public static System.Drawing.Point Centro_Raggio(double rag, double xi, double xf, double yi, double yf, short con)
         {
-            double num4;
+            double tmp;
             Point point = new Point
             {
                 X = 0,
                 Y = 0
             };
-            double y = yi;
-            double num5 = yf;
             rag = Math.Round(rag, 2);
-            double num6 = xf - xi;
-            double num7 = num5 - y;
-            double num8 = Math.Sqrt((num6 * num6) + (num7 * num7)) / 2.0;
-            num8 = Math.Round(num8, 2);
+            double dx = xf - xi;
+            double dy = yf - yi;
+            double halfChord = Math.Sqrt((dx * dx) + (dy * dy)) / 2.0;
+            halfChord = Math.Round(halfChord, 2);
             // A radius shorter than half the chord is stretched to half the chord with its sign
             // kept, so the centre lands on the chord midpoint. Example: from (0,0) to (10,0) with
             // rag 3 this gives rag 5 and centre (5,0), returned as (50000,0).
-            if ((rag < num8) && (rag > -num8))
+            if ((rag < halfChord) && (rag > -halfChord))
             {
-                rag = (rag / Math.Abs(rag)) * num8;
+                rag = (rag / Math.Abs(rag)) * halfChord;
             }
-            if ((num4 = rag) < 0.0)
+            if ((tmp = rag) < 0.0)
             {
-                num4 = -num4;
+                tmp = -tmp;
             }
-            if ((num4 >= num8) && (num8 > 0.0))
+            if ((tmp >= halfChord) && (halfChord > 0.0))
             {
-                double num3;
-                double a = Math.Atan2(num7, num6);
-                // This projection equals the half chord length. num10 is the perpendicular offset
+                double side;
+                double angle = Math.Atan2(dy, dx);
+                // This projection equals the half chord length. perp is the perpendicular offset
                 // sqrt(r² - h²) from the midpoint.
-                double num9 = ((num6 * Math.Cos(a)) + (num7 * Math.Sin(a))) / 2.0;
-                num9 = Math.Round(num9, 2);
-                double num10 = Math.Sqrt((rag * rag) - (num9 * num9));
-                num10 = Math.Round(num10, 2);
+                double halfProj = ((dx * Math.Cos(angle)) + (dy * Math.Sin(angle))) / 2.0;
+                halfProj = Math.Round(halfProj, 2);
+                double perp = Math.Sqrt((rag * rag) - (halfProj * halfProj));
+                perp = Math.Round(perp, 2);
                 if (con == 0)
                 {
-                    num3 = -rag / Math.Abs(rag);
+                    side = -rag / Math.Abs(rag);
                 }
                 else
                 {
-                    num3 = rag / Math.Abs(rag);
+                    side = rag / Math.Abs(rag);
                 }
-                num4 = (((num9 * Math.Cos(a)) - ((num3 * num10) * Math.Sin(a))) + xi);
-                point.X = (int) (num4 * 10000.0);
-                num4 = ((((num3 * num10) * Math.Cos(a)) + (num9 * Math.Sin(a))) + y);
-                point.Y = (int) (num4 * 10000.0);
+                tmp = (((halfProj * Math.Cos(angle)) - ((side * perp) * Math.Sin(angle))) + xi);
+                point.X = (int) (tmp * 10000.0);
+                tmp = ((((side * perp) * Math.Cos(angle)) + (halfProj * Math.Sin(angle))) + yi);
+                point.Y = (int) (tmp * 10000.0);
             }
             else
             {
-                rag = num8;
-                num4 = xi;
-                point.X = (int) (num4 * 10000.0);
-                num4 = y;
-                point.Y = (int) (num4 * 10000.0);
+                rag = halfChord;
+                tmp = xi;
+                point.X = (int) (tmp * 10000.0);
+                tmp = yi;
+                point.Y = (int) (tmp * 10000.0);
             }
             return point;
         }
@@ -687,50 +683,45 @@ namespace dorvoNix
         /// </summary>
         public static System.Drawing.Point InfoArco(double rag, double xi, double xf, double yi, double yf, short con)
         {
-            double a = 0.0;
-            double num2 = 0.0;
-            Point point = new Point();
-            Point point2 = new Point();
-            point = Centro_Raggio(rag, xi, xf, yi, yf, con);
-            double num3 = yi;
-            double num4 = yf;
-            double num5 = ((float) point.Y) / 10000f;
-            double num6 = ((float) point.X) / 10000f;
+            double startAngle = 0.0;
+            double endAngle = 0.0;
+            Point angles = new Point();
+            Point centre = Centro_Raggio(rag, xi, xf, yi, yf, con);
+            double cy = centre.Y / 10000f;
+            double cx = centre.X / 10000f;
             try
             {
-                a = Math.Atan2(num3 - num5, xi - num6);
-                num2 = Math.Atan2(num4 - num5, xf - num6);
+                startAngle = Math.Atan2(yi - cy, xi - cx);
+                endAngle = Math.Atan2(yf - cy, xf - cx);
             }
             catch
             {
             }
             // Shifts the start angle by a full turn so that con 1 gives end < start and con 0
             // gives start < end.
-            if ((con == 1) && (a < num2))
+            if ((con == 1) && (startAngle < endAngle))
             {
-                a += 6.2831853;
+                startAngle += 6.2831853;
             }
-            if ((con == 0) && (a > num2))
+            if ((con == 0) && (startAngle > endAngle))
             {
-                a -= 6.2831853;
+                startAngle -= 6.2831853;
             }
             // The quarter-turn shift follows the sweep direction, so each angle becomes the
             // tangent direction at that point, not the radius direction.
-            if (num2 < a)
+            if (endAngle < startAngle)
             {
-                a -= 1.570796325;
-                num2 -= 1.570796325;
+                startAngle -= 1.570796325;
+                endAngle -= 1.570796325;
             }
             else
             {
-                a += 1.570796325;
-                num2 += 1.570796325;
+                startAngle += 1.570796325;
+                endAngle += 1.570796325;
             }
-            double num = a;
-            point2.X = (int) (num * 10000.0);
-            num = num2;
-            point2.Y = (int) (num * 10000.0);
-            return point2;
+            angles.X = (int) (startAngle * 10000.0);
+            angles.Y = (int) (endAngle * 10000.0);
+            return angles;
         }
 
         /// <summary>
