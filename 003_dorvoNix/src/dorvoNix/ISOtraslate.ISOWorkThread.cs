@@ -336,9 +336,9 @@ namespace dorvoNix
                                             {
                                                 if (!beldenoISOClass.GetIsoLoading(beldenoISOClass.h1))
                                                 {
-                                                    string[] array = new string[txOut.Count];
-                                                    txOut.CopyTo(array);
-                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", array);
+                                                    string[] lines = new string[txOut.Count];
+                                                    txOut.CopyTo(lines);
+                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", lines);
                                                     beldenoISOClass.ReportCmd("***** INVIO FILE TEMP : temp$" + fnum + ".iso", true);
                                                     System.Threading.Thread.Sleep(1);
                                                     // fnum advances only after the board accepts the
@@ -395,9 +395,9 @@ namespace dorvoNix
                                             {
                                                 if (!beldenoISOClass.GetIsoLoading(beldenoISOClass.h1))
                                                 {
-                                                    string[] array = new string[txOut.Count];
-                                                    txOut.CopyTo(array);
-                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", array);
+                                                    string[] lines = new string[txOut.Count];
+                                                    txOut.CopyTo(lines);
+                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", lines);
                                                     beldenoISOClass.ReportCmd("***** INVIO FILE TEMP : temp$" + fnum + ".iso", true);
                                                     System.Threading.Thread.Sleep(1);
                                                     if (beldenoISOClass.SetIsoList(beldenoISOClass.h1, beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso"))
@@ -488,9 +488,9 @@ namespace dorvoNix
                                             {
                                                 if (!beldenoISOClass.GetIsoLoading(beldenoISOClass.h1))
                                                 {
-                                                    string[] array = new string[txOut.Count];
-                                                    txOut.CopyTo(array);
-                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", array);
+                                                    string[] lines = new string[txOut.Count];
+                                                    txOut.CopyTo(lines);
+                                                    File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", lines);
                                                     beldenoISOClass.ReportCmd("***** INVIO FILE TEMP : temp$" + fnum + ".iso", true);
                                                     System.Threading.Thread.Sleep(1);
                                                     if (beldenoISOClass.SetIsoList(beldenoISOClass.h1, beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso"))
@@ -632,9 +632,9 @@ namespace dorvoNix
                     {
                         if (!beldenoISOClass.GetIsoLoading(beldenoISOClass.h1))
                         {
-                            string[] array = new string[txOut.Count];
-                            txOut.CopyTo(array);
-                            File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", array);
+                            string[] lines = new string[txOut.Count];
+                            txOut.CopyTo(lines);
+                            File.WriteAllLines(beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso", lines);
                             beldenoISOClass.ReportCmd("***** INVIO FILE TEMP : temp$" + fnum + ".iso", true);
                             if (beldenoISOClass.SetIsoList(beldenoISOClass.h1, beldenoISOClass.BASETEMPFILE + "\\temp$" + fnum + ".iso"))
                             {
@@ -682,8 +682,8 @@ namespace dorvoNix
 
             while (File.Exists(path + "\\temp$" + fnum + ".iso"))
             {
-                string[] array = File.ReadAllLines(path + "\\temp$" + fnum + ".iso");
-                foreach (string e in array)
+                string[] lines = File.ReadAllLines(path + "\\temp$" + fnum + ".iso");
+                foreach (string e in lines)
                 {
                     if (e.Length > 1)
                     {
@@ -700,13 +700,13 @@ namespace dorvoNix
         public static string[] RecoveryIsoFile(string path)
         {
             int fnum = 1;
-            string[] array;
+            string[] lines;
             List<string> appo = new List<string>();
 
             while (File.Exists(path + "\\temp$" + fnum + ".iso"))
             {
-                array = File.ReadAllLines(path + "\\temp$" + fnum + ".iso");
-                foreach (string e in array)
+                lines = File.ReadAllLines(path + "\\temp$" + fnum + ".iso");
+                foreach (string e in lines)
                 {
                     if (e.Length > 1)
                     {

@@ -36,11 +36,11 @@ namespace Remoto
         /// <summary>Four bytes of 32 bits read one by one (bit n-1 for line n).</summary>
         private static string Maschera(Func<ushort, bool> bit)
         {
-            byte[] b = new byte[4];
+            byte[] bytes = new byte[4];
             if (Scheda)
                 for (ushort n = 1; n <= 32; n++)
-                    if (bit(n)) b[(n - 1) / 8] |= (byte)(1 << ((n - 1) % 8));
-            return b[0] + ";" + b[1] + ";" + b[2] + ";" + b[3];
+                    if (bit(n)) bytes[(n - 1) / 8] |= (byte)(1 << ((n - 1) % 8));
+            return bytes[0] + ";" + bytes[1] + ";" + bytes[2] + ";" + bytes[3];
         }
 
         /// <summary>
