@@ -99,7 +99,7 @@ public partial class ISOtraslate
                                     // Acceleration scales inversely with lastAcc[ASSEX]. For
                                     // example, CoeffAccM56 = 3 and lastAcc = 0.5 give
                                     // 1000*3/(60*0.5) = 100.
-                                    fAccXY = 1000 * (float) beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
+                                    fAccXY = 1000 * beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
                                     // A zero fAccXY means "no change". Matching the value already
                                     // sent suppresses a redundant G600.
                                     if (fAccXY == beldenoISOClass.lastAccSet) fAccXY = 0;
@@ -182,7 +182,7 @@ public partial class ISOtraslate
                                 float newAccXY;
                                 if (beldenoISOClass.canSpeedMode()) //SPEED MODE canSpeedMode
                                     {
-                                    newAccXY = 1000 * (float) beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
+                                    newAccXY = 1000 * beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
                                     fAccXY = newAccXY;
                                     if (fAccXY == beldenoISOClass.lastAccSet) fAccXY = 0;
                                     }
@@ -228,7 +228,7 @@ public partial class ISOtraslate
                                         {
                                         if (beldenoISOClass.canSpeedMode()) //SPEED MODE canSpeedMode
                                             {
-                                            fAccXY = 1000 * (float)beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
+                                            fAccXY = 1000 * beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
                                             if (fAccXY == beldenoISOClass.lastAccSet) fAccXY = 0;
                                             }
                                         else
@@ -313,7 +313,7 @@ public partial class ISOtraslate
                                 float urmtmpAccXY=0;//forzatura accelerazione di ritardo
                                 double umrUnittmpAccXY;
                                 if (beldenoISOClass.canSpeedMode()) //SPEED MODE canSpeedMode
-                                    urmtmpAccXY = 1000 * (float)beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
+                                    urmtmpAccXY = 1000 * beldenoISOClass.CoeffAccM56 / (60 * lastAcc[ASSEX]);
                                 else
                                     //profili normali
                                     urmtmpAccXY = 1000 * (float)beldenoISOClass.m_dRapp / (60 * lastAcc[ASSEX]);
@@ -610,8 +610,8 @@ public partial class ISOtraslate
                             // as radians times 10000. Point holds integers, so the angles carry
                             // 0.0001 rad resolution. The last argument is 1 for G02 and 0 for G03.
                             Point currentPoint = InfoArco(raggioini, Xini, Xfine, Yini, Yfine, 1);
-                            Zini = (float)(currentPoint.X / 10000f);
-                            Zfine = (float)(currentPoint.Y / 10000f);
+                            Zini = currentPoint.X / 10000f;
+                            Zfine = currentPoint.Y / 10000f;
                             //solo definisco la nuova posizione dell'utensile, non il prox
                             XCorreIni = (float)(Xini - beldenoISOClass.OffsetT * Math.Sin(Zini));
                             // Arc offsets use the tangent at each end, not one heading as straight
@@ -649,8 +649,8 @@ public partial class ISOtraslate
                         else
                             {
                             Point currentPoint = InfoArco(raggioini, Xini, Xfine, Yini, Yfine, 1);
-                            Zini = (float)(currentPoint.X / 10000f);
-                            Zfine = (float)(currentPoint.Y / 10000f);
+                            Zini = currentPoint.X / 10000f;
+                            Zfine = currentPoint.Y / 10000f;
                             XCorreIni = (float)(Xini + beldenoISOClass.OffsetL * Math.Cos(Zini) - beldenoISOClass.OffsetT * Math.Sin(Zini));
                             YCorreIni = (float)(Yini + beldenoISOClass.OffsetL * Math.Sin(Zini) + beldenoISOClass.OffsetT * Math.Cos(Zini));
                             msg2 = "G00X" + XCorreIni.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreIni.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;
@@ -687,8 +687,8 @@ public partial class ISOtraslate
                         if ((beldenoISOClass.Livello > 17) && (Math.Abs(beldenoISOClass.OffsetL) < Math.Abs(beldenoISOClass.fLimiteOffsetLdinamico)))
                             {
                             Point currentPoint = InfoArco(raggioini, Xini, Xfine, Yini, Yfine, 0);
-                            Zini = (float)(currentPoint.X / 10000f);
-                            Zfine = (float)(currentPoint.Y / 10000f);
+                            Zini = currentPoint.X / 10000f;
+                            Zfine = currentPoint.Y / 10000f;
                             //solo definisco la nuova posizione dell'utensile, non il prox
                             XCorreIni = (float)(Xini - beldenoISOClass.OffsetT * Math.Sin(Zini));
                             YCorreIni = (float)(Yini + beldenoISOClass.OffsetT * Math.Cos(Zini));
@@ -723,8 +723,8 @@ public partial class ISOtraslate
                         else
                             {
                             Point currentPoint = InfoArco(raggioini, Xini, Xfine, Yini, Yfine, 0);
-                            Zini = (float)(currentPoint.X / 10000f);
-                            Zfine = (float)(currentPoint.Y / 10000f);
+                            Zini = currentPoint.X / 10000f;
+                            Zfine = currentPoint.Y / 10000f;
                             XCorreIni = (float)(Xini + beldenoISOClass.OffsetL * Math.Cos(Zini) - beldenoISOClass.OffsetT * Math.Sin(Zini));
                             YCorreIni = (float)(Yini + beldenoISOClass.OffsetL * Math.Sin(Zini) + beldenoISOClass.OffsetT * Math.Cos(Zini));
                             msg2 = "G00X" + XCorreIni.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + "Y" + YCorreIni.ToString("0.000").Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn) + Environment.NewLine;

@@ -862,7 +862,7 @@ namespace dorvoNix
                     // old sub-board the range is 0..100 percent. For example, min 1000, max 3000
                     // and S2000 give 50. Other boards scale to PointMaxFresa, clamped to 0..5000.
                     // Nothing is sent here, and M3 uses speedM later.
-                    float f = ((float)value - beldenoISOClass.GiriMinFresa) * 100 / (beldenoISOClass.GiriMaxFresa - beldenoISOClass.GiriMinFresa);
+                    float f = (value - beldenoISOClass.GiriMinFresa) * 100 / (beldenoISOClass.GiriMaxFresa - beldenoISOClass.GiriMinFresa);
                     if (f > 100)
                         f = 100;
                     if (f < 0)
@@ -871,7 +871,7 @@ namespace dorvoNix
                 }
                 else
                 {
-                    float f = ((float)value - beldenoISOClass.GiriMinFresa) * beldenoISOClass.PointMaxFresa / (beldenoISOClass.GiriMaxFresa - beldenoISOClass.GiriMinFresa);
+                    float f = (value - beldenoISOClass.GiriMinFresa) * beldenoISOClass.PointMaxFresa / (beldenoISOClass.GiriMaxFresa - beldenoISOClass.GiriMinFresa);
                     if (f > 5000)
                         f = 5000;
                     if (f < 0)
@@ -1259,7 +1259,7 @@ namespace dorvoNix
                             if (lastAcc[(int)ASSEX] > 0)
                             {
                                 if (beldenoISOClass.canSpeedMode())
-                                    value = (1000 * (float)beldenoISOClass.CoeffAccM56) / (60 * lastAcc[(int)ASSEX]);
+                                    value = (1000 * beldenoISOClass.CoeffAccM56) / (60 * lastAcc[(int)ASSEX]);
                                 else
                                     value = (1000 * (float)beldenoISOClass.m_dRapp) / (60 * lastAcc[(int)ASSEX]);
                                 InterIso.BIARC_SetAccel(value, 0, beldenoISOClass.m_divBiarcAcc);
