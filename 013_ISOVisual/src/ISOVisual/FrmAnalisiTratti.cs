@@ -118,16 +118,14 @@ namespace ISOVisual
         }
         private List<ITEM_INFO_TRACCIATO> checkFile(string ISOpath)
         {
-            string[] filestr = new string[15000];
-            filestr = File.ReadAllLines(ISOpath);
-            return checkFileList(filestr);
+            return checkFileList(File.ReadAllLines(ISOpath));
         }
         /// <summary>
         /// Parses a whole program. Motion mode, X, Y, Z, R, F and N stay modal across lines,
         /// because they are declared outside the line loop. A line that sets only Y therefore
         /// reuses the last X.
         /// </summary>
-        private List<ITEM_INFO_TRACCIATO> checkFileList(string[] num)
+        private List<ITEM_INFO_TRACCIATO> checkFileList(string[] lines)
         { //checkFileList
             string[] stringhe = new string[10];
             bool rapid = false;
@@ -208,7 +206,7 @@ namespace ISOVisual
 
             // Each line is cut into at most 10 words, as noted below. Any further words on the
             // line are ignored.
-            for (long count = 0; count < num.Length; count++)
+            for (long count = 0; count < lines.Length; count++)
             {
                 start = 0;
                 nElement = 0;
@@ -223,20 +221,20 @@ namespace ISOVisual
                     // while start is 0. Each stored word runs from one stop letter up to the next.
                     // The final word is taken with Substring(end) once no further letter is found.
                     start = pos + 1;
-                    pos = num[count].IndexOfAny(stopchar, start);
+                    pos = lines[count].IndexOfAny(stopchar, start);
                     if (pos == -1)
                     {
-                        if (end < num[count].Length) stringhe[nElement++] = num[count].Substring(end);
+                        if (end < lines[count].Length) stringhe[nElement++] = lines[count].Substring(end);
                         break;
                     }
 
                     // The word before a comment is kept, the comment is skipped as a whole, and end
                     // moves past ')'. If ')' is missing, the rest of the line is dropped.
-                    if (num[count][pos] == stopchar[10])
+                    if (lines[count][pos] == stopchar[10])
                     {
-                        if (start > 0 && pos > end) stringhe[nElement++] = num[count].Substring(end, pos - end);
+                        if (start > 0 && pos > end) stringhe[nElement++] = lines[count].Substring(end, pos - end);
                         //salta la parentisi con word G
-                        pos = num[count].IndexOfAny(stopchar2, pos + 1);
+                        pos = lines[count].IndexOfAny(stopchar2, pos + 1);
                         if (pos == -1)
                         {
                             //errore no parentesi di chiusura
@@ -250,7 +248,7 @@ namespace ISOVisual
                     {
                         if (start > 0)
                         {
-                            stringhe[nElement++] = num[count].Substring(end, (pos - end));
+                            stringhe[nElement++] = lines[count].Substring(end, (pos - end));
                             end = pos;
                         }
                     }
@@ -258,7 +256,7 @@ namespace ISOVisual
                 // Blank lines and comment-only lines give no word and produce no segment.
                 if (nElement == 0 || stringhe[nElement - 1].Length == 0)
                 {
-                    //nessuna word nel num[count]
+                    //nessuna word nel lines[count]
                     //non faccio nulla e vado al numero di linea successivo 
                 }
                 else
@@ -386,7 +384,7 @@ namespace ISOVisual
                         i.angoloFine = ang;
                         i.lenght = distLin(xi, yi, xf, yf);
                         i.feed = feed;
-                        i.line = num[count];
+                        i.line = lines[count];
                         tracciato.Add(i);
                         // The end point becomes the start of the next segment. Without this step,
                         // every segment would be measured from the first point.
@@ -404,7 +402,7 @@ namespace ISOVisual
                         i.angoloFine = ang;
                         i.lenght = distLin(xi, yi, xf, yf);
                         i.feed = feed;
-                        i.line = num[count];
+                        i.line = lines[count];
                         tracciato.Add(i);
                         xi = xf;
                         yi = yf;
@@ -435,7 +433,7 @@ namespace ISOVisual
                         i.centroY = centroY;
                         i.lenght = distArc(R,Math.Abs(angFin-angIni));
                         i.feed = feed;
-                        i.line = num[count];
+                        i.line = lines[count];
                         tracciato.Add(i);
                         xi = xf;
                         yi = yf;
@@ -463,7 +461,7 @@ namespace ISOVisual
                         i.centroY = centroY;
                         i.lenght = distArc(R, Math.Abs(angFin - angIni));
                         i.feed = feed;
-                        i.line = num[count];
+                        i.line = lines[count];
                         tracciato.Add(i);
                         xi = xf;
                         yi = yf;
@@ -840,11 +838,8 @@ namespace ISOVisual
         {
             listBox1.Items.Clear();
             listBox2.Items.Clear();
-            // ReadAllLines replaces this array, so the 15000 size has no effect. The file is read
-            // twice: once for display and once by checkFile.
-            string[] stepFile = new string[15000];
-            stepFile = File.ReadAllLines(openFileDialog2.FileName);
-            listBox1.Items.AddRange(stepFile);
+            // The file is read twice: once for display and once by checkFile.
+            listBox1.Items.AddRange(File.ReadAllLines(openFileDialog2.FileName));
             tracciato = checkFile(openFileDialog2.FileName);
             double ultimoAngolo = 0;
             foreach (var item in tracciato)
