@@ -210,7 +210,7 @@ namespace ISOVisual
         {
             // xx and x are reused for several values. x holds yi and xx holds yf at first, then xx
             // becomes the projected half-chord length.
-            double z, x, xx, yy, A1, A2, M, Ugnt;
+            double z, x, xx, yy, A1, A2, M, chordAngle;
             Point cr;
 
             cr = new Point();
@@ -229,7 +229,7 @@ namespace ISOVisual
 
             // M is half the chord length. For example, start (0,0) and end (10,0) give A1 = 10, A2
             // = 0 and M = 5.
-            M = (double)Math.Sqrt((double)(A1 * A1 + A2 * A2)) / 2.0;
+            M = Math.Sqrt(A1 * A1 + A2 * A2) / 2.0;
             M = Math.Round(M, 2);
 
             // A radius shorter than half the chord cannot reach both ends. It is raised to M and
@@ -243,13 +243,13 @@ namespace ISOVisual
             if (z >= M && M > 0)
             {
                 double epsilon;
-                // Ugnt is the chord direction. xx is the half chord measured along it, and yy is
-                // the distance from the chord midpoint to the centre, found by Pythagoras.
-                Ugnt = Math.Atan2(A2, A1);
-                xx = ((A1) * Math.Cos(Ugnt) + (A2) * Math.Sin(Ugnt)) / 2.0;
+                // chordAngle is the chord direction. xx is the half chord measured along it, and
+                // yy is the distance from the chord midpoint to the centre, found by Pythagoras.
+                chordAngle = Math.Atan2(A2, A1);
+                xx = ((A1) * Math.Cos(chordAngle) + (A2) * Math.Sin(chordAngle)) / 2.0;
                 xx = Math.Round(xx, 2);
 
-                yy = Math.Sqrt((double)(rag * rag - xx * xx));
+                yy = Math.Sqrt(rag * rag - xx * xx);
                 yy = Math.Round(yy, 2);
 
                 // The direction flag con and the sign of the radius together choose which side of
@@ -260,12 +260,12 @@ namespace ISOVisual
                 else
                     epsilon = 1 * rag / Math.Abs(rag);
 
-                // Worked example: start (0,0), end (10,0), rag 5 gives Ugnt = 0, xx = 5 and yy =
-                // 0. The centre is (5,0), stored as (50000, 0).
-                z = ((xx) * Math.Cos(Ugnt) - epsilon * (yy) * Math.Sin(Ugnt) + xi);
+                // Worked example: start (0,0), end (10,0), rag 5 gives chordAngle = 0, xx = 5 and
+                // yy = 0. The centre is (5,0), stored as (50000, 0).
+                z = ((xx) * Math.Cos(chordAngle) - epsilon * (yy) * Math.Sin(chordAngle) + xi);
                 cr.X = (int)(z * 10000);
 
-                z = (epsilon * (yy) * Math.Cos(Ugnt) + (xx) * Math.Sin(Ugnt) + x);
+                z = (epsilon * (yy) * Math.Cos(chordAngle) + (xx) * Math.Sin(chordAngle) + x);
                 cr.Y = (int)(z * 10000);
             }
             else
@@ -288,24 +288,24 @@ namespace ISOVisual
             float x2, y2;
             double ang1 = 0;
             double ang2 = 0;
-            double Ugnt;
+            double startY;
             double cc;
             Point p;
 
             p = new Point();
             p = Centro_Raggio(rag, xi, xf, yi, yf, con);
 
-            Ugnt = yi;
+            startY = yi;
             cc = yf;
 
             // This undoes the x10000 scaling of Centro_Raggio. a is the centre Y and b is the
             // centre X.
-            float a = (float)p.Y / 10000f;
-            float b = (float)p.X / 10000f;
+            float a = p.Y / 10000f;
+            float b = p.X / 10000f;
 
             try
             {
-                ang1 = Math.Atan2(Ugnt - a, xi - b);
+                ang1 = Math.Atan2(startY - a, xi - b);
                 ang2 = Math.Atan2(cc - a, xf - b);
             }
             catch
