@@ -386,10 +386,7 @@ namespace CNC
         {
 
 
-            double valore;
-            valore = quadra(objectlistTemp[index2].ai - objectlistTemp[index1].af);
-
-            return valore;
+            return quadra(objectlistTemp[index2].ai - objectlistTemp[index1].af);
         }
 
         public short circle_divisor(double errmax, double ray, double ang1, double ang2)
@@ -397,9 +394,7 @@ namespace CNC
             // theta is the largest step angle whose chord strays at most errmax from the arc; the
             // step count is the sweep over theta, rounded down.
             double theta = 2 * Math.Acos((ray - errmax) / ray);
-            short num_of_step = (short)(Math.Floor((ang1 - ang2) / theta));
-
-            return (num_of_step);
+            return (short)(Math.Floor((ang1 - ang2) / theta));
 
 
         }
@@ -470,7 +465,7 @@ namespace CNC
             y1 = (float)yi;
             if (con == 1)
             {
-                for (double ang = df; ang > dee; ang = ang - (df - dee) / (double)circle_divisor(opt.Precision, rag, df, dee))
+                for (double ang = df; ang > dee; ang = ang - (df - dee) / circle_divisor(opt.Precision, rag, df, dee))
                 {
                     xmf = ray + rag * Math.Cos(ang);
                     dx2 = (float)xmf;
@@ -490,7 +485,7 @@ namespace CNC
             }
             else
             {
-                for (double ang = df; ang < dee; ang = ang + (df - dee) / (double)circle_divisor(opt.Precision, rag, df, dee))
+                for (double ang = df; ang < dee; ang = ang + (df - dee) / circle_divisor(opt.Precision, rag, df, dee))
                 {
                     xmf = ray + rag * Math.Cos(ang);
                     dx2 = (float)xmf;
@@ -1355,7 +1350,7 @@ namespace CNC
 
         #region Funzioni di alto livello
 
-        private long GetLineCouple(long num, out string line1, out string line2)
+        private long GetLineCouple(long index, out string line1, out string line2)
         {
 
 
@@ -1365,18 +1360,18 @@ namespace CNC
 
             line1 = line2 = "";
 
-            line1 = fisosrc[num++];
+            line1 = fisosrc[index++];
             if (line1 != null)
             {
                 line1 = line1.Trim();
             }
-            line2 = fisosrc[num++];
+            line2 = fisosrc[index++];
             if (line2 != null)
             {
                 line2 = line2.Trim();
             }
 
-            return num;
+            return index;
         }
 
         private long AngDirModule(long index, optionDXF opt)
