@@ -918,7 +918,7 @@ namespace SybeTo
             // buff[25] = 0x02.
             byte[] buff = new byte[28];
             int len = 28;
-            SerialPort sp = new SerialPort(com, (int)1000000);
+            SerialPort sp = new SerialPort(com, 1000000);
             sp.Open();
             buff[0] = 0x4;
             InvUW u = new InvUW();
@@ -1051,7 +1051,7 @@ namespace SybeTo
             byte[] buff = new byte[28];
             String s;
             int len = 28;
-            SerialPort sp = new SerialPort(com, (int)1000000);
+            SerialPort sp = new SerialPort(com, 1000000);
             sp.Open();
             buff[0] = 0x2;              //versione
             InvUW u = new InvUW();
@@ -1879,9 +1879,7 @@ namespace SybeTo
         /// </summary>
         public static bool read_bitw(short reg, byte n)
         {
-            bool _res = ((reg >> n) & 0x1) == 1;
-
-            return _res;
+            return ((reg >> n) & 0x1) == 1;
         }
 
         /// <summary>
@@ -1889,9 +1887,7 @@ namespace SybeTo
         /// </summary>
         static bool read_bit(byte reg, byte n)
         {
-            bool _res = ((reg >> n) & 0x1) == 1;
-
-            return _res;
+            return ((reg >> n) & 0x1) == 1;
         }
 
         /// <summary>
@@ -1900,9 +1896,7 @@ namespace SybeTo
         /// </summary>
         static byte set_bit(byte reg, byte n)
         {
-            byte _res = (byte)(reg | (byte)(1 << n));
-
-            return _res;
+            return (byte)(reg | (byte)(1 << n));
         }
 
         /// <summary>
@@ -1911,9 +1905,7 @@ namespace SybeTo
         /// </summary>
         static byte clear_bit(byte reg, byte n)
         {
-            byte _res = (byte)(reg & (byte)(~(byte)(1 << n)));
-
-            return _res;
+            return (byte)(reg & (byte)(~(byte)(1 << n)));
         }
 
         // DLL per PLC ********************************************************
