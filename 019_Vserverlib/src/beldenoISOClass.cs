@@ -1228,13 +1228,13 @@ namespace V_serverlib
                 GetBoardVersion(h1);
                 GetBoardSerial(h1);
                 char[] sv = new char[20];
-                int a = (int)0x1130;
+                int a = 0x1130;
                 string strVDati = "";
                 fixed (char* pD = sv)
                 {
                     // 40 bytes at this board address hold up to 20 characters, ending at the first
                     // NUL.
-                    if (GetDataMem(h1, pD, a, (int)40))
+                    if (GetDataMem(h1, pD, a, 40))
                     {
                         StringBuilder ss = new StringBuilder();
                         for (int i = 0; i < 20; i++)
@@ -1575,7 +1575,7 @@ namespace V_serverlib
                             if (changeKvel)
                             {
                                 changeKvel = false;
-                                int tmp = FloatToLong(h1, (float)1);
+                                int tmp = FloatToLong(h1, 1);
                                 tmp = ReverseBytes(tmp);
                                 SetDataUser(h1, &tmp, 12003, 4);
                             }
@@ -1947,10 +1947,10 @@ namespace V_serverlib
                     ReadInfoAxis(h1, &tp, p, -1);
                 }
                 Risposta = String.Format("X{0} Y{1} Z{2} W{3}",
-                        ia[(int)ASSEX].pos,
-                        ia[(int)ASSEY].pos,
-                        ia[(int)ASSEZ].pos,
-                        ia[(int)ASSEW].pos);
+                        ia[ASSEX].pos,
+                        ia[ASSEY].pos,
+                        ia[ASSEZ].pos,
+                        ia[ASSEW].pos);
             }
             else if (Comando[0] == 0x1C)
             {
@@ -1962,10 +1962,10 @@ namespace V_serverlib
                 }
 
                 Risposta = String.Format("X{0} Y{1} Z{2} W{3}",
-                        ia[(int)ASSEX].post,
-                        ia[(int)ASSEY].post,
-                        ia[(int)ASSEZ].post,
-                        ia[(int)ASSEW].post);
+                        ia[ASSEX].post,
+                        ia[ASSEY].post,
+                        ia[ASSEZ].post,
+                        ia[ASSEW].post);
             }
             else if (Comando[0] == 0x18)
             {
@@ -2332,10 +2332,10 @@ namespace V_serverlib
                         Comando = "M15";
                         break;
                     case 13:
-                        Comando = "G68 F" + ((int)(O_DISCESA_LENTA + 1)).ToString();
+                        Comando = "G68 F" + (O_DISCESA_LENTA + 1).ToString();
                         break;
                     case 14:
-                        Comando = "G67 F" + ((int)(O_DISCESA_LENTA + 1)).ToString();
+                        Comando = "G67 F" + (O_DISCESA_LENTA + 1).ToString();
                         break;
                     case 17:
                         break;
@@ -2414,7 +2414,7 @@ namespace V_serverlib
                             int val = 0;
                             if (!int.TryParse(Comando.Substring(p), out val)) val = 0;
                             // Q200 stores the order number as an int at board address 0x0960.
-                            fV = (float)(0x0960);
+                            fV = 0x0960;
                             if (!SetDataMem(h1, &val, (int)fV, 4))
                             {
                                 return fColloquio;
@@ -2433,7 +2433,7 @@ namespace V_serverlib
                             {
                                 // Q300 stores up to 40 bytes of text at 0x1130, the area read back
                                 // as "Dati" at connection.
-                                fV = (float)(0x1130);
+                                fV = 0x1130;
                                 if (SetDataMem(h1, p2, (int)fV, 40))
                                 {
                                     Risposta = "$";
@@ -2591,7 +2591,7 @@ namespace V_serverlib
                     case 200:       // numero ordine
                         {
                             Int32 val;
-                            fV = (float)(0x0960);
+                            fV = 0x0960;
                             if (!GetDataMem(h1, &val, (int)fV, 4))
                             {
                                 return fColloquio;
@@ -2602,7 +2602,7 @@ namespace V_serverlib
                     case 300:       //numero di matricola
                         {
                             char[] sv = new char[20];
-                            fV = (float)(0x1130);
+                            fV = 0x1130;
                             fixed (char* p2 = sv)
                             {
                                 if (GetDataMem(h1, p2, (int)fV, 40))
@@ -2962,7 +2962,7 @@ namespace V_serverlib
                 {
                     double d = Vmax[i];
                     if (lastVel > d)
-                        lastVel = (double)d;
+                        lastVel = d;
                 }
                 if (lastVel < 1) lastVel = 1;
 
@@ -3122,14 +3122,14 @@ namespace V_serverlib
                 // 400 PLC <--> 100 --> Selnovel
                 min_i = -100;
                 max_i = 100;
-                min_f = (float)(OvrAdcMin[0]);
-                max_f = (float)(OvrAdcMax[0]);
+                min_f = OvrAdcMin[0];
+                max_f = OvrAdcMax[0];
             }
             else if (op == IN2SELNOVEL)
             {
                 // 400 PLC <--> 100 --> Selnovel
-                min_i = (float)(OvrAdcMin[0]);
-                max_i = (float)(OvrAdcMax[0]);
+                min_i = OvrAdcMin[0];
+                max_i = OvrAdcMax[0];
                 min_f = -100;
                 max_f = 100;
             }
@@ -4071,7 +4071,7 @@ namespace V_serverlib
                                     // m_RaggioMaxCorre it is left as is.
                                     double tmp = ((row - m_RaggioMin) / (m_RaggioMaxCorre - m_RaggioMin) * (1 - m_AccRed) + m_AccRed);
                                     if (tmp > m_AccRed) tmp = m_AccRed;
-                                    fAccXY = ((float)(fTmp / (float)tmp));
+                                    fAccXY = fTmp / (float)tmp;
                                     if (fAccXY > XYacc)
                                         fAccXY = XYacc;
                                     if (fAccXY == lastAccSet)
@@ -4141,7 +4141,7 @@ namespace V_serverlib
                                     ListCmd[0] = "G00X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "Z" + Zfine.ToString("0.000") + Environment.NewLine;
                                     // Stored in radians, because the G01/G02/G03 branches below
                                     // use Zini and Zfine as radians.
-                                    Zfine = (float)((double)Zfine * Math.PI / 180);
+                                    Zfine = (float)(Zfine * Math.PI / 180);
                                 }
                                 else
                                     if (1 == ip_ConvRigaASCII_NUM(out Zfine, ListCmd[0], "W"))
@@ -4149,7 +4149,7 @@ namespace V_serverlib
                                     XCorreFine = (float)(Xfine + OffsetL * Math.Cos(Zfine * Math.PI / 180) - OffsetT * Math.Sin(Zfine * Math.PI / 180));
                                     YCorreFine = (float)(Yfine + OffsetL * Math.Sin(Zfine * Math.PI / 180) + OffsetT * Math.Cos(Zfine * Math.PI / 180));
                                     ListCmd[0] = "G00X" + XCorreFine.ToString("0.000") + "Y" + YCorreFine.ToString("0.000") + "W" + Zfine.ToString("0.000") + Environment.NewLine;
-                                    Zfine = (float)((double)Zfine * Math.PI / 180);
+                                    Zfine = (float)(Zfine * Math.PI / 180);
                                 }
                     }
 
