@@ -570,9 +570,9 @@ Public Class CuttingParameter
                 ' Migration for entries that predate the FDCut fields. For keys ending in "_R",
                 ' the old ExternalAdjustmentX value moves into ExternalAdjustmentXFDCut, and
                 ' ExternalAdjustmentX becomes 0. For example, X=1.5 on "ABC_R" becomes XFDCut=1.5,
-                ' X=0. Other keys keep X and get XFDCut=0. Key must exist here, because ToString
+                ' X=0. Other keys keep X and get XFDCut=0. Key must exist here, because EndsWith
                 ' on a missing Key raises NullReferenceException.
-                If CType(elementi.<Key>.Value, String).ToString.EndsWith("_R") Then
+                If elementi.<Key>.Value.EndsWith("_R") Then
                     ' The old value has to be copied before the next line zeroes it. Swapping the
                     ' two lines would lose it.
                     elementi.SetElementValue("ExternalAdjustmentXFDCut", elementi.<ExternalAdjustmentX>.Value)
@@ -590,7 +590,7 @@ Public Class CuttingParameter
             Next
             If trovato = False Then
                 ' The same one-time "_R" migration as above, for the Y pair.
-                If CType(elementi.<Key>.Value, String).ToString.EndsWith("_R") Then
+                If elementi.<Key>.Value.EndsWith("_R") Then
                     elementi.SetElementValue("ExternalAdjustmentYFDCut", elementi.<ExternalAdjustmentY>.Value)
                     elementi.SetElementValue("ExternalAdjustmentY", 0)
                 Else elementi.SetElementValue("ExternalAdjustmentYFDCut", 0)
