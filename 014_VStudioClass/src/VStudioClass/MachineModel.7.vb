@@ -35,185 +35,185 @@ Partial Public Class MachineModel
         ' The cases are not in numeric order, so check the whole list before adding a code. Select
         ' Case uses the first Case that matches, so a repeated code would silently be ignored.
         Select Case CodNumerico
-            Case 21
+            Case ModelloMacchina.MatProCmcIx80
                 Descmodelli = "Mat Pro cmc –iX 80"
-            Case 20
+            Case ModelloMacchina.MatProCmcIx100
                 Descmodelli = "Mat Pro cmc –iX 100"
-            Case 15
+            Case ModelloMacchina.MatProCmcIx120
                 Descmodelli = "Mat Pro cmc –iX 120"
-            Case 16
+            Case ModelloMacchina.MatProCmcIx150
                 Descmodelli = "Mat Pro cmc –iX 150"
-            Case 13
+            Case ModelloMacchina.SupremeiS120
                 Descmodelli = "Supreme-iS 120"
-            Case 14
+            Case ModelloMacchina.SupremeiS150
                 Descmodelli = "Supreme-iS 150"
-            Case 11
+            Case ModelloMacchina.PlusiS120
                 Descmodelli = "Plus-iS 120"
-            Case 12
+            Case ModelloMacchina.PlusiS150
                 Descmodelli = "Plus-iS 150"
-            Case 18
+            Case ModelloMacchina.Gtoi
                 Descmodelli = "Gto-i"
-            Case 26
+            Case ModelloMacchina.Libra
                 Descmodelli = "Libra-i"
-            Case 23
+            Case ModelloMacchina.Geminus
                 Descmodelli = "Geminus-i"
-            Case 24
+            Case ModelloMacchina.MatProIxV
                 Descmodelli = "Mat Pro cmc-ixV"
-            Case 28
+            Case ModelloMacchina.SupremeEvo120
                 Descmodelli = "Supreme Evo 120"
-            Case 29
+            Case ModelloMacchina.SupremeEvo150
                 Descmodelli = "Supreme Evo 150"
-            Case 27
+            Case ModelloMacchina.SupremeCbottoni
                 Descmodelli = "Supreme C/bottoni"
-            Case 30
+            Case ModelloMacchina.MatProUltra120
                 Descmodelli = "Mat Pro Ultra 120"
-            Case 31
+            Case ModelloMacchina.MatProUltra150
                 Descmodelli = "Mat Pro Ultra 150"
-            Case 32
+            Case ModelloMacchina.MatProUltra150V
                 Descmodelli = "Mat Pro Ultra 150 V"
-            Case 33
+            Case ModelloMacchina.MatProUltra120V
                 Descmodelli = "Mat Pro Ultra 120 V"
-            Case 34
+            Case ModelloMacchina.MatProUltra80
                 Descmodelli = "Mat Pro Ultra 80"
-            Case 35
+            Case ModelloMacchina.MatProUltra80V
                 Descmodelli = "Mat Pro Ultra 80 V"
-            Case 36
+            Case ModelloMacchina.MatPro80S
                 Descmodelli = "Mat Pro 80 S"
-            Case 37
+            Case ModelloMacchina.Optima160V
                 Descmodelli = "Optima 160 V"
-            Case 38
+            Case ModelloMacchina.MatProUltra150VBC
                 Descmodelli = "Mat Pro Ultra bc 150"
-            Case 39
+            Case ModelloMacchina.Optima80V
                 Descmodelli = "Optima 80 V"
-            Case 40
+            Case ModelloMacchina.MatProUltra80VAP
                 Descmodelli = "Mat Pro Ultra 80 V AP"
-            Case 41
+            Case ModelloMacchina.MatProUltra120VAP
                 Descmodelli = "Mat Pro Ultra 120 V AP"
-            Case 42
+            Case ModelloMacchina.MatProUltra150VAP
                 Descmodelli = "Mat Pro Ultra 150 V AP"
-            Case 43
+            Case ModelloMacchina.GeminusI250
                 Descmodelli = "Geminus-i 250"
-            Case 44
+            Case ModelloMacchina.Gladius265
                 Descmodelli = "Gladius 265"
-            Case 45
+            Case ModelloMacchina.Gladius300V
                 Descmodelli = "Gladius 300 V"
-            Case 46
+            Case ModelloMacchina.MatProUltra120vbc
                 Descmodelli = "Mat Pro Ultra bc 120"
-            Case 47
+            Case ModelloMacchina.Maximus80
                 Descmodelli = "Maximus 80"
-            Case 48
+            Case ModelloMacchina.Maximus160
                 Descmodelli = "Maximus 160"
-            Case 49
+            Case ModelloMacchina.Gladius80V
                 Descmodelli = "Gladius 80 V"
-            Case 50
+            Case ModelloMacchina.Optima250V
                 Descmodelli = "Optima 250 V"
-            Case 51
+            Case ModelloMacchina.Maximus250
                 Descmodelli = "Maximus 250"
-            Case 52
+            Case ModelloMacchina.Maximus80V
                 Descmodelli = "Maximus 80 V"
-            Case 53
+            Case ModelloMacchina.Maximus160V
                 Descmodelli = "Maximus 160 V"
-            Case 54
+            Case ModelloMacchina.Maximus250V
                 Descmodelli = "Maximus 250 V"
-            Case 55
+            Case ModelloMacchina.Maximus265V
                 Descmodelli = "Maximus 265 V"
-            Case 56
+            Case ModelloMacchina.GeminusBC
                 Descmodelli = "Geminus BC"
-            Case 57
+            Case ModelloMacchina.RV5080
                 Descmodelli = "RV5080"
-            Case 58
+            Case ModelloMacchina.Optima50V
                 Descmodelli = "Optima 50 V"
-            Case 59
+            Case ModelloMacchina.Nexus150
                 Descmodelli = "Nexus 150"
-            Case 60
+            Case ModelloMacchina.XOmnia75
                 Descmodelli = "X-Omnia 75"
-            Case 61
+            Case ModelloMacchina.Omnia75
                 Descmodelli = "Omnia 75"
-            Case 62
+            Case ModelloMacchina.Maximus50
                 Descmodelli = "Maximus 50"
-            Case 63
+            Case ModelloMacchina.Invicta150V
                 Descmodelli = "Invicta 150 V"
-            Case 64
+            Case ModelloMacchina.Invicta120V
                 Descmodelli = "Invicta 120 V"
-            Case 65
+            Case ModelloMacchina.Invicta80V
                 Descmodelli = "Invicta 80 V"
-            Case 66
+            Case ModelloMacchina.Invicta150VAP
                 Descmodelli = "Invicta 150 V AP"
-            Case 67
+            Case ModelloMacchina.Omnia80
                 Descmodelli = "Omnia 80"
-            Case 68
+            Case ModelloMacchina.Integra160
                 Descmodelli = "Integra 160"
-            Case 69
+            Case ModelloMacchina.Optima300V
                 Descmodelli = "Optima 300 V"
-            Case 70
+            Case ModelloMacchina.Nexus120
                 Descmodelli = "Nexus 120"
-            Case 71
+            Case ModelloMacchina.Integra200
                 Descmodelli = "Integra 200"
-            Case 72
+            Case ModelloMacchina.Integra250
                 Descmodelli = "Integra 250"
-            Case 73
+            Case ModelloMacchina.Integra300
                 Descmodelli = "Integra 300"
-            Case 74
+            Case ModelloMacchina.Omnia100
                 Descmodelli = "Omnia 100"
-            Case 75
+            Case ModelloMacchina.Omnia80duo
                 Descmodelli = "Omnia 80 Duo"
-            Case 76
+            Case ModelloMacchina.Optima180V
                 Descmodelli = "Optima 180 V"
-            Case 78
+            Case ModelloMacchina.GeminiS
                 Descmodelli = "Geminus-iS 190 V"
-            Case 79
+            Case ModelloMacchina.NexusEdge120
                 Descmodelli = "Nexus Edge 120"
-            Case 80
+            Case ModelloMacchina.NexusEdge120V
                 Descmodelli = "Nexus Edge 120 V"
-            Case 81
+            Case ModelloMacchina.NexusEdge150
                 Descmodelli = "Nexus Edge 150"
-            Case 82
+            Case ModelloMacchina.NexusEdge150V
                 Descmodelli = "Nexus Edge 150 V"
-            Case 83
+            Case ModelloMacchina.NexusEdgeH150
                 Descmodelli = "Nexus Edge H 150"
-            Case 84
+            Case ModelloMacchina.OmniaEvo100
                 Descmodelli = "Omnia Evo 100"
-            Case 85
+            Case ModelloMacchina.NexusEdgePlus150
                 Descmodelli = "Nexus Edge Plus 150"
-            Case 86
+            Case ModelloMacchina.NexusEdgePlus150V
                 Descmodelli = "Nexus Edge Plus 150 V"
-            Case 90
+            Case ModelloMacchina.GeminusGen2V
                 Descmodelli = "Geminus Gen2 V"
-            Case 91
+            Case ModelloMacchina.OmniaArt100
                 Descmodelli = "Omnia Art 100"
-            Case 101
+            Case ModelloMacchina.Invicta6
                 Descmodelli = "V0806-Invicta"
-            Case 102
+            Case ModelloMacchina.Invicta8
                 Descmodelli = "V0812-Invicta"
-            Case 103
+            Case ModelloMacchina.Invicta10
                 Descmodelli = "V1015-Invicta"
-            Case 104
+            Case ModelloMacchina.Invicta16
                 Descmodelli = "V1612-Invicta"
-            Case 105
+            Case ModelloMacchina.Optima12
                 Descmodelli = "V1208-Optima"
-            Case 106
+            Case ModelloMacchina.Optima12R
                 Descmodelli = "V1225-Optima"
-            Case 107
+            Case ModelloMacchina.Optima16
                 Descmodelli = "V1612-Optima"
-            Case 108
+            Case ModelloMacchina.Optima16X
                 Descmodelli = "V1630-Optima"
-            Case 109
+            Case ModelloMacchina.Integra12
                 Descmodelli = "V1225-Integra"
-            Case 110
+            Case ModelloMacchina.Integra16
                 Descmodelli = "V1612-Integra"
-            Case 111
+            Case ModelloMacchina.Integra16X
                 Descmodelli = "V1620-Integra"
-            Case 112
+            Case ModelloMacchina.Integra24
                 Descmodelli = "V1630-Integra"
-            Case 113
+            Case ModelloMacchina.omnia8
                 Descmodelli = "V0708-Omnia"
-            Case 114
+            Case ModelloMacchina.omnia10
                 Descmodelli = "V0710-Omnia"
-            Case 115
+            Case ModelloMacchina.omnia10evo
                 Descmodelli = "V0710-Omnia-EVO"
-            Case 116
+            Case ModelloMacchina.Invicta10AP
                 Descmodelli = "V1015-Invicta AP"
-            Case 117
+            Case ModelloMacchina.Invicta16AP
                 Descmodelli = "V1612-Invicta AP"
             ' Callers cannot tell an unmapped code from a model really named "Unknown", so no
             ' entry should use that name.
