@@ -448,20 +448,20 @@ Public Class UserControl1
 
                 ' prevText advances only when the text is numeric and within MinValue..MaxValue,
                 ' both bounds inclusive, so it always holds the last accepted value.
-                Dim flag As Boolean = True
+                Dim accepted As Boolean = True
                 If (Not IsNumeric(TextBox1.Text)) And IsNumericContent Then
                     TextBox1.Text = prevText
-                    flag = False
+                    accepted = False
                 End If
 
                 If IsNumericContent Then
                     If CDbl(TextBox1.Text) > MaxValue Or CDbl(TextBox1.Text) < MinValue Then
                         TextBox1.Text = prevText
-                        flag = False
+                        accepted = False
                     End If
                 End If
 
-                If flag Then
+                If accepted Then
                     prevText = TextBox1.Text
                 End If
             End If
