@@ -64,8 +64,7 @@ Public Class frmColoriAssociati
                 presenter = GetVisualChild(Of DataGridCellsPresenter)(row)
             End If
 
-            Dim cell As DataGridCell = DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(column), DataGridCell)
-            Return cell
+            Return DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(column), DataGridCell)
         End If
 
         Return Nothing
