@@ -169,8 +169,7 @@ Partial Public Class MainWindow
                 grid.ScrollIntoView(row.Item, grid.Columns(column))
                 presenter = GetVisualChild(Of DataGridCellsPresenter)(row)
             End If
-            Dim cell As DataGridCell = DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(column), DataGridCell)
-            Return cell
+            Return DirectCast(presenter.ItemContainerGenerator.ContainerFromIndex(column), DataGridCell)
         End If
         Return Nothing
     End Function
