@@ -266,8 +266,8 @@ Partial Public Class frmCutting
             ' then runs before and after ImpostaDistanzeEsterna(0), and accessories are recomputed
             ' last.
             LayerSettingsToList()
-            updDistX.Text = CInt(0)
-            updDistY.Text = CInt(0)
+            updDistX.Text = 0
+            updDistY.Text = 0
             updDistX_ButtonClick(Me, Nothing)
             ImpostaDistanzeEsterna(0)
             updDistX_ButtonClick(Me, Nothing)
@@ -319,8 +319,8 @@ Partial Public Class frmCutting
             LayerSettingsToList()
             ' Station-1 counterpart of the reset above, with updDistX1 and
             ' ImpostaDistanzeEsterna(1).
-            updDistX1.Text = CInt(0)
-            updDistY1.Text = CInt(0)
+            updDistX1.Text = 0
+            updDistY1.Text = 0
             updDistX1_ButtonClick(Me, Nothing)
             ImpostaDistanzeEsterna(1)
             updDistX1_ButtonClick(Me, Nothing)
