@@ -19,7 +19,7 @@ Public Class frmSquadra
     Dim XCartL, YCartL As Double
     Dim XCartR, YCartR As Double
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Dim mio As Visual = DirectCast(Me, Visual)
+        Dim mio As Visual = Me
 
         ImpostaLingua(mio, Me.Title)
 
