@@ -59,7 +59,7 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
         ' handled all higher-priority work, such as layout, rendering and input. This is how label
         ' changes become visible before the next blocking serial call. Input handlers can run
         ' inside this call, so callers may be re-entered.
-        dispatch.Invoke(CType(New Action(AddressOf DoEventsHandler), Action), Windows.Threading.DispatcherPriority.Background, New Object() {})
+        dispatch.Invoke(New Action(AddressOf DoEventsHandler), Windows.Threading.DispatcherPriority.Background, New Object() {})
     End Sub
 
 
