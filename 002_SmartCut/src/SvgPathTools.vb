@@ -290,7 +290,7 @@ Module SvgPathTools
         Dim newPathFigure As PathFigure
         Dim pnts As New List(Of Point)
         pnts.Clear()
-        pnts = Utility.EllipsPoint(W, H, 400)
+        pnts = Utility.EllipsPoint(W, H, Utility.ELLIPSE_POINT)
         ' The shift is a quarter of W and H; e.g. W = 100 moves every point by 25 + Ox.
         Dim originW As Double = W / 2 / 2
         Dim originH As Double = H / 2 / 2
