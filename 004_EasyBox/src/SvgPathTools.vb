@@ -292,7 +292,7 @@ Module SvgPathTools
         Dim newPathFigure As PathFigure
         Dim pnts As New List(Of Point)
         pnts.Clear()
-        pnts = Varie.EllipsPoint(W, H, 400)
+        pnts = Varie.EllipsPoint(W, H, CostantiGlobali.ELLIPSE_POINT)
         ' The shift is a quarter of W and H; e.g. W = 100 moves every point by 25 + Ox.
         Dim originW As Double = W / 2 / 2
         Dim originH As Double = H / 2 / 2
