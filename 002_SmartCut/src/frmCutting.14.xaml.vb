@@ -62,13 +62,13 @@ Partial Public Class frmCutting
         ' station). Each row is re-enabled and checked, and gets back its default material code
         ' from MatCodePredefinito(0, k).
         For k As Integer = 1 To 12
-            LayerGetObject("CBOLEN", k, 0).isenabled = True
-            LayerGetObject("CBOLEN", k, 0).ischecked = True
-            LayerGetObject("TXTL", k, 0).isenabled = True
-            LayerGetObject("TXTL", k, 0).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(0, k)
-            LayerGetObject("CMDMAT", k, 0).isenabled = True
-            LayerGetObject("CMDMD", k, 0).isenabled = True
-            LayerGetObject("CBOLREV", k, 0).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Sinistra).ischecked = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Sinistra).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(EnumClass.Stazioni.Sinistra, k)
+            LayerGetObject("CMDMAT", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CMDMD", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CBOLREV", k, EnumClass.Stazioni.Sinistra).isenabled = True
         Next
         updMatSizeX1.Text = 0
         updMatSizeY1.Text = 0
@@ -118,13 +118,13 @@ Partial Public Class frmCutting
             canvasPP.Children.Remove(sc)
         Next
         For k As Integer = 1 To 12
-            LayerGetObject("CBOLEN", k, 1).isenabled = True
-            LayerGetObject("CBOLEN", k, 1).ischecked = True
-            LayerGetObject("TXTL", k, 1).isenabled = True
-            LayerGetObject("TXTL", k, 1).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(1, k)
-            LayerGetObject("CMDMAT", k, 1).isenabled = True
-            LayerGetObject("CMDMD", k, 1).isenabled = True
-            LayerGetObject("CBOLREV", k, 1).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Destra).ischecked = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Destra).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(EnumClass.Stazioni.Destra, k)
+            LayerGetObject("CMDMAT", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CMDMD", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CBOLREV", k, EnumClass.Stazioni.Destra).isenabled = True
         Next
         updMatSizeX2.Text = 0
         updMatSizeY2.Text = 0
@@ -177,13 +177,13 @@ Partial Public Class frmCutting
             canvasPP.Children.Remove(sc)
         Next
         For k As Integer = 1 To 12
-            LayerGetObject("CBOLEN", k, 0).isenabled = True
-            LayerGetObject("CBOLEN", k, 0).ischecked = True
-            LayerGetObject("TXTL", k, 0).isenabled = True
-            LayerGetObject("TXTL", k, 0).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(0, k)
-            LayerGetObject("CMDMAT", k, 0).isenabled = True
-            LayerGetObject("CMDMD", k, 0).isenabled = True
-            LayerGetObject("CBOLREV", k, 0).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Sinistra).ischecked = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Sinistra).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(EnumClass.Stazioni.Sinistra, k)
+            LayerGetObject("CMDMAT", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CMDMD", k, EnumClass.Stazioni.Sinistra).isenabled = True
+            LayerGetObject("CBOLREV", k, EnumClass.Stazioni.Sinistra).isenabled = True
         Next
         updMatSizeX1.Text = 0
         updMatSizeY1.Text = 0
@@ -234,13 +234,13 @@ Partial Public Class frmCutting
             canvasPP.Children.Remove(sc)
         Next
         For k As Integer = 1 To 12
-            LayerGetObject("CBOLEN", k, 1).isenabled = True
-            LayerGetObject("CBOLEN", k, 1).ischecked = True
-            LayerGetObject("TXTL", k, 1).isenabled = True
-            LayerGetObject("TXTL", k, 1).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(1, k)
-            LayerGetObject("CMDMAT", k, 1).isenabled = True
-            LayerGetObject("CMDMD", k, 1).isenabled = True
-            LayerGetObject("CBOLREV", k, 1).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CBOLEN", k, EnumClass.Stazioni.Destra).ischecked = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("TXTL", k, EnumClass.Stazioni.Destra).text = VStudioWDLL.LavorazioneShared.MatCodePredefinito(EnumClass.Stazioni.Destra, k)
+            LayerGetObject("CMDMAT", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CMDMD", k, EnumClass.Stazioni.Destra).isenabled = True
+            LayerGetObject("CBOLREV", k, EnumClass.Stazioni.Destra).isenabled = True
         Next
         updMatSizeX2.Text = 0
         updMatSizeY2.Text = 0

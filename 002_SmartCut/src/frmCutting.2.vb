@@ -153,8 +153,8 @@ Partial Public Class frmCutting
         ' Both icons of layers 1 to 9 are hidden first, so flags from an earlier check do not
         ' survive a recheck. Index 0 is the left side and index 1 the right side.
         For xLayer As Integer = 1 To 9
-            LayerGetObject("IMG", xLayer, 0).visibility = Windows.Visibility.Hidden
-            LayerGetObject("IMG", xLayer, 1).visibility = Windows.Visibility.Hidden
+            LayerGetObject("IMG", xLayer, EnumClass.Stazioni.Sinistra).visibility = Windows.Visibility.Hidden
+            LayerGetObject("IMG", xLayer, EnumClass.Stazioni.Destra).visibility = Windows.Visibility.Hidden
         Next
 
         For Each PP As WPassepartout In ListaPassLeft
@@ -165,7 +165,7 @@ Partial Public Class frmCutting
                     ' short-circuit, GetAccessoryCodeByToolCode is still called when ck is empty.
                     If kk.UtensileCode.Contains("-") Then
                         Dim ck As String = CodLamaCartone(MatCode(kk.Layer), ToolCodeBase(kk.UtensileCode))
-                        If ck <> "" And Utility.GetAccessoryCodeByToolCode(kk.UtensileCode) <> ck Then LayerGetObject("IMG", kk.Layer, 0).visibility = Windows.Visibility.Visible
+                        If ck <> "" And Utility.GetAccessoryCodeByToolCode(kk.UtensileCode) <> ck Then LayerGetObject("IMG", kk.Layer, EnumClass.Stazioni.Sinistra).visibility = Windows.Visibility.Visible
                     End If
 
                 Next
@@ -177,7 +177,7 @@ Partial Public Class frmCutting
                 For Each kk As Apertura In pe.Apertures
                     If kk.UtensileCode.Contains("-") Then
                         Dim ck As String = CodLamaCartone(MatCode(kk.Layer), ToolCodeBase(kk.UtensileCode))
-                        If ck <> "" And Utility.GetAccessoryCodeByToolCode(kk.UtensileCode) <> ck Then LayerGetObject("IMG", kk.Layer, 1).visibility = Windows.Visibility.Visible
+                        If ck <> "" And Utility.GetAccessoryCodeByToolCode(kk.UtensileCode) <> ck Then LayerGetObject("IMG", kk.Layer, EnumClass.Stazioni.Destra).visibility = Windows.Visibility.Visible
                     End If
 
                 Next

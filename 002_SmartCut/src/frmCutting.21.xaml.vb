@@ -358,7 +358,7 @@ Partial Public Class frmCutting
                     End If
                 End If
             Next
-            RedrawAllPass(1)
+            RedrawAllPass(VStudioClass.EnumClass.Stazioni.Right)
         End If
         ' The outside-cut boxes were cleared before loading and are checked again only when
         ' external cutting is enabled in the settings.
@@ -366,7 +366,7 @@ Partial Public Class frmCutting
             cbxOutsidecut.IsChecked = True
             cbxOutsideCut1.IsChecked = True
         End If
-        RedrawAllPass(0)
+        RedrawAllPass(VStudioClass.EnumClass.Stazioni.Left)
         RedrawAllPass(VStudioClass.EnumClass.Stazioni.Right)
         MatDimension()
     End Sub

@@ -236,30 +236,30 @@ Partial Public Class frmCutting
                     ' If every non-empty layer 2 to 12 has the same code as layer 1, the pick
                     ' replaces all non-empty layers. Otherwise only layer 1 changes. Empty layers
                     ' stay empty either way.
-                    If LayerGetObject("TXTL", p, 0).text <> "" AndAlso LayerGetObject("TXTL", p, 0).text <> LayerGetObject("TXTL", 1, 0).text Then
+                    If LayerGetObject("TXTL", p, EnumClass.Stazioni.Sinistra).text <> "" AndAlso LayerGetObject("TXTL", p, EnumClass.Stazioni.Sinistra).text <> LayerGetObject("TXTL", 1, EnumClass.Stazioni.Sinistra).text Then
                         controllo = False
                     End If
                 Next
 
                 If controllo Then
                     For p As Integer = 1 To 12
-                        If LayerGetObject("TXTL", p, 0).text <> "" Then
-                            LayerGetObject("TXTL", p, 0).text = f.MatSel.MatCode
-                            AggiornaRecentMats(f.MatSel.MatCode, 0, p)
+                        If LayerGetObject("TXTL", p, EnumClass.Stazioni.Sinistra).text <> "" Then
+                            LayerGetObject("TXTL", p, EnumClass.Stazioni.Sinistra).text = f.MatSel.MatCode
+                            AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Sinistra, p)
                         End If
                     Next
 
                 Else
-                    LayerGetObject("TXTL", 1, 0).text = f.MatSel.MatCode
-                    AggiornaRecentMats(f.MatSel.MatCode, 0, 1)
+                    LayerGetObject("TXTL", 1, EnumClass.Stazioni.Sinistra).text = f.MatSel.MatCode
+                    AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Sinistra, 1)
                 End If
             Else
                 ' The layer number comes from the name: "cmdMat12" gives "12", while "cmdMat5"
                 ' gives "t5", which is not numeric, so the last character "5" is used.
                 Dim mia As String = Right(sender.name, 2)
                 If Not IsNumeric(mia) Then mia = Right(sender.name, 1)
-                LayerGetObject("TXTL", mia, 0).text = f.MatSel.MatCode
-                AggiornaRecentMats(f.MatSel.MatCode, 0, mia)
+                LayerGetObject("TXTL", mia, EnumClass.Stazioni.Sinistra).text = f.MatSel.MatCode
+                AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Sinistra, mia)
             End If
 
             ' After any material change the station-0 distances go back to 0. updDistX_ButtonClick
@@ -269,7 +269,7 @@ Partial Public Class frmCutting
             updDistX.Text = 0
             updDistY.Text = 0
             updDistX_ButtonClick(Me, Nothing)
-            ImpostaDistanzeEsterna(0)
+            ImpostaDistanzeEsterna(EnumClass.Stazioni.Sinistra)
             updDistX_ButtonClick(Me, Nothing)
             VStudioWDLL.LavorazioneShared.SetAccessories()
             SegnalaIncongruenzaAccessories()
@@ -291,29 +291,29 @@ Partial Public Class frmCutting
             If Right(sender.name, 4) = "t1_2" Then
                 Dim controllo As Boolean = True
                 For p As Integer = 2 To 12
-                    If LayerGetObject("TXTL", p, 1).text <> "" AndAlso LayerGetObject("TXTL", p, 1).text <> LayerGetObject("TXTL", 1, 1).text Then
+                    If LayerGetObject("TXTL", p, EnumClass.Stazioni.Destra).text <> "" AndAlso LayerGetObject("TXTL", p, EnumClass.Stazioni.Destra).text <> LayerGetObject("TXTL", 1, EnumClass.Stazioni.Destra).text Then
                         controllo = False
                     End If
                 Next
 
                 If controllo Then
                     For p As Integer = 1 To 12
-                        If LayerGetObject("TXTL", p, 1).text <> "" Then
-                            LayerGetObject("TXTL", p, 1).text = f.MatSel.MatCode
-                            AggiornaRecentMats(f.MatSel.MatCode, 1, p)
+                        If LayerGetObject("TXTL", p, EnumClass.Stazioni.Destra).text <> "" Then
+                            LayerGetObject("TXTL", p, EnumClass.Stazioni.Destra).text = f.MatSel.MatCode
+                            AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Destra, p)
                         End If
                     Next
 
                 Else
-                    LayerGetObject("TXTL", 1, 1).text = f.MatSel.MatCode
-                    AggiornaRecentMats(f.MatSel.MatCode, 1, 1)
+                    LayerGetObject("TXTL", 1, EnumClass.Stazioni.Destra).text = f.MatSel.MatCode
+                    AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Destra, 1)
                 End If
             Else
                 ' "cmdMat12_2" becomes "12_2", then "12", then "12". "cmdMat5_2" becomes "5_2",
                 ' then "5_", then "5".
                 Dim mia As String = sender.name.ToString.Replace("cmdMat", "").Substring(0, 2).Replace("_", "")
-                LayerGetObject("TXTL", mia, 1).text = f.MatSel.MatCode
-                AggiornaRecentMats(f.MatSel.MatCode, 1, mia)
+                LayerGetObject("TXTL", mia, EnumClass.Stazioni.Destra).text = f.MatSel.MatCode
+                AggiornaRecentMats(f.MatSel.MatCode, EnumClass.Stazioni.Destra, mia)
             End If
 
             LayerSettingsToList()
@@ -322,7 +322,7 @@ Partial Public Class frmCutting
             updDistX1.Text = 0
             updDistY1.Text = 0
             updDistX1_ButtonClick(Me, Nothing)
-            ImpostaDistanzeEsterna(1)
+            ImpostaDistanzeEsterna(EnumClass.Stazioni.Destra)
             updDistX1_ButtonClick(Me, Nothing)
             VStudioWDLL.LavorazioneShared.SetAccessories()
             SegnalaIncongruenzaAccessories()

@@ -296,7 +296,7 @@ Partial Public Class frmCutting
             End If
 
             updDistX_ButtonClick(Me, Nothing)
-            ImpostaDistanzeEsterna(0)
+            ImpostaDistanzeEsterna(EnumClass.Stazioni.Sinistra)
             updDistX_ButtonClick(Me, Nothing)
 
 

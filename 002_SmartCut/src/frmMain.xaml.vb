@@ -32,7 +32,7 @@ Partial Public Class frmCutting
             NumeroTxt = Right(sender.name, 1)
         End If
         ' These buttons pass the layer's text at index 0. The "_2" buttons use index 1.
-        Argomenti = LayerGetObject("TXTL", NumeroTxt, 0).text
+        Argomenti = LayerGetObject("TXTL", NumeroTxt, EnumClass.Stazioni.Sinistra).text
         Using pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
             ' Blocks the UI thread until the material database program closes, so accessories are
             ' reloaded only after its edits are saved.
@@ -62,7 +62,7 @@ Partial Public Class frmCutting
             NumeroTxt = Right(sender.name.ToString.Replace("_" & Right(sender.name, 1), ""), 1)
         End If
         ' Same flow as the buttons without a suffix, but reads the layer text at index 1.
-        Argomenti = LayerGetObject("TXTL", NumeroTxt, 1).text
+        Argomenti = LayerGetObject("TXTL", NumeroTxt, EnumClass.Stazioni.Destra).text
         Using pro As Process = System.Diagnostics.Process.Start(MatDB, Argomenti)
             pro.WaitForExit()
         End Using
