@@ -302,7 +302,7 @@ Partial Public Class frmCutting
         If Process.GetProcessesByName("ImageCut").Length > 0 Then
             ' When PLCBy is not 1, this window closes if ImageCut is already running. InitCnc and
             ' AppActivate still run afterwards in this same handler.
-            If VStudioWDLL.LavorazioneShared.Machine.PLCBy <> 1 Then Me.Close()
+            If VStudioWDLL.LavorazioneShared.Machine.PLCBy <> VStudioClass.EnumClass.PLCBYCODE.BELDENO Then Me.Close()
             beldenoISOClass.InitCnc()
             AppActivate("ImageCut")
             Exit Sub
@@ -319,7 +319,7 @@ Partial Public Class frmCutting
         DoEvents(Me.Dispatcher)
         ' CloseCnc and Close run only after a new launch and only when PLCBy is not 1. With PLCBy
         ' 1 the window stays open.
-        If VStudioWDLL.LavorazioneShared.Machine.PLCBy <> 1 Then
+        If VStudioWDLL.LavorazioneShared.Machine.PLCBy <> VStudioClass.EnumClass.PLCBYCODE.BELDENO Then
             CloseCnc()
             Me.Close()
         End If
