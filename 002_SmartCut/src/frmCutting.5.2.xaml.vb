@@ -81,7 +81,7 @@ Partial Public Class frmCutting
         VStudioWDLL.LavorazioneShared.VSettings.PrimaProfiloLMode = PrimaProfiloLModeSessione
 
         ' BackupMode 0 is fatal: after the message, End terminates the whole application.
-        If VStudioWDLL.LavorazioneShared.VSettings.BackupMode = 0 Then
+        If VStudioWDLL.LavorazioneShared.VSettings.BackupMode = EnumClass.BackupMode.None Then
             MsgBox(MLingua(76, "SET BACKUP MODE"), MsgBoxStyle.Critical)
             End
         End If
