@@ -116,7 +116,7 @@ Partial Public Class MainWindow
 
             ' Until a backup mode is saved only the backup settings can be used (cmdSaveSettings
             ' enables the rest).
-            If Me.MySettings.BackupMode = 0 Then
+            If Me.MySettings.BackupMode = EnumClass.BackupMode.None Then
                 Me.trvPreferences.IsEnabled = False
                 Me.TabItemMachineSettings.IsEnabled = False
                 Me.TabItemUser.IsEnabled = False

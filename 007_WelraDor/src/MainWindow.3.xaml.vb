@@ -113,7 +113,7 @@ Partial Public Class MainWindow
     Private Sub cmdSaveSettings_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdSaveSettings.Click
         ' The backup-mode checks run only while BackupMode is 0. Otherwise saving goes straight
         ' ahead.
-        If Me.MySettings.BackupMode = 0 Then
+        If Me.MySettings.BackupMode = EnumClass.BackupMode.None Then
             If Me.cboBackupMode.SelectedIndex = -1 Then
                 'utente non seleziona il tipo di backup
                 MsgBox(Lingua.MLingua(34, "NEED TO SET BACKUPMODE"), MsgBoxStyle.Critical)
