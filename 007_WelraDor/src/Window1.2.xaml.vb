@@ -39,7 +39,7 @@ Partial Public Class MainWindow
                     updOffsetZ.Text = oCorrection.OffsetZ
                     ' Only codes 9 (VCut) and 2 (V-Groove) keep the return-cut start and end
                     ' fields editable; every other cut type disables them.
-                    If oCorrection.CutTypeCode <> 9 And oCorrection.CutTypeCode <> 2 Then
+                    If oCorrection.CutTypeCode <> EnumClass.TypeOfCut.VCut And oCorrection.CutTypeCode <> EnumClass.TypeOfCut.VGroove Then
 
 
                         updRetEnd.IsEnabled = False
