@@ -41,7 +41,7 @@ Partial Public Class frmCutting
 
         LavorazioneON = False
         FaseDiTaglio = False
-        StazioneAttiva = -100
+        StazioneAttiva = EnumClass.Stazioni.Nessuna
         BloccaggiDaAbbassare = False
         cmdRoxy.IsEnabled = True
         cmdOrigin.IsEnabled = True

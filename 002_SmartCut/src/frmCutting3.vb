@@ -389,7 +389,7 @@ Partial Public Class frmCutting
                         lstMessaggiDX.Clear()
                         lstMessaggiDX.InsertRange(0, lstMessaggi)
                     End If
-                    StazioneAttiva = -100
+                    StazioneAttiva = EnumClass.Stazioni.Nessuna
 
                 Catch ex As Exception
                     ' On a write error the streams are closed and WriteFileIso is cleared. The
