@@ -326,7 +326,7 @@ Partial Public Class frmDiagnostic
                 lblVVZ.Visibility = Windows.Visibility.Hidden
 
                 ' Under BELDENO, the sensor group is shown only for PLC models 101, 102 and 103.
-                If Not macchina.PLCModel = 101 And Not macchina.PLCModel = 102 And Not macchina.PLCModel = 103 Then
+                If Not macchina.PLCModel = EnumClass.PLC.T1600 And Not macchina.PLCModel = EnumClass.PLC.EI400 And Not macchina.PLCModel = EnumClass.PLC.EI800 Then
                     grpSensor.Visibility = Windows.Visibility.Hidden
                 End If
 
