@@ -13,17 +13,11 @@ Module FunzioniGeneriche
     Public Function ConvertUM(ByVal UnitToConvert As String, ByVal Value As Double) As Double
         Select Case UnitToConvert.ToLower
             Case "inch"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((25.4 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((25.4 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "mm"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((1 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((1 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "cm", "Cm"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((10 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((10 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
         End Select
     End Function
     ''' <summary>
@@ -33,17 +27,11 @@ Module FunzioniGeneriche
     Public Function Millimetri(ByVal Value As Double) As Double
         Select Case VSettings.UM
             Case "inch"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "mm"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "cm", "Cm"
-                Dim NewValue As Double
-                NewValue = CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
-                Return NewValue
+                Return CDbl(Format((VSettings.ConvertFactor) * Value, VSettings.FormatString))
         End Select
     End Function
     ''' <summary>
