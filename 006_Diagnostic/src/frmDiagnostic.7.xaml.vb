@@ -379,7 +379,7 @@ Partial Public Class frmDiagnostic
         For kk = 0 To 9
             ' LeggiE0 also returns "0" for unreadable cells, so a controller that does not answer
             ' stops the reset here as well.
-            If CDbl(Val(LeggiE0(kk, 2))) <> 0 Then
+            If Val(LeggiE0(kk, 2)) <> 0 Then
                 Value = False
                 Exit For
             End If
