@@ -1,5 +1,5 @@
 ''' <summary>
-''' Raises Evento for the window's event test (frmCutting: WithEvents abcde, DoWork2 calls test).
+''' Raises Evento for the window's event test (frmCutting: WithEvents testEventSource, DoWork2 calls test).
 ''' </summary>
 Public Class TestEvent
     Public Event Evento(ByVal te As TestEvent, ByVal i As Boolean)

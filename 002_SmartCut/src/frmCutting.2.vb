@@ -21,12 +21,12 @@ Partial Public Class frmCutting
 
 
 
-    Private Sub aaaa(ByVal te As TestEvent, ByVal i As Boolean) Handles abcde.Evento
+    Private Sub OnTestEventFired(ByVal te As TestEvent, ByVal i As Boolean) Handles testEventSource.Evento
         MsgBox("Evento ... " & i)
     End Sub
 
     Private Sub DoWork2()
-        abcde.test(20)
+        testEventSource.test(20)
     End Sub
 
     Private Sub cmdProve_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdProve.Click

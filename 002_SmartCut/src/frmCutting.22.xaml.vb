@@ -11,11 +11,11 @@ Partial Public Class frmCutting
     Inherits System.Windows.Window
 
 
-    Private Sub OnTestEventFired(te As TestEvent, i As Boolean) Handles abcde.Evento
+    Private Sub OnTestEventFired(te As TestEvent, i As Boolean) Handles testEventSource.Evento
         MsgBox("Evento ... " & i)
     End Sub
     Private Sub DoWork2()
-        abcde.test(20)
+        testEventSource.test(20)
     End Sub
 
 

@@ -34,7 +34,7 @@ Partial Public Class frmCutting
     ''' WithEvents lets Handles clauses on this field receive its events. Assigning a new instance
     ''' moves those handlers to it.
     ''' </summary>
-    Private WithEvents abcde As New TestEvent
+    Private WithEvents testEventSource As New TestEvent
     Private NumeroFoglioLetturaBordi As Integer = 0
     Private RicalcoloFogliPossibile As Boolean = False
     Private FogliScrittiDaCodice As Boolean = False
