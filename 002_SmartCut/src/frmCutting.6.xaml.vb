@@ -90,7 +90,7 @@ Partial Public Class frmCutting
 
     Private Sub cmdExtDir_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdExtDir.Click
         ResetResume()
-        Dim miop As New f
+        Dim miop As New CutDirectionWindow
         miop.BilamaTool = GetToolByCode(imgOutsideTool.ToolTip).Bilama Or GetToolByCode(imgOutsideTool1.ToolTip).Bilama
         miop.Owner = Me
         miop.ShowDialog()
@@ -105,7 +105,7 @@ Partial Public Class frmCutting
 
     Private Sub cmdOrigin_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOrigin.Click
         ResetResume()
-        Dim miop As New g
+        Dim miop As New OriginSetupWindow
         miop.ShowDialog()
         If miop.XPos <> -100 Or miop.YPos <> -100 Then
             If miop.Stazione = 0 Then
