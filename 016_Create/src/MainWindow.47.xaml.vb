@@ -297,7 +297,7 @@ Partial Public Class MainWindow
     Private Sub changeLayersMultiTesto()
         Dim first As PassElement = SelectedPassElements(0)
         Dim lInt As Integer = 0
-        Dim tInt As EnumClass.TypeOfCut = -1
+        Dim tInt As EnumClass.TypeOfCut = EnumClass.TypeOfCut.Indefinito
         If first.Apertures.Count = 2 Then
             lInt = first.Apertures(0).Layer
             tInt = first.Apertures(0).CutType

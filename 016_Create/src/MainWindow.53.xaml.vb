@@ -67,9 +67,9 @@ Partial Public Class MainWindow
                             Dim tmpPel As New V000(l_PathGeometry)
 
 
-                            ' Every pass in this method uses pass list {1} and cut type 0. Only
+                            ' Every pass in this method uses pass list {1} and normalCut. Only
                             ' the tool code in the last list tells the passes apart.
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -107,7 +107,7 @@ Partial Public Class MainWindow
 
                             Dim tmpPel As New V000(l_PathGeometry)
 
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -141,7 +141,7 @@ Partial Public Class MainWindow
 
                             Dim tmpPel As New V000(l_PathGeometry)
 
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -168,7 +168,7 @@ Partial Public Class MainWindow
 
                             Dim tmpPel As New V000(l_PathGeometry)
 
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -197,7 +197,7 @@ Partial Public Class MainWindow
 
                             Dim tmpPel As New V000(l_PathGeometry)
 
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -225,7 +225,7 @@ Partial Public Class MainWindow
 
                             Dim tmpPel As New V000(l_PathGeometry)
 
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
 
@@ -260,7 +260,7 @@ Partial Public Class MainWindow
                             Dim tmpPel As New V000(l_PathGeometry)
                             ' Outer edges with .ET: three sides, both open ends w past the split
                             ' line at x = .Ew / 2.
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             ' Selects the last canvas child on the assumption that Draw has just
@@ -290,7 +290,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -319,7 +319,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -344,7 +344,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -372,7 +372,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -396,7 +396,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -421,7 +421,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -444,7 +444,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -471,7 +471,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -496,7 +496,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -524,7 +524,7 @@ Partial Public Class MainWindow
 
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -547,7 +547,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -581,7 +581,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -602,7 +602,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -629,7 +629,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -650,7 +650,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -680,7 +680,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -699,7 +699,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -727,7 +727,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -747,7 +747,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -776,7 +776,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -796,7 +796,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -825,7 +825,7 @@ Partial Public Class MainWindow
                             l_PathGeometry.Add(l_pathGeo)
 
                             Dim tmpPel As New V000(l_PathGeometry)
-                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                            Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -845,7 +845,7 @@ Partial Public Class MainWindow
 
                             tmpPel = New V000(l_PathGeometry)
 
-                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                            t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                             t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                             MyPassP.PassElements.Add(t)
                             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -880,7 +880,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -900,7 +900,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
 
                     MyPassP.PassElements.Add(t2)
@@ -919,7 +919,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
 
                     MyPassP.PassElements.Add(t_Line1)
@@ -938,7 +938,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -965,7 +965,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
 
                     MyPassP.PassElements.Add(t)
@@ -985,7 +985,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
 
                     MyPassP.PassElements.Add(t2)
@@ -1005,7 +1005,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
 
                     MyPassP.PassElements.Add(t_Line1)
@@ -1022,7 +1022,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1048,7 +1048,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1067,7 +1067,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1085,7 +1085,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line1)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1103,7 +1103,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1126,7 +1126,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1143,7 +1143,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1162,7 +1162,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line1)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1180,7 +1180,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1203,7 +1203,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1222,7 +1222,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t2)
 
@@ -1240,7 +1240,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line1)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1257,7 +1257,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1280,7 +1280,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel As New V000(l_PathGeometry)
-                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.ET}))
+                    Dim t = New PassElement(tmpPel, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.ET}))
                     t.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t)
                     SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - 1), False)
@@ -1298,7 +1298,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel2 As New V000(l_PathGeometry)
-                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.OT}))
+                    Dim t2 = New PassElement(tmpPel2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.OT}))
                     t2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t2)
 
@@ -1317,7 +1317,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line1 As New V000(l_PathGeometry)
-                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line1 = New PassElement(tmpPel_Line1, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line1.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line1)
 
@@ -1335,7 +1335,7 @@ Partial Public Class MainWindow
                     l_PathGeometry.Add(l_pathGeo)
 
                     Dim tmpPel_Line2 As New V000(l_PathGeometry)
-                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({CType(0, EnumClass.TypeOfCut)}), New List(Of String)({.BT}))
+                    Dim t_Line2 = New PassElement(tmpPel_Line2, New List(Of Short)({1S}), New List(Of EnumClass.TypeOfCut)({EnumClass.TypeOfCut.normalCut}), New List(Of String)({.BT}))
                     t_Line2.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(t_Line2)
 

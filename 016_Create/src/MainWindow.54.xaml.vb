@@ -177,7 +177,7 @@ Partial Public Class MainWindow
             End Select
 
             If g.Figures.Count > 0 Then
-                Dim TC As TypeOfCut = 0
+                Dim TC As TypeOfCut = TypeOfCut.normalCut
                 Dim codegiven As String = FunzioniGeneriche.GetDefautlToolCode
                 If Not IsNothing(colore) Then
                     TC = ConvertColorCodeInTypeOfCut(colore)

@@ -151,9 +151,9 @@ Partial Public Class MainWindow
                 Case Else
             End Select
             If pg.Figures.Count > 0 Then
-                Dim TipoDiTaglio As VStudioClass.EnumClass.TypeOfCut = 0
+                Dim TipoDiTaglio As VStudioClass.EnumClass.TypeOfCut = VStudioClass.EnumClass.TypeOfCut.normalCut
                 Dim ToolNumber As String = GetToolDefaultPerTipoTaglioSVG(TipoDiTaglio)
-                ' Each figure becomes its own cut path with the default tool for cut type 0.
+                ' Each figure becomes its own cut path with the default tool for normalCut.
                 For Each pfc As PathFigure In pg.Figures
                     If pfc.Segments.Count > 0 Then
                         UNDO = False
