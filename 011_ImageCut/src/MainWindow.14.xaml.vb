@@ -601,10 +601,10 @@ Partial Public Class MainWindow
             pGeom = New _0_WPFLibrary.V000(MyPathGeometryList)
             ' The cut index, cut type and tool code lists are filled once here and passed to all
             ' three PassElements. Every panel gets the same single entry: layer LayerMax, the cut
-            ' tool and cut type 0.
+            ' tool and normalCut.
             MyCutIndexList.Add(LayerMax)
             MyListaCodici.Add(MyTool.ToolCode)
-            MyTypeOfCutList.Add(CType(0, TypeOfCut)) 'Cut type
+            MyTypeOfCutList.Add(TypeOfCut.normalCut) 'Cut type
             aPassElem = New PassElement(pGeom, MyCutIndexList, MyTypeOfCutList, MyListaCodici, True, Nothing)
 
             aPassElem.Draw(CanvasPP, MyPassP.Width, MyPassP.Height, True)

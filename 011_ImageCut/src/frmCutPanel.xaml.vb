@@ -1444,9 +1444,9 @@ Class frmCutPanel
         For Each pe As PassElement In DirectCast(ListaPassLeft(0), Passepartout).PassElements
             For Each ap As Apertura In pe.Apertures
                 alltools.Add(GetToolByCode(ap.UtensileCode))
-                ' CutType 2 forces a top cut and 9 a reverse cut, whatever the tool says.
-                If ap.CutType = 2 Then has_topCut = True
-                If ap.CutType = 9 Then has_sideCut = True
+                ' A VGroove (2) forces a top cut and a VCut (9) a reverse cut, whatever the tool says.
+                If ap.CutType = TypeOfCut.VGroove Then has_topCut = True
+                If ap.CutType = TypeOfCut.VCut Then has_sideCut = True
                 If GetToolByCode(ap.UtensileCode).DefaultSideCut = "FD" Then is_reverse = True
             Next
         Next

@@ -17,7 +17,7 @@ Public Class frmPenColor
     ''' </summary>
     Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         If Not Confermato Then
-            TipoLavorazione = CType(-1, VStudioClass.EnumClass.TypeOfCut)
+            TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Indefinito
             Exit Sub
         End If
         If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
@@ -111,8 +111,8 @@ Public Class frmPenColor
 
     Private Sub cmdCancel_Click(sender As Object, e As RoutedEventArgs) Handles cmdCancel.Click
         lstTipoLav.SelectedIndex = -1
-        ' Callers can test for -1 to detect a cancelled choice.
-        TipoLavorazione = CType(-1, VStudioClass.EnumClass.TypeOfCut)
+        ' Callers can test for Indefinito (-1) to detect a cancelled choice.
+        TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.Indefinito
         Me.Close()
 
     End Sub
