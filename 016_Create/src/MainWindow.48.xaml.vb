@@ -98,10 +98,10 @@ Partial Public Class MainWindow
                             If TypeOf elmCanv Is Image Then
                                 Dim dg As DrawingGroup = DirectCast((DirectCast(elmCanv, Image).Source), DrawingImage).Drawing
 
-                                Dim truu As Boolean = UiElementContainsPassElement(pp, dg)
+                                Dim containsPel As Boolean = UiElementContainsPassElement(pp, dg)
 
 
-                                If truu And Not l.Contains(elmCanv) Then
+                                If containsPel And Not l.Contains(elmCanv) Then
                                     ld.Add(DirectCast((DirectCast(elmCanv, Image).Source), DrawingImage).Drawing)
                                     l.Add(elmCanv)
 

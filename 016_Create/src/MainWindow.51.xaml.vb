@@ -348,13 +348,13 @@ Partial Public Class MainWindow
             sourceCorner = CType(selPassElement.ObjTemplate, _0_WPFLibrary.C000).C1
             ' Any text other than 1 to 4 keeps corner C1.
             Select Case UpdActiveCorner.Text
-                Case CStr(1)
+                Case "1"
                     sourceCorner = (CType(selPassElement.ObjTemplate, _0_WPFLibrary.C000).C1)
-                Case CStr(2)
+                Case "2"
                     sourceCorner = (CType(selPassElement.ObjTemplate, _0_WPFLibrary.C000).C2)
-                Case CStr(3)
+                Case "3"
                     sourceCorner = (CType(selPassElement.ObjTemplate, _0_WPFLibrary.C000).C3)
-                Case CStr(4)
+                Case "4"
                     sourceCorner = (CType(selPassElement.ObjTemplate, _0_WPFLibrary.C000).C4)
 
             End Select

@@ -122,12 +122,12 @@ Partial Public Class MainWindow
         VariabiliGlobali.UNDO = False
         cmdElimina_Click(Me, Nothing)
         VariabiliGlobali.UNDO = True
-        Dim bdidi As Boolean
+        Dim oldDynamicOutside As Boolean
         ' DynamicOutside is forced on only for this AutoSize call, and the user's setting is put
         ' back afterwards.
-        bdidi = VariabiliGlobali.VSettings.DynamicOutside
+        oldDynamicOutside = VariabiliGlobali.VSettings.DynamicOutside
         VariabiliGlobali.VSettings.DynamicOutside = True
         AutoSize(False)
-        VariabiliGlobali.VSettings.DynamicOutside = bdidi
+        VariabiliGlobali.VSettings.DynamicOutside = oldDynamicOutside
     End Sub
 End Class

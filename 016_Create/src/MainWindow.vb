@@ -48,7 +48,7 @@ Partial Public Class MainWindow
 
         Dim myCar As String
 
-        Dim VVv As Boolean = False
+        Dim isSpace As Boolean = False
 
         Dim sB As Double = FunzioniGeneriche.ConvertUM("mm", 5)
 
@@ -64,9 +64,9 @@ Partial Public Class MainWindow
 
             If Asc(myCar) = 32 Then
                 extraX += 3 * CSng(sB)
-                VVv = True
+                isSpace = True
             Else
-                VVv = False
+                isSpace = False
                 Select Case myCar
                     Case """"
                         path = "apici.ff"
@@ -146,7 +146,7 @@ Partial Public Class MainWindow
                 End Select
             End If
 
-            If VVv = False Then
+            If isSpace = False Then
 
                 ' SL_ fonts load from singlelinefonts, all others from selnovelfonts, each in a
                 ' folder named after the font.
@@ -223,7 +223,7 @@ Partial Public Class MainWindow
 
                 End If
             Else
-                VVv = False
+                isSpace = False
             End If
 
         Next
