@@ -98,8 +98,8 @@ Partial Public Class MainWindow
 
         Parametri.Clear()
         doc = CaricaXmlSicuro(filePath)
-        Dim ztrbs As XElement = doc.Element("paths").Nodes(0)
-        contatoresegmenti = ztrbs.Nodes.Count
+        Dim firstPath As XElement = doc.Element("paths").Nodes(0)
+        contatoresegmenti = firstPath.Nodes.Count
 
 
         For Each ee3 As XElement In doc.Element("paths").Nodes()

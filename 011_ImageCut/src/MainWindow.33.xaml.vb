@@ -159,7 +159,7 @@ Partial Public Class MainWindow
         posMacchina1 = MachinePosition(False)
         Dim posTemp22 As Point = XImage.RealPositionBorders(posMacchina1, Pout)
 
-        Dim Azzarooo As String
+        Dim sideText As String
 
         ' Both coordinates negative is the parser's not-found result.
         If Pout.X < 0 And Pout.Y < 0 Then 'Non ha trovato il riferimento
@@ -175,19 +175,19 @@ Partial Public Class MainWindow
             ' Counts above 5 match no case, and the message then carries no position text.
             Select Case t
                 Case 0
-                    Azzarooo = " (LEFT SIDE, UPPER) "
+                    sideText = " (LEFT SIDE, UPPER) "
                 Case 1
-                    Azzarooo = " (LEFT SIDE, LOWER) "
+                    sideText = " (LEFT SIDE, LOWER) "
                 Case 2
-                    Azzarooo = " (BOTTOM SIDE, LEFT) "
+                    sideText = " (BOTTOM SIDE, LEFT) "
                 Case 3
-                    Azzarooo = " (BOTTOM SIDE, RIGHT) "
+                    sideText = " (BOTTOM SIDE, RIGHT) "
                 Case 4
-                    Azzarooo = " (RIGHT SIDE, LOWER) "
+                    sideText = " (RIGHT SIDE, LOWER) "
                 Case 5
-                    Azzarooo = " (RIGHT SIDE, UPPER) "
+                    sideText = " (RIGHT SIDE, UPPER) "
             End Select
-            MessageToWebCamApp("!" & SharedLingua.MLingua(91, "* Bordo non trovato, ripetere lettura") & Azzarooo)
+            MessageToWebCamApp("!" & SharedLingua.MLingua(91, "* Bordo non trovato, ripetere lettura") & sideText)
 
             Torretta(10, True)
 
