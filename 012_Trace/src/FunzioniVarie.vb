@@ -102,7 +102,7 @@ Module FunzioniVarie
     ' Trova la circonferenza per 3 punti e ritorna la lista dei punti dell'arco
     Function ListaPuntiArcoPer3Punti(ByVal p1 As Point, ByVal p2 As Point, ByVal p3 As Point) As List(Of Point)
         Dim Axis As New Vector(1, 0)
-        Dim startAngle, endAngle, step_Renamed As Double
+        Dim startAngle, endAngle, angleStep As Double
         Dim center As Point
         Dim radius As Double
         Dim vPoint As New List(Of Point)
@@ -110,9 +110,9 @@ Module FunzioniVarie
         ' The closing p1 is needed for the shoelace sum. Clockwise means decreasing angles, which
         ' makes the arc sweep through p2 rather than the other way round.
         If RotazioneOraria(New List(Of Point) From {p1, p2, p3, p1}) Then
-            step_Renamed = -0.5
+            angleStep = -0.5
         Else
-            step_Renamed = 0.5
+            angleStep = 0.5
         End If
         Dim v1, v2 As Vector
         Dim ang As Double
@@ -126,14 +126,14 @@ Module FunzioniVarie
         endAngle = ang
         ' Shifts one end by 360 so that stepping by ±0.5° reaches endAngle without wrapping.
         ' Example: +0.5 from 350° to 10° becomes -10° to 10°.
-        If step_Renamed > 0 And endAngle < startAngle Then startAngle -= 360
-        If step_Renamed < 0 And endAngle > startAngle Then endAngle -= 360
+        If angleStep > 0 And endAngle < startAngle Then startAngle -= 360
+        If angleStep < 0 And endAngle > startAngle Then endAngle -= 360
         vPoint.Add(getPointAtAngle(center, radius, startAngle))
         Dim i As Integer = 1
         ' Example: 10° to 20° at +0.5 gives samples at 10.5° through 20°, so p3 below lands on or
         ' next to the last sample.
-        For angle As Double = startAngle To endAngle - step_Renamed Step step_Renamed
-            vPoint.Add(getPointAtAngle(center, radius, startAngle + step_Renamed * i))
+        For angle As Double = startAngle To endAngle - angleStep Step angleStep
+            vPoint.Add(getPointAtAngle(center, radius, startAngle + angleStep * i))
             i += 1
         Next
         ' Aggiungo come passaggio obbligato il punto p3
@@ -151,48 +151,48 @@ Module FunzioniVarie
         Dim Axis As New Vector(1, 0)
         Dim angle As Double = Vector.AngleBetween(Axis, v)
         If angle < 0 Then angle += 360
-        Dim step_Renamed As Double
+        Dim angleStep As Double
         Dim startAngle, endAngle As Double
         Dim vPoint As New List(Of Point)
         Dim c As Point
         Select Case angle
             Case 0.0001 To 89.9999
                 If Verso = ArcDirection.Clockwise Then
-                    step_Renamed = -0.5
+                    angleStep = -0.5
                     startAngle = 180 : endAngle = 90
                     c = New Point(p2.X, p1.Y)
                 Else
-                    step_Renamed = 0.5
+                    angleStep = 0.5
                     startAngle = 270 : endAngle = 360
                     c = New Point(p1.X, p2.Y)
                 End If
             Case 90.0001 To 179.9999
                 If Verso = ArcDirection.Clockwise Then
-                    step_Renamed = -0.5
+                    angleStep = -0.5
                     startAngle = 270 : endAngle = 180
                     c = New Point(p1.X, p2.Y)
                 Else
-                    step_Renamed = 0.5
+                    angleStep = 0.5
                     startAngle = 0 : endAngle = 90
                     c = New Point(p2.X, p1.Y)
                 End If
             Case 180.0001 To 269.9999
                 If Verso = ArcDirection.Clockwise Then
-                    step_Renamed = -0.5
+                    angleStep = -0.5
                     startAngle = 360 : endAngle = 270
                     c = New Point(p2.X, p1.Y)
                 Else
-                    step_Renamed = 0.5
+                    angleStep = 0.5
                     startAngle = 90 : endAngle = 180
                     c = New Point(p1.X, p2.Y)
                 End If
             Case 270.0001 To 359.9999
                 If Verso = ArcDirection.Clockwise Then
-                    step_Renamed = -0.5
+                    angleStep = -0.5
                     startAngle = 90 : endAngle = 0
                     c = New Point(p1.X, p2.Y)
                 Else
-                    step_Renamed = 0.5
+                    angleStep = 0.5
                     startAngle = 180 : endAngle = 270
                     c = New Point(p2.X, p1.Y)
                 End If
@@ -212,8 +212,8 @@ Module FunzioniVarie
             RaggioY = 2 * Math.Abs(p1.Y - p2.Y)
             vPoint.Add([Point].Add(c, EllipsPointAt(RaggioX, RaggioY, startAngle)))
             Dim i As Integer = 1
-            For ang As Double = startAngle To endAngle - step_Renamed Step step_Renamed
-                vPoint.Add([Point].Add(c, EllipsPointAt(RaggioX, RaggioY, startAngle + step_Renamed * i)))
+            For ang As Double = startAngle To endAngle - angleStep Step angleStep
+                vPoint.Add([Point].Add(c, EllipsPointAt(RaggioX, RaggioY, startAngle + angleStep * i)))
                 i += 1
             Next
         End If
