@@ -49,11 +49,11 @@ Module FunzioniAccessorie
         End Select
         Select Case UnitToConvert.ToLower
             Case "inch"
-                Return Format(CDbl(25.4 / M * Value), "0.0000")
+                Return Format(25.4 / M * Value, "0.0000")
             Case "mm"
-                Return Format(CDbl(1 / M * Value), "0.0000")
+                Return Format(1 / M * Value, "0.0000")
             Case "cm"
-                Return Format(CDbl(10 / M * Value), "0.0000")
+                Return Format(10 / M * Value, "0.0000")
         End Select
         Return 0
     End Function
