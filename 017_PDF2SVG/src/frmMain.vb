@@ -42,7 +42,6 @@ Public Class frmMain
                 If NbPagePDF = 1 Then
                     Dim lstFile As List(Of String) = IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\Import.svg").ToList
                     ' On cherche la première ouverture du SVG <svg ... >: 
-                    Dim posDebut As Integer = lstFile(2).LastIndexOf("width")
                     lstFile(2) = lstFile(2).Substring(0, lstFile(2).LastIndexOf("width")) & " width=""" & Str(Format(DimW, "0.0000")).Trim & """ height=""" & Str(Format(DimH, "0.0000")).Trim & """ > "
                     ' On rajoute à la fin :
                     lstFile.Add("<!-- VSTUDIO  #" & Str(DimW) & "#" & Str(DimH) & "# -->")
@@ -59,7 +58,6 @@ Public Class frmMain
                         ' missing file makes ReadAllLines throw.
                         Dim lstFile As List(Of String) = IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\Import_" & i & ".SVG").ToList
                         ' On cherche la première ouverture du SVG <svg ... >: 
-                        Dim posDebut As Integer = lstFile(2).LastIndexOf("width")
                         lstFile(2) = lstFile(2).Substring(0, lstFile(2).LastIndexOf("width")) & " width=""" & Str(Format(DimW, "0.0000")).Trim & """ height=""" & Str(Format(DimH, "0.0000")).Trim & """ > "
                         ' On rajoute à la fin :
                         lstFile.Add("<!-- VSTUDIO  #" & Str(DimW) & "#" & Str(DimH) & "# -->")
