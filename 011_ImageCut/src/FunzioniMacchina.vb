@@ -74,7 +74,7 @@ Module FunzioniMacchina
 
         If RisultatoConnessione = 0 Then Return 0
 
-        Dim VVCFind = CStr(Comando)
+        Dim VVCFind = Comando
         If VVCFind.StartsWith("VVC") Then
             Dim mch As New MachineModel(True)
             ' Only an exact match of the whole command string is translated. An unmatched "VVC"
@@ -214,7 +214,7 @@ Module FunzioniMacchina
 
         If RisultatoConnessione = 0 Then Return 0
 
-        Dim VVCFind = CStr(Comando)
+        Dim VVCFind = Comando
         If VVCFind.StartsWith("VVC") Then
             Dim mch As New MachineModel(True)
             Dim res As Long = mch.VirtualSelnovelCommandMask.FindIndex(Function(p) p.VVC = VVCFind)
