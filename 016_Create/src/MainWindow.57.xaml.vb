@@ -91,13 +91,13 @@ Partial Public Class MainWindow
 
                     Dim mynewv000 As New _0_WPFLibrary.V000(New List(Of PathGeometry) From {myG})
                     Dim miolayer As Integer = apert.Layer
-                    Dim mylaylaylaylaylayelay As New List(Of Short)
-                    mylaylaylaylaylayelay.Add(miolayer)
-                    Dim myTTTTot As New List(Of VStudioClass.EnumClass.TypeOfCut)
-                    Dim myTTTTTTTTToolllList As New List(Of String)
-                    myTTTTTTTTToolllList.Add(apert.UtensileCode)
-                    myTTTTot.Add(apert.CutType)
-                    Dim newp As New PassElement(mynewv000, mylaylaylaylaylayelay, myTTTTot, myTTTTTTTTToolllList)
+                    Dim myLayerList As New List(Of Short)
+                    myLayerList.Add(miolayer)
+                    Dim myCutTypeList As New List(Of VStudioClass.EnumClass.TypeOfCut)
+                    Dim myToolList As New List(Of String)
+                    myToolList.Add(apert.UtensileCode)
+                    myCutTypeList.Add(apert.CutType)
+                    Dim newp As New PassElement(mynewv000, myLayerList, myCutTypeList, myToolList)
                     newp.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
                     MyPassP.PassElements.Add(newp)
 
@@ -135,14 +135,14 @@ Partial Public Class MainWindow
                 ' Layer, tool code and cut type come from the last aperture. Every selected
                 ' element needs at least one aperture, or Item(Count - 1) throws.
                 Dim miolayer As Integer = (Me.SelectedPassElements(cu).Apertures.Item(Me.SelectedPassElements(cu).Apertures.Count - 1)).Layer
-                Dim mylaylaylaylaylayelay As New List(Of Short)
-                mylaylaylaylaylayelay.Add(miolayer)
-                Dim myTTTTot As New List(Of VStudioClass.EnumClass.TypeOfCut)
-                Dim myTTTTTTTTToolllList As New List(Of String)
-                myTTTTTTTTToolllList.Add((Me.SelectedPassElements(cu).Apertures.Item(Me.SelectedPassElements(cu).Apertures.Count - 1)).UtensileCode)
+                Dim myLayerList As New List(Of Short)
+                myLayerList.Add(miolayer)
+                Dim myCutTypeList As New List(Of VStudioClass.EnumClass.TypeOfCut)
+                Dim myToolList As New List(Of String)
+                myToolList.Add((Me.SelectedPassElements(cu).Apertures.Item(Me.SelectedPassElements(cu).Apertures.Count - 1)).UtensileCode)
 
-                myTTTTot.Add((Me.SelectedPassElements(cu).Apertures.Item(Me.SelectedPassElements(cu).Apertures.Count - 1)).CutType)
-                Dim newp As New PassElement(mynewv000, mylaylaylaylaylayelay, myTTTTot, myTTTTTTTTToolllList)
+                myCutTypeList.Add((Me.SelectedPassElements(cu).Apertures.Item(Me.SelectedPassElements(cu).Apertures.Count - 1)).CutType)
+                Dim newp As New PassElement(mynewv000, myLayerList, myCutTypeList, myToolList)
                 newp.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
                 MyPassP.PassElements.Add(newp)
             Next
@@ -185,8 +185,8 @@ Partial Public Class MainWindow
 
 
         Dim mylayerlist As New System.Collections.Generic.List(Of Int16)
-        Dim mytoolllList As New List(Of VStudioClass.EnumClass.TypeOfCut)
-        Dim myTTTTTTTTToolllList As New List(Of String)
+        Dim myCutTypeList As New List(Of VStudioClass.EnumClass.TypeOfCut)
+        Dim myToolList As New List(Of String)
         Dim pe As PassElement
 
         ' All guide and opening elements are placed on the layer returned by GetMaxLayer.
@@ -235,10 +235,10 @@ Partial Public Class MainWindow
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
 
         mylayerlist.Add(MaxLayer)
-        myTTTTTTTTToolllList.Add(ExtToolCode)
+        myToolList.Add(ExtToolCode)
 
-        mytoolllList.Add(VStudioClass.EnumClass.TypeOfCut.E0013010)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        myCutTypeList.Add(VStudioClass.EnumClass.TypeOfCut.E0013010)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         ' Only the outer guide gets LiftBlade.
         pe.LiftBlade = True
@@ -268,13 +268,13 @@ Partial Public Class MainWindow
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
 
-        myTTTTTTTTToolllList.Clear()
-        myTTTTTTTTToolllList.Add(VToolCode)
-        mytoolllList.Clear()
+        myToolList.Clear()
+        myToolList.Add(VToolCode)
+        myCutTypeList.Clear()
         ' All six vertical guides use VToolCode and cut type E0013020. Their CutIndex runs from 1
         ' to 6.
-        mytoolllList.Add(VStudioClass.EnumClass.TypeOfCut.E0013020)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        myCutTypeList.Add(VStudioClass.EnumClass.TypeOfCut.E0013020)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 1
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -292,7 +292,7 @@ Partial Public Class MainWindow
         myCanvasGeom.Clear()
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 2
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -309,7 +309,7 @@ Partial Public Class MainWindow
         myCanvasGeom.Clear()
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 3
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -326,7 +326,7 @@ Partial Public Class MainWindow
         myCanvasGeom.Clear()
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 4
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -344,7 +344,7 @@ Partial Public Class MainWindow
         myCanvasGeom.Clear()
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 5
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -361,7 +361,7 @@ Partial Public Class MainWindow
         myCanvasGeom.Clear()
         myCanvasGeom.Add(myMiniPath)
         myV000 = New _0_WPFLibrary.V000(myCanvasGeom)
-        pe = New PassElement(myV000, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+        pe = New PassElement(myV000, mylayerlist, myCutTypeList, myToolList)
         pe.CutIndex = 6
         pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         MyPassP.PassElements.Add(pe)
@@ -375,21 +375,21 @@ Partial Public Class MainWindow
         Dim tr As New Point(3 * ExtW + 8 * Thick + (ExtW - OpenW) / 2, (ExtH - OpenH) / 2)
 
 
-        myTTTTTTTTToolllList.Clear()
-        myTTTTTTTTToolllList.Add(OpToolCode)
-        mytoolllList.Clear()
-        mytoolllList.Add(VStudioClass.EnumClass.TypeOfCut.E0013010)
+        myToolList.Clear()
+        myToolList.Add(OpToolCode)
+        myCutTypeList.Clear()
+        myCutTypeList.Add(VStudioClass.EnumClass.TypeOfCut.E0013010)
 
 
         ' Oval picks S002 over S001. Both are built with the same size and the same corner point.
         If Oval = True Then
             Dim s002 As New _0_WPFLibrary.S002(OpenW, OpenH, 1, New List(Of Double), tl.X, tl.Y)
 
-            pe = New PassElement(s002, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+            pe = New PassElement(s002, mylayerlist, myCutTypeList, myToolList)
             pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         Else
             Dim S001 As New _0_WPFLibrary.S001(OpenW, OpenH, 1, New List(Of Double), tl.X, tl.Y)
-            pe = New PassElement(S001, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+            pe = New PassElement(S001, mylayerlist, myCutTypeList, myToolList)
             pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         End If
 
@@ -403,11 +403,11 @@ Partial Public Class MainWindow
         If Oval = True Then
             Dim s002 As New _0_WPFLibrary.S002(OpenW, OpenH, 1, New List(Of Double), tr.X, tr.Y)
 
-            pe = New PassElement(s002, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+            pe = New PassElement(s002, mylayerlist, myCutTypeList, myToolList)
             pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
         Else
             Dim s001 As New _0_WPFLibrary.S001(OpenW, OpenH, 1, New List(Of Double), tr.X, tr.Y)
-            pe = New PassElement(s001, mylayerlist, mytoolllList, myTTTTTTTTToolllList)
+            pe = New PassElement(s001, mylayerlist, myCutTypeList, myToolList)
             pe.Draw(CanvasPP, updMatW.Text, updMatH.Text, VariabiliGlobali.VSettings.ShowPelLabel, True)
 
         End If
