@@ -579,7 +579,7 @@ Module FunzioniVarie
                         lstMessaggiDX.Clear()
                         lstMessaggiDX.InsertRange(0, lstMessaggi)
                     End If
-                    StazioneAttiva = -100
+                    StazioneAttiva = StazioneInesistente
                 Catch ex As Exception
                     Try
                         ' Closes the ISO streams left open by the failed generation. Errors while

@@ -222,7 +222,7 @@ Public Class Apertura
     ''' from 0, so layer 3 reads entry 2. The default Stazione is neither SX nor DX and gives
     ''' IndianRed. A layer of 0 or less keeps the initial colour.
     ''' </summary>
-    Public Sub RedrawForCut(Optional ByVal Stazione As EnumClass.Stazioni = -100)
+    Public Sub RedrawForCut(Optional ByVal Stazione As EnumClass.Stazioni = StazioneInesistente)
         Dim LayerColor As Media.Color = Hex2RGB("#FFEFA9A9")
 
         For i As Integer = 1 To _Layer

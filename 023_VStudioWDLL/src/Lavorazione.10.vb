@@ -160,7 +160,7 @@ FineCicloAuto:
                         Else
                             ' Server mode does not wait for start. A station value of -100 becomes
                             ' 0 so that a station is set.
-                            If StazioneAttiva = -100 Then StazioneAttiva = 0
+                            If StazioneAttiva = StazioneInesistente Then StazioneAttiva = Stazioni.Sinistra
                         End If
 
                         If Stopped = True Or LavorazioneON = False Then GoTo FineCicloAuto2

@@ -252,7 +252,7 @@ Partial Public Class Lavorazione
 
         RaiseEvent PremutoStart(Me)
 
-        RiempiListaLayerDaLavorare(CType(-100, Stazioni))
+        RiempiListaLayerDaLavorare(StazioneInesistente)
 
         If LavorazioneShared.StazioneAttiva = Stazioni.Sinistra Then
             ' 06.09.12 I pass vengono gestiti e inseriti in lista quando sono totalmente dentro

@@ -90,7 +90,7 @@ Partial Public Class Lavorazione
             ' The other station's start is already pressed or queued, so parking is skipped. -100
             ' marks that no station is active, and AttesaStart and AttendiPressioneStart then
             ' choose the next one.
-            StazioneAttiva = -100
+            StazioneAttiva = StazioneInesistente
             Exit Sub
           End If
         Else
@@ -101,7 +101,7 @@ Partial Public Class Lavorazione
             If Machine.Stations = 2 Then
               OutCommand("T20", False)
             End If
-            StazioneAttiva = -100
+            StazioneAttiva = StazioneInesistente
             Exit Sub
           End If
         End If
@@ -173,7 +173,7 @@ Partial Public Class Lavorazione
       End If
     End If
 
-    StazioneAttiva = -100
+    StazioneAttiva = StazioneInesistente
 
     If Not VSettings.FineLavorazioneOgniPezzo And (MultiPagesState = EnumClass.MultiPagesCutState.None Or MultiPagesState = EnumClass.MultiPagesCutState.previewAutostart) And (ServerMode = False) And Not CaricamentoAutomatico Then
       RaiseEvent MessVarie(Me, SharedLingua.MLingua(7, "Press start to cut..."))
@@ -282,7 +282,7 @@ Partial Public Class Lavorazione
     If CaricamentoAutomatico Or (VSettings.MessaggiRidotti And VSettings.FineLavorazioneOgniPezzo And MultiPagesState = EnumClass.MultiPagesCutState.None) Then
       RaiseEvent EnableStart(Me, False)
       RaiseEvent EnableStop(Me, True)
-      If StazioneAttiva = -100 Then StazioneAttiva = EnumClass.Stazioni.Sinistra
+      If StazioneAttiva = StazioneInesistente Then StazioneAttiva = EnumClass.Stazioni.Sinistra
       Exit Sub
     End If
 
@@ -364,7 +364,7 @@ Partial Public Class Lavorazione
       End If
     End If
 
-    If StazioneAttiva = -100 Then
+    If StazioneAttiva = StazioneInesistente Then
       If StartDX Then
         StazioneAttiva = EnumClass.Stazioni.Destra
       Else

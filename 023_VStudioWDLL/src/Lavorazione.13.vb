@@ -132,7 +132,7 @@ Partial Public Class Lavorazione
         LavorazioneShared.TipoTaglioToCut = -1 'entrambe
         ' Station 0 comes first, with its layer list and the left passes. The right station
         ' follows with its own lists.
-        LavorazioneShared.RiempiListaLayerDaLavorare(0)
+        LavorazioneShared.RiempiListaLayerDaLavorare(Stazioni.Sinistra)
 
         LavorazioneShared.ListaPassDaLavorare.Clear()
         For Each pass1 As WPassepartout In LavorazioneShared.ListaPassLeft
@@ -187,7 +187,7 @@ Partial Public Class Lavorazione
         ' The right station runs only on two-station machines or when Virtual2Stations is set.
         If LavorazioneShared.Machine.Stations = 2 Or LavorazioneShared.VSettings.Virtual2Stations Then
 
-            LavorazioneShared.RiempiListaLayerDaLavorare(1)
+            LavorazioneShared.RiempiListaLayerDaLavorare(Stazioni.Destra)
 
             ' Cleared so the right station does not repeat the left passes.
             LavorazioneShared.ListaPassDaLavorare.Clear()
@@ -290,7 +290,7 @@ Partial Public Class Lavorazione
         ' Face-down layers use mirrored numbering: setting n starts at the corner that setting 3 -
         ' n picks on a face-up layer. Both run BottomRight, TopRight, TopLeft, BottomLeft, so only
         ' the start corner differs. Values outside 0-3 leave pf unchanged.
-        If LavorazioneShared.LayerFaceDown(ap.Layer, -100) Then
+        If LavorazioneShared.LayerFaceDown(ap.Layer, StazioneInesistente) Then
 
             Select Case LavorazioneShared.VSettings.RectStartPoint
                 Case 3

@@ -21,7 +21,7 @@ Partial Public Class Lavorazione
 
         '___________________________PARAMETRI________________________
         Dim Spessore As Double = SpessoreCartone(Matcode)
-        Dim FaceDown As Boolean = LayerFaceDown(L, -100)
+        Dim FaceDown As Boolean = LayerFaceDown(L, StazioneInesistente)
         ' "FU" or "FD" overrides the face read from the layer. Any other Side, including the
         ' default, keeps the layer's face.
         If Side = "FU" Then
@@ -134,7 +134,7 @@ Partial Public Class Lavorazione
 
         '********************************************
         Dim Spessore As Double = SpessoreCartone(Matcode)
-        Dim FaceDown As Boolean = LayerFaceDown(L, -100)
+        Dim FaceDown As Boolean = LayerFaceDown(L, StazioneInesistente)
         Dim cr As Double
 
         ' Only the first row for this mat and tool whose key has the suffix for the current
@@ -212,7 +212,7 @@ Partial Public Class Lavorazione
 
         ' The face comes from the current LayerToCut, so the result depends on which layer is
         ' set when this is called.
-        Return MDBCFinder(Mc, ToolCodeBase(Ucode), TipoLav, IIf(LayerFaceDown(LayerToCut, -100), "FaceDOWN", "FaceUP"), GetAccessoryCodeByToolCode(Ucode)).BladeExitRotation
+        Return MDBCFinder(Mc, ToolCodeBase(Ucode), TipoLav, IIf(LayerFaceDown(LayerToCut, StazioneInesistente), "FaceDOWN", "FaceUP"), GetAccessoryCodeByToolCode(Ucode)).BladeExitRotation
     End Function
 
     ''' <summary>
@@ -228,14 +228,14 @@ Partial Public Class Lavorazione
         ' Here the last matching row wins, while the end corrections add up every matching
         ' row. With no match z stays 0.
         For Each TC As ToolCorrections In ListaToolsCorrections
-            If ap.UtensileCode.ToUpper.Contains(TC.ToolCode.ToUpper) And TC.CutTypeCode = ap.CutType And ((LayerFaceDown(ap.Layer, -100) And TC.CutSide = "FaceDOWN") Or (Not LayerFaceDown(ap.Layer, -100) And TC.CutSide = "FaceUP")) Then
+            If ap.UtensileCode.ToUpper.Contains(TC.ToolCode.ToUpper) And TC.CutTypeCode = ap.CutType And ((LayerFaceDown(ap.Layer, StazioneInesistente) And TC.CutSide = "FaceDOWN") Or (Not LayerFaceDown(ap.Layer, StazioneInesistente) And TC.CutSide = "FaceUP")) Then
                 z = TC.OffsetZ
             End If
 
         Next
 
         Dim MC As String = MatCode(ap.Layer)
-        Dim FD As Boolean = LayerFaceDown(ap.Layer, -100)
+        Dim FD As Boolean = LayerFaceDown(ap.Layer, StazioneInesistente)
         Dim Mdbc As MatDBCorrections = MDBCFinder(MC, ToolCodeBase(ap.UtensileCode), ap.CutType, IIf(FD, "FaceDOWN", "FaceUP"), GetAccessoryCodeByToolCode(ap.UtensileCode))
         ' A first angle of -100 selects the no-corner offsets.
         If PrimoAngolo(pf) = -100 Then

@@ -242,7 +242,7 @@ Partial Public Class Lavorazione
         If Mode = 0 Then
 
             If tTool.CuttingAngle <> 90 Then
-                If LayerFaceDown(LavorazioneShared.LayerToCut, CType(-100, Stazioni)) Then
+                If LayerFaceDown(LavorazioneShared.LayerToCut, StazioneInesistente) Then
                     ' The angle correction is the thickness term times KResizingDiritto / 10 times
                     ' tan(angle). Example: board 2, calibration 0.5, K 10, angle 45 gives (2 -
                     ' 0.5) x 1 x 1 = 1.5, taken off each offset.
@@ -265,7 +265,7 @@ Partial Public Class Lavorazione
                 If (tTool.InvertCutFaceDown And LayerFaceDown(LayerToCut, stazione)) Or (tTool.InvertCutFaceUp And Not LayerFaceDown(LayerToCut, stazione)) Then
                     'questo vuol dire che devo invertire il verso del taglio
                     Dim SpecificaLoad As String
-                    If LayerFaceDown(LayerToCut, CType(-100, Stazioni)) Then
+                    If LayerFaceDown(LayerToCut, StazioneInesistente) Then
                         SpecificaLoad = "FU"
                     Else
                         SpecificaLoad = "FD"
@@ -334,7 +334,7 @@ Partial Public Class Lavorazione
         Else 'determino utensile dx
 
             If tTool.CuttingAngle <> 90 Then
-                If Not LayerFaceDown(LayerToCut, CType(-100, Stazioni)) Then
+                If Not LayerFaceDown(LayerToCut, StazioneInesistente) Then
                     ' Mode 4 swaps the face conditions of mode 0: here the full (thickness -
                     ' calibration) term applies when the layer is not face down.
                     X1 -= Utility.ConvertUM("mm", (SpessoreCartone(MatCode(LayerToCut)) - tTool.CalibrationThickness) * (tTool.KResizingDiritto / 10) * Tan(tTool.CuttingAngle * PI / 180))
@@ -353,7 +353,7 @@ Partial Public Class Lavorazione
                 If (tTool.InvertCutFaceDown And LayerFaceDown(LayerToCut, stazione)) Or (tTool.InvertCutFaceUp And Not LayerFaceDown(LayerToCut, stazione)) Then
                     'questo vuol dire che devo invertire il verso del taglio
                     Dim SpecificaLoad As String
-                    If LayerFaceDown(LayerToCut, CType(-100, Stazioni)) Then
+                    If LayerFaceDown(LayerToCut, StazioneInesistente) Then
                         SpecificaLoad = "FU"
                     Else
                         SpecificaLoad = "FD"

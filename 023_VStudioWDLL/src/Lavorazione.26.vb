@@ -125,9 +125,9 @@ Partial Public Class Lavorazione
     ''' <summary>
     ''' Passing -100, which is also the default, means the currently active station is used.
     ''' </summary>
-    Private Function TestaPerEsterna(Optional stazione As EnumClass.Stazioni = -100) As String
+    Private Function TestaPerEsterna(Optional stazione As EnumClass.Stazioni = StazioneInesistente) As String
         Dim testa As String
-        If stazione = -100 Then   '-stazione attiva
+        If stazione = StazioneInesistente Then   '-stazione attiva
             If StazioneAttiva = EnumClass.Stazioni.DX Then
                 testa = _TestaPerEsternaDX
             Else

@@ -127,7 +127,7 @@ Partial Public Class Lavorazione
                                             ' does not ignore head depth.
                                             If GetToolByCode(ToolToCut).BladeAdjustMessage Or Not GetToolByCode(ToolToCut).IgnoreHeadDepthMessage Or NumPrimiTagli = 1 Then
                                                 'per determinare il coprilama non uso sharedclass.matcode ma determino il coprilama in base al tooltip selezionato, che prende il coprilama qui in base alla zona in cui vado a tagliare
-                                                Dim Mdbc As MatDBCorrections = MDBCFinder(MatCode(LayerToCut), ToolCodeBase(tl), cutType, IIf(LayerFaceDown(LayerToCut, CType(-100, Stazioni)), "FaceDOWN", "FaceUP"), Utility.GetAccessoryCodeByToolCode(tl))
+                                                Dim Mdbc As MatDBCorrections = MDBCFinder(MatCode(LayerToCut), ToolCodeBase(tl), cutType, IIf(LayerFaceDown(LayerToCut, StazioneInesistente), "FaceDOWN", "FaceUP"), Utility.GetAccessoryCodeByToolCode(tl))
                                                 Dim NumIterator As Integer = 1
                                                 ' The material's own step count applies only when
                                                 ' there is no two-step split and the run is not

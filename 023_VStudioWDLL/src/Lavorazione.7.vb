@@ -31,7 +31,7 @@ Partial Public Class Lavorazione
 
         ' -100 is not a station value, so StazioneAttiva stays invalid until one of the branches
         ' below sets it.
-        StazioneAttiva = -100
+        StazioneAttiva = StazioneInesistente
 
         'Riempimento listapassAttivi
         If stazione = VStudioClass.EnumClass.Stazioni.Left Then

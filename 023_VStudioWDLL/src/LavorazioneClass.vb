@@ -60,16 +60,16 @@ Partial Public Class Lavorazione
                 PosHeadKnob = CalcolaPosizionePOMELLONEStack(MaxCuttingLayer(), ToolCode, VStudioClass.EnumClass.TypeOfCut.Normal)
 
             Else
-                PosHeadKnob = CalcolaPosizionePOMELLONE(ToolCode, MatCode(Lay), LayerFaceDown(Lay, CType(-100, VStudioClass.EnumClass.Stazioni)), CutType, False)
-                PosBladeKnob = CalcolaPosizionePomello(ToolCode, MatCode(Lay), LayerFaceDown(Lay, CType(-100, VStudioClass.EnumClass.Stazioni)), CutType, False)
+                PosHeadKnob = CalcolaPosizionePOMELLONE(ToolCode, MatCode(Lay), LayerFaceDown(Lay, StazioneInesistente), CutType, False)
+                PosBladeKnob = CalcolaPosizionePomello(ToolCode, MatCode(Lay), LayerFaceDown(Lay, StazioneInesistente), CutType, False)
             End If
         Else
 
             ' The per-layer position is used unless the job is stacked, cut bottom-up, and the cut
             ' is Normal, Scoring or Perforation.
             If _BottomUp = False Or (_BottomUp = True And Not Stacked()) Or (CutType <> VStudioClass.EnumClass.TypeOfCut.Normal And CutType <> VStudioClass.EnumClass.TypeOfCut.Scoring And CutType <> VStudioClass.EnumClass.TypeOfCut.Perforation) Then
-                PosHeadKnob = CalcolaPosizionePOMELLONE(ToolCode, MatCode(Lay), LayerFaceDown(Lay, CType(-100, VStudioClass.EnumClass.Stazioni)), CutType, False)
-                PosBladeKnob = CalcolaPosizionePomello(ToolCode, MatCode(Lay), LayerFaceDown(Lay, CType(-100, VStudioClass.EnumClass.Stazioni)), CutType, False)
+                PosHeadKnob = CalcolaPosizionePOMELLONE(ToolCode, MatCode(Lay), LayerFaceDown(Lay, StazioneInesistente), CutType, False)
+                PosBladeKnob = CalcolaPosizionePomello(ToolCode, MatCode(Lay), LayerFaceDown(Lay, StazioneInesistente), CutType, False)
             Else
                 Dim _dist As Double
                 If Lay > 0 Then

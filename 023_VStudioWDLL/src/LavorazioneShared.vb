@@ -14,7 +14,7 @@ Public Class LavorazioneShared
     ''' <summary>
     ''' -100 is used across this class as the "not set" marker, here and for PLC addresses.
     ''' </summary>
-    Public Shared StazioneAttiva As EnumClass.Stazioni = -100
+    Public Shared StazioneAttiva As EnumClass.Stazioni = StazioneInesistente
     Public Const StazioneInesistente As EnumClass.Stazioni = -100
     ''' <summary>
     ''' Setting.SharingMode of the material list (015 frmMatDB): 0 not shared, 1 this machine shares
@@ -1681,8 +1681,8 @@ Public Class LavorazioneShared
     ''' <summary>
     ''' l is 1-based. The default -100 means use StazioneAttiva.
     ''' </summary>
-    Public Shared Function LayerFaceDown(ByVal l As Integer, Optional ByVal stazione As EnumClass.Stazioni = -100) As Boolean
-        If stazione = -100 Then
+    Public Shared Function LayerFaceDown(ByVal l As Integer, Optional ByVal stazione As EnumClass.Stazioni = StazioneInesistente) As Boolean
+        If stazione = StazioneInesistente Then
             If StazioneAttiva = EnumClass.Stazioni.Right Then
                 Return _LayerFaceDownDX(l - 1)
             Else
@@ -1709,7 +1709,7 @@ Public Class LavorazioneShared
     ''' Either condition selecting Left wins, so an active left station overrides Staz = Right.
     ''' Flags [True, False, True] give [1, 3]: collected descending, then reversed.
     ''' </summary>
-    Public Shared Sub RiempiListaLayerDaLavorare(Optional ByVal Staz As EnumClass.Stazioni = -100)
+    Public Shared Sub RiempiListaLayerDaLavorare(Optional ByVal Staz As EnumClass.Stazioni = StazioneInesistente)
         ListaLayerDaLavorare.Clear()
         If StazioneAttiva = EnumClass.Stazioni.Left Or Staz = EnumClass.Stazioni.Left Then
             For K As Integer = _LayerDaLavorareSX.Count - 1 To 0 Step -1

@@ -181,7 +181,7 @@ Public Class PassElement
         _TopBoundsReal = Template.pathgeo(Template.pathgeo.Count - 1).bounds
         _BottomBoundsReal = Template.pathgeo(0).bounds
         For Each el As Apertura In Apertures
-            el.RedrawForCut(-100)
+            el.RedrawForCut(StazioneInesistente)
         Next
     End Sub
     ''' <summary>
@@ -745,7 +745,7 @@ Public Class PassElement
         Dim xmin As Double = 1 * 10 ^ 7
         For i As Integer = Apertures.Count - 1 To 0 Step -1
             pp = Apertures(i)
-            pp.RedrawForCut(-100)
+            pp.RedrawForCut(StazioneInesistente)
             Dim DrawGr As New DrawingGroup
             pp.GeoDrawVideo.Geometry = PathGeometryToVideoCoord(pp.GeoDraw.Geometry, DrawCanvas, RealXcanv, RealYcanv)
             ' Face-down mirrors each point about the canvas width: with width 800, x 120 becomes
@@ -780,7 +780,7 @@ Public Class PassElement
         Canvas.SetLeft(img, xmin)
         Canvas.SetTop(img, _TopBounds.Top)
     End Sub
-    Public Sub DrawForCut(ByRef DrawCanvas As Canvas, RealXcanv As Double, RealYcanv As Double, IsBox As Boolean, Optional Rebuilded As Boolean = True, Optional Stazione As EnumClass.Stazioni = -100)
+    Public Sub DrawForCut(ByRef DrawCanvas As Canvas, RealXcanv As Double, RealYcanv As Double, IsBox As Boolean, Optional Rebuilded As Boolean = True, Optional Stazione As EnumClass.Stazioni = StazioneInesistente)
         Dim DrAppoggio As New DrawingGroup
         Dim pp As Apertura
         Dim xmin As Double = 1 * 10 ^ 7
@@ -827,7 +827,7 @@ Public Class PassElement
         Canvas.SetTop(img, _TopBounds.Top)
     End Sub
 
-    Public Sub DrawForPool(ByRef DrawCanvas As Canvas, RealXcanv As Double, RealYcanv As Double, isbox As Boolean, FaceDown As Boolean, Optional Rebuilded As Boolean = True, Optional Stazione As EnumClass.Stazioni = -100)
+    Public Sub DrawForPool(ByRef DrawCanvas As Canvas, RealXcanv As Double, RealYcanv As Double, isbox As Boolean, FaceDown As Boolean, Optional Rebuilded As Boolean = True, Optional Stazione As EnumClass.Stazioni = StazioneInesistente)
         Dim DrAppoggio As New DrawingGroup
         Dim pp As Apertura
         Dim xmin As Double = 1 * 10 ^ 7
