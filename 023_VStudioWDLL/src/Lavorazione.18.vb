@@ -448,12 +448,12 @@ Partial Public Class Lavorazione
 
         Else
             ' When _Clamped is set the clamps are left as they are. Otherwise station BTSX
-            ' releases clamp 0 and the other station clamp 1.
+            ' releases the left station's clamps and any other station the right's.
             If Not _Clamped Then
                 If StazioneAttiva = EnumClass.Stazioni.BTSX Then
-                    Bloccaggio(EnumClass.Bloccaggi.Scollegato, 0, False)
+                    Bloccaggio(EnumClass.Bloccaggi.Scollegato, EnumClass.Stazioni.Sinistra, False)
                 Else
-                    Bloccaggio(EnumClass.Bloccaggi.Scollegato, 1, False)
+                    Bloccaggio(EnumClass.Bloccaggi.Scollegato, EnumClass.Stazioni.Destra, False)
                 End If
             End If
             GoToParkPosition()
@@ -487,9 +487,9 @@ Partial Public Class Lavorazione
                 ' The board is clamped again only after vacuum is confirmed.
                 If Not _Clamped Then
                     If StazioneAttiva = EnumClass.Stazioni.BTSX Then
-                        Bloccaggio(EnumClass.Bloccaggi.Bloccata, 0, False)
+                        Bloccaggio(EnumClass.Bloccaggi.Bloccata, EnumClass.Stazioni.Sinistra, False)
                     Else
-                        Bloccaggio(EnumClass.Bloccaggi.Bloccata, 1, False)
+                        Bloccaggio(EnumClass.Bloccaggi.Bloccata, EnumClass.Stazioni.Destra, False)
                     End If
                 End If
             End If

@@ -254,7 +254,7 @@ Partial Public Class Lavorazione
         WorkingConfigurations.Clear()
 
         ' ordinamento dei pass da partendo da senistra
-        If Stazione = 1 And Not VSettings.Virtual2Stations Then
+        If Stazione = EnumClass.Stazioni.Destra And Not VSettings.Virtual2Stations Then
             ListaPassDaLavorare.Sort(Function(ui1 As WPassepartout, ui2 As WPassepartout)
                                          ' For this station the X distance is measured from
                                          ' X_ZeroPezzoDX rather than from 0.
