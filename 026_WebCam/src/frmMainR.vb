@@ -109,21 +109,21 @@ Public Class frmMainR
 
         orgW = Me.Width
         Dim resolutionList As List(Of WebCamera.CamResolution) = dynamicDotNetTwain1.ResolutionForCamList
-        Dim rrr As Dynamsoft.DotNet.TWAIN.WebCamera.CamResolution
-        rrr = resolutionList.Find(Function(p) p.Width = 1280 And p.Height = 960)
-        If Not rrr Is Nothing Then
-            ResX = rrr.Width
-            ResY = rrr.Height
+        Dim res As Dynamsoft.DotNet.TWAIN.WebCamera.CamResolution
+        res = resolutionList.Find(Function(p) p.Width = 1280 And p.Height = 960)
+        If Not res Is Nothing Then
+            ResX = res.Width
+            ResY = res.Height
         Else
-            rrr = resolutionList.Find(Function(p) p.Width = 1024 And p.Height = 768)
-            If Not rrr Is Nothing Then
-                ResX = rrr.Width
-                ResY = rrr.Height
+            res = resolutionList.Find(Function(p) p.Width = 1024 And p.Height = 768)
+            If Not res Is Nothing Then
+                ResX = res.Width
+                ResY = res.Height
             Else
-                rrr = resolutionList.Find(Function(p) p.Width = 640 And p.Height = 480)
-                If Not rrr Is Nothing Then
-                    ResX = rrr.Width
-                    ResY = rrr.Height
+                res = resolutionList.Find(Function(p) p.Width = 640 And p.Height = 480)
+                If Not res Is Nothing Then
+                    ResX = res.Width
+                    ResY = res.Height
                 End If
             End If
         End If
@@ -335,13 +335,10 @@ Public Class frmMainR
 
     Private Sub ProcessMessage(pipeserverloc As NamedPipeServerStream)
         Try
-            Dim ssss As String
-
             MessaggioRicevuto = ""
             Dim srw As StreamReadWriteToString = New StreamReadWriteToString(pipeserverloc)
             srw.WriteString("SelnoVel")
-            ssss = srw.ReadString()
-            MessaggioRicevuto = ssss
+            MessaggioRicevuto = srw.ReadString()
         Catch ex As Exception
         End Try
 
