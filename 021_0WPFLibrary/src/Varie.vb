@@ -184,8 +184,7 @@ Public Module Varie
     Return ValFormat
   End Function
   Function Distanza(ByVal p1 As Point, ByVal p2 As Point) As Single
-    Dim D As Single = Math.Sqrt(Math.Pow(p1.X - p2.X, 2) + Math.Pow(p1.Y - p2.Y, 2))
-    Return D
+    Return Math.Sqrt(Math.Pow(p1.X - p2.X, 2) + Math.Pow(p1.Y - p2.Y, 2))
   End Function
   ''' <summary>
   ''' X and Y are full axis lengths and Lt is the polar radius, so points are equally spaced in
