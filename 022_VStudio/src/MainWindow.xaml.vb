@@ -318,9 +318,7 @@ Partial Public Class MainWindow
 
     Public Function Hex2RGB(ByVal hex As String) As Color
         Dim converter As New ColorConverter()
-        Dim result As New Color
-        result = CType(converter.ConvertFrom(hex), Color)
-        Return result
+        Return CType(converter.ConvertFrom(hex), Color)
     End Function
 
     Public Shared Sub DoEvents(ByVal dispatch As System.Windows.Threading.Dispatcher)
