@@ -1747,9 +1747,7 @@ Public Class LavorazioneShared
         End If
         Dim AccCode As String = ToolCode.Substring(ToolCode.IndexOf("-") + 1)
         Dim AList As List(Of ToolAccessories) = ToolAccessories.LoadFromFile(PathSettings & "\settings\toolaccessories.xml", ToolCodeBase(ToolCode))
-        Dim _Acc As ToolAccessories
-        _Acc = AList.Find(Function(p) p.Code = AccCode)
-        Return _Acc
+        Return AList.Find(Function(p) p.Code = AccCode)
     End Function
 
     Public Shared Sub CallDoEvents()
