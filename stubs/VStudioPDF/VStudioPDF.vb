@@ -1,5 +1,5 @@
-' Stand-in for VStudioPDF, the in-process PDF reader ImageCut uses when Use_0-LibreriaPDF.flg is present (not to be had),
-' written from 011's calls (MainWindow.vb OpenPDF): PdfDocumentReader(file).ReadPage(i, ...), PdfToDrawing.Build(page, ...),
+' VStudioPDF: no stand-in but the suite's own in-process PDF reader, which ImageCut uses when Use_0-LibreriaPDF.flg is present
+' and which no part held. Written from 011's calls (MainWindow.vb OpenPDF): PdfDocumentReader(file).ReadPage(i, ...), PdfToDrawing.Build(page, ...),
 ' the result's Root, Page and LayerOf(group).Name, PdfException.Kind() and PdfErrorKind. The PDF is read with the served
 ' PdfPig package; each page's vector paths become GeometryDrawings (stroke and fill colours kept: they choose the cut type).
 Imports System.Text
