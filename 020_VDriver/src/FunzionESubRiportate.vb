@@ -69,11 +69,11 @@ Module FunzionESubRiportate
             Case "inch"
                 ' Value * 25.4 / ConvertFactor, rounded through FormatString; with factor 1, 2
                 ' inch gives 50.8.
-                Return CDbl(Format(CDbl(CDbl((25.4 / VSettings.ConvertFactor) * Value)), VSettings.FormatString))
+                Return CDbl(Format((25.4 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "mm"
-                Return CDbl(Format(CDbl(CDbl((1 / VSettings.ConvertFactor) * Value)), VSettings.FormatString))
+                Return CDbl(Format((1 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
             Case "cm", "Cm"
-                Return CDbl(Format(CDbl(CDbl((10 / VSettings.ConvertFactor) * Value)), VSettings.FormatString))
+                Return CDbl(Format((10 / VSettings.ConvertFactor) * Value, VSettings.FormatString))
         End Select
     End Function
     Public Sub LuceTelecamera(ByVal Accesa As Boolean)
