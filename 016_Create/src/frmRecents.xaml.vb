@@ -1,4 +1,4 @@
-' Copy of 011_ImageCut/src/frmRecents.xaml.vb (the recent designs list, q in the first commit); it reads Create's Recents.dat.
+' Copy of 011_ImageCut/src/frmRecents.xaml.vb (the recent designs list); it reads Create's Recents.dat.
 Imports System.Windows
 Imports System.Windows.Controls
 Imports s = Create.VariabiliGlobali
