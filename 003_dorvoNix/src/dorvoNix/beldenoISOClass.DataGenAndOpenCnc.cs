@@ -531,19 +531,19 @@ namespace dorvoNix
             }
             else
             {
-                uint d1, d2, d3, d4;
+                uint cntTX, cntRX, cntTO, cntCRC;
                 SetStats(h1);
-                GetStats(h1, out d1, out d2, out d3, out d4);
-                // Polls the statistics for up to 2000 ms until both d1 and d2 reach 2. The tick
-                // difference stays correct across a TickCount wraparound.
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                // Polls the statistics for up to 2000 ms until both cntTX and cntRX reach 2. The
+                // tick difference stays correct across a TickCount wraparound.
                 tWaitEnd = System.Environment.TickCount;
                 do
                 {
-                    GetStats(h1, out d1, out d2, out d3, out d4);
-                } while (((System.Environment.TickCount - tWaitEnd) < 2000) && ((d1 < 2) || (d2 < 2)));
+                    GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                } while (((System.Environment.TickCount - tWaitEnd) < 2000) && ((cntTX < 2) || (cntRX < 2)));
 
                 // The handle is released on both outcomes so the test leaves no open connection.
-                if (CheckComHandler(h1) && (d1 >= 2) && (d2 >= 2))
+                if (CheckComHandler(h1) && (cntTX >= 2) && (cntRX >= 2))
                 {
                     DelComHandler(out h1);
                     return 0;
@@ -569,16 +569,16 @@ namespace dorvoNix
             }
             else
             {
-                uint d1, d2, d3, d4;
+                uint cntTX, cntRX, cntTO, cntCRC;
                 SetStats(h1);
-                GetStats(h1, out d1, out d2, out d3, out d4);
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
                 tWaitEnd = System.Environment.TickCount;
                 do
                 {
-                    GetStats(h1, out d1, out d2, out d3, out d4);
-                } while (((System.Environment.TickCount - tWaitEnd) < 2000) && ((d1 < 2) || (d2 < 2)));
+                    GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                } while (((System.Environment.TickCount - tWaitEnd) < 2000) && ((cntTX < 2) || (cntRX < 2)));
 
-                if (CheckComHandler(h1) && (d1 >= 2) && (d2 >= 2))
+                if (CheckComHandler(h1) && (cntTX >= 2) && (cntRX >= 2))
                 {
                     DelComHandler(out h1);
                     return 0;

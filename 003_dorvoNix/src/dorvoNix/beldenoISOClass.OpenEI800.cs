@@ -34,7 +34,7 @@ namespace dorvoNix
         /// </summary>
         private static int inOpenCncEI800(int Com, int CncType,int mode, int Debug1,bool special)
         {
-            uint a, b, f, g, ua, ub, uc, ud, ue, uf, ug, uh;
+            uint cntTX, cntRX, cntTO, cntCRC, ua, ub, uc, ud, ue, uf, ug, uh;
             System.Globalization.CultureInfo ci = new System.Globalization.CultureInfo(CultureInfo.CurrentCulture.Name);
             System.Globalization.NumberFormatInfo nfi = new System.Globalization.NumberFormatInfo();
             nfi = ci.NumberFormat;
@@ -180,7 +180,7 @@ namespace dorvoNix
                     }
                     catch (Exception exc)
                     {
-                        string str1 = exc.ToString();
+                        string problem = exc.ToString();
                         chiudi = true;
                         esci = true;
                         ReportCloseCmd();
@@ -210,20 +210,20 @@ namespace dorvoNix
                     return -4;
                 }
                 SetStats(h1);
-                GetStats(h1, out a, out b, out f, out g);
-                dbgStr = "CONNECT:" + a.ToString() + "," + b.ToString() + "," + f.ToString() + "," + g.ToString();
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
                 ReportCmd(dbgStr, true);
                 tWaitEnd = Environment.TickCount;
                 do
-                    GetStats(h1, out a, out b, out f, out g);
-                while (Environment.TickCount - tWaitEnd < 500 && (a < 2U || b < 2U));
+                    GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                while (Environment.TickCount - tWaitEnd < 500 && (cntTX < 2U || cntRX < 2U));
                 // The link is accepted only if the handler reports healthy and both counters
                 // reached 2 within the wait; otherwise this pass falls through to unloading.
-                if (CheckComHandler(h1) && a >= 2U && b >= 2U)
+                if (CheckComHandler(h1) && cntTX >= 2U && cntRX >= 2U)
                 {
                     DebugConnectLog("in Open CNC 10 (Connessione stabilita) ");
 
-                    dbgStr = "CONNECT:" + a.ToString() + "," + b.ToString() + "," + f.ToString() + "," + g.ToString();
+                    dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
                     MAX_BUF_START = m_attesaISO;
                     SetPVT(h1, false);
                     TrajStartDelay(h1, true);
