@@ -1402,8 +1402,7 @@ namespace dorvoNix
                     // becomes "2,5" with the local separator.
                     if ((bb - (int)bb) == 0)
                     {
-                        int b = (int)bb;
-                        Risposta = b.ToString().Replace(nDecOut, nDecIn) + "$";
+                        Risposta = ((int)bb).ToString().Replace(nDecOut, nDecIn) + "$";
                     }
                     else Risposta =
                         bb.ToString(fDEC).Replace(nDecOut, nDecIn) + "$";
@@ -1414,26 +1413,26 @@ namespace dorvoNix
                 if (board == TBoardType.BOARDTYPE_T1110)
                 {
                     Risposta = "X";
-                    int a;
+                    int word;
                     // The replies from GetDataUser are not checked here. If a read fails, the
-                    // value left in a is what gets reported.
-                    GetDataUser(h1, &a, 0x2717, 4);
-                    a = ReverseBytes(a);
-                    float b = LongToFloat(h1, a);
-                    Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                    // value left in word is what gets reported.
+                    GetDataUser(h1, &word, 0x2717, 4);
+                    word = ReverseBytes(word);
+                    float value = LongToFloat(h1, word);
+                    Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                     Risposta += ",";
-                    GetDataUser(h1, &a, 0x2719, 4);
-                    a = ReverseBytes(a);
-                    Risposta += a.ToString();
+                    GetDataUser(h1, &word, 0x2719, 4);
+                    word = ReverseBytes(word);
+                    Risposta += word.ToString();
                     Risposta += "Y";
-                    GetDataUser(h1, &a, 0x2718, 4);
-                    a = ReverseBytes(a);
-                    b = LongToFloat(h1, a);
-                    Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                    GetDataUser(h1, &word, 0x2718, 4);
+                    word = ReverseBytes(word);
+                    value = LongToFloat(h1, word);
+                    Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                     Risposta += ",";
-                    GetDataUser(h1, &a, 0x271A, 4);
-                    a = ReverseBytes(a);
-                    Risposta += a.ToString();
+                    GetDataUser(h1, &word, 0x271A, 4);
+                    word = ReverseBytes(word);
+                    Risposta += word.ToString();
                     // Z is always reported as zero.
                     Risposta += "Z0.0,0";
                 }
@@ -1444,20 +1443,20 @@ namespace dorvoNix
                     if (Comando.Contains("X"))
                     {
                         Risposta = "X";
-                        int a;
-                        GetDataUser(h1, &a, 0x10640000, 4);
-                        float b = LongToFloat(h1, a);
-                        Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                        int word;
+                        GetDataUser(h1, &word, 0x10640000, 4);
+                        float value = LongToFloat(h1, word);
+                        Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                         Risposta += ",";
-                        GetDataUser(h1, &a, 0x10660000, 4);
-                        Risposta += a.ToString();
+                        GetDataUser(h1, &word, 0x10660000, 4);
+                        Risposta += word.ToString();
                         Risposta += "Y";
-                        GetDataUser(h1, &a, 0x10650000, 4);
-                        b = LongToFloat(h1, a);
-                        Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                        GetDataUser(h1, &word, 0x10650000, 4);
+                        value = LongToFloat(h1, word);
+                        Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                         Risposta += ",";
-                        GetDataUser(h1, &a, 0x10670000, 4);
-                        Risposta += a.ToString();
+                        GetDataUser(h1, &word, 0x10670000, 4);
+                        Risposta += word.ToString();
                         Risposta += "Z0.0,0";
                     }
                     else if (Comando.Contains("C"))
@@ -1465,13 +1464,13 @@ namespace dorvoNix
                         if (Livello > 5)
                         {
                             Risposta = "C";
-                            int a;
-                            GetDataUser(h1, &a, 0x10680000, 4);
-                            float b = LongToFloat(h1, a);
-                            Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                            int word;
+                            GetDataUser(h1, &word, 0x10680000, 4);
+                            float value = LongToFloat(h1, word);
+                            Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                             Risposta += ",";
-                            GetDataUser(h1, &a, 0x10690000, 4);
-                            Risposta += a.ToString();
+                            GetDataUser(h1, &word, 0x10690000, 4);
+                            Risposta += word.ToString();
                         }
                         else
                         {
@@ -1487,24 +1486,24 @@ namespace dorvoNix
                             if (_subBoard == TBoardType.BOARDTYPE_T1100_6_EXT_IP_OLD)
                             {
                                 Risposta = "V";
-                                int a;
-                                GetDataUser(h1, &a, 0x10860000, 4);
-                                float b = LongToFloat(h1, a);
-                                Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                                int word;
+                                GetDataUser(h1, &word, 0x10860000, 4);
+                                float value = LongToFloat(h1, word);
+                                Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                                 Risposta += ",";
-                                GetDataUser(h1, &a, 0x10870000, 4);
-                                Risposta += a.ToString();
+                                GetDataUser(h1, &word, 0x10870000, 4);
+                                Risposta += word.ToString();
                             }
                             else if (_subBoard == TBoardType.BOARDTYPE_EI0800_EXT_IP)
                             {
                                 Risposta = "V";
-                                int a;
-                                GetDataUser(h1, &a, 0x10920000, 4);
-                                float b = LongToFloat(h1, a);
-                                Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                                int word;
+                                GetDataUser(h1, &word, 0x10920000, 4);
+                                float value = LongToFloat(h1, word);
+                                Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                                 Risposta += ",";
-                                GetDataUser(h1, &a, 0x10930000, 4);
-                                Risposta += a.ToString();
+                                GetDataUser(h1, &word, 0x10930000, 4);
+                                Risposta += word.ToString();
                             }
                             else Risposta += "V0.0,0";
                         }
@@ -1520,24 +1519,24 @@ namespace dorvoNix
                             if (_subBoard == TBoardType.BOARDTYPE_T1100_6_EXT_IP_OLD)
                             {
                                 Risposta = "U";
-                                int a;
-                                GetDataUser(h1, &a, 0x10880000, 4);
-                                float b = LongToFloat(h1, a);
-                                Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                                int word;
+                                GetDataUser(h1, &word, 0x10880000, 4);
+                                float value = LongToFloat(h1, word);
+                                Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                                 Risposta += ",";
-                                GetDataUser(h1, &a, 0x10890000, 4);
-                                Risposta += a.ToString();
+                                GetDataUser(h1, &word, 0x10890000, 4);
+                                Risposta += word.ToString();
                             }
                             else if (_subBoard == TBoardType.BOARDTYPE_EI0800_EXT_IP)
                             {
                                 Risposta = "U";
-                                int a;
-                                GetDataUser(h1, &a, 0x10940000, 4);
-                                float b = LongToFloat(h1, a);
-                                Risposta += b.ToString(fDEC).Replace(nDecOut, nDecIn);
+                                int word;
+                                GetDataUser(h1, &word, 0x10940000, 4);
+                                float value = LongToFloat(h1, word);
+                                Risposta += value.ToString(fDEC).Replace(nDecOut, nDecIn);
                                 Risposta += ",";
-                                GetDataUser(h1, &a, 0x10950000, 4);
-                                Risposta += a.ToString();
+                                GetDataUser(h1, &word, 0x10950000, 4);
+                                Risposta += word.ToString();
                             }
                             else Risposta += "U0.0,0";
                         }
@@ -2666,9 +2665,9 @@ namespace dorvoNix
                             int sp = Comando.IndexOfAny(" ".ToCharArray());
                             if (sp >= 0)
                             {
-                                short i2;
-                                if (!short.TryParse(Comando.Substring(sp + 1), out i2)) i2 = 0;
-                                if (i2 == 0) qualeM = 150;
+                                short param;
+                                if (!short.TryParse(Comando.Substring(sp + 1), out param)) param = 0;
+                                if (param == 0) qualeM = 150;
                                 else qualeM = 50;
                             }
                             else
