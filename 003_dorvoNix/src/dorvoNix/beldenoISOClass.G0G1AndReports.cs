@@ -918,7 +918,7 @@ namespace dorvoNix
             j = str.IndexOf(key);
             if (j >= 0)
             {
-                StringBuilder str1 = new StringBuilder();
+                StringBuilder digits = new StringBuilder();
                 short cnt_d = 0;
 
                 j = j + key.Length;
@@ -928,7 +928,7 @@ namespace dorvoNix
                     j++;
                 while (str.Length > j && str.Substring(j, 1).IndexOfAny(",.+-1234567890".ToCharArray()) >= 0)
                 {
-                    str1.Append(str[j++]);
+                    digits.Append(str[j++]);
                     // More than IP_MAX_STR_ISO characters gives 0, the same code as "key without a
                     // number".
                     if ((cnt_d = (short)(cnt_d + 1)) > IP_MAX_STR_ISO)
@@ -940,7 +940,7 @@ namespace dorvoNix
                 {
                     // Without a comma, Split gives a single element and only var1 is read; var2
                     // stays 0.
-                    string[] parts = str1.ToString().Split(',');
+                    string[] parts = digits.ToString().Split(',');
                     float.TryParse(parts[0].Replace(nDecIn, nDecOut), out var1);
                     if (parts.Length > 1) float.TryParse(parts[1].Replace(nDecIn, nDecOut), out var2);
                     retval = 1;
@@ -965,7 +965,7 @@ namespace dorvoNix
             j = str.IndexOf(key);
             if (j >= 0)
             {
-                StringBuilder str1 = new StringBuilder();
+                StringBuilder digits = new StringBuilder();
                 short cnt_d = 0;
 
                 j = j + key.Length;
@@ -973,7 +973,7 @@ namespace dorvoNix
                     j++;
                 while (str.Length > j && str.Substring(j, 1).IndexOfAny(".+-1234567890".ToCharArray()) >= 0)
                 {
-                    str1.Append(str[j++]);
+                    digits.Append(str[j++]);
                     if ((cnt_d = (short)(cnt_d + 1)) > IP_MAX_STR_ISO)
                     {
                         return 0;
@@ -983,7 +983,7 @@ namespace dorvoNix
                 {
                     // A string such as "1-2" passes the character filter, fails TryParse and
                     // leaves var at 0 while still returning 1.
-                    float.TryParse(str1.ToString().Replace(nDecIn, nDecOut), out var);
+                    float.TryParse(digits.ToString().Replace(nDecIn, nDecOut), out var);
                     retval = 1;
                 }
                 else
@@ -1021,7 +1021,7 @@ namespace dorvoNix
                             {
                                 float r;
                                 float.TryParse(temp.Substring(i, j - i), out r);
-                                if (r == (float)2)
+                                if (r == 2)
                                 {
                                     if ((var >= 0 && var <= 590) || (var >= 991.0 && var <= 999.0))
                                     {
@@ -1082,10 +1082,10 @@ namespace dorvoNix
 
             // When the interpreter was suspended, it is resumed only after MAX_BUF_START further
             // sends, so its buffer fills first; a value of 1 or less turns this off.
-            if (MAX_BUF_START > (uint)1)
+            if (MAX_BUF_START > 1)
             {
                 if (fInterpSuspended &&
-                   (++countInterpSuspended >= (long)MAX_BUF_START))
+                   (++countInterpSuspended >= MAX_BUF_START))
                 {
                     ReportCmd("resume", true);
                     ResumeInterp(h1);
@@ -1158,10 +1158,10 @@ namespace dorvoNix
                 ReportCmd("***** ERROR SENDING COMMAND FILE *****", true);
                 return false;
             }
-            if (MAX_BUF_START > (uint)1)
+            if (MAX_BUF_START > 1)
             {
                 if (fInterpSuspended &&
-                   (++countInterpSuspended >= (long)MAX_BUF_START))
+                   (++countInterpSuspended >= MAX_BUF_START))
                 {
                     ReportCmd("resume", true);
                     ResumeInterp(h1);

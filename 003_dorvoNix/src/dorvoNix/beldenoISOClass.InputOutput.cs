@@ -199,7 +199,7 @@ namespace dorvoNix
                 default:
                     break;
             }
-            return (byte)0;
+            return 0;
         }
 
 
@@ -430,7 +430,7 @@ namespace dorvoNix
                 case 31:
                     return statOutputMax;
                 default:
-                    return (byte)0;
+                    return 0;
             }
         }
 
@@ -514,7 +514,7 @@ namespace dorvoNix
                     return 21;
 
                 default:
-                    return (byte)0;
+                    return 0;
             }
         }
 
@@ -695,7 +695,7 @@ namespace dorvoNix
                 default:
                     break;
             }
-            return (byte)0;
+            return 0;
         }
 
 
