@@ -455,25 +455,25 @@ namespace dorvoNix
                     if (TipoTappeto == 0)
                         PresetA(h1, (ushort)ASSEC, 0);
 
-                    bool b;
+                    bool ok;
                     // Input channel 0 keeps its mask and the other 15 are cleared. Channel 19 is
                     // cleared separately because it is outside the 0 to 15 loop.
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 0)
-                            b = SetInputMask(h1, n, false);
+                            ok = SetInputMask(h1, n, false);
                     }
-                    b = SetInputMask(h1, 19, false);
+                    ok = SetInputMask(h1, 19, false);
 
                     for (ushort n = 0; n < 16; n++)
                     {
-                        b = SetOutputMask(h1, n, false);
+                        ok = SetOutputMask(h1, n, false);
                     }
 
-                    b = SetTastTab(h1, 0, ProbeDat.senso_on, (float)ProbeDat.vel_on, ProbeDat.senso_off, (float)ProbeDat.vel_off, (int)ProbeDat.inp, (int)ProbeDat.mask);
+                    ok = SetTastTab(h1, 0, ProbeDat.senso_on, (float)ProbeDat.vel_on, ProbeDat.senso_off, (float)ProbeDat.vel_off, (int)ProbeDat.inp, (int)ProbeDat.mask);
                     // Probe table entry 1 uses fixed values here. In the Fresa branch it takes the
                     // speeds from ProbeDat instead.
-                    b = SetTastTab(h1, 1, 0, 2, 0, 1, 1009, 0);
+                    ok = SetTastTab(h1, 1, 0, 2, 0, 1, 1009, 0);
 
                     fSistema = true;
                     fFresa = false;
@@ -492,20 +492,20 @@ namespace dorvoNix
                 {
                     ReportCmd("OpenCNC...FRESA Add ", true);
 
-                    bool b;
+                    bool ok;
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 0)
-                            b = SetInputMask(h1, n, false);
+                            ok = SetInputMask(h1, n, false);
                     }
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 12)
-                            b = SetOutputMask(h1, n, false);
+                            ok = SetOutputMask(h1, n, false);
                     }
 
-                    b = SetTastTab(h1, 0, ProbeDat.senso_on, (float)ProbeDat.vel_on, ProbeDat.senso_off, (float)ProbeDat.vel_off, (int)ProbeDat.inp, (int)ProbeDat.mask);
-                    b = SetTastTab(h1, 1, 0, (float)ProbeDat.vel_on, 0, (float)ProbeDat.vel_off, 1009, 0);
+                    ok = SetTastTab(h1, 0, ProbeDat.senso_on, (float)ProbeDat.vel_on, ProbeDat.senso_off, (float)ProbeDat.vel_off, (int)ProbeDat.inp, (int)ProbeDat.mask);
+                    ok = SetTastTab(h1, 1, 0, (float)ProbeDat.vel_on, 0, (float)ProbeDat.vel_off, 1009, 0);
 
                     fFresa = true;
                     fSistema = false;
@@ -522,20 +522,20 @@ namespace dorvoNix
                 {
                     ReportCmd("OpenCNC...GEMINUS Add ", true);
 
-                    bool b;
+                    bool ok;
                     // Geminus keeps input 7 and outputs 2 and 8, and also turns on input 13
                     // directly.
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 7)
-                            b = SetInputMask(h1, n, false);
+                            ok = SetInputMask(h1, n, false);
                     }
-                    b = SetInputMask(h1, 13, true);
+                    ok = SetInputMask(h1, 13, true);
 
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 2 && n != 8)
-                            b = SetOutputMask(h1, n, false);
+                            ok = SetOutputMask(h1, n, false);
                     }
 
                     fFresa = false;
@@ -551,17 +551,17 @@ namespace dorvoNix
                 }
                 else
                 {
-                    bool b;
+                    bool ok;
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 7)
-                            b = SetInputMask(h1, n, false);
+                            ok = SetInputMask(h1, n, false);
                     }
 
                     for (ushort n = 0; n < 16; n++)
                     {
                         if (n != 2)
-                            b = SetOutputMask(h1, n, false);
+                            ok = SetOutputMask(h1, n, false);
                     }
 
                     fSistema = false;

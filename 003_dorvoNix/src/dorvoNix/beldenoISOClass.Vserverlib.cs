@@ -66,17 +66,17 @@ namespace dorvoNix
             /// </summary>
             public int GetLivello(string vMax, string vMed, string vMin)
             {
-                int r = -1;
-                int f = 0;
+                int last = -1;
+                int found = 0;
                 for (int i = 0; i < lv.Count; i++)
                 {
                     // Each search starts after the last match, so the loop ends on the highest
                     // matching index. A non-numeric part throws, and the caller turns that into
                     // level 0.
-                    f = lv.FindIndex(r + 1, ii => int.Parse(ii.Max) <= int.Parse(vMax) && int.Parse(ii.Med) <= int.Parse(vMed) && int.Parse(ii.Min) <= int.Parse(vMin));
-                    if (f > -1) r = f;
+                    found = lv.FindIndex(last + 1, ii => int.Parse(ii.Max) <= int.Parse(vMax) && int.Parse(ii.Med) <= int.Parse(vMed) && int.Parse(ii.Min) <= int.Parse(vMin));
+                    if (found > -1) last = found;
                 }
-                return r;
+                return last;
             }
         }
 
