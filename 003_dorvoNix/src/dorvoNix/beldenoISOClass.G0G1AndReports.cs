@@ -868,12 +868,10 @@ namespace dorvoNix
             end = temp1.Length - 1;
             while (end > start && (temp1[end] == ' ' || temp1[end] == '\t'))
                 end--;
-            string temp2;
             // The length is cast to short, so strings longer than 32767 characters overflow the
             // cast.
             short length = (short)(end - start + 1);
-            temp2 = temp1.Substring(start, length);
-            return temp2;
+            return temp1.Substring(start, length);
         }
 
         static public float OvrConvertion(float x, bool op)
