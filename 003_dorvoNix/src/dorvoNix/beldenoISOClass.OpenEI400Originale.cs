@@ -19,8 +19,8 @@ namespace dorvoNix
 
         private static unsafe int inOpenCncEI400Originale(int Com, int CncType, int mode, int Debug1, bool special)
         {
-            uint stats1, stats2, card_status0 = 0, card_status1 = 0;
-            uint ua = 0, ub = 0;
+            uint cntTX, cntRX, card_status0 = 0, card_status1 = 0;
+            uint cntTO = 0, cntCRC = 0;
 
             System.Globalization.CultureInfo myCI = new System.Globalization.CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
             System.Globalization.NumberFormatInfo myNum = new System.Globalization.NumberFormatInfo();
@@ -262,24 +262,24 @@ namespace dorvoNix
 
             SetStats(h1);
 
-            GetStats(h1, out stats1, out stats2, out ua, out ub);
-            dbgStr = "CONNECT:" + stats1.ToString() + "," + stats2.ToString() + "," + ua.ToString() + "," + ub.ToString();
+            GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+            dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
             ReportCmd(dbgStr, true);
 
             tWaitEnd = Environment.TickCount;
             do
             {
-                GetStats(h1, out stats1, out stats2, out ua, out ub);
-            } while ((Environment.TickCount - tWaitEnd) < 3000 && (stats1 < 2 || stats2 < 2));
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+            } while ((Environment.TickCount - tWaitEnd) < 3000 && (cntTX < 2 || cntRX < 2));
 
             // The link counts as up only if the handler is still valid and both counters got to 2.
             // A timeout with either counter below 2 takes the -2 path, which closes the board and
             // the report files.
-            if (CheckComHandler(h1) && stats1 >= 2 && stats2 >= 2)
+            if (CheckComHandler(h1) && cntTX >= 2 && cntRX >= 2)
             {
                 DebugConnectLog("in Open CNC 10 (Connessione stabilita) ");
 
-                dbgStr = "CONNECT:" + stats1.ToString() + "," + stats2.ToString() + "," + ua.ToString() + "," + ub.ToString();
+                dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
 
                 // The ISO start buffer size is taken from m_attesaISO before trajectory settings
                 // are sent to the board.

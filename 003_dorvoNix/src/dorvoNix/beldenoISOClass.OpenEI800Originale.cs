@@ -13,7 +13,7 @@ namespace dorvoNix
         /// </summary>
         private static unsafe int inOpenCncEI800Originale(int Com, int CncType, int mode, int Debug1, bool special)
         {
-            uint stat1, stat2, stat3, stat4;
+            uint cntTX, cntRX, cntTO, cntCRC;
             System.Globalization.CultureInfo cInfo = new System.Globalization.CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name);
             System.Globalization.NumberFormatInfo nInfo = new System.Globalization.NumberFormatInfo();
             nInfo      = cInfo.NumberFormat;
@@ -271,20 +271,20 @@ namespace dorvoNix
             }
 
             SetStats(h1);
-            GetStats(h1, out stat1, out stat2, out stat3, out stat4);
-            dbgStr = "CONNECT:" + stat1.ToString() + "," + stat2.ToString() + "," + stat3.ToString() + "," + stat4.ToString();
+            GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+            dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
             ReportCmd(dbgStr, true);
 
             tWaitEnd = System.Environment.TickCount;
             do
             {
-                GetStats(h1, out stat1, out stat2, out stat3, out stat4);
-            } while (((System.Environment.TickCount - tWaitEnd) < 500) && ((stat1 < 2) || (stat2 < 2)));
-            if ((CheckComHandler(h1)==true) && (stat1 >= 2) && (stat2 >= 2))
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+            } while (((System.Environment.TickCount - tWaitEnd) < 500) && ((cntTX < 2) || (cntRX < 2)));
+            if ((CheckComHandler(h1)==true) && (cntTX >= 2) && (cntRX >= 2))
             {
 
                 DebugConnectLog("in Open CNC 10 (Connessione stabilita) ");
-                dbgStr = "CONNECT:" + stat1.ToString() + "," + stat2.ToString() + "," + stat3.ToString() + "," + stat4.ToString();
+                dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
 
                 // The buffer start threshold is copied from the ISO wait setting. It is set before
                 // motion mode is configured.
