@@ -59,10 +59,10 @@ namespace dorvoNix
             chiudi = true;
             if (h1 != IntPtr.Zero)
             {
-                uint ionline, rx, tx, err;
+                uint cntTX, cntTO, cntRX, cntCRC;
                 // Statistics must be read before StopAll and DelComHandler release h1.
-                GetStats(h1, out ionline, out tx, out rx, out err);
-                dbgStr = "CONNECT:" + ionline.ToString() + "," + tx.ToString() + "," + rx.ToString() + "," + err.ToString();
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
                 ReportCmd(dbgStr, true);
 
                 StopAll(h1);

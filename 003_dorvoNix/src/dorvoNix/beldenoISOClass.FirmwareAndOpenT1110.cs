@@ -219,7 +219,7 @@ namespace dorvoNix
         /// </summary>
         public static int inOpenA1004(int Com)
         {
-            uint catena, internalerr, inter, intra;
+            uint cntTX, cntRX, cntCRC, cntTO;
 
             try
             {
@@ -235,17 +235,17 @@ namespace dorvoNix
             }
 
             SetStats(h_exp);
-            GetStats(h_exp, out catena, out internalerr, out intra, out inter);
+            GetStats(h_exp, out cntTX, out cntRX, out cntTO, out cntCRC);
 
             tWaitEnd = Environment.TickCount;
             do
             {
-                GetStats(h_exp, out catena, out internalerr, out intra, out inter);
+                GetStats(h_exp, out cntTX, out cntRX, out cntTO, out cntCRC);
             }
-            while ((Environment.TickCount - tWaitEnd < 5000) && ((catena < 2) || (internalerr < 2)));
+            while ((Environment.TickCount - tWaitEnd < 5000) && ((cntTX < 2) || (cntRX < 2)));
 
 
-            if (CheckComHandler(h_exp) && (catena >= 2) && (internalerr >= 2))
+            if (CheckComHandler(h_exp) && (cntTX >= 2) && (cntRX >= 2))
             {
                 GetBoardVersion(h_exp);
                 return 0;
@@ -257,7 +257,7 @@ namespace dorvoNix
 
         public static int inOpenA1001(int Com)
         {
-            uint catena, internalerr, inter, intra;
+            uint cntTX, cntRX, cntCRC, cntTO;
             try
             {
                 ForceCom((short)Com);
@@ -270,16 +270,16 @@ namespace dorvoNix
             }
 
             SetStats(h_expIO1);
-            GetStats(h_expIO1, out catena, out internalerr, out intra, out inter);
+            GetStats(h_expIO1, out cntTX, out cntRX, out cntTO, out cntCRC);
             tWaitEnd = Environment.TickCount;
 
             do
             {
-                GetStats(h_expIO1, out catena, out internalerr, out intra, out inter);
+                GetStats(h_expIO1, out cntTX, out cntRX, out cntTO, out cntCRC);
             }
-            while ((Environment.TickCount - tWaitEnd < 5000) && ((catena < 2) || (internalerr < 2)));
+            while ((Environment.TickCount - tWaitEnd < 5000) && ((cntTX < 2) || (cntRX < 2)));
 
-            if (CheckComHandler(h_expIO1) && (catena >= 2) && (internalerr >= 2))
+            if (CheckComHandler(h_expIO1) && (cntTX >= 2) && (cntRX >= 2))
             {
                 GetBoardVersion(h_expIO1);
                 return 0;
@@ -370,7 +370,7 @@ namespace dorvoNix
 
         private static int inOpenCncT1110(int Com, int CncType, int mode, int Debug1, bool special)
         {
-            uint catena, internalerr, inter, intra;
+            uint cntTX, cntRX, cntCRC, cntTO;
             // The system decimal separator is cached in nDecOut, and SaveDataGen swaps it for
             // nDecIn so the INI values do not depend on the locale.
             CultureInfo cltr = new CultureInfo(CultureInfo.CurrentCulture.Name);  //Serve a ricavare il punto decimale di sistema
@@ -521,20 +521,20 @@ namespace dorvoNix
             }
 
             SetStats(h1);
-            GetStats(h1, out catena, out internalerr, out intra, out inter);
-            dbgStr = "CONNECT:" + catena.ToString() + "," + internalerr.ToString() + "," + intra.ToString() + "," + inter.ToString();
+            GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+            dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
             ReportCmd(dbgStr, true);
 
             tWaitEnd = Environment.TickCount;
             do
             {
-                GetStats(h1, out catena, out internalerr, out intra, out inter);
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
             }
-            while ((Environment.TickCount - tWaitEnd < 500) && ((catena < 2) || (internalerr < 2)));
+            while ((Environment.TickCount - tWaitEnd < 500) && ((cntTX < 2) || (cntRX < 2)));
 
-            if (CheckComHandler(h1) && (catena >= 2) && (internalerr >= 2))
+            if (CheckComHandler(h1) && (cntTX >= 2) && (cntRX >= 2))
             {
-                dbgStr = "CONNECT:" + catena.ToString() + "," + internalerr.ToString() + "," + intra.ToString() + "," + inter.ToString();
+                dbgStr = "CONNECT:" + cntTX.ToString() + "," + cntRX.ToString() + "," + cntTO.ToString() + "," + cntCRC.ToString();
                 // The instruction wait from the configuration becomes the start buffer size before
                 // the trajectory settings are sent.
                 MAX_BUF_START = m_attesaISO;

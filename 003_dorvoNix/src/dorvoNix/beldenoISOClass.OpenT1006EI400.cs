@@ -39,10 +39,10 @@ namespace dorvoNix
 
             chiudi = false;
 
-            uint Com_Fin_Q;
-            uint Com_Fin_X;
-            uint Com_Fin_Y;
-            uint Com_Fin_Z;
+            uint cntTX;
+            uint cntRX;
+            uint cntTO;
+            uint cntCRC;
 
 
             h1 = new IntPtr();
@@ -272,14 +272,14 @@ namespace dorvoNix
 
                 SetStats(h1);
 
-                GetStats(h1, out Com_Fin_Q, out Com_Fin_X, out Com_Fin_Y, out Com_Fin_Z);
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
 
 
                 dbgStr = "CONNECT:" +
-                                 Com_Fin_Q.ToString() + "," +
-                                 Com_Fin_X.ToString() + "," +
-                                 Com_Fin_Y.ToString() + "," +
-                                 Com_Fin_Z.ToString();
+                                 cntTX.ToString() + "," +
+                                 cntRX.ToString() + "," +
+                                 cntTO.ToString() + "," +
+                                 cntCRC.ToString();
                 ReportCmd(dbgStr, true);
 
                 // The poll below waits at most 500 ms, measured with int TickCount. The
@@ -287,29 +287,29 @@ namespace dorvoNix
                 // -2147483548 minus 2147483600 gives 148.
                 tWaitEnd = Environment.TickCount;
 
-                // Busy loop with no sleep. It ends as soon as both the Q and X counters reach 2,
-                // or when the 500 ms run out.
+                // Busy loop with no sleep. It ends as soon as both the cntTX and cntRX counters reach
+                // 2, or when the 500 ms run out.
                 do
                 {
-                    GetStats(h1, out Com_Fin_Q, out Com_Fin_X, out Com_Fin_Y, out Com_Fin_Z);
+                    GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
                     // attende fino a timeout o connessioni asse disponibili
                     if (
                         Environment.TickCount - tWaitEnd >= 500 ||
-                        (Com_Fin_Q >= 2 && Com_Fin_X >= 2))
+                        (cntTX >= 2 && cntRX >= 2))
                         break;
                 }
                 while (true);
 
                 // collegato
 
-                if (CheckComHandler(h1) && Com_Fin_Q >= 2 && Com_Fin_X >= 2)
+                if (CheckComHandler(h1) && cntTX >= 2 && cntRX >= 2)
                 {
                     DebugConnectLog("in Open CNC 10 (Connessione stabilita) ");
                     dbgStr = "CONNECT:" +
-                                     Com_Fin_Q.ToString() + "," +
-                                     Com_Fin_X.ToString() + "," +
-                                     Com_Fin_Y.ToString() + "," +
-                                     Com_Fin_Z.ToString();
+                                     cntTX.ToString() + "," +
+                                     cntRX.ToString() + "," +
+                                     cntTO.ToString() + "," +
+                                     cntCRC.ToString();
 
                     // The board is configured with work mode off. PVT is disabled and the
                     // trajectory start delay is enabled before the firmware is read.
@@ -470,10 +470,10 @@ namespace dorvoNix
 
             chiudi = false;
 
-            uint Com_Fin_Q;
-            uint Com_Fin_X;
-            uint Com_Fin_Y;
-            uint Com_Fin_Z;
+            uint cntTX;
+            uint cntRX;
+            uint cntTO;
+            uint cntCRC;
 
 
             h1 = new IntPtr();
@@ -700,39 +700,39 @@ namespace dorvoNix
 
                 SetStats(h1);
 
-                GetStats(h1, out Com_Fin_Q, out Com_Fin_X, out Com_Fin_Y, out Com_Fin_Z);
+                GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
 
 
                 dbgStr = "CONNECT:" +
-                                 Com_Fin_Q.ToString() + "," +
-                                 Com_Fin_X.ToString() + "," +
-                                 Com_Fin_Y.ToString() + "," +
-                                 Com_Fin_Z.ToString();
+                                 cntTX.ToString() + "," +
+                                 cntRX.ToString() + "," +
+                                 cntTO.ToString() + "," +
+                                 cntCRC.ToString();
                 ReportCmd(dbgStr, true);
 
                 tWaitEnd = Environment.TickCount;
 
                 do
                 {
-                    GetStats(h1, out Com_Fin_Q, out Com_Fin_X, out Com_Fin_Y, out Com_Fin_Z);
+                    GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
                     // attende fino a timeout o connessioni asse disponibili
                     if (
                         Environment.TickCount - tWaitEnd >= 500 ||
-                        (Com_Fin_Q >= 2 && Com_Fin_X >= 2))
+                        (cntTX >= 2 && cntRX >= 2))
                         break;
                 }
                 while (true);
 
                 // collegato
                 
-                if (CheckComHandler(h1) && Com_Fin_Q >= 2 && Com_Fin_X >= 2)
+                if (CheckComHandler(h1) && cntTX >= 2 && cntRX >= 2)
                 {
                     DebugConnectLog("in Open CNC 10 (Connessione stabilita) ");
                     dbgStr = "CONNECT:" +
-                                     Com_Fin_Q.ToString() + "," +
-                                     Com_Fin_X.ToString() + "," +
-                                     Com_Fin_Y.ToString() + "," +
-                                     Com_Fin_Z.ToString();
+                                     cntTX.ToString() + "," +
+                                     cntRX.ToString() + "," +
+                                     cntTO.ToString() + "," +
+                                     cntCRC.ToString();
 
                     MAX_BUF_START = m_attesaISO;
                     SetPVT(h1, false);
@@ -874,7 +874,7 @@ namespace dorvoNix
 
             }
 
-            // Reached only after both driver sets failed to bring up the Q and X counters.
+            // Reached only after both driver sets failed to bring up the cntTX and cntRX counters.
             DebugConnectLog("in Open CNC 11 (Connessione non stabilita) ");
             inCloseCncNotConnected();
             chiudi = true;
