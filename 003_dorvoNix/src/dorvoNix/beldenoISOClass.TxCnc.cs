@@ -777,9 +777,9 @@ namespace dorvoNix
                     // the link is lost.
                     if (!fStartUp && ((stateSpecial & CONNECTION) == CONNECTION))
                     {
-                        uint SendCommandsTot, SendCommandsOut, ReceivePacketsTot, ReceivePacketsOut;
-                        GetStats(h1, out SendCommandsTot, out SendCommandsOut, out ReceivePacketsTot, out ReceivePacketsOut);
-                        dbgStr = "CONNECT:" + SendCommandsTot.ToString() + "/" + SendCommandsOut.ToString() + "/" + ReceivePacketsTot.ToString() + "/" + ReceivePacketsOut.ToString() + "/" + TrajGetEntity(h1).ToString();
+                        uint cntTX, cntRX, cntTO, cntCRC;
+                        GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                        dbgStr = "CONNECT:" + cntTX.ToString() + "/" + cntRX.ToString() + "/" + cntTO.ToString() + "/" + cntCRC.ToString() + "/" + TrajGetEntity(h1).ToString();
                         ReportCmd(dbgStr, true);
                     }
                     if (GetIsoErrorClass(h1) > 0)
@@ -847,9 +847,9 @@ namespace dorvoNix
                     ReportCmd(dbgStr, true);
                     if (!fStartUp && ((stateSpecial & CONNECTION) == CONNECTION))
                     {
-                        uint SendCommandsTot, SendCommandsOut, ReceivePacketsTot, ReceivePacketsOut;
-                        GetStats(h1, out SendCommandsTot, out SendCommandsOut, out ReceivePacketsTot, out ReceivePacketsOut);
-                        dbgStr = "CONNECT:" + SendCommandsTot.ToString() + "/" + SendCommandsOut.ToString() + "/" + ReceivePacketsTot.ToString() + "/" + ReceivePacketsOut.ToString() + "/" + TrajGetEntity(h1).ToString();
+                        uint cntTX, cntRX, cntTO, cntCRC;
+                        GetStats(h1, out cntTX, out cntRX, out cntTO, out cntCRC);
+                        dbgStr = "CONNECT:" + cntTX.ToString() + "/" + cntRX.ToString() + "/" + cntTO.ToString() + "/" + cntCRC.ToString() + "/" + TrajGetEntity(h1).ToString();
                         ReportCmd(dbgStr, true);
                     }
                     if (GetIsoErrorClass(h1) > 0)
