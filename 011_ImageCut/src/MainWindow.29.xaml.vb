@@ -428,9 +428,9 @@ Partial Public Class MainWindow
     Private Sub ProcessMessage(ByVal pipeserverloc As NamedPipeServerStream)
         MessaggioRicevuto = ""
         Try
-            Dim ssss As New StreamReadWriteToString(pipeserverloc)
-            ssss.WriteString("SelnoVel")
-            MessaggioRicevuto = ssss.ReadString
+            Dim srw As New StreamReadWriteToString(pipeserverloc)
+            srw.WriteString("SelnoVel")
+            MessaggioRicevuto = srw.ReadString
         Catch ex As Exception
 
         End Try
@@ -471,10 +471,10 @@ Partial Public Class MainWindow
                 Else
                     If PServer = "PipeServerCAM" Then dbgCam("connected")
                 End If
-                Dim ssss As New StreamReadWriteToString(PipeClient)
+                Dim srw As New StreamReadWriteToString(PipeClient)
 
-                If ssss.ReadString = "SelnoVel" Then
-                    ssss.WriteString(mess)
+                If srw.ReadString = "SelnoVel" Then
+                    srw.WriteString(mess)
                     If PServer = "PipeServerCAM" Then dbgCam("WriteString done")
                 End If
             End Using
@@ -493,9 +493,9 @@ Partial Public Class MainWindow
     Private Sub ProcessMessageCam(ByVal pipeserverloc As NamedPipeServerStream)
         MessaggioRicevuto = ""
         Try
-            Dim ssss As New StreamReadWriteToString(pipeserverloc)
-            ssss.WriteString("SelnoVel")
-            MessaggioRicevuto = ssss.ReadString
+            Dim srw As New StreamReadWriteToString(pipeserverloc)
+            srw.WriteString("SelnoVel")
+            MessaggioRicevuto = srw.ReadString
         Catch ex As Exception
 
         End Try
