@@ -29,7 +29,7 @@ Partial Public Class MainWindow
             Dim Continuo As Boolean
             For Each child In ODGChild.Children
                 If TypeOf child Is GeometryDrawing Then
-                    Dim cActior As New PathGeometry
+                    Dim geoCrocino As New PathGeometry
                     Select Case child.Geometry.GetType().Name
                         Case = "RectangleGeometry"
                             Dim ss As System.Windows.Media.RectangleGeometry = child.Geometry
@@ -88,14 +88,14 @@ Partial Public Class MainWindow
                                 pf.Segments.Add(New LineSegment(New Point(ss.Rect.BottomRight.X * cf, ss.Rect.BottomRight.Y * cf), True))
                                 pf.Segments.Add(New LineSegment(New Point(ss.Rect.BottomLeft.X * cf, ss.Rect.BottomLeft.Y * cf), True))
                             End If
-                            cActior.Figures.Add(pf)
+                            geoCrocino.Figures.Add(pf)
                             If ss.Transform IsNot System.Windows.Media.Transform.Identity Then
                                 Dim miaTR As New MatrixTransform
                                 ' Only the offsets are multiplied by cf, because the points are
                                 ' already scaled and the linear part must not scale them again.
                                 ' For example, an offset of 10 with cf 2 becomes 20.
                                 miaTR.Matrix = New Matrix(CType(ss.Transform, MatrixTransform).Matrix.M11, CType(ss.Transform, MatrixTransform).Matrix.M12, CType(ss.Transform, MatrixTransform).Matrix.M21, CType(ss.Transform, MatrixTransform).Matrix.M22, CType(ss.Transform, MatrixTransform).Matrix.OffsetX * cf, CType(ss.Transform, MatrixTransform).Matrix.OffsetY * cf)
-                                cActior = SVG.RotateGeometryMatrix(cActior, miaTR)
+                                geoCrocino = SVG.RotateGeometryMatrix(geoCrocino, miaTR)
                             End If
 
                             If VariabiliGlobali.TipoCrocino = "S" Then
@@ -103,7 +103,7 @@ Partial Public Class MainWindow
                                 ' width and height must each be within 0.03 of dimCrocino. For
                                 ' example, 5.004 against 5 gives 0 and passes, while 5.04 gives
                                 ' 0.04 and fails.
-                                If (Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
+                                If (Math.Abs(Format(geoCrocino.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(geoCrocino.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
                                     ' Black and three near-black values are accepted at once, and
                                     ' coloreCrocino decides on other colours. The test reads the
                                     ' fill brush, not the pen colour kept in colore.
@@ -128,15 +128,15 @@ Partial Public Class MainWindow
                             Catch ex As Exception
                             End Try
                             ' The size is the diameter, twice each radius, scaled by cf.
-                            cActior = SVG.GetEllipse(sss.RadiusX * 2 * cf, sss.RadiusY * 2 * cf, (sss.Center.X - (sss.RadiusX / 2)) * cf, (sss.Center.Y - (sss.RadiusY / 2)) * cf)
+                            geoCrocino = SVG.GetEllipse(sss.RadiusX * 2 * cf, sss.RadiusY * 2 * cf, (sss.Center.X - (sss.RadiusX / 2)) * cf, (sss.Center.Y - (sss.RadiusY / 2)) * cf)
                             If sss.Transform IsNot System.Windows.Media.Transform.Identity Then
                                 Dim miaTR As New MatrixTransform
                                 miaTR.Matrix = New Matrix(CType(sss.Transform, MatrixTransform).Matrix.M11, CType(sss.Transform, MatrixTransform).Matrix.M12, CType(sss.Transform, MatrixTransform).Matrix.M21, CType(sss.Transform, MatrixTransform).Matrix.M22, CType(sss.Transform, MatrixTransform).Matrix.OffsetX * cf, CType(sss.Transform, MatrixTransform).Matrix.OffsetY * cf)
-                                cActior = SVG.RotateGeometryMatrix(cActior, miaTR)
+                                geoCrocino = SVG.RotateGeometryMatrix(geoCrocino, miaTR)
                             End If
 
                             If VariabiliGlobali.TipoCrocino = "C" Then
-                                If (Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
+                                If (Math.Abs(Format(geoCrocino.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(geoCrocino.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03) AndAlso TypeOf child.Brush Is SolidColorBrush Then
                                     Dim isblk As Boolean = CType(child.Brush, SolidColorBrush).Color = Colors.Black Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF2B2A29") Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF131516") Or CType(child.Brush, SolidColorBrush).Color = FunzioniESub.Hex2RGB("#FF231F20")
                                     If isblk Or coloreCrocino(CType(child.Brush, SolidColorBrush).Color.ToString()) Then
                                         nc = nc + 1
@@ -159,29 +159,29 @@ Partial Public Class MainWindow
                                 NoColore = True
                                 Continuo = False
                             End Try
-                            cActior = child.Geometry.GetFlattenedPathGeometry().Clone()
-                            cActior = SVG.ToLineSegmentSVG(child.Geometry.Clone(), cf)
-                            SVG.ScalaPuntiIllustrator(cActior, cf)
-                            cActior.FillRule = child.Geometry.FillRule
+                            geoCrocino = child.Geometry.GetFlattenedPathGeometry().Clone()
+                            geoCrocino = SVG.ToLineSegmentSVG(child.Geometry.Clone(), cf)
+                            SVG.ScalaPuntiIllustrator(geoCrocino, cf)
+                            geoCrocino.FillRule = child.Geometry.FillRule
                             ' Taken before the closing edges and the transform are added, at the
                             ' same stage as preCroc, so the comparison on the skip test is
                             ' like-for-like.
-                            Dim preCr As PathGeometry = cActior.Clone()
+                            Dim preCr As PathGeometry = geoCrocino.Clone()
                             If NoColore Then
-                                preCroc = cActior.Clone()
+                                preCroc = geoCrocino.Clone()
                             End If
                             ' Figures are matched by index with the source geometry. A closed
                             ' figure, whose text ends with "z", gets an explicit edge back to its
                             ' start point so the shape tests see the whole outline.
                             For p = 0 To child.Geometry.Figures.Count - 1
                                 If child.Geometry.Figures(p).ToString().EndsWith("z") Then
-                                    cActior.Figures(p).Segments.Add(New LineSegment(cActior.Figures(p).StartPoint, True))
+                                    geoCrocino.Figures(p).Segments.Add(New LineSegment(geoCrocino.Figures(p).StartPoint, True))
                                 End If
                             Next
                             If child.Geometry.Transform IsNot System.Windows.Media.Transform.Identity Then
                                 Dim miaTr As New MatrixTransform
                                 miaTr.Matrix = New Matrix(CType(child.Geometry.Transform, MatrixTransform).Matrix.M11, CType(child.Geometry.Transform, MatrixTransform).Matrix.M12, CType(child.Geometry.Transform, MatrixTransform).Matrix.M21, CType(child.Geometry.Transform, MatrixTransform).Matrix.M22, CType(child.Geometry.Transform, MatrixTransform).Matrix.OffsetX * cf, CType(child.Geometry.Transform, MatrixTransform).Matrix.OffsetY * cf)
-                                cActior = SVG.RotateGeometryMatrix(cActior, miaTr)
+                                geoCrocino = SVG.RotateGeometryMatrix(geoCrocino, miaTr)
                             End If
                             ' A path whose stroke colour was read is skipped when its
                             ' untransformed geometry equals that of the directly preceding path
@@ -190,8 +190,8 @@ Partial Public Class MainWindow
                             If Not Continuo Or Not UgualePrecedenteGeometria(preCr, preCroc) Then
                                 ' Only paths with a single figure can be marks, and that figure
                                 ' must match the chosen shape type.
-                                If (VariabiliGlobali.TipoCrocino = "S" AndAlso cActior.Figures.Count = 1 AndAlso IsRettangolo(cActior.Figures(0).Clone())) Or (VariabiliGlobali.TipoCrocino = "C" AndAlso cActior.Figures.Count = 1 AndAlso IsEllisseOCerchio(cActior.Figures(0).Clone())) Then
-                                    If Math.Abs(Format(cActior.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(cActior.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
+                                If (VariabiliGlobali.TipoCrocino = "S" AndAlso geoCrocino.Figures.Count = 1 AndAlso IsRettangolo(geoCrocino.Figures(0).Clone())) Or (VariabiliGlobali.TipoCrocino = "C" AndAlso geoCrocino.Figures.Count = 1 AndAlso IsEllisseOCerchio(geoCrocino.Figures(0).Clone())) Then
+                                    If Math.Abs(Format(geoCrocino.Bounds.Width, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 And Math.Abs(Format(geoCrocino.Bounds.Height, "0.00") - Format(VariabiliGlobali.dimCrocino, "0.00")) <= 0.03 Then
                                         ' A fill that is missing or not a SolidColorBrush makes
                                         ' the cast throw, and the mark is then not counted.
                                         Try
