@@ -115,7 +115,7 @@ Partial Public Class MainWindow
                 AssiReady = AssiReady And ((stprobz And 32) <> 0)
             End If
 
-            Dim mmm_ As New MachineModel(True)
+            Dim mch As New MachineModel(True)
             posizx = InStr(msgg.ToString, "W")
             If posizx <> 0 Then
                 For i As Integer = posizx + 1 To Len(msgg.ToString) + 1
@@ -126,7 +126,7 @@ Partial Public Class MainWindow
 
                 ' The W field is always parsed when present, but it only affects readiness when
                 ' the machine model has a virtual W axis.
-                If mmm_.VirtualWAx Then
+                If mch.VirtualWAx Then
                     AssiReady = AssiReady And ((stprobz And 32) <> 0)
                 End If
             End If
