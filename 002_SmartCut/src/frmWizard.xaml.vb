@@ -1328,9 +1328,9 @@ Public Class frmWizard
     ''' re-centres left and bottom rather than keeping an edited value.
     ''' </summary>
     Private Sub cmdSwapOpening_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdSwapOpening.Click
-        Dim parapara As Double = updOpeningW.Text
+        Dim tmp As Double = updOpeningW.Text
         updOpeningW.Text = updOpeningH.Text
-        updOpeningH.Text = parapara
+        updOpeningH.Text = tmp
         updRightB_ButtonClick(Me, Nothing)
 
     End Sub
@@ -1339,9 +1339,9 @@ Public Class frmWizard
     ''' Like the opening swap, this recalculates with the window name as sender.
     ''' </summary>
     Private Sub Button2_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Button2.Click
-        Dim parapara As Double = updMatW.Text
+        Dim tmp As Double = updMatW.Text
         updMatW.Text = updMatH.Text
-        updMatH.Text = parapara
+        updMatH.Text = tmp
         updRightB_ButtonClick(Me, Nothing)
     End Sub
 End Class
