@@ -415,13 +415,13 @@ Public Class frmOpenPlt
             mygeo = TrasformGeo.MoveToXY(mygeo, neww, newh)
 
 
-            Dim gdd As New GeometryDrawing
-            gdd.Geometry = mygeo
-            gdd.Pen = New Pen(New SolidColorBrush(Colors.White), VStudioWDLL.LavorazioneShared.PEN_SIZE)
-            gdd.Brush = New SolidColorBrush(Colors.Transparent)
+            Dim myDrawing As New GeometryDrawing
+            myDrawing.Geometry = mygeo
+            myDrawing.Pen = New Pen(New SolidColorBrush(Colors.White), VStudioWDLL.LavorazioneShared.PEN_SIZE)
+            myDrawing.Brush = New SolidColorBrush(Colors.Transparent)
 
             Dim dg As New DrawingGroup
-            dg.Children.Add(gdd)
+            dg.Children.Add(myDrawing)
 
 
             Dim myDrawingImage As New DrawingImage
