@@ -475,14 +475,14 @@ Public Class frmPool
 
             If Not JobNamesToSkip.Contains(RowPart.Item("job")) Then
 
-                Dim roq As New DataView(VirtualTable)
+                Dim dv As New DataView(VirtualTable)
                 ' Single quotes are doubled so a job name containing one still forms a valid
                 ' RowFilter literal.
-                roq.RowFilter = "Job ='" & RowPart.Item("job").ToString.Replace("'", "''") & "'"
-                roq.Sort = "Layer ASC"
+                dv.RowFilter = "Job ='" & RowPart.Item("job").ToString.Replace("'", "''") & "'"
+                dv.Sort = "Layer ASC"
 
                 Dim tableImport As New DataTable
-                tableImport = roq.ToTable
+                tableImport = dv.ToTable
 
                 ' The outer loop visits every CSV row, but a job's layers are all built from the
                 ' filtered view the first time the job appears. JobList stops the same job from
