@@ -76,24 +76,24 @@ Partial Public Class frmCutting
 
     Private Sub cmdOrd_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOrd.Click
         ResetResume()
-        Dim miop As New frmOrdineTaglio
-        miop.Owner = Me
-        miop.ShowDialog()
+        Dim fordine As New frmOrdineTaglio
+        fordine.Owner = Me
+        fordine.ShowDialog()
     End Sub
 
     Private Sub cmdTagli_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdTagli.Click
         ResetResume()
-        Dim miop As New frmSquadra
-        miop.Owner = Me
-        miop.ShowDialog()
+        Dim SQUARE As New frmSquadra
+        SQUARE.Owner = Me
+        SQUARE.ShowDialog()
     End Sub
 
     Private Sub cmdExtDir_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdExtDir.Click
         ResetResume()
-        Dim miop As New CutDirectionWindow
-        miop.BilamaTool = GetToolByCode(imgOutsideTool.ToolTip).Bilama Or GetToolByCode(imgOutsideTool1.ToolTip).Bilama
-        miop.Owner = Me
-        miop.ShowDialog()
+        Dim FExt As New CutDirectionWindow
+        FExt.BilamaTool = GetToolByCode(imgOutsideTool.ToolTip).Bilama Or GetToolByCode(imgOutsideTool1.ToolTip).Bilama
+        FExt.Owner = Me
+        FExt.ShowDialog()
     End Sub
 
     Private Sub cmdStopFP_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdStopFP.Click
@@ -105,16 +105,16 @@ Partial Public Class frmCutting
 
     Private Sub cmdOrigin_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdOrigin.Click
         ResetResume()
-        Dim miop As New OriginSetupWindow
-        miop.ShowDialog()
-        If miop.XPos <> -100 Or miop.YPos <> -100 Then
-            If miop.Stazione = 0 Then
-                updDistX.Text = Utility.ConvertUM("mm", miop.XPos)
-                updDistY.Text = Utility.ConvertUM("mm", miop.YPos)
+        Dim FRif As New OriginSetupWindow
+        FRif.ShowDialog()
+        If FRif.XPos <> -100 Or FRif.YPos <> -100 Then
+            If FRif.Stazione = 0 Then
+                updDistX.Text = Utility.ConvertUM("mm", FRif.XPos)
+                updDistY.Text = Utility.ConvertUM("mm", FRif.YPos)
                 updDistX_ButtonClick(Me, Nothing)
             Else
-                updDistX1.Text = Utility.ConvertUM("mm", miop.XPos)
-                updDistY1.Text = Utility.ConvertUM("mm", miop.YPos)
+                updDistX1.Text = Utility.ConvertUM("mm", FRif.XPos)
+                updDistY1.Text = Utility.ConvertUM("mm", FRif.YPos)
                 updDistX1_ButtonClick(Me, Nothing)
             End If
         End If
