@@ -400,7 +400,7 @@ Partial Public Class ImportXmlWindow
                 Dim ListoTool As New List(Of String)
                 ListoTool.Add(VStudioClass.Utility.ConvertiToolCode(CStr(ds.Tables(i).Rows(0)("ToolCode"))))
 
-                Dim aaa As New PassElement(grd, ListLayer, ListTyp, ListoTool)
+                Dim mPassElement As New PassElement(grd, ListLayer, ListTyp, ListoTool)
 
                 canvasPrev.InvalidateArrange()
                 canvasPrev.InvalidateMeasure()
@@ -420,14 +420,14 @@ Partial Public Class ImportXmlWindow
                     Exit Sub
                 End If
 
-                aaa.Draw(canvasPrev, W, H, False)
+                mPassElement.Draw(canvasPrev, W, H, False)
 
                 If Filetoopen <> _SelectedFile Then
                     lbxFiles.InvalidateArrange()
                     Exit Sub
                 End If
 
-                appPass.PassElements.Add(aaa)
+                appPass.PassElements.Add(mPassElement)
                 DoEvents(Me.Dispatcher)
 
                 If Filetoopen <> _SelectedFile Then
