@@ -56,14 +56,14 @@ Partial Public Class MainWindow
                                 listaPT = New List(Of Point)
                                 listaSegment = New List(Of Segment)
                                 mylff = EliminaPuntiIntermediSuStessaRetta(mylff)
-                                Dim ffa = FiguraNonChiusa(mylff)
+                                Dim nonChiusa = FiguraNonChiusa(mylff)
                                 listaPT.Add(mylff.StartPoint)
                                 For ii As Integer = 0 To mylff.Segments.Count - 1
                                     ' Every segment must be a LineSegment, or the cast throws.
                                     listaPT.Add(CType(mylff.Segments(ii), LineSegment).Point)
                                     listaSegment.Add(New Segment(listaPT(listaPT.Count - 2), listaPT.Last))
                                 Next
-                                If ffa = False Then 'forma chiusa
+                                If nonChiusa = False Then 'forma chiusa
                                     ' A closed outline whose closing corner is not sharp is
                                     ' rotated to start and end at its first sharp corner, so no
                                     ' smoothed run crosses the seam. Example: if the corner is
@@ -94,7 +94,7 @@ Partial Public Class MainWindow
                                         llist.Add(ii)
                                     End If
                                 Next
-                                If ffa = False Then 'forma chiusa
+                                If nonChiusa = False Then 'forma chiusa
                                     If AngoloNettoBetween(listaSegment.Last, listaSegment.First, 35, 0) Then
                                         ' Adding both ends lets the runs between corners cover the
                                         ' whole loop, from the seam corner back to itself.
@@ -113,7 +113,7 @@ Partial Public Class MainWindow
                                         mynewpoints.AddRange(mylist)
                                     Next
                                 Else
-                                    If ffa = False Then
+                                    If nonChiusa = False Then
                                     Else
                                         ' An open outline has no corner at its start, so index 0
                                         ' opens the first run. The points after the last corner
