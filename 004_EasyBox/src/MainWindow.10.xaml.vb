@@ -194,9 +194,9 @@ Partial Public Class MainWindow
             If defarray(nnn).Trim.StartsWith("<DrawingGroup") Then
                 If defarray(nnn).IndexOf("x:Name=") > 0 Then
                     ' Adding 8 skips the text x:Name=" so the name starts at the first character.
-                    Dim wws As String = defarray(nnn).Substring(defarray(nnn).IndexOf("x:Name=") + 8)
-                    wws = wws.Substring(0, wws.IndexOf(Chr(34)))
-                    listaNomi.Add(wws)
+                    Dim nome As String = defarray(nnn).Substring(defarray(nnn).IndexOf("x:Name=") + 8)
+                    nome = nome.Substring(0, nome.IndexOf(Chr(34)))
+                    listaNomi.Add(nome)
                 Else
 
                     listaNomi.Add("")
