@@ -48,9 +48,9 @@ Partial Public Class MainWindow
         If (MyPassP.Width = lblMatWValue.Content) And (MyPassP.Height = lblMatHValue.Content) And (Force) = False Then Exit Sub
         ' Copy of the selection, used after DeselectAll below to reselect the same shapes once
         ' they have moved.
-        Dim eraa As New List(Of PassElement)
+        Dim selectionCopy As New List(Of PassElement)
         For Each Ele As PassElement In SelectedPassElements
-            eraa.Add(Ele)
+            selectionCopy.Add(Ele)
         Next
         ' Shifting by these amounts puts the selection's left edge on the left margin and its Top
         ' on the bottom margin. Example: rec.Left 30, left margin 5, shift 25, new left 5.
@@ -87,7 +87,7 @@ Partial Public Class MainWindow
         Next
 
         DeselectAll()
-        For Each ele As PassElement In eraa
+        For Each ele As PassElement In selectionCopy
             For Each obj As UIElement In CanvasPP.Children
                 If TypeOf obj Is Image Then
                     Dim Dr As DrawingGroup = DrGr(obj)
