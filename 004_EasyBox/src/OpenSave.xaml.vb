@@ -631,9 +631,9 @@ Public Class OpenSave
 
     Private Sub cmdLan_Click(sender As Object, e As RoutedEventArgs) Handles cmdLan.Click
         Dim listafolder As New List(Of String)
-        Dim ciao As New System.Windows.Forms.FolderBrowserDialog
-        ciao.ShowDialog()
-        listafolder.Add(ciao.SelectedPath)
+        Dim fbd As New System.Windows.Forms.FolderBrowserDialog
+        fbd.ShowDialog()
+        listafolder.Add(fbd.SelectedPath)
         If listafolder(0) <> "" Then
 
             Me.TreeView1.Items.Clear()
