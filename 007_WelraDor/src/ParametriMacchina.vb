@@ -103,17 +103,17 @@ Public Module ParametriMacchina
                     For Each t As Tools In listaTools
                         t.WriteToXml(PathSettings + "\settings\tools.xml")
                     Next
-                    Dim ddd As DateTime = Now
+                    Dim dataSincro As DateTime = Now
                     Dim Sincro As String = LeggiMatricola()
                     ' ddMMyy and HHmmss pass through CDbl, which drops leading zeros. For example,
                     ' an HHmmss of "070102" becomes 70102. The same stamp goes to row 998/999, so
                     ' the file and the controller agree.
-                    Sincro += "_" + CStr(CDbl(Format(ddd, "ddMMyy"))) + CStr(CDbl(Format(ddd, "HHmmss")))
+                    Sincro += "_" + CStr(CDbl(Format(dataSincro, "ddMMyy"))) + CStr(CDbl(Format(dataSincro, "HHmmss")))
                     File.WriteAllText(PathSettings + "\_datasinc.dat", Sincro)
-                    ' The same ddd feeds the file and both controller rows, so all three carry one
+                    ' The same dataSincro feeds the file and both controller rows, so all three carry one
                     ' instant.
-                    ScriviE0(998, 2, Format(ddd, "ddMMyy"))
-                    ScriviE0(999, 2, Format(ddd, "HHmmss"))
+                    ScriviE0(998, 2, Format(dataSincro, "ddMMyy"))
+                    ScriviE0(999, 2, Format(dataSincro, "HHmmss"))
                     ' For MW controllers "&22" is sent and the sub returns. Other controllers fall
                     ' through to the end of the sub.
                     If Machine.PLCBy = PLCBYCODE.PLCBYMW Then
