@@ -105,10 +105,10 @@ Partial Public Class MainWindow
                         Dim Start As Point = New Point(e.GetPosition(CanvasPP).X, e.GetPosition(CanvasPP).Y)
                         ' A start on another shape's last node makes that shape the one being
                         ' extended. The shape being built is closed off first.
-                        Dim Othedshape As Shape = SnapToOtherShapeLastNode(Start)
-                        If Othedshape IsNot Nothing Then
+                        Dim OtherShape As Shape = SnapToOtherShapeLastNode(Start)
+                        If OtherShape IsNot Nothing Then
                             ChiusuraForzataBuildingShape()
-                            BuildingShape = Othedshape
+                            BuildingShape = OtherShape
                         End If
                         ' A new shape starts when nothing is being built, when the current shape
                         ' is still empty, or when the click is not on its last node. OrElse keeps
