@@ -699,13 +699,13 @@ Class MainWindow
         End If
 
         Try
-            Dim NewNew As New List(Of Mat)
+            Dim NuovaLista As New List(Of Mat)
             For Each mats As Mat In NewlistaMats
-                NewNew.Add(mats)
+                NuovaLista.Add(mats)
             Next
             'NOTE: PER IL RAPPORTO con il datagrid è indispensabile clearare prima la lista
             ListaMats.Clear()
-            ListaMats = NewNew
+            ListaMats = NuovaLista
 
             Me.DataGridMats.ItemsSource = ListaMats
             Me.DataGridMats.SelectedIndex = 0
