@@ -371,8 +371,8 @@ Partial Public Class MainWindow
             Dim tmpPpEl As PassElement
             Dim lst As New List(Of PathGeometry)
             lst.Add(FromStringToGeo(dst.Tables.Item(ii).Rows.Item(0).Item("Geometry"), UMPercentual))
-            Dim obj000 As New _0_WPFLibrary.V000(lst)
-            tmpPpEl = New PassElement(obj000,
+            Dim GeometryHolder As New _0_WPFLibrary.V000(lst)
+            tmpPpEl = New PassElement(GeometryHolder,
                                     New List(Of Short) From {CInt(dst.Tables.Item(ii).Rows.Item(0).Item("Layer"))},
                                     New List(Of VStudioClass.EnumClass.TypeOfCut) From {dst.Tables.Item(ii).Rows.Item(0).Item("TypeOfCut")},
                                     New List(Of String) From {dst.Tables.Item(ii).Rows.Item(0).Item("ToolCode")})
