@@ -285,9 +285,9 @@ Partial Public Class MainWindow
                         For Each el As UIElement In CanvasPP.Children
 
                             If TypeOf el Is Controls.Image Then
-                                Dim ddg As DrawingGroup = CType(CType(CType(el, Windows.Controls.Image).Source, DrawingImage).Drawing, DrawingGroup)
+                                Dim uiGroup As DrawingGroup = CType(CType(CType(el, Windows.Controls.Image).Source, DrawingImage).Drawing, DrawingGroup)
 
-                                If UiElementContainsPassElement(pelement, ddg) Then
+                                If UiElementContainsPassElement(pelement, uiGroup) Then
                                     ' An image already taken for this group is not added twice.
                                     If removables.Contains(el) Then
                                         Continue For
