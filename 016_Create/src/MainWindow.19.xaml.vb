@@ -83,36 +83,36 @@ Partial Public Class MainWindow
             HeightControl = CSng(updMatH.Text)
             ' Subtracting 60 leaves 30 px on each side for the 20 px rulers placed next to the
             ' canvas.
-            Dim areahhh As Double = DockPanelAreaLavoro.ActualHeight - 60
-            Dim areawww As Double = DockPanelAreaLavoro.ActualWidth - 60
-            ' area disponibile in pixel = areawww x areahhh
+            Dim areaH As Double = DockPanelAreaLavoro.ActualHeight - 60
+            Dim areaW As Double = DockPanelAreaLavoro.ActualWidth - 60
+            ' area disponibile in pixel = areaW x areaH
             ' area richiesta in pixel = alfa * (WidthControl x HeightControl)
             ' dove alfa = moltiplicatore di zoom
 
             If WidthControl > HeightControl Then
                 ' larghezza > altezza
-                CanvasPP.Width = areawww
-                CanvasPP.Height = areawww * HeightControl / WidthControl
-                If CanvasPP.Height >= areahhh Then
-                    CanvasPP.Height = areahhh
-                    CanvasPP.Width = areahhh * WidthControl / HeightControl
+                CanvasPP.Width = areaW
+                CanvasPP.Height = areaW * HeightControl / WidthControl
+                If CanvasPP.Height >= areaH Then
+                    CanvasPP.Height = areaH
+                    CanvasPP.Width = areaH * WidthControl / HeightControl
                 End If
             End If
 
             If WidthControl < HeightControl Then
                 ' larghezza < altezza
-                CanvasPP.Height = areahhh
-                CanvasPP.Width = areahhh * WidthControl / HeightControl
-                If CanvasPP.Width >= areawww Then
-                    CanvasPP.Width = areawww
-                    CanvasPP.Height = areawww * HeightControl / WidthControl
+                CanvasPP.Height = areaH
+                CanvasPP.Width = areaH * WidthControl / HeightControl
+                If CanvasPP.Width >= areaW Then
+                    CanvasPP.Width = areaW
+                    CanvasPP.Height = areaW * HeightControl / WidthControl
                 End If
             End If
             ' A square mat takes the smaller side of the area. When both sizes are zero, this
             ' branch also runs.
             If WidthControl = HeightControl Then
                 ' larghezza = altezza
-                CanvasPP.Height = Math.Min(areawww, areahhh)
+                CanvasPP.Height = Math.Min(areaW, areaH)
                 CanvasPP.Width = CanvasPP.Height
             End If
 
