@@ -480,9 +480,9 @@ Public Class PassElement
             End If
 
         Next
-        Dim dame As Double = ObjTemplate.width
+        Dim tmp As Double = ObjTemplate.width
         ObjTemplate.width = ObjTemplate.height
-        ObjTemplate.height = dame
+        ObjTemplate.height = tmp
         UpdatePositionAndBounds()
 
     End Sub
