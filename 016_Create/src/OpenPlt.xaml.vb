@@ -923,8 +923,8 @@ Partial Public Class OpenPlt
         ' units the last match wins. With none of them, or a UM other than MM, INCH or CM, DimXmm
         ' stays 1. With Coeff = 2 and a file in mm shown in MM, DimXmm = 0.5.
         If CoefAdobeTag = 0 Then
-            Dim piro As String = File.ReadAllText(temp)
-            If piro.Contains("mm""") Then
+            Dim contenuto As String = File.ReadAllText(temp)
+            If contenuto.Contains("mm""") Then
                 If VSettings.UM.ToUpper = "MM" Then
                     DimXmm = 1 / Coeff
                 End If
@@ -936,7 +936,7 @@ Partial Public Class OpenPlt
                     DimXmm = 1 / 10 / Coeff
                 End If
             End If
-            If piro.Contains("in""") Then
+            If contenuto.Contains("in""") Then
                 If VSettings.UM.ToUpper = "MM" Then
                     DimXmm = 1 * 25.4 / Coeff
                 End If
@@ -947,7 +947,7 @@ Partial Public Class OpenPlt
                     DimXmm = 1 * 2.54 / Coeff
                 End If
             End If
-            If piro.Contains("cm""") Then
+            If contenuto.Contains("cm""") Then
                 If VSettings.UM.ToUpper = "MM" Then
                     DimXmm = 1 * 10 / Coeff
                 End If
