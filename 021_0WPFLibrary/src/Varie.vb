@@ -66,15 +66,15 @@ Public Module Varie
     Dim v2 As New Vector(b.X - c.X, b.Y - c.Y)
     Dim v3 As New Vector(d.X - c.X, d.Y - c.Y)
     Dim vXpos As New Vector(1, 0)
-    Dim enso As Boolean
-    enso = IIf((b.X - a.X) * (d.Y - b.Y) - (b.Y - a.Y) * (d.X - b.X) > 0, False, True)
+    Dim senso As Boolean
+    senso = IIf((b.X - a.X) * (d.Y - b.Y) - (b.Y - a.Y) * (d.X - b.X) > 0, False, True)
 
     Dim ThetaEnd As Double = Vector.AngleBetween(vXpos, v1)
     Dim ThetaBegin As Double = Vector.AngleBetween(vXpos, v3)
 
     ' AngleBetween returns -180..180, so ThetaBegin is shifted a full turn to make the sweep from
     ' ThetaEnd run in the turning sense of a, b, d.
-    If enso = True Then
+    If senso = True Then
       If ThetaBegin > ThetaEnd Then
         ThetaBegin -= 360
       End If
@@ -86,7 +86,7 @@ Public Module Varie
 
     ' npel must be at least 2: with 1 the step is infinite and the angle becomes NaN.
     Dim steptheta As Double = Math.Abs(Math.Abs(ThetaBegin - ThetaEnd) / (n - 1))
-    If enso = False Then
+    If senso = False Then
       steptheta = steptheta * -1
     End If
 
