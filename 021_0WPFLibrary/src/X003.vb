@@ -175,7 +175,7 @@ Imports System.Windows.Media.Animation
         Dim v2 As New Vector(pmaggiore.X - centro.X, pmaggiore.Y - centro.Y)
         Dim v3 As New Vector
 
-        Dim afl As New Vector(1, 0)
+        Dim vXpos As New Vector(1, 0)
 
         Dim valoreangolo As Double
         Dim incrementoangolo As Double
@@ -194,12 +194,12 @@ Imports System.Windows.Media.Animation
             paltezza = New Point(centro.X + incrementoangolo, centro.Y + cateto)
             v1 = New Vector(pmedio.X - centro.X, pmedio.Y - centro.Y)
             v3 = New Vector(paltezza.X - centro.X, paltezza.Y - centro.Y)
-            valoreangolo = Vector.AngleBetween(afl, v1)
+            valoreangolo = Vector.AngleBetween(vXpos, v1)
             ' Lifting a negative angle into 0..360 keeps the start above the end, so stepping
             ' downward covers the arc between the ends.
             If valoreangolo < 0 Then valoreangolo = 360 + valoreangolo
             ' 149 steps give 150 points, so the last point lands on the end angle.
-            incrementoangolo = Abs(Abs(Vector.AngleBetween(afl, v3) - valoreangolo) / (Int(150) - 1)) ' incremento per tracciare l'arco
+            incrementoangolo = Abs(Abs(Vector.AngleBetween(vXpos, v3) - valoreangolo) / (Int(150) - 1)) ' incremento per tracciare l'arco
 
             Dim myPathFigure1 As New PathFigure()
             ' The full-width part starts at P4 - offset, so the step line moves down by the offset
