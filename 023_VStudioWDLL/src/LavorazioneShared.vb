@@ -171,7 +171,7 @@ Public Class LavorazioneShared
                 Threading.Thread.Sleep(2000)
             End If
         End While
-        Dim Alletas As New StringBuilder(200)
+        Dim Allarmi As New StringBuilder(200)
         Dim Mess As New StringBuilder(200)
         Dim Speri As New StringBuilder(200)
         If InStr(PlcResponse.ToString, "_") <> 0 Then Throw New CNCException(1, PlcResponse.ToString)
@@ -184,9 +184,9 @@ Public Class LavorazioneShared
                 InterpretaEmergenzeSeH(tmp)
                 RaiseEvent EnableMainForm(New Lavorazione, True)
             Else
-                CallTxCnc("%81 Q0", Alletas)
-                Alletas = Alletas.Replace("$", "")
-                Dim Array() As String = Alletas.ToString.Split(CChar("-"))
+                CallTxCnc("%81 Q0", Allarmi)
+                Allarmi = Allarmi.Replace("$", "")
+                Dim Array() As String = Allarmi.ToString.Split(CChar("-"))
                 ' The mask is tested one bit at a time in this fixed order, and the first set bit
                 ' decides the exception, so the order is a priority list rather than ascending.
                 ' For example, mask 9 (bits 0 and 3) matches none of the earlier tests and throws
@@ -195,24 +195,24 @@ Public Class LavorazioneShared
                 Select Case CULng(Array(0))
                     Case 0
                     Case Else
-                        If CULng(CULng(Array(0)) >> 23) And 1 Then Throw New CNCException(15, Alletas.ToString) 'XSOFERR  
-                        If CULng(CULng(Array(0)) >> 31) And 1 Then Throw New CNCException(5000, Alletas.ToString) 'XPZASBPHIMA  
-                        If CULng(CULng(Array(0)) >> 32) And 1 Then Throw New CNCException(5001, Alletas.ToString) 'XPZASBPYMA  
-                        If CULng(CULng(Array(0)) >> 34) And 1 Then Throw New CNCException(19, Alletas.ToString) 'SXPZINP  
-                        If CULng(CULng(Array(0)) >> 35) And 1 Then Throw New CNCException(35, Alletas.ToString) 'PIOROSSO  
-                        If CULng(CULng(Array(0)) >> 33) And 1 Then Throw New CNCException(20, Alletas.ToString) 'DXPZINP  
-                        If CULng(CULng(Array(0)) >> 24) And 1 Then Throw New CNCException(16, Alletas.ToString) 'SPSHIFT  
-                        If CULng(CULng(Array(0)) >> 25) And 1 Then Throw New CNCException(17, Alletas.ToString) 'BGLIMIT  
-                        If CULng(CULng(Array(0)) >> 26) And 1 Then Throw New CNCException(18, Alletas.ToString) 'DXLIMIT  
-                        If CULng(CULng(Array(0)) >> 20) And 1 Then Throw New CNCException(3, Alletas.ToString) 'SX_INGIP  
-                        If CULng(CULng(Array(0)) >> 21) And 1 Then Throw New CNCException(13, Alletas.ToString) 'SXPZSHIFT  
-                        If CULng(CULng(Array(0)) >> 16) And 1 Then Throw New CNCException(-10007, Alletas.ToString) 'SXINR  
-                        If CULng(CULng(Array(0)) >> 17) And 1 Then Throw New CNCException(-10007, Alletas.ToString) 'DXINR  
-                        If CULng(Array(0)) And 1 Then Throw New CNCException(10, Alletas.ToString) 'SXX 
-                        If CULng(CULng(Array(0)) >> 1) And 1 Then Throw New CNCException(11, Alletas.ToString) 'SXY  
-                        If (CULng(CULng(Array(0)) >> 2) And 1) Or (CULng(CULng(Array(0)) >> 3) And 1) Then Throw New CNCException(12, Alletas.ToString) 'Z_ERR ,SXZ 
-                        If CULng(CULng(Array(0)) >> 22) And 1 Then Throw New CNCException(14, Alletas.ToString) 'DXPZSHIFT  
-                        Throw New CNCException(-100, Alletas.ToString)
+                        If CULng(CULng(Array(0)) >> 23) And 1 Then Throw New CNCException(15, Allarmi.ToString) 'XSOFERR  
+                        If CULng(CULng(Array(0)) >> 31) And 1 Then Throw New CNCException(5000, Allarmi.ToString) 'XPZASBPHIMA  
+                        If CULng(CULng(Array(0)) >> 32) And 1 Then Throw New CNCException(5001, Allarmi.ToString) 'XPZASBPYMA  
+                        If CULng(CULng(Array(0)) >> 34) And 1 Then Throw New CNCException(19, Allarmi.ToString) 'SXPZINP  
+                        If CULng(CULng(Array(0)) >> 35) And 1 Then Throw New CNCException(35, Allarmi.ToString) 'PIOROSSO  
+                        If CULng(CULng(Array(0)) >> 33) And 1 Then Throw New CNCException(20, Allarmi.ToString) 'DXPZINP  
+                        If CULng(CULng(Array(0)) >> 24) And 1 Then Throw New CNCException(16, Allarmi.ToString) 'SPSHIFT  
+                        If CULng(CULng(Array(0)) >> 25) And 1 Then Throw New CNCException(17, Allarmi.ToString) 'BGLIMIT  
+                        If CULng(CULng(Array(0)) >> 26) And 1 Then Throw New CNCException(18, Allarmi.ToString) 'DXLIMIT  
+                        If CULng(CULng(Array(0)) >> 20) And 1 Then Throw New CNCException(3, Allarmi.ToString) 'SX_INGIP  
+                        If CULng(CULng(Array(0)) >> 21) And 1 Then Throw New CNCException(13, Allarmi.ToString) 'SXPZSHIFT  
+                        If CULng(CULng(Array(0)) >> 16) And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'SXINR  
+                        If CULng(CULng(Array(0)) >> 17) And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'DXINR  
+                        If CULng(Array(0)) And 1 Then Throw New CNCException(10, Allarmi.ToString) 'SXX 
+                        If CULng(CULng(Array(0)) >> 1) And 1 Then Throw New CNCException(11, Allarmi.ToString) 'SXY  
+                        If (CULng(CULng(Array(0)) >> 2) And 1) Or (CULng(CULng(Array(0)) >> 3) And 1) Then Throw New CNCException(12, Allarmi.ToString) 'Z_ERR ,SXZ 
+                        If CULng(CULng(Array(0)) >> 22) And 1 Then Throw New CNCException(14, Allarmi.ToString) 'DXPZSHIFT  
+                        Throw New CNCException(-100, Allarmi.ToString)
                 End Select
                 ' The second part of the reply must be "group/code". A reply without "-" or "/"
                 ' fails here with an index error rather than a CNCException.
@@ -223,27 +223,27 @@ Public Class LavorazioneShared
                 Select Case Gruppo
                     Case 2UL
                         Select Case Codice
-                            Case 1UL : Throw New CNCException(21, Alletas.ToString) 'Timeout Plugin
-                            Case 103UL : Throw New CNCException(22, Alletas.ToString) 'Parita' Errata                            
-                            Case Else : Throw New CNCException(-100, Alletas.ToString)
+                            Case 1UL : Throw New CNCException(21, Allarmi.ToString) 'Timeout Plugin
+                            Case 103UL : Throw New CNCException(22, Allarmi.ToString) 'Parita' Errata                            
+                            Case Else : Throw New CNCException(-100, Allarmi.ToString)
                         End Select
                     Case 3UL
                         Select Case Codice
-                            Case 10UL : Throw New CNCException(23, Alletas.ToString) 'XSOFERR  
-                            Case 11UL : Throw New CNCException(24, Alletas.ToString) 'XPZASBPHIMA  
-                            Case 12UL : Throw New CNCException(25, Alletas.ToString) 'XPZASBPYMA  
-                            Case 13UL : Throw New CNCException(26, Alletas.ToString) 'SXPZINP  
-                            Case 14UL : Throw New CNCException(27, Alletas.ToString) 'PIOROSSO  
-                            Case 15UL : Throw New CNCException(28, Alletas.ToString) 'DXPZINP  
-                            Case 16UL : Throw New CNCException(29, Alletas.ToString) 'SPSHIFT  
-                            Case 17UL : Throw New CNCException(30, Alletas.ToString) 'BGLIMIT  
-                            Case 18UL : Throw New CNCException(31, Alletas.ToString) 'DXLIMIT  
-                            Case 19UL : Throw New CNCException(32, Alletas.ToString) 'SX_INGIP  
-                            Case 20UL : Throw New CNCException(33, Alletas.ToString) 'SXPZSHIFT  
-                            Case 21UL : Throw New CNCException(34, Alletas.ToString) 'SXINR 
-                            Case Else : Throw New CNCException(-100, Alletas.ToString)
+                            Case 10UL : Throw New CNCException(23, Allarmi.ToString) 'XSOFERR  
+                            Case 11UL : Throw New CNCException(24, Allarmi.ToString) 'XPZASBPHIMA  
+                            Case 12UL : Throw New CNCException(25, Allarmi.ToString) 'XPZASBPYMA  
+                            Case 13UL : Throw New CNCException(26, Allarmi.ToString) 'SXPZINP  
+                            Case 14UL : Throw New CNCException(27, Allarmi.ToString) 'PIOROSSO  
+                            Case 15UL : Throw New CNCException(28, Allarmi.ToString) 'DXPZINP  
+                            Case 16UL : Throw New CNCException(29, Allarmi.ToString) 'SPSHIFT  
+                            Case 17UL : Throw New CNCException(30, Allarmi.ToString) 'BGLIMIT  
+                            Case 18UL : Throw New CNCException(31, Allarmi.ToString) 'DXLIMIT  
+                            Case 19UL : Throw New CNCException(32, Allarmi.ToString) 'SX_INGIP  
+                            Case 20UL : Throw New CNCException(33, Allarmi.ToString) 'SXPZSHIFT  
+                            Case 21UL : Throw New CNCException(34, Allarmi.ToString) 'SXINR 
+                            Case Else : Throw New CNCException(-100, Allarmi.ToString)
                         End Select
-                    Case Else : Throw New CNCException(-100, Alletas.ToString)
+                    Case Else : Throw New CNCException(-100, Allarmi.ToString)
                 End Select
             End If
         End If
@@ -255,21 +255,21 @@ Public Class LavorazioneShared
     ''' removed.
     ''' </summary>
     Private Shared Sub InterpretaEmergenzeSeH(ByVal LastCommand As String)
-        Dim Alletas As New StringBuilder(200)
+        Dim Allarmi As New StringBuilder(200)
         Dim Mess As New StringBuilder(200)
         Dim Speri As New StringBuilder(200)
         Dim Posizioni As New StringBuilder(200)
 
         Delay(0.8)
         CallTxCnc("%100" & vbCrLf, Posizioni)
-        CallTxCnc(Chr(18), Alletas)
+        CallTxCnc(Chr(18), Allarmi)
         CallTxCnc(Chr(4), Mess)
-        If InStr(Alletas.ToString, "?0-f51") <> 0 Then If LavorazioneShared.Machine.HeadsNumber = 2 Then Throw New CNCException(3, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) Else Throw New CNCException(4, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) '3=SHUTTLE 4 =  ALTRE TESTE
-        If InStr(Alletas.ToString, "?0-f52") <> 0 Then If LavorazioneShared.Machine.HeadsNumber = 2 Then Throw New CNCException(5, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) Else Throw New CNCException(6, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) '5=SHUTTLE 6 =  ALTRE TESTE
-        If InStr(Alletas.ToString, "?0-f53") <> 0 Then Throw New CNCException(7, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'bg limit
-        If InStr(Alletas.ToString, "?0-f54") <> 0 Then Throw New CNCException(8, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'dx limit
-        If InStr(Alletas.ToString, "?0-f55") <> 0 Then Throw New CNCException(9, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'Cag 1 Mancante (Manca la lama)
-        If InStr(Alletas.ToString, "?0-f56") <> 0 Then Throw New CNCException(15, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'Shift pezzo da vetro
+        If InStr(Allarmi.ToString, "?0-f51") <> 0 Then If LavorazioneShared.Machine.HeadsNumber = 2 Then Throw New CNCException(3, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) Else Throw New CNCException(4, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) '3=SHUTTLE 4 =  ALTRE TESTE
+        If InStr(Allarmi.ToString, "?0-f52") <> 0 Then If LavorazioneShared.Machine.HeadsNumber = 2 Then Throw New CNCException(5, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) Else Throw New CNCException(6, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) '5=SHUTTLE 6 =  ALTRE TESTE
+        If InStr(Allarmi.ToString, "?0-f53") <> 0 Then Throw New CNCException(7, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'bg limit
+        If InStr(Allarmi.ToString, "?0-f54") <> 0 Then Throw New CNCException(8, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'dx limit
+        If InStr(Allarmi.ToString, "?0-f55") <> 0 Then Throw New CNCException(9, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'Cag 1 Mancante (Manca la lama)
+        If InStr(Allarmi.ToString, "?0-f56") <> 0 Then Throw New CNCException(15, PlcResponse.ToString, Posizioni.ToString.Replace("$", "")) 'Shift pezzo da vetro
         ' When X, Y and Z all have bit 2 (value 4) set, this reports -101 instead of a single-axis
         ' code. It has to stay ahead of the per-axis checks below.
         If (ValoreRegistro("X", Mess.ToString) And 4) <> 0 AndAlso (ValoreRegistro("Y", Mess.ToString) And 4) <> 0 AndAlso (ValoreRegistro("Z", Mess.ToString) And 4) <> 0 Then Throw New CNCException(-101, PlcResponse.ToString, Posizioni.ToString.Replace("$", ""))
