@@ -104,7 +104,7 @@ Partial Public Class Lavorazione
 
             Dim L1Fig As New List(Of Apertura)
             Dim L2Fig As New List(Of Apertura)
-            Dim FFF As New List(Of Apertura)
+            Dim TestiOrdinati As New List(Of Apertura)
 
             For Each p1 As PassElement In p.PassElements
                 If p1.TemplateCode.ToUpper = "TESTO" Then
@@ -139,10 +139,10 @@ Partial Public Class Lavorazione
             End If
 
             For kk As Integer = 0 To LFig.Count - 1
-                FFF.Add(LFig.Item(kk))
+                TestiOrdinati.Add(LFig.Item(kk))
             Next
             For kk As Integer = 0 To LFig2.Count - 1
-                FFF.Add(LFig2.Item(kk))
+                TestiOrdinati.Add(LFig2.Item(kk))
             Next
 
             Dim AperturaList As New List(Of Apertura)
@@ -150,7 +150,7 @@ Partial Public Class Lavorazione
             For Each p1 As PassElement In p.PassElements
                 If (p1.ObjTemplate.LargeVG = False Or (p1.ObjTemplate.LargeVG = True And p1.Apertures.Count = 1)) Then
                     For Each ap As Apertura In p1.Apertures
-                        ' Text apertures of these types were already placed in FFF; skipping them
+                        ' Text apertures of these types were already placed in TestiOrdinati; skipping them
                         ' here keeps them from being cut twice.
                         If p1.TemplateCode.ToUpper = "TESTO" And (ap.CutType = TypeOfCut.Generica Or ap.CutType = TypeOfCut.Lavorazione Or ap.CutType = TypeOfCut.VCut) Then Continue For
                         If ap.Layer = Lay And (ap.CutIndex = CutIdxToCut Or CutIdxToCut = -1 Or ap.CutIndex = 10000) AndAlso (ap.CuttingGroup = CuttingGroupToCut Or CuttingGroupToCut = "TUTTI") AndAlso (ap.UtensileCode = ToolToCut Or ToolToCut = "TUTTI") AndAlso (ap.CutType = TipoTaglioToCut Or CInt(TipoTaglioToCut) = -1) Then
@@ -304,8 +304,8 @@ Partial Public Class Lavorazione
 
             ' Final order: first text apertures, then second text apertures, then regular
             ' openings, then large V-grooves.
-            For ff As Integer = 0 To FFF.Count - 1
-                LaivaEsterniOrdinati2.Add(FFF.Item(ff))
+            For ff As Integer = 0 To TestiOrdinati.Count - 1
+                LaivaEsterniOrdinati2.Add(TestiOrdinati.Item(ff))
             Next
             For ff As Integer = 0 To Lave1.Count - 1
                 LaivaEsterniOrdinati2.Add(Lave1.Item(ff))
