@@ -156,13 +156,13 @@ Partial Public Class MainWindow
     Private Function FontExist(ByVal NomeFont As String) As Boolean
         ' Items may be ComboBoxItem or plain strings, so both forms are compared late-bound. An
         ' empty list returns False.
-        For Each fff In Me.cboTextFont.Items
-            If TypeOf fff Is ComboBoxItem Then
-                If fff.Content = NomeFont Then
+        For Each fontItem In Me.cboTextFont.Items
+            If TypeOf fontItem Is ComboBoxItem Then
+                If fontItem.Content = NomeFont Then
                     Return True
                 End If
             Else
-                If fff = NomeFont Then
+                If fontItem = NomeFont Then
                     Return True
 
                 End If
