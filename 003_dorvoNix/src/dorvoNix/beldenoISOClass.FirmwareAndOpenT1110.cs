@@ -106,7 +106,7 @@ namespace dorvoNix
                 // eject.
                 char[] punto = new char[1 + 1];
                 unita.CopyTo(0, punto, 0, 1);
-                char Iden = (char)punto[0];
+                char Iden = punto[0];
                 EjectUSB.EjectDrive(Iden);
 
                 frmMessage.SetString("T1006 EJECT!");
@@ -399,7 +399,7 @@ namespace dorvoNix
                     clientStream.Write(ba, 0, ba.Length);
                     //Controllo se e libero
                     clientStream.Flush(); DebugConnectLog("in Open CNC 2 (ISWORK?)");
-                    int k = clientStream.Read(bufferrx, 0, (int)bufferrx.Length);
+                    int k = clientStream.Read(bufferrx, 0, bufferrx.Length);
                     string ricevuto = asen.GetString(bufferrx, 0, k);
                     string[] ritorno = ricevuto.Split(';');
                     // The third field of the ISWORK reply is a process id; a nonzero value means a
@@ -664,18 +664,18 @@ namespace dorvoNix
                 if (TempoDiscesa > 20000) TempoDiscesa = 20000;
                 TempoVuotoOn = TempoVuotoOnXML;
                 TempoVuotoOff = TempoVuotoOffXML;
-                tM100 = (short)tM100XML;
-                tM101 = (short)tM101XML;
-                tM102 = (short)tM102XML;
-                tM103 = (short)tM103XML;
-                tM104 = (short)tM104XML;
-                tM105 = (short)tM105XML;
-                tM105b = (short)tM105bXML;
-                tM106 = (short)tM106XML;
-                tM107 = (short)tM107XML;
-                tM110 = (short)tM110XML;
-                tM111 = (short)tM111XML;
-                tM200Inv = (short)tM200InvXML;
+                tM100 = tM100XML;
+                tM101 = tM101XML;
+                tM102 = tM102XML;
+                tM103 = tM103XML;
+                tM104 = tM104XML;
+                tM105 = tM105XML;
+                tM105b = tM105bXML;
+                tM106 = tM106XML;
+                tM107 = tM107XML;
+                tM110 = tM110XML;
+                tM111 = tM111XML;
+                tM200Inv = tM200InvXML;
 
             }
         }

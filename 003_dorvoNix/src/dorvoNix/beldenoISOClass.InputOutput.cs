@@ -1209,7 +1209,7 @@ namespace dorvoNix
                 if (!long.TryParse(linea[y++].Trim(), out statistiche.workU)) statistiche.workU = 0;
                 if (!long.TryParse(linea[y++].Trim(), out statistiche.workV)) statistiche.workV = 0;
                 if (!long.TryParse(linea[y++].Trim(), out statistiche.workC)) statistiche.workC = 0;
-                for (int i = y; i < (y+(int)statOutputMax); i++) if (!int.TryParse(linea[i].Trim(), out statistiche.outputOnOffCounter[i-y])) statistiche.outputOnOffCounter[i-y]= 0; 
+                for (int i = y; i < (y+statOutputMax); i++) if (!int.TryParse(linea[i].Trim(), out statistiche.outputOnOffCounter[i-y])) statistiche.outputOnOffCounter[i-y]= 0; 
                 statAppend = true;
                 // Removing today's row keeps SaveListStat from writing it twice.
                 statisticheList.RemoveAt(statisticheList.Count - 1);
@@ -1232,7 +1232,7 @@ namespace dorvoNix
                 statistiche.workU = 0;
                 statistiche.workV = 0;
                 statistiche.workC = 0;
-                for (int i = 0; i < (int)statOutputMax; i++) statistiche.outputOnOffCounter[i] = 0;
+                for (int i = 0; i < statOutputMax; i++) statistiche.outputOnOffCounter[i] = 0;
                 statAppend = false;
             }
         }
@@ -1307,7 +1307,7 @@ namespace dorvoNix
                statistiche.workC.ToString() + ",";
             // Every field, including the last counter, is followed by a comma, so each row ends
             // with an empty trailing column.
-            for (int i = 0; i < (int)statOutputMax; i++) fileLine = fileLine + statistiche.outputOnOffCounter[i].ToString() + ",";
+            for (int i = 0; i < statOutputMax; i++) fileLine = fileLine + statistiche.outputOnOffCounter[i].ToString() + ",";
             fileLine = fileLine + Environment.NewLine;
             File.AppendAllText(path, fileLine);
 
@@ -1329,7 +1329,7 @@ namespace dorvoNix
             statisticheSingle.workU = 0;
             statisticheSingle.workV = 0;
             statisticheSingle.workC = 0;
-            for (int i = 0; i < (int)statOutputMax; i++) statisticheSingle.outputOnOffCounter[i] = 0;
+            for (int i = 0; i < statOutputMax; i++) statisticheSingle.outputOnOffCounter[i] = 0;
             statAppend = false;
         }
        
@@ -1399,7 +1399,7 @@ namespace dorvoNix
                 statisticheSingle.workU.ToString() + "," +
                 statisticheSingle.workV.ToString() + "," +
                 statisticheSingle.workC.ToString() + ",";
-            for (int i = 0; i < (int)statOutputMax; i++) fileLine = fileLine + statisticheSingle.outputOnOffCounter[i].ToString() + ",";
+            for (int i = 0; i < statOutputMax; i++) fileLine = fileLine + statisticheSingle.outputOnOffCounter[i].ToString() + ",";
             fileLine = fileLine + Environment.NewLine;
             File.AppendAllText(path, fileLine);
 

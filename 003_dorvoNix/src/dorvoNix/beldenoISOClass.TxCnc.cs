@@ -98,7 +98,7 @@ namespace dorvoNix
                 // marker.
                 if ((OldComando[0] >= 0x01) && (OldComando[0] <= 0x1F))
                 {
-                    string st = "(CTRL+" + ((char)('A' + OldComando[0] - 1)).ToString() + " : 0x" + Convert.ToByte((char)(OldComando[0])).ToString("X2") + ")";
+                    string st = "(CTRL+" + ((char)('A' + OldComando[0] - 1)).ToString() + " : 0x" + Convert.ToByte(OldComando[0]).ToString("X2") + ")";
                     dbgStr += st;
                 }
                 else if (OldComando[0] == 0)

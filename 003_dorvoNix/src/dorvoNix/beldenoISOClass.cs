@@ -1007,12 +1007,12 @@ namespace dorvoNix
     /// </summary>
     private static UInt64 set_bit(UInt64 reg, byte n)
     {
-      return (UInt64)((reg) | (UInt64)1 << (n));
+      return (reg) | (UInt64)1 << (n);
     }
 
     private static UInt64 clear_bit(UInt64 reg, byte n)
     {
-      return (UInt64)((reg) & ~((UInt64)1 << (n)));
+      return (reg) & ~((UInt64)1 << (n));
     }
 
     /// <summary>
