@@ -427,11 +427,11 @@ Partial Public Class Lavorazione
                 ' Inserting each cut at index 0 puts the squaring cuts ahead of every board cut,
                 ' but in reverse list order: a list a, b comes out as b, a. The clones keep later
                 ' changes to the returned lines out of the stored squaring lists.
-                ListaTagli.Insert(0, CType(lgSX.Clone, LineGeometry))
+                ListaTagli.Insert(0, lgSX.Clone)
             Next
         Else
             For Each lgDX In lstTagliSquadraDX
-                ListaTagli.Insert(0, CType(lgDX.Clone, LineGeometry))
+                ListaTagli.Insert(0, lgDX.Clone)
             Next
         End If
 

@@ -530,7 +530,7 @@ Partial Public Class Lavorazione
                                                         ' IdxInt. Cut type Undefined also takes openings
                                                         ' flagged LVG or TEXT. On the second of two slips
                                                         ' only PDV, Undefined, Slot and Ridge openings pass.
-                                                        If (AperturaToCut.UtensileCode = Rot And AperturaToCut.CuttingGroup = CuttingGroupToCut And (AperturaToCut.CutIndex = CutIdxToCut Or AperturaToCut.CutIndex = 10000) And (AperturaToCut.CutType = CType(TipoTaglio, TypeOfCut) Or (CType(TipoTaglio, TypeOfCut) = TypeOfCut.Undefined And (AperturaToCut.LVG Or AperturaToCut.TEXT))) And (I20_ValStep = 1 Or (I20_ValStep = 2 And (Islip = 1 Or (Islip = 2 And (AperturaToCut.CutType = TypeOfCut.PDV Or AperturaToCut.CutType = TypeOfCut.Undefined Or AperturaToCut.CutType = TypeOfCut.Slot Or AperturaToCut.CutType = TypeOfCut.Ridge)))))) Then
+                                                        If (AperturaToCut.UtensileCode = Rot And AperturaToCut.CuttingGroup = CuttingGroupToCut And (AperturaToCut.CutIndex = CutIdxToCut Or AperturaToCut.CutIndex = 10000) And (AperturaToCut.CutType = TipoTaglio Or (TipoTaglio = TypeOfCut.Undefined And (AperturaToCut.LVG Or AperturaToCut.TEXT))) And (I20_ValStep = 1 Or (I20_ValStep = 2 And (Islip = 1 Or (Islip = 2 And (AperturaToCut.CutType = TypeOfCut.PDV Or AperturaToCut.CutType = TypeOfCut.Undefined Or AperturaToCut.CutType = TypeOfCut.Slot Or AperturaToCut.CutType = TypeOfCut.Ridge)))))) Then
 
 
                                                             Dim CurToolConf1 As HeadConfig

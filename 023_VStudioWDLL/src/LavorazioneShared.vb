@@ -195,23 +195,23 @@ Public Class LavorazioneShared
                 Select Case CULng(Array(0))
                     Case 0
                     Case Else
-                        If CULng(CULng(Array(0)) >> 23) And 1 Then Throw New CNCException(15, Allarmi.ToString) 'XSOFERR  
-                        If CULng(CULng(Array(0)) >> 31) And 1 Then Throw New CNCException(5000, Allarmi.ToString) 'XPZASBPHIMA  
-                        If CULng(CULng(Array(0)) >> 32) And 1 Then Throw New CNCException(5001, Allarmi.ToString) 'XPZASBPYMA  
-                        If CULng(CULng(Array(0)) >> 34) And 1 Then Throw New CNCException(19, Allarmi.ToString) 'SXPZINP  
-                        If CULng(CULng(Array(0)) >> 35) And 1 Then Throw New CNCException(35, Allarmi.ToString) 'PIOROSSO  
-                        If CULng(CULng(Array(0)) >> 33) And 1 Then Throw New CNCException(20, Allarmi.ToString) 'DXPZINP  
-                        If CULng(CULng(Array(0)) >> 24) And 1 Then Throw New CNCException(16, Allarmi.ToString) 'SPSHIFT  
-                        If CULng(CULng(Array(0)) >> 25) And 1 Then Throw New CNCException(17, Allarmi.ToString) 'BGLIMIT  
-                        If CULng(CULng(Array(0)) >> 26) And 1 Then Throw New CNCException(18, Allarmi.ToString) 'DXLIMIT  
-                        If CULng(CULng(Array(0)) >> 20) And 1 Then Throw New CNCException(3, Allarmi.ToString) 'SX_INGIP  
-                        If CULng(CULng(Array(0)) >> 21) And 1 Then Throw New CNCException(13, Allarmi.ToString) 'SXPZSHIFT  
-                        If CULng(CULng(Array(0)) >> 16) And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'SXINR  
-                        If CULng(CULng(Array(0)) >> 17) And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'DXINR  
+                        If CULng(Array(0)) >> 23 And 1 Then Throw New CNCException(15, Allarmi.ToString) 'XSOFERR  
+                        If CULng(Array(0)) >> 31 And 1 Then Throw New CNCException(5000, Allarmi.ToString) 'XPZASBPHIMA  
+                        If CULng(Array(0)) >> 32 And 1 Then Throw New CNCException(5001, Allarmi.ToString) 'XPZASBPYMA  
+                        If CULng(Array(0)) >> 34 And 1 Then Throw New CNCException(19, Allarmi.ToString) 'SXPZINP  
+                        If CULng(Array(0)) >> 35 And 1 Then Throw New CNCException(35, Allarmi.ToString) 'PIOROSSO  
+                        If CULng(Array(0)) >> 33 And 1 Then Throw New CNCException(20, Allarmi.ToString) 'DXPZINP  
+                        If CULng(Array(0)) >> 24 And 1 Then Throw New CNCException(16, Allarmi.ToString) 'SPSHIFT  
+                        If CULng(Array(0)) >> 25 And 1 Then Throw New CNCException(17, Allarmi.ToString) 'BGLIMIT  
+                        If CULng(Array(0)) >> 26 And 1 Then Throw New CNCException(18, Allarmi.ToString) 'DXLIMIT  
+                        If CULng(Array(0)) >> 20 And 1 Then Throw New CNCException(3, Allarmi.ToString) 'SX_INGIP  
+                        If CULng(Array(0)) >> 21 And 1 Then Throw New CNCException(13, Allarmi.ToString) 'SXPZSHIFT  
+                        If CULng(Array(0)) >> 16 And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'SXINR  
+                        If CULng(Array(0)) >> 17 And 1 Then Throw New CNCException(-10007, Allarmi.ToString) 'DXINR  
                         If CULng(Array(0)) And 1 Then Throw New CNCException(10, Allarmi.ToString) 'SXX 
-                        If CULng(CULng(Array(0)) >> 1) And 1 Then Throw New CNCException(11, Allarmi.ToString) 'SXY  
-                        If (CULng(CULng(Array(0)) >> 2) And 1) Or (CULng(CULng(Array(0)) >> 3) And 1) Then Throw New CNCException(12, Allarmi.ToString) 'Z_ERR ,SXZ 
-                        If CULng(CULng(Array(0)) >> 22) And 1 Then Throw New CNCException(14, Allarmi.ToString) 'DXPZSHIFT  
+                        If CULng(Array(0)) >> 1 And 1 Then Throw New CNCException(11, Allarmi.ToString) 'SXY  
+                        If (CULng(Array(0)) >> 2 And 1) Or (CULng(Array(0)) >> 3 And 1) Then Throw New CNCException(12, Allarmi.ToString) 'Z_ERR ,SXZ 
+                        If CULng(Array(0)) >> 22 And 1 Then Throw New CNCException(14, Allarmi.ToString) 'DXPZSHIFT  
                         Throw New CNCException(-100, Allarmi.ToString)
                 End Select
                 ' The second part of the reply must be "group/code". A reply without "-" or "/"
