@@ -415,11 +415,11 @@ Partial Public Class MainWindow
 
         ' This lets the dispatcher process pending work, such as the tab switch, before the texts
         ' are set and the markers are drawn.
-        DoEvents(CType(Me.Dispatcher, System.Windows.Threading.Dispatcher))
+        DoEvents(Me.Dispatcher)
 
         ImpostaLingua(Me.TabSelection, Me.Title)
 
-        DoEvents(CType(Me.Dispatcher, System.Windows.Threading.Dispatcher))
+        DoEvents(Me.Dispatcher)
         ' The flag is raised only while the markers are drawn.
         Me.BloccaEventoSelChange = True
         DisegnaLatoBevel(False)

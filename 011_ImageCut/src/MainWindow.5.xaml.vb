@@ -36,15 +36,15 @@ Partial Public Class MainWindow
                     For Each elem In pel.Apertures
                         cmdL1.Visibility = Visibility.Visible
                         imgL1.Visibility = Visibility.Visible
-                        imgL1.Source = New BitmapImage(New Uri("/immagini/" + FunzioniGeneriche.GetToolIconName(CType(elem, VStudioWDLL.Apertura).UtensileCode) + ".ico", UriKind.Relative))
-                        cboL1.SelectedIndex = CType(elem, VStudioWDLL.Apertura).CutType
-                        Dim descrizioneAggiuntiva As String = FunzioniGeneriche.GetToolByCode(CType(elem, VStudioWDLL.Apertura).UtensileCode).ToolDescription
-                        Dim acc = FunzioniGeneriche.GetAccessoryByToolCode(CType(elem, VStudioWDLL.Apertura).UtensileCode)
+                        imgL1.Source = New BitmapImage(New Uri("/immagini/" + FunzioniGeneriche.GetToolIconName(elem.UtensileCode) + ".ico", UriKind.Relative))
+                        cboL1.SelectedIndex = elem.CutType
+                        Dim descrizioneAggiuntiva As String = FunzioniGeneriche.GetToolByCode(elem.UtensileCode).ToolDescription
+                        Dim acc = FunzioniGeneriche.GetAccessoryByToolCode(elem.UtensileCode)
                         If Not acc Is Nothing Then
                             descrizioneAggiuntiva = descrizioneAggiuntiva + ", " + acc.Description
                         End If
-                        imgL1.ToolTip = CType(elem, VStudioWDLL.Apertura).UtensileCode + " " + descrizioneAggiuntiva
-                        lblToolCode.Content = CType(elem, VStudioWDLL.Apertura).UtensileCode.ToUpper
+                        imgL1.ToolTip = elem.UtensileCode + " " + descrizioneAggiuntiva
+                        lblToolCode.Content = elem.UtensileCode.ToUpper
                     Next
                     ' A CutType above 1000 is shown as no cut type and no tool, even though the
                     ' loop above has just filled them in.
@@ -105,14 +105,14 @@ Partial Public Class MainWindow
                     ' range.
                     If tuttoStesso Then
                         Dim elem = SelectedPassElements(0).Apertures(0)
-                        imgL1.Source = New BitmapImage(New Uri("/immagini/" + FunzioniGeneriche.GetToolIconName(CType(elem, VStudioWDLL.Apertura).UtensileCode) + ".ico", UriKind.Relative))
-                        Dim descrizioneAggiuntiva As String = FunzioniGeneriche.GetToolByCode(CType(elem, VStudioWDLL.Apertura).UtensileCode).ToolDescription
-                        Dim acc = FunzioniGeneriche.GetAccessoryByToolCode(CType(elem, VStudioWDLL.Apertura).UtensileCode)
+                        imgL1.Source = New BitmapImage(New Uri("/immagini/" + FunzioniGeneriche.GetToolIconName(elem.UtensileCode) + ".ico", UriKind.Relative))
+                        Dim descrizioneAggiuntiva As String = FunzioniGeneriche.GetToolByCode(elem.UtensileCode).ToolDescription
+                        Dim acc = FunzioniGeneriche.GetAccessoryByToolCode(elem.UtensileCode)
                         If Not acc Is Nothing Then
                             descrizioneAggiuntiva = descrizioneAggiuntiva + ", " + acc.Description
                         End If
-                        imgL1.ToolTip = CType(elem, VStudioWDLL.Apertura).UtensileCode + " " + descrizioneAggiuntiva
-                        lblToolCode.Content = CType(elem, VStudioWDLL.Apertura).UtensileCode.ToUpper
+                        imgL1.ToolTip = elem.UtensileCode + " " + descrizioneAggiuntiva
+                        lblToolCode.Content = elem.UtensileCode.ToUpper
                     Else
                         imgL1.Source = Nothing
                         lblToolCode.Content = ""
@@ -120,10 +120,10 @@ Partial Public Class MainWindow
 
                     If TuttoLavorato Then
                         Dim elem = SelectedPassElements(0).Apertures(0)
-                        cboL1.SelectedIndex = CType(elem, VStudioWDLL.Apertura).CutType
+                        cboL1.SelectedIndex = elem.CutType
                         ' CutType is also an index into cboL1.Items. A value outside the list
                         ' throws here and ends the refresh in the Catch.
-                        cboL1.Text = CType(cboL1.Items.Item(CType(elem, VStudioWDLL.Apertura).CutType), ComboBoxItem).Content
+                        cboL1.Text = CType(cboL1.Items.Item(elem.CutType), ComboBoxItem).Content
                         DoEvents(Dispatcher)
                     Else
                         cboL1.Text = ""

@@ -134,8 +134,8 @@ Partial Public Class MainWindow
 
                newApr.GeoDraw = CaricaESalva.ParseXaml(aprTable.Rows(0)("GeoDraw"))
                newApr.GeoDrawVideo = CaricaESalva.ParseXaml(aprTable.Rows(0)("GeoDrawVideo"))
-               CType(newApr.GeoDraw, System.Windows.Media.GeometryDrawing).Geometry = ToLineSegment(CType(newApr.GeoDraw, System.Windows.Media.GeometryDrawing).Geometry)
-               CType(newApr.GeoDrawVideo, System.Windows.Media.GeometryDrawing).Geometry = ToLineSegment(CType(newApr.GeoDrawVideo, System.Windows.Media.GeometryDrawing).Geometry)
+               newApr.GeoDraw.Geometry = ToLineSegment(newApr.GeoDraw.Geometry)
+               newApr.GeoDrawVideo.Geometry = ToLineSegment(newApr.GeoDrawVideo.Geometry)
                newApr.Layer = aprTable.Rows(0)("Layer")
                newApr.CutType = aprTable.Rows(0)("CutType")
                newApr.UtensileCode = ConvertiToolCode(aprTable.Rows(0)("UtensileCode"))
