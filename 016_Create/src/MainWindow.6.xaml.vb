@@ -211,7 +211,7 @@ Partial Public Class MainWindow
         Try
             ' Every number between the lowest and highest group is visited, including unused ones.
             ' For those, listOfGroups stays empty.
-            For ng = CInt(GroupsToPaste.Min) To CInt(GroupsToPaste.Max)
+            For ng = GroupsToPaste.Min To GroupsToPaste.Max
                 Dim listOfGroups As New List(Of DrawingGroup)
                 For Each po As PassElement In MyPassP.PassElements
                     If po.Groups.Contains(ng) Then
@@ -381,7 +381,7 @@ Partial Public Class MainWindow
 
         ListOfImages = New List(Of Image)
         Try
-            For ng = CInt(GroupsToPaste.Min) To CInt(GroupsToPaste.Max)
+            For ng = GroupsToPaste.Min To GroupsToPaste.Max
                 Dim listOfGroups As New List(Of DrawingGroup)
                 For Each po As PassElement In MyPassP.PassElements
                     If po.Groups.Contains(ng) Then

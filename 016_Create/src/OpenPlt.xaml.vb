@@ -771,7 +771,7 @@ Partial Public Class OpenPlt
                     End If
                 Case "PathGeometry"
 
-                    PathGeom = DirectCast(DirectCast(ODGChild.Geometry, PathGeometry).GetFlattenedPathGeometry, PathGeometry).Clone
+                    PathGeom = DirectCast(ODGChild.Geometry, PathGeometry).GetFlattenedPathGeometry.Clone
                     PathGeom = ToLineSegmentSVG(DirectCast(ODGChild.Geometry, PathGeometry).Clone, CF)
                     ScalaPuntiIllustrator(PathGeom, CF)
                     PathGeom.FillRule = DirectCast(ODGChild.Geometry, PathGeometry).FillRule

@@ -89,7 +89,7 @@ Public Class frmRealView
         ' Creates one layer for every number from 1 to the highest layer used, even numbers no
         ' aperture uses, so that ap.Layer - 1 below is always a valid index. Layer N takes its
         ' colour from the swatch named "Rectangle" & N.
-        For ln = 0 To CInt(LayerPresentiPass(OriginalPass).Max) - 1
+        For ln = 0 To LayerPresentiPass(OriginalPass).Max - 1
             layer = New RLayer
             layer.Width = Millimetri(OriginalPass.Width)
             layer.Height = Millimetri(OriginalPass.Height)
@@ -115,7 +115,7 @@ Public Class frmRealView
         ' to them.
         realpass.Layers.InsertRange(0, listalayer)
         Dim layerImage As LayerImage
-        Dim liviewer = CInt(LayerPresentiPass(OriginalPass).Min)
+        Dim liviewer = LayerPresentiPass(OriginalPass).Min
         ' Only the lowest-numbered layer in use gets the photo. ApertureImages are added only for
         ' Cut and RevCut openings that pass both filters below.
         For Each lo In realpass.Layers(liviewer - 1).Objects
@@ -398,7 +398,7 @@ Public Class frmRealView
             ImagePath = ofd.FileName
             File.WriteAllText(My.Application.Info.DirectoryPath & "\imagepath.dat", ImagePath)
             ' Only the lowest layer in use holds images, matching BuildRealView.
-            Dim liviewer = CInt(LayerPresentiPass(OriginalPass).Min)
+            Dim liviewer = LayerPresentiPass(OriginalPass).Min
             For Each layerimg In realpass.Layers(liviewer - 1).Images
                 layerimg.Image = LoadBitmapFlippedY(ImagePath)
             Next

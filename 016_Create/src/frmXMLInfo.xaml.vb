@@ -63,7 +63,7 @@ Partial Public Class frmXMLInfo
         ' Note must be set before the window loads, since a Nothing value throws here. Removing LF
         ' and then splitting on CR accepts both CRLF and CR-only text, but LF-only text turns into
         ' one long line.
-        Dim SingleNote() As String = CType(Note.Replace(ControlChars.Lf, ""), String).Split(ControlChars.Cr)
+        Dim SingleNote() As String = Note.Replace(ControlChars.Lf, "").Split(ControlChars.Cr)
 
         For iCount As Integer = 0 To SingleNote.Count - 1
             If SingleNote(iCount).StartsWith("ORDER:") Then
