@@ -391,19 +391,19 @@ Public Module ParametriMacchina
         Dim Risultato As String
         If Posis Then
             If PlcResponse.ToString.ToUpper.Contains("E-") Then
-                Risultato = CType("0", String)
+                Risultato = "0"
             Else
                 Dim valStr = Left(PlcResponse.ToString, Posis - 1)
                 If IsNumeric(valStr) = False Then
                     File.AppendAllText(PathSettings + "\Sincro.log", " SETTINGS Leggi E0 PLCRESPONSE " + PlcResponse.ToString + vbCrLf)
                     File.AppendAllText(PathSettings + "\Sincro.log", " SETTINGS Leggi E0 di " + valStr + " Risultato " + IsNumeric(valStr).ToString + vbCrLf)
-                    Risultato = CType("0", String)
+                    Risultato = "0"
                 Else
                     Risultato = Left(PlcResponse.ToString, Posis - 1)
                 End If
             End If
         Else
-            Risultato = CType("0", String)
+            Risultato = "0"
         End If
         Return Risultato
     End Function
@@ -420,13 +420,13 @@ Public Module ParametriMacchina
             If Posis Then
                 Dim pos2 As Integer = InStr(PlcResponse.ToString, ".")
                 If pos2 Then
-                    Return CType(Left(PlcResponse.ToString, pos2 - 1), String)
+                    Return Left(PlcResponse.ToString, pos2 - 1)
                 Else
-                    Return CType(Left(PlcResponse.ToString, Posis - 1), String)
+                    Return Left(PlcResponse.ToString, Posis - 1)
                 End If
             End If
         Else
-            Return CType("0", String)
+            Return "0"
         End If
     End Function
 
