@@ -51,7 +51,7 @@ Partial Public Class frmCutting
                     Try
                         ' If the pen is missing or is not a SolidColorBrush, the error is
                         ' swallowed and colore stays Nothing, as it is reset before every shape.
-                        colore = CType(CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color, System.Windows.Media.Color)
+                        colore = CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color
                     Catch ex As Exception
                     End Try
 
@@ -143,7 +143,7 @@ Partial Public Class frmCutting
 
                     'converto il colore del pen dell'ellisse in tipodicorte
                     Try
-                        colore = CType(CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color, System.Windows.Media.Color)
+                        colore = CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color
                     Catch ex As Exception
                     End Try
 
@@ -168,7 +168,7 @@ Partial Public Class frmCutting
 
                     'converto il colore del pen del pathgeometry in tipodicorte
                     Try
-                        colore = CType(CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color, System.Windows.Media.Color)
+                        colore = CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color
                     Catch ex As Exception
 
                     End Try
@@ -216,7 +216,7 @@ Partial Public Class frmCutting
 
                     'converto il colore del pen  della linea in tipodicorte
                     Try
-                        colore = CType(CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color, System.Windows.Media.Color)
+                        colore = CType(guidaChild.Pen.Brush, System.Windows.Media.SolidColorBrush).Color
                     Catch ex As Exception
                     End Try
 

@@ -160,7 +160,7 @@ Partial Public Class frmCutting
     Private Sub cmdStopFP_Click(sender As Object, e As RoutedEventArgs) Handles cmdStopFP.Click
         PausaFinePezzo = True
         ' Only this PLC type is sent an immediate command. For other PLCs only the flag is set.
-        If Machine.PLCBy = CType(VStudioClass.EnumClass.PLCBYCODE.SITMECOSPAInterBase, VStudioClass.EnumClass.PLCBYCODE) Then
+        If Machine.PLCBy = VStudioClass.EnumClass.PLCBYCODE.SITMECOSPAInterBase Then
 
             OutCommand(Chr(6), False)
         End If
