@@ -590,11 +590,11 @@ Public Class frmMain
         Me.dynamicDotNetTwain1.Margin = New System.Windows.Forms.Padding(0)
         Me.dynamicDotNetTwain1.Name = "dynamicDotNetTwain1"
         Me.dynamicDotNetTwain1.PDFConvertMode = Enums.EnumPDFConvertMode.CM_RENDERALL
-        Me.dynamicDotNetTwain1.PDFMarginBottom = CType(0UI, UInteger)
-        Me.dynamicDotNetTwain1.PDFMarginLeft = CType(0UI, UInteger)
-        Me.dynamicDotNetTwain1.PDFMarginRight = CType(0UI, UInteger)
-        Me.dynamicDotNetTwain1.PDFMarginTop = CType(0UI, UInteger)
-        Me.dynamicDotNetTwain1.PDFXConformance = CType(0UI, UInteger)
+        Me.dynamicDotNetTwain1.PDFMarginBottom = 0UI
+        Me.dynamicDotNetTwain1.PDFMarginLeft = 0UI
+        Me.dynamicDotNetTwain1.PDFMarginRight = 0UI
+        Me.dynamicDotNetTwain1.PDFMarginTop = 0UI
+        Me.dynamicDotNetTwain1.PDFXConformance = 0UI
         Me.dynamicDotNetTwain1.ProductFamily = "Dynamic .NET TWAIN (.NET Framewor"
         Me.dynamicDotNetTwain1.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.dynamicDotNetTwain1.Size = New System.Drawing.Size(267, 199)
