@@ -170,7 +170,7 @@ Partial Public Class MainWindow
             Case Modalità.Rectangle, Modalità.Polyline
                 Dim listPointA As New List(Of Point)
                 listPointA = ListToVideoCoord(se.Nodes)
-                PFig.StartPoint = CType(listPointA(0), Point)
+                PFig.StartPoint = listPointA(0)
                 For i As Integer = 1 To (listPointA.Count - 1)
                     PFig.Segments.Add(New LineSegment(listPointA(i), True))
                 Next
@@ -424,7 +424,7 @@ Partial Public Class MainWindow
             ElseIf Not BuildingShapeElement Is Nothing AndAlso BuildingShapeElement.Nodes.Count > 0 Then
                 firstNode = ToVideoCoord(BuildingShapeElement.Nodes(0))
             Else
-                firstNode = CType(lstNodes(0), Point)
+                firstNode = lstNodes(0)
                 ' A far-away point turns first-node snapping off while drawing a polyline.
                 If SelectedMode = Modalità.Polyline Then firstNode = New Point(-1000000, -1000000)
             End If

@@ -226,7 +226,7 @@ Partial Public Class MainWindow
         If Dragging = True Then
             Dragging = False
             ScrollView.StopScroll = False
-            If CStr(sender.info.ToString).StartsWith("DRAG") = True Then
+            If sender.info.ToString.StartsWith("DRAG") = True Then
                 'Drag intero Shape
                 Dim sh As Shape = FindShapeByTag(sender.info.ToString.Substring(4, 7))
                 ' After "DRAG" and the 7-character shape tag, from character 12 the tag holds the
@@ -270,7 +270,7 @@ Partial Public Class MainWindow
         End If
         ScrollView.StopScroll = True
         ScrollView.ExternalCancelDrug()
-        If CStr(sender.info.ToString).StartsWith("DRAG") = True Then
+        If sender.info.ToString.StartsWith("DRAG") = True Then
             'Drag intero shape
             Dim sh As Shape = FindShapeByTag(sender.info.ToString.Substring(4, 7)).CreaTemp
             Dim StartCoord = sender.info.ToString.Substring(12).Split(";")
