@@ -504,7 +504,7 @@ Partial Public Class frmDiagnostic
         ' & binds tighter than And, so the whole "&H" & reply string is converted as hexadecimal
         ' and then masked with bit ing. Example: the reply "5" is binary 0101, so ing 0 and 2 give
         ' True and ing 1 gives False.
-        If CLng("&H" & SiAcceso And (2 ^ ing)) <> 0 Then rispMacro = True Else rispMacro = False
+        If ("&H" & SiAcceso And (2 ^ ing)) <> 0 Then rispMacro = True Else rispMacro = False
 
         Return rispMacro
     End Function
@@ -564,7 +564,7 @@ Partial Public Class frmDiagnostic
         If SiAcceso = "" Then SiAcceso = 0
 
 
-        If CLng("&H" & SiAcceso And (2 ^ (U - 1))) <> 0 Then rispMacro = True Else rispMacro = False
+        If ("&H" & SiAcceso And (2 ^ (U - 1))) <> 0 Then rispMacro = True Else rispMacro = False
         Return rispMacro
     End Function
     ''' <summary>
@@ -582,7 +582,7 @@ Partial Public Class frmDiagnostic
         SiAcceso = If(sb.Length = 0, "", sb.ToString.Substring(0, sb.Length - 1).Trim)
         If SiAcceso = "" Then SiAcceso = 0
 
-        If CLng("&H" & SiAcceso And (2 ^ U)) <> 0 Then rispMacro = True Else rispMacro = False
+        If ("&H" & SiAcceso And (2 ^ U)) <> 0 Then rispMacro = True Else rispMacro = False
         Return rispMacro
     End Function
     ''' <summary>
