@@ -398,9 +398,8 @@ Public Class TrasformGeo
                     DrawingGroup Then Mirror(CType(Drawing,  _
                                                    DrawingGroup), asse, Mode) : Continue For
                 CType(Drawing, System.Windows.Media.GeometryDrawing).Geometry = _
-                    MirrorOnYAxisGeometry(CType(CType(Drawing,  _
-                                                      System.Windows.Media.GeometryDrawing).Geometry,  _
-                                                Geometry), asse)
+                    MirrorOnYAxisGeometry(CType(Drawing,  _
+                                                      System.Windows.Media.GeometryDrawing).Geometry, asse)
 
 
             Next
@@ -411,9 +410,8 @@ Public Class TrasformGeo
                     DrawingGroup Then Mirror(CType(Drawing,  _
                                                    DrawingGroup), asse, Mode) : Continue For
                 CType(Drawing, System.Windows.Media.GeometryDrawing).Geometry = _
-                    MirrorOnXAxisGeometry(CType(CType(Drawing,  _
-                                                      System.Windows.Media.GeometryDrawing).Geometry,  _
-                                                Geometry), asse)
+                    MirrorOnXAxisGeometry(CType(Drawing,  _
+                                                      System.Windows.Media.GeometryDrawing).Geometry, asse)
 
 
             Next
