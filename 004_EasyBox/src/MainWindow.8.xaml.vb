@@ -218,7 +218,7 @@ Partial Public Class MainWindow
         listaElementi.Reverse()
         Dim i As Integer = 1
         For Each islola As Image In listaElementi
-            Panel.SetZIndex(DirectCast(islola, Image), i)
+            Panel.SetZIndex(islola, i)
             i += 1
 
 
