@@ -129,7 +129,7 @@ Partial Public Class Lavorazione
 
         Dim List As List(Of Apertura)
 
-        LavorazioneShared.TipoTaglioToCut = -1 'entrambe
+        LavorazioneShared.TipoTaglioToCut = TypeOfCut.NONE 'entrambe
         ' Station 0 comes first, with its layer list and the left passes. The right station
         ' follows with its own lists.
         LavorazioneShared.RiempiListaLayerDaLavorare(Stazioni.Sinistra)
@@ -170,7 +170,7 @@ Partial Public Class Lavorazione
                         Me.CutIdxToCut = -1
                         'list sort
 
-                        List = OrdinaApertureDaTagliare(LavorazioneShared.ListaPassDaLavorare(pass), lflsg, False, 0)
+                        List = OrdinaApertureDaTagliare(LavorazioneShared.ListaPassDaLavorare(pass), lflsg, False, Stazioni.SINISTRA)
 
                         For cut As Integer = 0 To List.Count - 1
                             Me.AperturaToCut = List(cut)
@@ -219,7 +219,7 @@ Partial Public Class Lavorazione
                             Me.CutIdxToCut = -1
                             'list sort
 
-                            List = OrdinaApertureDaTagliare(LavorazioneShared.ListaPassDaLavorare(pass), lflsg, False, 0)
+                            List = OrdinaApertureDaTagliare(LavorazioneShared.ListaPassDaLavorare(pass), lflsg, False, Stazioni.SINISTRA)
 
                             For cut As Integer = 0 To List.Count - 1
                                 Me.AperturaToCut = List(cut)
@@ -379,8 +379,8 @@ Partial Public Class Lavorazione
         Dim FA As FirstAngle = PrimoAngolo(opf)
 
         ' -100 and -1 mean no usable corner, and the figure is left as it is.
-        If FA = -100 Then Exit Sub 'il Layer del Primo Angolo non interferisce con il Layer della Lavorazione
-        If FA = -1 Then Exit Sub
+        If FA = FirstAngle.NoAngleFound Then Exit Sub 'il Layer del Primo Angolo non interferisce con il Layer della Lavorazione
+        If FA = FirstAngle.FirstAngleInStartPoint Then Exit Sub
 
         Dim opf2 As New Windows.Media.PathFigure
         opf2.StartPoint = CType(opf.Segments(FA), Windows.Media.LineSegment).Point

@@ -58,11 +58,11 @@ Partial Public Class Lavorazione
             For Each Layer As Integer In ListaLayerDaLavorare
                 ' With stacked layers the largest reduction among them wins. Starting from 0 means
                 ' an empty list gives 0 and negative reductions are ignored.
-                ResultTemp = Math.Max(ResultTemp, RiduzioneVelocità(MatCode(Layer), TestaPerEsterna, 0))
+                ResultTemp = Math.Max(ResultTemp, RiduzioneVelocità(MatCode(Layer), TestaPerEsterna, EnumClass.TypeOfCut.Normal))
             Next
             Return ResultTemp
         Else
-            Return RiduzioneVelocità(MatCode(LayerToCut), TestaPerEsterna, 0)
+            Return RiduzioneVelocità(MatCode(LayerToCut), TestaPerEsterna, EnumClass.TypeOfCut.Normal)
         End If
     End Function
     Public Function LeftTurn(ByVal a0 As Double, ByVal a1 As Double) As Boolean

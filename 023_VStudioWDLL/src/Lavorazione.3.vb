@@ -76,7 +76,7 @@ Partial Public Class Lavorazione
         ' ConfigCounter. It returns before any command is written, and CuttingCounter stays
         ' unchanged.
         If SoloSimulazionePerPreanalisi Then
-            ConfigurazioneTeste(ConfigCounter, TestaPerEsterna, -LayerToCut, 0, _lastconfig)
+            ConfigurazioneTeste(ConfigCounter, TestaPerEsterna, -LayerToCut, EnumClass.TypeOfCut.Normal, _lastconfig)
 
             ConfigCounter += 1
             Exit Sub
@@ -211,7 +211,7 @@ Partial Public Class Lavorazione
             If Stacked() Or VSettings.ExternalAutocicleAtEnd Then
                 QuotaPomellone = CalcolaPosizionePOMELLONEStack(MaxCuttingLayer, TestaPerEsterna)
             Else
-                QuotaPomellone = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(LayerToCut), LayerFaceDown(LayerToCut), 0)
+                QuotaPomellone = CalcolaPosizionePOMELLONE(TestaPerEsterna, MatCode(LayerToCut), LayerFaceDown(LayerToCut), EnumClass.TypeOfCut.Normal)
             End If
 
             G0V(QuotaPomellone)

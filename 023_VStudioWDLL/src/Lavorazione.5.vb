@@ -121,7 +121,7 @@ Partial Public Class Lavorazione
         If ApplyCleaningOffset And Not ServerMode Then
             If Acc.CleaningPassOffset <> 0 Then
                 Try
-                    If ap.CutType <> 13 Then
+                    If ap.CutType <> TypeOfCut.Drop Then
                         Acc.CleaningPassOffset = -Acc.CleaningPassOffset
                     End If
 
@@ -137,12 +137,12 @@ Partial Public Class Lavorazione
             Dim offset As Double
 
             Select Case ap.CutType
-                Case 0, 6, LIMITE_VELOCITA_LINEARE
+                Case TypeOfCut.Normal, TypeOfCut.internalcut, LIMITE_VELOCITA_LINEARE
                     ' The tool compensation is half of Radius plus RadiusOffset. Radius 2 with
                     ' RadiusOffset 0.4 gives -1.2, inward for types 0, 6 and the linear-speed
                     ' type and outward for type 13. Other types keep 0.
                     offset = -((accessorio.Radius / 2) + (accessorio.RadiusOffset / 2))
-                Case 13 '160912 il crimping lo faccio con l'offset utensile
+                Case TypeOfCut.Drop '160912 il crimping lo faccio con l'offset utensile
                     offset = (accessorio.Radius / 2) + (accessorio.RadiusOffset / 2)
             End Select
 
@@ -187,7 +187,7 @@ Partial Public Class Lavorazione
 
 
         '-------OFFSET CUT
-        If (Not ServerMode) And (ap.CutType = 2 Or ap.CutType = 9) Then
+        If (Not ServerMode) And (ap.CutType = TypeOfCut.VGroove Or ap.CutType = TypeOfCut.VCut) Then
 
             'Parte per il V-Groove
 
@@ -207,7 +207,7 @@ Partial Public Class Lavorazione
                 Dim ang As Double
                 Dim offs1 As Double = 0
                 Dim offs2 As Double = 0
-                If ap.CutType = 2 Then
+                If ap.CutType = TypeOfCut.VGroove Then
 
                     ' A single axis-aligned V-groove segment is split into two passes shifted by
                     ' ±VGrooveOffsetA across the cut. pts2 is written end-to-start, so the blade
@@ -278,7 +278,7 @@ Partial Public Class Lavorazione
 
                 Dim LAYER_SKEW As Single
                 Dim tot As Single
-                If ap.CutType = 2 Then ' V-Groove 0.5 + utensileoffset
+                If ap.CutType = TypeOfCut.VGroove Then ' V-Groove 0.5 + utensileoffset
                     ' For V-groove the tab is a fixed 0.5. For type 9, tot is twice offs1, but no
                     ' tab is added.
                     tot = 0.5 '0.5 è metà cerchio
@@ -290,7 +290,7 @@ Partial Public Class Lavorazione
                 ' 0 and tot = 0.5, xoff1 is 0 and yoff1 is -0.5.
                 Dim xoff1 As Single = (tot + LAYER_SKEW) * Cos((ang1 + 90) * PI / 180)
                 Dim yoff1 As Single = -(tot + LAYER_SKEW) * Sin((ang1 + 90) * PI / 180)
-                If ap.CutType <> 9 Then
+                If ap.CutType <> TypeOfCut.VCut Then
                     ' The index relies on pf1 having as many segments as opf. This holds because
                     ' pts was built from a clone of opf, or from the two points of a
                     ' single-segment figure.
@@ -309,7 +309,7 @@ Partial Public Class Lavorazione
 
                 xoff1 = (tot + LAYER_SKEW) * Cos((ang1 + 90) * PI / 180)
                 yoff1 = -(tot + LAYER_SKEW) * Sin((ang1 + 90) * PI / 180)
-                If ap.CutType <> 9 Then
+                If ap.CutType <> TypeOfCut.VCut Then
                     pf2.Segments.Add(New LineSegment(New Point(DirectCast(pf2.Segments(opf.Segments.Count - 1), LineSegment).Point.X + xoff1, DirectCast(pf2.Segments(opf.Segments.Count - 1), LineSegment).Point.Y + yoff1), True))
                 End If
 
@@ -322,7 +322,7 @@ Partial Public Class Lavorazione
                 Dim vco As Double = VCutOffset(ap.UtensileCode, MatCode(ap.Layer), ap.Layer, ap.CutType)
 
                 Dim offs1, offs2 As Double
-                If ap.CutType = 2 Then
+                If ap.CutType = TypeOfCut.VGroove Then
                     offs1 = t.VGrooveOffsetA
                     offs2 = t.VGrooveOffsetR
                 Else
@@ -358,7 +358,7 @@ Partial Public Class Lavorazione
 
 
         '-------OFFSET CUT OPPOSITE BEVEL
-        If (Not ServerMode) And ap.CutType = 11 Then
+        If (Not ServerMode) And ap.CutType = TypeOfCut.Bevel Then
 
             Dim offs As Double = (((SpessoreCartone(MatCode(ap.Layer)) - t.CalibrationThickness) * (t.KResizingDiritto / 10) * Tan(t.CuttingAngle * PI / 180)))
 
@@ -398,7 +398,7 @@ Partial Public Class Lavorazione
         'Applica il ratio
         Dim k As Double, ky As Double
         If FiguraNonChiusa(opf) = False And (Not ServerMode) Then
-            If ap.CutType = 0 Or ap.CutType = 7 Or ap.CutType = 6 Or ap.CutType = LIMITE_VELOCITA_LINEARE Then
+            If ap.CutType = TypeOfCut.Normal Or ap.CutType = TypeOfCut.PartialCut Or ap.CutType = TypeOfCut.internalcut Or ap.CutType = LIMITE_VELOCITA_LINEARE Then
                 If LayerFaceDown(ap.Layer) Then
                     '160922 ripristino correzione costante nel face down, poiche' gia' inserita nel generatore
                     k = t.KResizingRovescio
@@ -410,7 +410,7 @@ Partial Public Class Lavorazione
                     ky = k
                 End If
 
-            ElseIf ap.CutType = 1 Then
+            ElseIf ap.CutType = TypeOfCut.ReverseCut Then
                 '28/11/16 nella misura del contornatore deve prendere @94
                 If LayerFaceDown(ap.Layer) Then
                     k = ((SpessoreCartone(MatCode(ap.Layer)) - t.CalibrationThickness) * (t.KResizingDiritto / 10) * Tan(t.CuttingAngle * PI / 180))
@@ -496,7 +496,7 @@ Partial Public Class Lavorazione
                 ' Reversal here is an exclusive-or: face-down lines are reversed unless
                 ' InvertCutFaceDown is set, and cut type 9 turns that rule around. The reversals
                 ' at each later step are applied one after another, so any two of them cancel out.
-                If ((Not t.InvertCutFaceDown) And (Not ap.CutType = 9)) Or ((t.InvertCutFaceDown) And (ap.CutType = 9)) Then
+                If ((Not t.InvertCutFaceDown) And (Not ap.CutType = TypeOfCut.VCut)) Or ((t.InvertCutFaceDown) And (ap.CutType = TypeOfCut.VCut)) Then
                     pg.Reverse()
 
                     For i As Integer = 0 To pg.Count - 1 Step 1
@@ -520,7 +520,7 @@ Partial Public Class Lavorazione
             End If
 
 
-            If (Not LayerFaceDown(ap.Layer)) And t.InvertCutFaceUp And Not ap.CutType = 11 Then
+            If (Not LayerFaceDown(ap.Layer)) And t.InvertCutFaceUp And Not ap.CutType = TypeOfCut.Bevel Then
                 invertito = Not invertito
                 pg.Reverse()
 
@@ -530,7 +530,7 @@ Partial Public Class Lavorazione
                     pg(i).EndPoint = ancora
                 Next
             End If
-            If ap.CutType = 1 Or ap.CutType = 13 Then
+            If ap.CutType = TypeOfCut.ReverseCut Or ap.CutType = TypeOfCut.Drop Then
                 invertito = Not invertito
                 pg.Reverse()
 
@@ -566,7 +566,7 @@ Partial Public Class Lavorazione
         Dim FoamOff20Rot, ADFoamOff20Rot As String
         Dim correttLunghRot, ADcorrettLunghRot As Double
 
-        If SpessoreCartone(MatCode(ap.Layer)) > CARTONE_RIFERIMENTO And SpessoreCartone(MatCode(ap.Layer)) > t.OvercutActivationHeight And Not LayerFaceDown(ap.Layer) And ap.CutType = 0 Or ap.CutType = 6 Then
+        If SpessoreCartone(MatCode(ap.Layer)) > CARTONE_RIFERIMENTO And SpessoreCartone(MatCode(ap.Layer)) > t.OvercutActivationHeight And Not LayerFaceDown(ap.Layer) And ap.CutType = TypeOfCut.Normal Or ap.CutType = TypeOfCut.internalcut Then
             Dim sospar, Stopario, tangol As Double
             sospar = SpessoreCartone(MatCode(ap.Layer))
             Stopario = t.StopAnticipatoOvercut / 10  '160412 in mm
@@ -715,7 +715,7 @@ Partial Public Class Lavorazione
             End If
 
             If LayerFaceDown(ap.Layer) And Not PassToCut.isBox Then
-                If ((Not t.InvertCutFaceDown) And (Not ap.CutType = 9)) Or ((t.InvertCutFaceDown) And (ap.CutType = 9)) Then
+                If ((Not t.InvertCutFaceDown) And (Not ap.CutType = TypeOfCut.VCut)) Or ((t.InvertCutFaceDown) And (ap.CutType = TypeOfCut.VCut)) Then
                     pgr.Reverse()
 
                     For i As Integer = 0 To pgr.Count - 1 Step 1
@@ -735,7 +735,7 @@ Partial Public Class Lavorazione
             End If
 
 
-            If Not LayerFaceDown(ap.Layer) And t.InvertCutFaceUp And Not ap.CutType = 11 Then
+            If Not LayerFaceDown(ap.Layer) And t.InvertCutFaceUp And Not ap.CutType = TypeOfCut.Bevel Then
                 invertito = Not invertito
                 pgr.Reverse()
 
@@ -826,7 +826,7 @@ Partial Public Class Lavorazione
         Dim OverCutCount As Integer
 
         If Not ServerMode Then
-            If Not FiguraNonChiusa(opf) And (PrimoAngolo(opf) = -100 And Not DisabilitaDiscesaLenta(ap.Layer, ap.UtensileCode)) And Utility.CanCut(t, 0) And (ap.CutType = 0 Or ap.CutType = 1 Or ap.CutType = 13 Or ap.CutType = 6 Or ap.CutType = 2 Or ap.CutType = 7) Then
+            If Not FiguraNonChiusa(opf) And (PrimoAngolo(opf) = -100 And Not DisabilitaDiscesaLenta(ap.Layer, ap.UtensileCode)) And Utility.CanCut(t, TypeOfCut.Normal) And (ap.CutType = TypeOfCut.Normal Or ap.CutType = TypeOfCut.ReverseCut Or ap.CutType = TypeOfCut.Drop Or ap.CutType = TypeOfCut.internalcut Or ap.CutType = TypeOfCut.VGroove Or ap.CutType = TypeOfCut.PartialCut) Then
 
                 ' The count is a Double assigned to an Integer, so it rounds half to even: 40
                 ' segments give 2.5, which becomes 2, and 56 give 3.5, which becomes 4.
@@ -860,7 +860,7 @@ Partial Public Class Lavorazione
                 End If
 
 
-                If (ap.CutType = 2) Then
+                If (ap.CutType = TypeOfCut.VGroove) Then
                     Dim pgr1 As New List(Of LineGeometry)
                     Dim pgr2 As New List(Of LineGeometry)
 
@@ -903,7 +903,7 @@ Partial Public Class Lavorazione
             Else
                 'END APPLICA OVERCUT
 
-                If (t.RecutAtEnd > 0) And FiguraNonChiusa(opf) = False And PrimoAngolo(opf) = -100 And Utility.CanCut(t, 0) And (ap.CutType = 0 Or ap.CutType = 1 Or ap.CutType = 13 Or ap.CutType = 6) Then '180327 esteso anche al crimping
+                If (t.RecutAtEnd > 0) And FiguraNonChiusa(opf) = False And PrimoAngolo(opf) = -100 And Utility.CanCut(t, TypeOfCut.Normal) And (ap.CutType = TypeOfCut.Normal Or ap.CutType = TypeOfCut.ReverseCut Or ap.CutType = TypeOfCut.Drop Or ap.CutType = TypeOfCut.internalcut) Then '180327 esteso anche al crimping
                     Dim lenOversize As Double = t.RecutAtEnd '160826 prendo il valore dalla macchina
                     Dim tot As Double
                     OverCutCount = 0
@@ -938,7 +938,7 @@ Partial Public Class Lavorazione
             l.EndPoint = New Point(l.EndPoint.X + ConvertToMm(PassToCut.Origin.X), l.EndPoint.Y + ConvertToMm(PassToCut.Origin.Y))
         Next
 
-        If VSettings.InvertedVGroove And ap.CutType = 2 And (Not ServerMode) Then
+        If VSettings.InvertedVGroove And ap.CutType = TypeOfCut.VGroove And (Not ServerMode) Then
             Dim togli1 As New List(Of LineGeometry)
             ' For inverted V-groove the second pass is returned first, followed by the first pass.
             For i As Integer = TrattiAndataIncisione To pg.Count - 1

@@ -201,12 +201,12 @@ Partial Public Class Lavorazione
                                                         End If
 
                                                         'Check Cutting Parameters
-                                                        If AperturaToCut.UtensileCode = UtensileInCorso And AperturaToCut.CuttingGroup = CuttingGroupToCut And (AperturaToCut.CutIndex = CutIdxToCut Or AperturaToCut.CutIndex = 10000) And ((AperturaToCut.CutType = LavorazioneInCorso) Or (LavorazioneInCorso = 0 And (AperturaToCut.LVG Or AperturaToCut.TEXT))) And (FaseCounter = 1 Or (FaseCounter = 2 And (Fase = 1 Or (Fase = 2 And (AperturaToCut.CutType = 1 Or AperturaToCut.CutType = 0 Or AperturaToCut.CutType = 6 Or AperturaToCut.CutType = 13))))) Then
+                                                        If AperturaToCut.UtensileCode = UtensileInCorso And AperturaToCut.CuttingGroup = CuttingGroupToCut And (AperturaToCut.CutIndex = CutIdxToCut Or AperturaToCut.CutIndex = 10000) And ((AperturaToCut.CutType = LavorazioneInCorso) Or (LavorazioneInCorso = VStudioClass.EnumClass.TypeOfCut.Normal And (AperturaToCut.LVG Or AperturaToCut.TEXT))) And (FaseCounter = 1 Or (FaseCounter = 2 And (Fase = 1 Or (Fase = 2 And (AperturaToCut.CutType = VStudioClass.EnumClass.TypeOfCut.ReverseCut Or AperturaToCut.CutType = VStudioClass.EnumClass.TypeOfCut.Normal Or AperturaToCut.CutType = VStudioClass.EnumClass.TypeOfCut.internalcut Or AperturaToCut.CutType = VStudioClass.EnumClass.TypeOfCut.Drop))))) Then
                                                             MessaggisticaTeste(CuttingCounter)
                                                             ' The message index is taken before the increment,
                                                             ' so the first aperture uses 0.
                                                             CuttingCounter += +1
-                                                            If (VStudioClass.Utility.CanCut(LavorazioneShared.GetToolByCode(AperturaToCut.UtensileCode), 0)) And Not ServerMode Then
+                                                            If (VStudioClass.Utility.CanCut(LavorazioneShared.GetToolByCode(AperturaToCut.UtensileCode), VStudioClass.EnumClass.TypeOfCut.Normal)) And Not ServerMode Then
                                                                 Dim StepCut = StepPerforating(MatCode(AperturaToCut.Layer), AperturaToCut.UtensileCode)
                                                                 AperturaToCut.BrakePerforating(VStudioClass.Utility.ConvertUM("mm", StepCut.X), VStudioClass.Utility.ConvertUM("mm", StepCut.Y))
                                                             End If

@@ -15,7 +15,7 @@ Public Class LavorazioneShared
     ''' -100 is used across this class as the "not set" marker, here and for PLC addresses.
     ''' </summary>
     Public Shared StazioneAttiva As EnumClass.Stazioni = StazioneInesistente
-    Public Const StazioneInesistente As EnumClass.Stazioni = -100
+    Public Const StazioneInesistente As EnumClass.Stazioni = EnumClass.Stazioni.Undefined
     ''' <summary>
     ''' Setting.SharingMode of the material list (015 frmMatDB): 0 not shared, 1 this machine shares
     ''' its list, 2 it downloads the shared list.
@@ -130,7 +130,7 @@ Public Class LavorazioneShared
         If Stopped Then Throw New CNCException(-1000)
         ' G52Z is dropped on PLCBy=1 controllers. G0 and G0Z send it every time and rely on this
         ' filter.
-        If Machine.PLCBy = 1 And c = "G52Z" Then Exit Sub
+        If Machine.PLCBy = PLCBYCODE.BELDENO And c = "G52Z" Then Exit Sub
         tmp = c
         ' Commas become dots, so numbers formatted under a comma-decimal culture reach the
         ' controller with dots. Commands whose syntax uses the comma as a separator (G68 O2, &30,
@@ -180,7 +180,7 @@ Public Class LavorazioneShared
         ' controller type. The bits tested just above (mask 7, bits 0-2) have already been
         ' checked.
         If (PlcRetVal And 65536) <> 0 Then
-            If LavorazioneShared.Machine.PLCBy <> 1 Then
+            If LavorazioneShared.Machine.PLCBy <> PLCBYCODE.BELDENO Then
                 InterpretaEmergenzeSeH(tmp)
                 RaiseEvent EnableMainForm(New Lavorazione, True)
             Else
@@ -300,7 +300,7 @@ Public Class LavorazioneShared
                 Comando = MachMod.VirtualSelnovelCommandMask(Index).ISOCommand
             End If
         End If
-        If LavorazioneShared.Machine.PLCBy = 1 Then
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
             Return beldenoISOClass.inTxCnc(Comando, Risposta)
         Else
             Return TxCnc(Comando, Risposta)
@@ -665,7 +665,7 @@ Public Class LavorazioneShared
     ''' dwell with G04. Any Testa other than 1 uses the head 2 output.
     ''' </summary>
     Public Shared Sub AbbassaLama(ByVal TempoAttesa As Double, Optional ByVal Testa As Integer = 1)
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             If Testa = 1 Then
                 OutCommand("G268 P" & Machine.ABBASSA_LAMA.ToString & " L" & TempoAttesa.ToString)
             Else
@@ -682,7 +682,7 @@ Public Class LavorazioneShared
     End Sub
 
     Public Shared Sub AlzaLama(ByVal TempoAttesa As Double, Optional ByVal Testa As Integer = 1)
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             If Testa = 1 Then
                 OutCommand("G267 P" & Machine.ABBASSA_LAMA.ToString & " L" & TempoAttesa.ToString)
             Else
@@ -699,7 +699,7 @@ Public Class LavorazioneShared
     End Sub
 
     Public Shared Sub AbbassaTesta(Optional ByVal Testa As Integer = 1)
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             If Testa = 1 Then
                 OutCommand("G268 P" & Machine.ABBASSA_TESTA.ToString & " L" & Machine.Tempo_Attesa_Testa_Bassa_Impostato.ToString)
             Else
@@ -722,7 +722,7 @@ Public Class LavorazioneShared
         OutCommand("M12")
     End Sub
     Public Shared Sub AlzaTesta(ByVal Testa As Integer)
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             If Testa = 1 Then
                 OutCommand("G267 P" & Machine.ABBASSA_TESTA.ToString & " L" & Machine.Tempo_Attesa_Testa_Alta_Impostato.ToString)
             Else
@@ -742,7 +742,7 @@ Public Class LavorazioneShared
     ''' Acts only on PLCBy=1 with a configured pump.
     ''' </summary>
     Public Shared Sub SpengiPompa()
-        If Machine.ACCENSIONE_POMPA <> -100 AndAlso Machine.PLCBy = 1 Then
+        If Machine.ACCENSIONE_POMPA <> -100 AndAlso Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("M58")
         End If
     End Sub
@@ -755,7 +755,7 @@ Public Class LavorazioneShared
         Dim TC As Tools
         If Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool) = -100 Then Exit Sub
         TC = GetToolByCode(Machine.ExtraNoTanToolcodes(NumExtraTool))
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("G268 P" & Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool).ToString & " L" & TC.Tempo_Attesa_Lama_Bassa.ToString)
         Else
             OutCommand("G68 P" & Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool).ToString)
@@ -767,7 +767,7 @@ Public Class LavorazioneShared
         Dim TC As Tools
         If Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool) = -100 Then Exit Sub
         TC = GetToolByCode(Machine.ExtraNoTanToolcodes(NumExtraTool))
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("G267 P" & Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool).ToString & " L" & TC.Tempo_Attesa_Lama_Alta.ToString)
         Else
             OutCommand("G67 P" & Machine.ABBASSA_LAMA_EXTRA_TOOLS(NumExtraTool).ToString)
@@ -778,7 +778,7 @@ Public Class LavorazioneShared
 
     Public Shared Sub AbbassaTestaExtraTool(ByVal NumExtraTool As Integer, ByVal WaitToolDown As Single)
         If Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool) = -100 Then Exit Sub
-        If LavorazioneShared.Machine.PLCBy = 1 Then
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("G268 P" & Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool).ToString & " L" & WaitToolDown.ToString)
         Else
             ' Skips both the command and the dwell when the output already reads as on.
@@ -790,7 +790,7 @@ Public Class LavorazioneShared
 
     Public Shared Sub AlzaTestaExtraTool(ByVal NumExtraTool As Integer)
         If Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool) = -100 Then Exit Sub
-        If LavorazioneShared.Machine.PLCBy = 1 Then
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("G267 P" & Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool).ToString & " L" & Machine.Tempo_Attesa_Testa_Alta.ToString)
         Else
             OutCommand("G67 P" & Machine.ABBASSA_TESTA_EXTRA_TOOLS(NumExtraTool).ToString)
@@ -820,7 +820,7 @@ Public Class LavorazioneShared
         Dim VAs As String
         Dim VA As Long
         If ing = -100 Then Return False
-        If LavorazioneShared.Machine.PLCBy = 1 Then OutCommand("%81 Q217") Else OutCommand("%Q217") 'INGRESSI
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then OutCommand("%81 Q217") Else OutCommand("%Q217") 'INGRESSI
         If PlcResponse.Length = 0 Then
             VAs = 0
         Else
@@ -887,7 +887,7 @@ Public Class LavorazioneShared
             R = CallTxCnc(Chr(1), Risposta)
             If (R And 65536) Or (ValoreRegistro("D", Risposta.ToString) >= 128) Then
                 If LavorazioneON = False Then Exit Do
-                If LavorazioneShared.Machine.PLCBy = 0 Then
+                If LavorazioneShared.Machine.PLCBy = PLCBYCODE.SEH Then
                     InterpretaEmergenzeSeH("^A")
                 Else
                     Throw New CNCException(-100, Risposta.ToString)
@@ -953,7 +953,7 @@ Public Class LavorazioneShared
         Dim R As StringBuilder = New StringBuilder(200)
         RaiseEvent EnableMainForm(New Lavorazione, False)
         RoxyInCorso = True
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             ScriviE0(2, 2, Machine.ZeroPezzo.X)
             ScriviE0(3, 2, Machine.ZeroPezzo.Y)
             If Machine.Caricatore = True Then
@@ -978,7 +978,7 @@ Public Class LavorazioneShared
             Next
         End If
         If Machine.BILAMA_1_ABBASSA_LAMA_1 <> -100 And Machine.BILAMA_1_ABBASSA_LAMA_2 <> -100 Then
-            If Machine.PLCBy = 1 Then
+            If Machine.PLCBy = PLCBYCODE.BELDENO Then
                 OutCommand("G267 P" & Machine.BILAMA_1_ABBASSA_LAMA_1.ToString & " L0")
                 OutCommand("G267 P" & Machine.BILAMA_1_ABBASSA_LAMA_2.ToString & " L0")
             Else
@@ -1024,16 +1024,16 @@ Public Class LavorazioneShared
         Else
             OutCommand("@6Y1") : OutCommand("G51 Y+ F" & (300 * MoltiplicatoreVelocità).ToString)
         End If
-        If LavorazioneShared.Machine.PLCBy <> 1 Then G04(0.4)
+        If LavorazioneShared.Machine.PLCBy <> PLCBYCODE.BELDENO Then G04(0.4)
         strZeroZ = Machine.Z_ZeroPezzo.ToString
         Machine.lastRoxyZ = Machine.Z_ZeroPezzo
         strZeroX = Machine.ZeroPezzo.X.ToString
         strZeroY = Machine.ZeroPezzo.Y.ToString
         ' The Value argument takes effect only for the G2G3 speed. Other speeds come from Machine.
-        SetVelocità(2, 0, Machine.Velocità_Roxy)
+        SetVelocità(EnumClass.Velocità.G2G3, EnumClass.TipoTratto.Rettilineo, Machine.Velocità_Roxy)
         ' Only this path moves X and Y to zero and sets their G54. PLCBy=1 had the X/Y zero
         ' written into E0 at the start.
-        If LavorazioneShared.Machine.PLCBy <> 1 Then
+        If LavorazioneShared.Machine.PLCBy <> PLCBYCODE.BELDENO Then
             OutCommand("G0 X" & strZeroX & " Y" & strZeroY & " Z" & strZeroZ)
             If LavorazioneShared.Machine.LamaMotorizzata Then
                 OutCommand("G0 W" & Machine.ZeroLama.ToString & " F400")
@@ -1065,7 +1065,7 @@ Public Class LavorazioneShared
         If Machine.Stations = 2 Then OutCommand("@84#1") : OutCommand("T16")
         ' Parks only when neither start input is active.
         If Not Ingresso(Machine.START_SX) And Not Ingresso(Machine.START_DX) Then
-            SetVelocità(0)
+            SetVelocità(EnumClass.Velocità.G0)
             GoToParkPosition()
             AttendiFineIstruzioni()
         End If
@@ -1144,7 +1144,7 @@ Public Class LavorazioneShared
         Dim FirstCycle As Boolean = True
         While (PlcRetVal And 131072) = 0 Or FirstCycle
             FirstCycle = False
-            If LavorazioneShared.Machine.PLCBy = 1 Then
+            If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
                 OutCommand("G67 O1")
                 VerificaPausaDaBarriere()
             ElseIf GestioneBarriere Then
@@ -1157,7 +1157,7 @@ Public Class LavorazioneShared
     End Sub
 
     Public Shared Sub Torretta(ByVal Colore As Integer, ByVal Stato As Boolean)
-        If Machine.PLCBy <> 1 Then Exit Sub
+        If Machine.PLCBy <> PLCBYCODE.BELDENO Then Exit Sub
         If Stato = True Then
             OutCommand("&20 T" & Colore.ToString & "=1")
         Else
@@ -1331,7 +1331,7 @@ Public Class LavorazioneShared
     ''' reply, means active. Otherwise bit 0 of variable 106 decides.
     ''' </summary>
     Public Shared Function BarriereAttive() As Boolean
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             Dim tmp As New Text.StringBuilder(200)
             CallTxCnc("%81 S3" & vbCr, tmp)
             If tmp.ToString.StartsWith("0") Then
@@ -1501,7 +1501,7 @@ Public Class LavorazioneShared
     ''' GestioneBarriere, but M32 is always sent.
     ''' </summary>
     Public Shared Sub PausaBarriereON()
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("[")
         Else
             If GestioneBarriere Then
@@ -1510,7 +1510,7 @@ Public Class LavorazioneShared
         End If
     End Sub
     Public Shared Sub PausaBarriereOFF()
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.BELDENO Then
             OutCommand("]")
         Else
             OutCommand("M32")
@@ -1652,7 +1652,7 @@ Public Class LavorazioneShared
         Dim Answer As New System.Text.StringBuilder(200)
         If Machine.Pause = True And Not Machine.TastieraABordo Then Exit Sub
         If Not Machine.Connected Then Exit Sub
-        If LavorazioneShared.Machine.PLCBy = 1 Then
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
             CallTxCnc("^", Answer)
             RetS = Answer.ToString.ToUpper
             If RetS.Contains("ON") Or RetS.Contains("ONV") Then
@@ -1894,7 +1894,7 @@ Public Class LavorazioneShared
             End If
         End If
 
-        If LavorazioneShared.Machine.PLCBy = 1 Then
+        If LavorazioneShared.Machine.PLCBy = PLCBYCODE.BELDENO Then
             Dim Reply As New System.Text.StringBuilder(200)
             CallTxCnc(Chr(24), Reply)
             If Directory.Exists(PathSettings & "\inReport") Then
@@ -1937,7 +1937,7 @@ Public Class LavorazioneShared
         End If
         If Auto Then
             Dim exportedZip As String
-            If Machine.PLCBy = 1 Then
+            If Machine.PLCBy = PLCBYCODE.BELDENO Then
                 ' Renaming into LOG_A with "<Matricola>_A_" makes the zip match the "*_A_*.ZIP"
                 ' pattern used for rotation.
                 exportedZip = PathLog.Replace("\LOG\" & "inReport-", "\LOG_A\" & Machine.Matricola.ToString & "_A_") & ".ZIP"
