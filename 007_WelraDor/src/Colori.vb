@@ -64,7 +64,7 @@ Public Class Colori
                     ' Case that writes this same file in WriteToFile. Otherwise a saved colour
                     ' moves to another cut type after a reload. Here, PenBlack is read as index 0
                     ' and written from NOCUT.
-                    col.CutType = Utility.GetCutTypeName(0)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.NOCUT)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -75,7 +75,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenRed.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(4)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.CUTTING)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -86,7 +86,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenGreen.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(6)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.MARKING)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -97,7 +97,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenBlue.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(3)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.ENGRAVING)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -108,7 +108,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenYellow.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(7)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.COMPRA)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -119,7 +119,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenBrown.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(1)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.DRILL)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -130,7 +130,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenCyan.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(9)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.TAGLIO_INCIDE_AG_DISC)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -141,7 +141,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenMagenta.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(5)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.INCISIONE_AG_DISC)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -152,7 +152,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenOrange.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(2)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.ENGRAVING_INC_TG)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -163,7 +163,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenPink.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(10)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.OscillatingCut)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -174,7 +174,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenIndigo.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(8)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.INNER_CUT_SPONCES)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -185,7 +185,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenViolet.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(11)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.INNER_CUT_QUOTES)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -196,7 +196,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenGray.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(12)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.CHAMFER)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next
@@ -207,7 +207,7 @@ Public Class Colori
             Try
                 For Each l In IO.File.ReadAllLines(My.Application.Info.DirectoryPath & "\PenRed2.ini")
                     col = New Colori
-                    col.CutType = Utility.GetCutTypeName(13)
+                    col.CutType = Utility.GetCutTypeName(EnumClass.TypeOfCut.AGGRESSIVE_CUT)
                     col.ColorCode = Utility.Hex2RGB(l)
                     retlista.Add(col)
                 Next

@@ -460,33 +460,33 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Function GetCutTypeName(ByVal ToC As VStudioClass.EnumClass.TypeOfCut) As String
         Select Case ToC
-            Case 0
+            Case EnumClass.TypeOfCut.normalCut
                 Return "Normal Cut"
-            Case 1
+            Case EnumClass.TypeOfCut.ReverseCut
                 Return "Reverse Cut"
-            Case 2
+            Case EnumClass.TypeOfCut.VGroove
                 Return "V-Groove"
-            Case 3
+            Case EnumClass.TypeOfCut.Decoration
                 Return "Decor"
-            Case 4
+            Case EnumClass.TypeOfCut.Creasing
                 Return "Creasing"
-            Case 5
+            Case EnumClass.TypeOfCut.Debossing
                 Return "Debossing"
-            Case 6
+            Case EnumClass.TypeOfCut.InnerCut
                 Return "InnerCut"
-            Case 7
+            Case EnumClass.TypeOfCut.HalfCut
                 Return "HalfCut"
-            Case 8
+            Case EnumClass.TypeOfCut.PerforatingCut
                 Return "PerforatingCut"
-            Case 9
+            Case EnumClass.TypeOfCut.VCut
                 Return "VCut"
-            Case 10
+            Case EnumClass.TypeOfCut.OscillatingCut
                 Return "OscillatingCut"
-            Case 11
+            Case EnumClass.TypeOfCut.BevelCut
                 Return "BevelCut"
-            Case 12
+            Case EnumClass.TypeOfCut.KissCut
                 Return "KissCut"
-            Case 13
+            Case EnumClass.TypeOfCut.Drop
                 Return "Drop"
         End Select
     End Function
