@@ -52,7 +52,7 @@ Public Class SceltaTemplate
         Dim layout01 As New S001(TemplateCanvas01.ActualWidth - 20, TemplateCanvas01.ActualHeight - 20, 1, dbl, 10, 10)
         ' List, type and sens each have two entries.
         Dim list As New List(Of Short) From {1, 2}
-        Dim type As New List(Of TypeOfCut) From {0, 0}
+        Dim type As New List(Of TypeOfCut) From {TypeOfCut.normalCut, TypeOfCut.normalCut}
         Dim sens As New List(Of String) From {"", ""}
         Call (New PassElement(layout01, list, type, sens, False, Nothing)).Draw(TemplateCanvas01, TemplateCanvas01.ActualWidth, TemplateCanvas01.ActualHeight, True)
 

@@ -628,9 +628,9 @@ Module Variabili_e_Funzioni_Pubbliche__ex_Lavorazione_
     ''' station reads imgOutsideTool. The tooltip must hold the tool code as a string. Fixed tools
     ''' are expanded to their full code.
     ''' </summary>
-    Public Function TestaPerEsterna(Optional stazione As VStudioClass.EnumClass.Stazioni = -100) As String
+    Public Function TestaPerEsterna(Optional stazione As VStudioClass.EnumClass.Stazioni = VStudioClass.EnumClass.Stazioni.NESSUNA) As String
         Dim Tool As String
-        If stazione = -100 Then
+        If stazione = VStudioClass.EnumClass.Stazioni.NESSUNA Then
             If LavorazioneShared.StazioneAttiva = VStudioClass.EnumClass.Stazioni.ss2 Then
                 Tool = frmC.imgOutsideTool1.ToolTip
             Else

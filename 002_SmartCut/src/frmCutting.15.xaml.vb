@@ -150,8 +150,8 @@ Partial Public Class frmCutting
                 ListTypeOfCut.Add(ConvertSPCodeInTypeOfCut(ToolNumber))
                 ListTool.Add(GetToolDefaultPerTipoTaglio(ConvertSPCodeInTypeOfCut(ToolNumber), "EASYBOX"))
             Else
-                ListTool.Add(GetToolDefaultPerTipoTaglio(CType(0, VStudioClass.EnumClass.TypeOfCut), "EASYBOX"))
-                ListTypeOfCut.Add(CType(0, VStudioClass.EnumClass.TypeOfCut))
+                ListTool.Add(GetToolDefaultPerTipoTaglio(TypeOfCut.normalCut, "EASYBOX"))
+                ListTypeOfCut.Add(TypeOfCut.normalCut)
             End If
             Dim pass As New PassElement(vcollPathGeo, ListInt, ListTypeOfCut, ListTool, False, Nothing)
 

@@ -253,7 +253,7 @@ Partial Public Class frmCutting
                     ' -1 means the pen colour form gave no cut type. Disegna then returns False,
                     ' and the recursive caller stops on it too, so the remaining shapes are
                     ' skipped. Elements already added to passToSave stay.
-                    If TipoTaglio = -1 Then
+                    If TipoTaglio = EnumClass.TypeOfCut.NONE Then
                         colore = Nothing
                         Return False
                     End If

@@ -676,7 +676,7 @@ Partial Public Class frmCutting
 
                         For Each pep As PassElement In MyPassP.PassElements
 
-                            pep.DrawForCut(c1, MyPassP.Width, MyPassP.Height, MyPassP.isBox, False, CType(-100, Stazioni))
+                            pep.DrawForCut(c1, MyPassP.Width, MyPassP.Height, MyPassP.isBox, False, Stazioni.NESSUNA)
 
                         Next
                         Dim r As New Rectangle

@@ -11,7 +11,7 @@ Public TipoLavorazione As EnumClass.TypeOfCut
 ''' </summary>
 Private Sub frmPenColor_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
     If Not Confermato Then
-        TipoLavorazione = -1
+        TipoLavorazione = EnumClass.TypeOfCut.NONE
         Exit Sub
     End If
     If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
@@ -102,7 +102,7 @@ Private Sub cmdCancel_Click(sender As System.Object, e As System.Windows.RoutedE
     ' Index -1 matches no case in the Closing handler, so Cancel writes no pen file.
     lstTipoLav.SelectedIndex = -1
     ' A value of -1 tells the caller the dialog was cancelled.
-    TipoLavorazione = -1
+    TipoLavorazione = EnumClass.TypeOfCut.NONE
     Me.Close()
 End Sub
 End Class

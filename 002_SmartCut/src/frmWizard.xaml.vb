@@ -1270,7 +1270,7 @@ Public Class frmWizard
         LevelList.Add(Livello)
         Dim TypeList As New List(Of EnumClass.TypeOfCut)
         ' The whole clip art gets a single level and the first TypeOfCut value.
-        TypeList.Add(0)
+        TypeList.Add(EnumClass.TypeOfCut.normalCut)
         Dim ToolList As New List(Of String)
         ToolList.Add(imgTool.ToolTip)
         ' The opening takes the clip-art size. The mat is then rebuilt around it from the four
