@@ -318,7 +318,7 @@ Partial Public Class MainWindow
 
         ' lastSpeed is updated here. It is reset to 0 at the end of the routine so the next
         ' SetVelocità always resends F.
-        SetVelocità(VStudioClass.EnumClass.Velocità.NO_Modal, 0, Machine.Velocità_Roxy)
+        SetVelocità(VStudioClass.EnumClass.Velocità.NO_Modal, VStudioClass.EnumClass.TipoTratto.Dritto, Machine.Velocità_Roxy)
         If Machine.PLCBy <> VStudioClass.EnumClass.PLCBYCODE.Siemens Then
             OutCommand("G0 X" & X & " Y" & Y & " Z" & Z)
             If Machine.LamaMotorizzata Then

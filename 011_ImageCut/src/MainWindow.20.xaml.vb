@@ -302,7 +302,7 @@ Partial Public Class MainWindow
                                 If IsNothing(colore) = False Then
                                     CurType = ConvertColorCodeInTypeOfCut(colore)
                                     If VariabiliGlobali.ICSetting.EnableUnknownCutType Then
-                                        If CurType = -1 Then
+                                        If CurType = TypeOfCut.Indefinito Then
                                             If VariabiliGlobali.ListaColoriSconosciuti.Contains(colore.ToString) Then
                                                 ' Each distinct unknown colour string gets a stable
                                                 ' code of 1001 plus its position in
@@ -316,7 +316,7 @@ Partial Public Class MainWindow
                                             End If
                                         End If
                                     Else
-                                        If CurType = -1 Then
+                                        If CurType = TypeOfCut.Indefinito Then
                                             colore = Nothing
                                             ' With unknown cut types disabled, an unrecognised
                                             ' colour returns False, and the DrawingGroup loop
@@ -427,7 +427,7 @@ Partial Public Class MainWindow
                 If IsNothing(colore) = False Then
                     CurType = ConvertColorCodeInTypeOfCut(colore)
                     If VariabiliGlobali.ICSetting.EnableUnknownCutType Then
-                        If CurType = -1 Then
+                        If CurType = TypeOfCut.Indefinito Then
                             If VariabiliGlobali.ListaColoriSconosciuti.Contains(colore.ToString) Then
                                 CurType = 1001 + VariabiliGlobali.ListaColoriSconosciuti.IndexOf(colore.ToString)
                             Else
@@ -436,7 +436,7 @@ Partial Public Class MainWindow
                             End If
                         End If
                     Else
-                        If CurType = -1 Then
+                        If CurType = TypeOfCut.Indefinito Then
                             colore = Nothing
                             ' Same rule as for paired paths: an unrecognised colour aborts the
                             ' import unless unknown cut types are enabled.
@@ -526,8 +526,8 @@ Partial Public Class MainWindow
                             ' A crop mark always gets cut type 0, its default tool and
                             ' CutIndex -100.
                             If VariabiliGlobali.crocino Then
-                                lista.Add(0)
-                                toolcode = FunzioniGeneriche.GetToolDefaultPerTipoTaglio(0)
+                                lista.Add(TypeOfCut.normalCut)
+                                toolcode = FunzioniGeneriche.GetToolDefaultPerTipoTaglio(TypeOfCut.normalCut)
                             Else
                                 lista.Add(CurType)
                             End If

@@ -449,7 +449,7 @@ Public Class OpenPlt
                     Tool.Add(GetToolDefaultPerTipoTaglio(aryToolPos(aryToolPos.Count - 1)))
                 Else
                     Tool.Add(GetDefautlToolCode)
-                    aryToolPos.Add(0)
+                    aryToolPos.Add(TypeOfCut.normalCut)
                 End If
 
 

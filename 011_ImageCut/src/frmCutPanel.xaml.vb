@@ -290,7 +290,7 @@ Class frmCutPanel
 
                 ' No station is active after generation. cmdEndSub treats any value other than
                 ' Left as the right station when releasing clamps.
-                StazioneAttiva = -100
+                StazioneAttiva = Stazioni.NESSUNA
             Catch ex As Exception
                 Try
                     wfs.Close()
