@@ -315,7 +315,7 @@ Partial Public Class MainWindow
                 FunzioniGrafiche.Hex2RGB(ColorList(j)))
             ' An unmapped color stops the import. Elements of earlier cut types stay on the
             ' canvas, and AggiornaInterfaccia is not called for them.
-            If TypeOfConv = -1 Then
+            If TypeOfConv = TypeOfCut.NONE Then
                 Mouse.OverrideCursor = Nothing
                 DoEvents(Dispatcher)
                 Return

@@ -158,7 +158,7 @@ Partial Public Class MainWindow
                     Dim matchingtype As EnumClass.TypeOfCut = ConvertColorCodeInTypeOfCut(Hex2RGB(ent.Color))
                     ' A colour with no matching cut type ends the import at this entity. Elements
                     ' already added stay on the canvas.
-                    If matchingtype = -1 Then
+                    If matchingtype = TypeOfCut.NONE Then
                         Exit Sub
                     Else
                         MyPassP.isBox = True

@@ -41,7 +41,7 @@ Partial Public Class MainWindow
         rn.Add(1)
         Dim rDir As List(Of EnumClass.TypeOfCut)
         rDir = New List(Of EnumClass.TypeOfCut)
-        rDir.Add(0) '0 percorso fisico, 1 percorso Geometrico
+        rDir.Add(TypeOfCut.normalCut) '0 percorso fisico, 1 percorso Geometrico
         Dim listatooli As List(Of String)
         listatooli = New List(Of String)
         listatooli.Add(VariabiliGlobali.VSettings.CutTool)

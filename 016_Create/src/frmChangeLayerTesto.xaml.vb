@@ -13,7 +13,7 @@ Public Class frmChangeLayerTesto
     Public Sub apri(ByVal orglayerInt As Integer, ByVal orglayerExt As Integer, ByVal tipolavInt As VStudioClass.EnumClass.TypeOfCut, ByVal tipolavExt As VStudioClass.EnumClass.TypeOfCut)
         _orglayerInt = orglayerInt
         If orglayerInt <> 0 Then
-            If tipolavInt = -1 Then
+            If tipolavInt = TypeOfCut.NONE Then
                 cboTipoLavI.SelectedIndex = -1
             Else
                 ' The combo index must equal the TypeOfCut value.
@@ -27,7 +27,7 @@ Public Class frmChangeLayerTesto
             txtLI.Visibility = Windows.Visibility.Hidden
             lblTextInt.Visibility = Windows.Visibility.Hidden
         End If
-        If tipolavExt = -1 Then
+        If tipolavExt = TypeOfCut.NONE Then
             cboTipoLavE.SelectedIndex = -1
         Else
             cboTipoLavE.SelectedIndex = CType(tipolavExt, Integer)

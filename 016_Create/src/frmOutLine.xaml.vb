@@ -60,14 +60,14 @@ Public Class frmOutLine
         For i = 0 To SelectedPel.Count - 1
             For Each lApertures In SelectedPel.Item(i).Apertures
                 If lApertures.CutType <> OldTIpoTaglio Then
-                    OldTIpoTaglio = -1
+                    OldTIpoTaglio = EnumClass.TypeOfCut.NONE
                     Exit For
                 End If
             Next
-            If OldTIpoTaglio = -1 Then Exit For
+            If OldTIpoTaglio = EnumClass.TypeOfCut.NONE Then Exit For
         Next
         ' -1 marks mixed cut types; then the first cut type stays selected.
-        If Not OldTIpoTaglio = -1 Then
+        If Not OldTIpoTaglio = EnumClass.TypeOfCut.NONE Then
             cboL3.SelectedIndex = OldTIpoTaglio
         End If
     End Sub
