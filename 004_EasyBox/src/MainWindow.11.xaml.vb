@@ -230,7 +230,7 @@ Partial Public Class MainWindow
             End Select
 
             If P.Figures.Count > 0 Then
-                Dim cuttype As EnumClass.TypeOfCut = CType(0, EnumClass.TypeOfCut)
+                Dim cuttype As EnumClass.TypeOfCut = EnumClass.TypeOfCut.normalCut
                 Dim cutcode As String = FunzioniGeneriche.GetDefautlToolCode
                 If Not IsNothing(colore) Then
                     cuttype = ConvertColorCodeInTypeOfCut(colore)

@@ -298,7 +298,7 @@ Partial Public Class MainWindow
             ' Each unknown colour gets a code from 1001 upward by its position in
             ' ListaColoriSconosciuti. A repeated colour reuses its code. Example: red gives 1001,
             ' blue 1002, red again 1001.
-            If EBSetting.EnableUnknownCutType AndAlso ctP = -1 Then
+            If EBSetting.EnableUnknownCutType AndAlso ctP = TypeOfCut.UnknowCut Then
                 'non c'è la coddifica colore
 
                 If ListaColoriSconosciuti.Contains(Hex2RGB(SEGTYPE(j)).ToString) Then

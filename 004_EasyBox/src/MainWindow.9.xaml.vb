@@ -320,7 +320,7 @@ Partial Public Class MainWindow
                 ToolC.Add(GetToolDefaultPerTipoTaglio(ConvertSPCodeInTypeOfCut(newCut)))
             Else
                 ToolC.Add(GetDefautlToolCode)
-                TOCC.Add(0)
+                TOCC.Add(TypeOfCut.normalCut)
             End If
 
             Dim newPassEl As New PassElement(myGeometryHolder, newLayerC, TOCC, ToolC)

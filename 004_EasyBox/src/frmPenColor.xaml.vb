@@ -11,7 +11,7 @@ Public Class frmPenColor
         ' changes both the stored type and the file written. This runs on every close; only a
         ' close through OK applies the current selection.
         If Not Confermato Then
-            TipoLavorazione = -1
+            TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.UnknowCut
             Exit Sub
         End If
         If lstTipoLav.SelectedIndex >= 1 Then RemoveColorFromPens()
@@ -105,7 +105,7 @@ Public Class frmPenColor
         ' Index -1 matches no case in Closing, so nothing is written and the -1 below is kept.
         lstTipoLav.SelectedIndex = -1
         ' -1 marks Cancel for the caller.
-        TipoLavorazione = -1
+        TipoLavorazione = VStudioClass.EnumClass.TypeOfCut.UnknowCut
         Me.Close()
     End Sub
 End Class
