@@ -518,7 +518,7 @@ Module FunzioniVarie
             End Try
             ' ISO files are produced here only for PLCBy 1, or under a debugger with no machine
             ' connected. The old station files are removed first.
-            If (Machine.PLCBy = 1) Or (Debugger.IsAttached And Not Machine.Connected) Then
+            If (Machine.PLCBy = PLCBYCODE.ISO) Or (Debugger.IsAttached And Not Machine.Connected) Then
                 File.Delete(My.Application.Info.DirectoryPath + "\_SX_" + inFile)
                 File.Delete(My.Application.Info.DirectoryPath + "\_DX_" + inFile)
                 File.Delete(My.Application.Info.DirectoryPath + "\" + inFile)
@@ -674,7 +674,7 @@ Module FunzioniVarie
     ''' Only PLCBy 1 machines get RESETRESUME. Errors are ignored.
     ''' </summary>
     Private Sub ResetResume()
-        If Machine.PLCBy = 1 Then
+        If Machine.PLCBy = PLCBYCODE.ISO Then
             Try
                 VStudioWDLL.LavorazioneShared.OutCommand("RESETRESUME", False)
             Catch ex As Exception
@@ -818,7 +818,7 @@ Module FunzioniVarie
         End If
         If Machine.PLCBy = PLCBYCODE.TAB2012 Then OutCommand("@202#0", False)
         ' Called last, after every command has been sent and all state cleared.
-        StatoMacchina(1)
+        StatoMacchina(MachineStatus.Idle)
     End Sub
 
     ''' <summary>
