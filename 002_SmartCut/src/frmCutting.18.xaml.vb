@@ -200,7 +200,7 @@ Partial Public Class frmCutting
         If _f.CutPool = True Then
             If _f.StationsPool.Contains("L") Then
                 ClearLeft(False)
-                LavorazioneShared.ListaPassLeft.AddRange(LavorazioneShared.WPool.ListaWPassDef)
+                LavorazioneShared.ListaPassLeft.AddRange(LavorazioneShared.WPool.ListaWPassDef.ConvertAll(Function(p) p.clone()))
                 RedrawPool(EnumClass.Stazioni.Left)
                 ' Layers are taken from the last frame in the list, so the list must not be empty
                 ' here. Index Count - 1 throws on an empty list.
