@@ -89,7 +89,7 @@ Public Class frmMessaggiCaricatore
 
 
     Private Sub cmdVuoto_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdVuoto.Click
-        cmdVuoto_Click(Me, Nothing)
+        frmC.cmdVuoto_Click(Me, Nothing)
     End Sub
 
     Private Sub cmdToLeft2_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles cmdToLeft2.Click
