@@ -368,12 +368,12 @@ Public Class frmSquadra
                     If click.Y > (canvas.Height / 2) Then
                         offset = 0
                     Else
-                        offset = ps.Height
+                        offset = Utility.ConvertUM(ps.UM, ps.Height)
                     End If
                     ' On the left station the cut starts at the piece's right edge and runs toward
                     ' larger X. Cut points stay in machine units and are converted to pixels only
                     ' in RedrawTagli.
-                    nuovaRiga.StartPoint = New Point(ps.Origin.X + ps.Width, ps.Origin.Y + offset)
+                    nuovaRiga.StartPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + Utility.ConvertUM(ps.UM, ps.Width), Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
 
                     If tmpTagliSquadraSX.Count > 0 Then
 
@@ -385,12 +385,12 @@ Public Class frmSquadra
                             tmpTagliSquadraSX(0).StartPoint.Y <= nuovaRiga.StartPoint.Y And
                             tmpTagliSquadraSX(0).EndPoint.Y >= nuovaRiga.StartPoint.Y Then
 
-                            nuovaRiga.EndPoint = New Point(tmpTagliSquadraSX(0).StartPoint.X, ps.Origin.Y + offset)
+                            nuovaRiga.EndPoint = New Point(tmpTagliSquadraSX(0).StartPoint.X, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                         Else
-                            nuovaRiga.EndPoint = New Point(XCartL, ps.Origin.Y + offset)
+                            nuovaRiga.EndPoint = New Point(XCartL, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                         End If
                     Else
-                        nuovaRiga.EndPoint = New Point(XCartL, ps.Origin.Y + offset)
+                        nuovaRiga.EndPoint = New Point(XCartL, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                     End If
 
 
@@ -419,9 +419,9 @@ Public Class frmSquadra
                     If click.X < (canvas.Width / 2) Then
                         offset = 0
                     Else
-                        offset = ps.Width
+                        offset = Utility.ConvertUM(ps.UM, ps.Width)
                     End If
-                    nuovaRiga.StartPoint = New Point(ps.Origin.X + offset, ps.Origin.Y + ps.Height)
+                    nuovaRiga.StartPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, Utility.ConvertUM(ps.UM, ps.Origin.Y) + Utility.ConvertUM(ps.UM, ps.Height))
 
                     If tmpTagliSquadraSX.Count > 0 Then
 
@@ -432,12 +432,12 @@ Public Class frmSquadra
                             tmpTagliSquadraSX(0).StartPoint.X <= nuovaRiga.StartPoint.X And
                             tmpTagliSquadraSX(0).EndPoint.X >= nuovaRiga.StartPoint.X Then
 
-                            nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, tmpTagliSquadraSX(0).StartPoint.Y)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, tmpTagliSquadraSX(0).StartPoint.Y)
                         Else
-                            nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, YCartL)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, YCartL)
                         End If
                     Else
-                        nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, YCartL)
+                        nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, YCartL)
                     End If
 
                     tmpTagliSquadraSX.Add(nuovaRiga)
@@ -473,11 +473,11 @@ Public Class frmSquadra
                     If click.Y > (canvas.Height / 2) Then
                         offset = 0
                     Else
-                        offset = ps.Height
+                        offset = Utility.ConvertUM(ps.UM, ps.Height)
                     End If
                     ' On the right station the horizontal cut starts at the piece's left edge,
                     ' Origin.X.
-                    nuovaRiga.StartPoint = New Point(ps.Origin.X, ps.Origin.Y + offset)
+                    nuovaRiga.StartPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X), Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
 
                     If tmpTagliSquadraDX.Count > 0 Then
 
@@ -488,12 +488,12 @@ Public Class frmSquadra
                             tmpTagliSquadraDX(0).StartPoint.Y <= nuovaRiga.StartPoint.Y And
                             tmpTagliSquadraDX(0).EndPoint.Y >= nuovaRiga.StartPoint.Y Then
 
-                            nuovaRiga.EndPoint = New Point(tmpTagliSquadraDX(0).StartPoint.X, ps.Origin.Y + offset)
+                            nuovaRiga.EndPoint = New Point(tmpTagliSquadraDX(0).StartPoint.X, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                         Else
-                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                         End If
                     Else
-                        nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, ps.Origin.Y + offset)
+                        nuovaRiga.EndPoint = New Point(Utility.ConvertUM("mm", Lavorazioneshared.Machine.X_ZeroPezzoDX) - XCartR, Utility.ConvertUM(ps.UM, ps.Origin.Y) + offset)
                     End If
 
                     tmpTagliSquadraDX.Add(nuovaRiga)
@@ -519,9 +519,9 @@ Public Class frmSquadra
                     If click.X < (canvas.Width / 2) Then
                         offset = 0
                     Else
-                        offset = ps.Width
+                        offset = Utility.ConvertUM(ps.UM, ps.Width)
                     End If
-                    nuovaRiga.StartPoint = New Point(ps.Origin.X + offset, ps.Origin.Y + ps.Height)
+                    nuovaRiga.StartPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, Utility.ConvertUM(ps.UM, ps.Origin.Y) + Utility.ConvertUM(ps.UM, ps.Height))
 
                     If tmpTagliSquadraDX.Count > 0 Then
 
@@ -532,12 +532,12 @@ Public Class frmSquadra
                             tmpTagliSquadraDX(0).StartPoint.X >= nuovaRiga.StartPoint.X And
                             tmpTagliSquadraDX(0).EndPoint.X <= nuovaRiga.StartPoint.X Then
 
-                            nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, tmpTagliSquadraDX(0).StartPoint.Y)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, tmpTagliSquadraDX(0).StartPoint.Y)
                         Else
-                            nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, YCartR)
+                            nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, YCartR)
                         End If
                     Else
-                        nuovaRiga.EndPoint = New Point(ps.Origin.X + offset, YCartR)
+                        nuovaRiga.EndPoint = New Point(Utility.ConvertUM(ps.UM, ps.Origin.X) + offset, YCartR)
                     End If
 
                     tmpTagliSquadraDX.Add(nuovaRiga)
