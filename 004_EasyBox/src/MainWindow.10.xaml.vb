@@ -25,12 +25,6 @@ Partial Public Class MainWindow
     Private Sub OpenSVG(ByVal Rotated As Boolean, ByVal FileToOpen As String)
 
         Dim UseGeneric As Boolean = False
-        CanvasPP.Children.Clear()
-        MyPassP.PassElements.Clear()
-        ' UNDO stays False while loading. The DXF, CF2 and SVG paths set it back to True when they
-        ' finish.
-        UNDO = False
-        addStepToUndoRedoList(True)
 
 
         Dim MySvgSettings As New SharpVectors.Renderers.Wpf.WpfDrawingSettings
@@ -76,8 +70,8 @@ Partial Public Class MainWindow
         Dim FileResult As String = FileToOpen
         If FileToOpen = "" Then
             dlg.ShowDialog()
-            ' Cancelling leaves FileName empty. Any other extension also exits, and the canvas has
-            ' already been cleared above.
+            ' Cancelling leaves FileName empty. Any other extension also exits, before the canvas
+            ' is cleared below.
             If dlg.FileName = "" Or (Not (dlg.FileName.ToUpper.EndsWith("SVG") Or dlg.FileName.ToUpper.EndsWith("DXF") Or dlg.FileName.ToUpper.EndsWith("CF2") Or dlg.FileName.ToUpper.EndsWith("PLT") Or dlg.FileName.ToUpper.EndsWith("PDF") Or dlg.FileName.ToUpper.EndsWith("VXML"))) Then
                 Exit Sub
             Else
@@ -89,6 +83,12 @@ Partial Public Class MainWindow
                 End If
             End If
         End If
+        CanvasPP.Children.Clear()
+        MyPassP.PassElements.Clear()
+        ' UNDO stays False while loading. The DXF, CF2 and SVG paths set it back to True when they
+        ' finish.
+        UNDO = False
+        addStepToUndoRedoList(True)
 
         RegistraLastLoaded(FileResult)
 
