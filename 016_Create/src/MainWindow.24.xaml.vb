@@ -69,8 +69,8 @@ Partial Public Class MainWindow
                     ' False sums the template's stored distances even when e holds panel values.
                     ' True sums e. When ConsiderOldLayer is also True, both give the same total.
                     If ConsiderOlDistances = False Then
-                        ' The number of distances summed is always the template's own count,
-                        ' whichever list supplies the values.
+                        ' The number of distances summed is the template's own count here. The
+                        ' branches that sum e stop at e's count when e is shorter.
                         For i = 0 To CType(template, S001).Distances.Count - 1
                             totale += CType(template, S001).Distances(i)
                         Next
@@ -86,12 +86,11 @@ Partial Public Class MainWindow
                         ' height 400 resized to 300 give 50 + 30 + 50 = 130.
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        ' Precondition: e must hold at least as many entries as the template's
-                        ' Distances. The loop bound comes from Distances, but the values come from
-                        ' e, so a shorter e throws ArgumentOutOfRangeException and a longer e has
+                        ' The values come from e, up to the template's Distances count, so a
+                        ' shorter e (fewer active layers) is summed in full and a longer e has
                         ' its extra entries ignored. When ConsiderOldLayer is set, e was taken
                         ' from Distances, so the counts agree.
-                        For i = 0 To CType(template, S001).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S001).Distances.Count, e.Count) - 1
                             ' Each pass adds one distance value. Order does not matter, since only
                             ' the total is used.
                             totale += e(i)
@@ -105,7 +104,7 @@ Partial Public Class MainWindow
                 Else
                     ' With an explicit position the sum always comes from e, whatever
                     ' ConsiderOlDistances says.
-                    For i = 0 To CType(template, S001).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S001).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     ' No centring term here, because the caller gives the position directly. PosX
@@ -141,7 +140,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S002).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S002).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -150,7 +149,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S002).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S002).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -314,7 +313,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S008).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S008).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -323,7 +322,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S008).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S008).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -354,7 +353,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S009).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S009).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -363,7 +362,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S009).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S009).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -394,7 +393,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S010).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S010).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -403,7 +402,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S010).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S010).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -459,7 +458,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S999).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S999).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -468,7 +467,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S999).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S999).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -499,7 +498,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, S998).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, S998).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -508,7 +507,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, S998).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, S998).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -561,7 +560,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, C000).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, C000).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -570,7 +569,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, C000).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, C000).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -606,7 +605,7 @@ Partial Public Class MainWindow
                         pos = chr.Position
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, X001).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X001).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -615,7 +614,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, X001).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X001).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -653,7 +652,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X002).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X002).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -663,7 +662,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X002).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X002).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -701,7 +700,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X003).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X003).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -712,7 +711,7 @@ Partial Public Class MainWindow
                     End If
 
                 Else
-                    For i = 0 To CType(template, X003).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X003).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -745,7 +744,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X004).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X004).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -755,7 +754,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X004).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X004).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -790,7 +789,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X005).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X005).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -800,7 +799,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X005).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X005).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -834,7 +833,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X006).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X006).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -844,7 +843,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X006).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X006).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -878,7 +877,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X007).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X007).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -888,7 +887,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X007).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X007).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -922,7 +921,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X008).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X008).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -931,7 +930,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, X008).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X008).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -1023,7 +1022,7 @@ Partial Public Class MainWindow
                         pos = chr.Position
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, X011).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X011).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1032,7 +1031,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, X011).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X011).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -1366,7 +1365,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X023).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X023).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1376,7 +1375,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X023).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X023).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -1413,7 +1412,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, X024).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, X024).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1423,7 +1422,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, X024).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, X024).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -1566,7 +1565,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M001).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M001).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1576,7 +1575,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M001).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M001).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     ' An explicit position adds the offset and the sum but no centring. PosX 40
@@ -1613,7 +1612,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M002).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M002).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1623,7 +1622,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M002).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M002).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1657,7 +1656,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M003).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M003).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1667,7 +1666,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M003).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M003).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1702,7 +1701,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M004).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M004).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1712,7 +1711,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M004).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M004).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1749,7 +1748,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M005).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M005).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1759,7 +1758,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M005).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M005).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1797,7 +1796,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M006).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M006).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1807,7 +1806,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M006).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M006).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1845,7 +1844,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M007).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M007).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1855,7 +1854,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M007).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M007).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1888,7 +1887,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M008).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M008).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1898,7 +1897,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M008).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M008).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1931,7 +1930,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M009).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M009).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1941,7 +1940,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M009).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M009).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -1979,7 +1978,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M010).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M010).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -1989,7 +1988,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M010).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M010).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2027,7 +2026,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M011).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M011).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2037,7 +2036,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M011).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M011).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2073,7 +2072,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M012).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M012).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2083,7 +2082,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M012).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M012).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2118,7 +2117,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M013).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M013).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2128,7 +2127,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M013).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M013).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2163,7 +2162,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M014).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M014).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2173,7 +2172,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M014).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M014).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2210,7 +2209,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M015).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M015).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2220,7 +2219,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M015).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M015).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2257,7 +2256,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M016).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M016).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2267,7 +2266,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M016).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M016).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2304,7 +2303,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M017).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M017).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2314,7 +2313,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M017).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M017).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2353,7 +2352,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M018).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M018).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2363,7 +2362,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M018).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M018).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2400,7 +2399,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M019).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M019).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2410,7 +2409,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M019).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M019).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2444,7 +2443,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M020).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M020).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2454,7 +2453,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M020).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M020).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2494,7 +2493,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + chr.OffsetOriginPosition.Height + totale + ((chr.Height - H) / 2)
 
                     Else
-                        For i = 0 To CType(template, M021).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, M021).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = chr.Position
@@ -2504,7 +2503,7 @@ Partial Public Class MainWindow
 
                     End If
                 Else
-                    For i = 0 To CType(template, M021).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, M021).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + chr.OffsetOriginPosition.Width + totale
@@ -2576,7 +2575,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, P014).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, P014).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -2585,7 +2584,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, P014).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, P014).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
@@ -2615,7 +2614,7 @@ Partial Public Class MainWindow
                         pos = c.Position
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     Else
-                        For i = 0 To CType(template, P015).Distances.Count - 1
+                        For i = 0 To Math.Min(CType(template, P015).Distances.Count, e.Count) - 1
                             totale += e(i)
                         Next
                         pos = c.Position
@@ -2624,7 +2623,7 @@ Partial Public Class MainWindow
                         p0y = pos.Y + totale + ((c.Height - H) / 2)
                     End If
                 Else
-                    For i = 0 To CType(template, P015).Distances.Count - 1
+                    For i = 0 To Math.Min(CType(template, P015).Distances.Count, e.Count) - 1
                         totale += e(i)
                     Next
                     p0x = PosX + totale
