@@ -80,6 +80,9 @@ Partial Public Class frmDiagnostic
                 indexY = InStr(LetteraM, "Y", CompareMethod.Text)
                 indexZ = InStr(LetteraM, "Z", CompareMethod.Text)
 
+                ' A failed command, or a reply without Y after X and Z after Y, leaves the labels
+                ' as they were.
+                If PlcRetVal <> 0 OrElse indexY <= lenghtString OrElse indexZ <= indexY Then Exit Sub
 
                 indexVelocityX = Val(Mid(LetteraM, lenghtString + 1, indexY - lenghtString - 1))
                 indexVelocityY = Val(Mid(LetteraM, indexY + 1, indexZ - indexY - 1))
