@@ -171,10 +171,9 @@ Partial Public Class frmDiagnostic
         Dim files As FileInfo() = Di.GetFiles()
 
         For Each fileInfo In files
-            ' This copy does not overwrite, so it relies on DIA-LOG having been deleted at the end
-            ' of the previous run. A leftover file makes it throw. GetFiles above also needs
-            ' PathSettings\Settings to exist.
-            System.IO.File.Copy(fileInfo.FullName, PathSettings & "\DIA-LOG\Settings\" & fileInfo.Name)
+            ' This copy overwrites a file left in DIA-LOG by a run that stopped before its final
+            ' delete. GetFiles above also needs PathSettings\Settings to exist.
+            System.IO.File.Copy(fileInfo.FullName, PathSettings & "\DIA-LOG\Settings\" & fileInfo.Name, True)
         Next
 
         Dim vi As FileVersionInfo
@@ -185,21 +184,21 @@ Partial Public Class frmDiagnostic
         Try
             vi = FileVersionInfo.GetVersionInfo(PathSettings & "\COMCNC.DLL")
             File.WriteAllText(PathSettings & "\DIA-LOG\ComCncDLLVersion.txt", vi.ToString())
-            File.Copy(PathSettings & "\COMCNC.INI", PathSettings & "\DIA-LOG\COMCNC.INI")
+            File.Copy(PathSettings & "\COMCNC.INI", PathSettings & "\DIA-LOG\COMCNC.INI", True)
         Catch ex As Exception
         End Try
 
         Try
             vi = FileVersionInfo.GetVersionInfo(PathSettings & "\intrp32.DLL")
             File.WriteAllText(PathSettings & "\DIA-LOG\intrp32DLLVersion.txt", vi.ToString())
-            File.Copy(PathSettings & "\intrp32.INI", PathSettings & "\DIA-LOG\intrp32.INI")
+            File.Copy(PathSettings & "\intrp32.INI", PathSettings & "\DIA-LOG\intrp32.INI", True)
         Catch ex As Exception
         End Try
         Try
             vi = FileVersionInfo.GetVersionInfo(PathSettings & "\dorvoNix.DLL")
             File.WriteAllText(PathSettings & "\DIA-LOG\dorvoNixDLLVersion.txt", vi.ToString())
-            File.Copy(PathSettings & "\dorvoNix.CFG", PathSettings & "\DIA-LOG\dorvoNix.CFG")
-            File.Copy(PathSettings & "\BIARC.DAT", PathSettings & "\DIA-LOG\BIARC.DAT")
+            File.Copy(PathSettings & "\dorvoNix.CFG", PathSettings & "\DIA-LOG\dorvoNix.CFG", True)
+            File.Copy(PathSettings & "\BIARC.DAT", PathSettings & "\DIA-LOG\BIARC.DAT", True)
         Catch ex As Exception
         End Try
         ' Optional files are copied only when present and overwrite older copies.
@@ -279,9 +278,9 @@ Partial Public Class frmDiagnostic
         End Try
 
         Try
-            System.IO.File.Copy(PathSettings & "\dorvoNix.DLL", PathSettings & "\DIA-LOG\dorvoNix.DLL")
-            System.IO.File.Copy(PathSettings & "\dorvoNix.CFG", PathSettings & "\DIA-LOG\dorvoNix.CFG")
-            System.IO.File.Copy(PathSettings & "\BIARC.DAT", PathSettings & "\DIA-LOG\BIARC.DAT")
+            System.IO.File.Copy(PathSettings & "\dorvoNix.DLL", PathSettings & "\DIA-LOG\dorvoNix.DLL", True)
+            System.IO.File.Copy(PathSettings & "\dorvoNix.CFG", PathSettings & "\DIA-LOG\dorvoNix.CFG", True)
+            System.IO.File.Copy(PathSettings & "\BIARC.DAT", PathSettings & "\DIA-LOG\BIARC.DAT", True)
         Catch ex As Exception
         End Try
 
