@@ -200,6 +200,8 @@ Public Class frmOffsetTastatore
     End Sub
 
     Private Sub cmdAutoAdj_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdAutoAdj.Click
+        ' After Save a later probe can still turn the box into "EMERGENCY", which is no offset.
+        If Not IsNumeric(txtValue.Text) Then Exit Sub
         If MsgBox("ATTENZIONE! Questa operazione potrebbe cambiare completamente la configurazione della macchina!" & vbCrLf & "WARNING! This operation could change completely the machine calibration!" & vbCrLf & vbCrLf & "Sei sicuro di voler applicare permanentemente queste modifiche ? / Are you sure you want to permanently apply these changes ?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.Critical, "Warning") = MsgBoxResult.No Then Exit Sub
 
         ' confermato
@@ -231,6 +233,9 @@ Public Class frmOffsetTastatore
     End Sub
 
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdSave.Click
+
+        ' Before probing the box holds "...", and after a failed probe "EMERGENCY"; neither is saved.
+        If Not IsNumeric(txtValue.Text) Then Exit Sub
 
         Dim MSettings As New MachineModel(True)
         With MSettings
