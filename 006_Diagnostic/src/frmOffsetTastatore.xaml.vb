@@ -207,9 +207,9 @@ Public Class frmOffsetTastatore
         ' confermato
         'aggiungo ErrOffset a tutti gli utensili non a tastatore
         Dim ErrOffset As Double
-        ' PrevOffset is the value read when the window loaded, so the correction is the change
-        ' from that value. Example: previous 12.50 and new 12.80 give -0.30, which is added to
-        ' every non-probe tool.
+        ' PrevOffset is the offset the tools were last adjusted to (at first the value read when
+        ' the window loaded), so the correction is the change from that value. Example: previous
+        ' 12.50 and new 12.80 give -0.30, which is added to every non-probe tool.
         ErrOffset = PrevOffset - CDbl(txtValue.Text)
 
         Dim l_tools As New List(Of Tools)
@@ -224,6 +224,7 @@ Public Class frmOffsetTastatore
                 l_tools(u).WriteToXml(PathSettings & "\Settings\" & "Tools.xml")
             End If
         Next
+        PrevOffset = CDbl(txtValue.Text)
 
         MsgBox("Correzioni completate / Adjustment completed", MsgBoxStyle.OkOnly + MsgBoxStyle.Information)
 
