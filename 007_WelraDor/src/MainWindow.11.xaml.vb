@@ -19,14 +19,30 @@ Partial Public Class MainWindow
 
         Dim xmlDoc As XDocument = XDocument.Load(VariabiliGlobali.PathSettings & "\settings\machinemodels.xml")
 
+        ' Nothing is cleared or saved unless every entry below converts and a node carries the
+        ' model name.
+        If Not IsNumeric(updXAxisHome.Text) Or Not IsNumeric(updYAxisHome.Text) Or Not IsNumeric(updXAxisHomeRight.Text) Or _
+            Not IsNumeric(updZAxisHome.Text) Or Not IsNumeric(updZAxisHome2.Text) Or _
+            Not IsNumeric(updMinBorderDistCW.Text) Or Not IsNumeric(updMinBorderDistCCW.Text) Or _
+            Not IsNumeric(updBladeDepth.Text) Or Not IsNumeric(updVGrooveDepth.Text) Or _
+            Not IsNumeric(upd2HeadX.Text) Or Not IsNumeric(upd2HeadY.Text) Or Not IsNumeric(updCameraX.Text) Or Not IsNumeric(updCameraY.Text) Or _
+            Not IsNumeric(updHeadUp.Text) Or Not IsNumeric(updHeadDown.Text) Or _
+            Not IsNumeric(updHeadChPosX.Text) Or Not IsNumeric(updHeadChPosY.Text) Or Not IsNumeric(updBladeChPosX.Text) Or Not IsNumeric(updBladeChPosY.Text) Or _
+            Not IsNumeric(updStepRatioX.Text) Or Not IsNumeric(updStepRatioY.Text) Or Not IsNumeric(updOffsetTast.Text) Or _
+            Not IsNumeric(updStepRatioC.Text) Or Not IsNumeric(updStepRatioU.Text) Or Not IsNumeric(updStepRatioV.Text) Or _
+            Not IsNumeric(cboCameraOrient.Text) Or _
+            Not xmlDoc.Descendants("MachineModels").Any(Function(n) n.Element("Model").Value = txtMachineModel.Text) Then
+            MsgBox(Lingua.MLingua(41, "*Invalid values"))
+            Exit Sub
+        End If
+
         For Each foundedNode As Object In xmlDoc.Descendants("MachineModels")
             ' Only the first node marked Selected is cleared. Any other selected nodes stay as
             ' they are.
             If foundedNode.Element("Selected").Value Then
                 foundedNode.Element("Selected").SetValue(False)
-                ' The clear is saved before the model is searched. If a later CDbl or CInt throws,
-                ' or no model matches txtMachineModel.Text, the file is left with no model
-                ' selected.
+                ' The clear is saved before the model is searched; the check above has made sure
+                ' that a model matches txtMachineModel.Text and that every value converts.
                 xmlDoc.Save(VariabiliGlobali.PathSettings & "\settings\machinemodels.xml")
                 Exit For
             End If
