@@ -22,6 +22,8 @@ Partial Public Class frmDiagnostic
 
 
         PlcRetVal = CallTxCnc("%51 XYZ" + vbCr, PlcResponse)
+        ' A failed command leaves the boxes as they were, as the axis speeds do.
+        If PlcRetVal <> 0 Then Exit Sub
         TmpStr = PlcResponse.ToString
         ' With no comma, InStr returns 0 and the Mid length goes negative, so Mid throws and the
         ' handler ends with an exception.
