@@ -40,6 +40,32 @@ namespace dorvoNix.Tests
         }
 
         [Fact]
+        public void ParseCmd_G52_VSullaTesta0RestaVComeG54()
+        {
+            beldenoISOClass.Init(Comune.Cartella());
+            beldenoISOClass.nDecIn = '.';
+            beldenoISOClass.nDecOut = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator[0];
+            beldenoISOClass.board = beldenoISOClass.TBoardType.BOARDTYPE_T1100_6_EXT_IP;
+            byte testa = beldenoISOClass.fTesta;
+            try
+            {
+                string c;
+                beldenoISOClass.fTesta = 0;
+                Traduci("G54 V", out c);
+                Assert.Equal("G52 V", c);
+                Traduci("G52 V10", out c);
+                Assert.Equal("G56 V-10.000", c);
+                beldenoISOClass.fTesta = 1;
+                Traduci("G52 V10", out c);
+                Assert.Equal("G56 U-10.000", c);
+            }
+            finally
+            {
+                beldenoISOClass.fTesta = testa;
+            }
+        }
+
+        [Fact]
         public void InTxCnc_RigheDelProgrammaTradotteENumerateNelFileIso()
         {
             beldenoISOClass.Init(Comune.Cartella());

@@ -479,12 +479,12 @@ namespace dorvoNix
                                 if (ip_ConvRigaASCII_NUM(out f, Comando, "V") == 1)
                                 {
                                     stmp = "";
-                                    // Program V maps to U on head 0 and stays V on head 1. This is
-                                    // the opposite of the G50 and G54 mappings.
+                                    // Program V stays V on head 0 and maps to U on head 1, as in
+                                    // the G50 and G54 mappings.
                                     if (beldenoISOClass.fTesta == 0)
-                                        stmp = " U" + (-f).ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
-                                    else if (beldenoISOClass.fTesta == 1)
                                         stmp = " V" + (-f).ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
+                                    else if (beldenoISOClass.fTesta == 1)
+                                        stmp = " U" + (-f).ToString(beldenoISOClass.fDEC).Replace(beldenoISOClass.nDecOut, beldenoISOClass.nDecIn);
                                     tmp += stmp;
                                     ok = true;
                                 }
