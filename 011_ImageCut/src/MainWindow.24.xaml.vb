@@ -151,16 +151,21 @@ Partial Public Class MainWindow
                     End If
 
                     Dim Process = "WEBCAM"
-                    ' This waits, without a limit, until a process whose name contains WEBCAM
-                    ' exists.
-                    Do
+                    ' This waits up to 8 seconds, polling every 0.4 s as cmdStartWebCam_Click
+                    ' waits for the camera, until a process whose name contains WEBCAM exists.
+                    ' Without one the reading is aborted.
+                    Dim WaitTimerStart As Double = DateAndTime.Timer
+                    Do While DateAndTime.Timer - WaitTimerStart < 8
                         Dim ProcessList() = System.Diagnostics.Process.GetProcesses()
                         For Each p In ProcessList
                             If p.ProcessName.ToString.ToUpper.Contains(Process) Then
                                 GoTo TROVATO
                             End If
                         Next
+                        Delay(0.4)
                     Loop
+                    AbortLettura(True)
+                    Exit Sub
 TROVATO:
                     Delay(2.8)
                     If RisultatoConnessione = 1 Then
