@@ -184,8 +184,8 @@ Partial Public Class MainWindow
                     Cal2svg(sfn)
                 End If
                 ' Timer counts seconds, so the loop waits at most about 15 s for semaforo.done
-                ' while pumping the dispatcher. After the timeout it goes on and reads Import.svg
-                ' anyway.
+                ' while pumping the dispatcher. After the timeout it goes on, and a conversion that
+                ' left no Import.svg ends the import with a message.
                 Dim timeout As Long = Microsoft.VisualBasic.DateAndTime.Timer
                 While System.IO.File.Exists(My.Application.Info.DirectoryPath & "\semaforo.done") = False And Microsoft.VisualBasic.DateAndTime.Timer - timeout < 15
                     DoEvents(Me.Dispatcher)
@@ -193,6 +193,10 @@ Partial Public Class MainWindow
                 ' From here sfn names the converted file, while sfile still holds the user's file
                 ' for the title and Info.
                 sfn = My.Application.Info.DirectoryPath & "\Import.svg"
+                If Not System.IO.File.Exists(sfn) Then
+                    MsgBox("Import failed" & vbCrLf & "Filename:#" & sfile & "#", MsgBoxStyle.Critical)
+                    Return
+                End If
             Catch ex As Exception
                 MsgBox(ex.Message)
                 Return

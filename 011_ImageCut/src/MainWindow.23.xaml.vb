@@ -186,6 +186,11 @@ Partial Public Class MainWindow
                 filename = My.Application.Info.DirectoryPath & "\Import.svg"
                 IO.File.WriteAllText(My.Application.Info.DirectoryPath & "\semaforo.done", "")
             End If
+            ' A conversion that left no Import.svg ends the import with a message.
+            If Not IO.File.Exists(filename) Then
+                MsgBox("Import failed" & vbCrLf & "Filename:#" & FDD.Path & "#", MsgBoxStyle.Critical)
+                Exit Sub
+            End If
             Dim converter As New SharpVectors.Converters.FileSvgConverter(settings)
 
             Try
