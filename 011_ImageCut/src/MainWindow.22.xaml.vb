@@ -44,13 +44,6 @@ Partial Public Class MainWindow
     Private Sub OpenSVG(Rotated As Boolean, Optional NomeFile As String = "")
         Dim sfn As String
         Dim MyConverter As FileSvgConverter
-        listaLetture.Clear()
-        listaPosTeoricheCrocini.Clear()
-        CanvasPP.Children.Clear()
-        MyPassP.PassElements.Clear()
-        MyPassP.FaceDownCut = False
-        UNDO = False
-        addStepToUndoRedoList(True)
         Dim drawSettings As New WpfDrawingSettings
         drawSettings.IncludeRuntime = False
         drawSettings.TextAsGeometry = True
@@ -109,6 +102,13 @@ Partial Public Class MainWindow
         Else
             sfn = NomeFile
         End If
+        listaLetture.Clear()
+        listaPosTeoricheCrocini.Clear()
+        CanvasPP.Children.Clear()
+        MyPassP.PassElements.Clear()
+        MyPassP.FaceDownCut = False
+        UNDO = False
+        addStepToUndoRedoList(True)
         CrociniPosizioneRelativaAdAngoli.Clear()
         Dim sfile As String = sfn
         RegistraLastLoaded(sfn)

@@ -50,16 +50,6 @@ Partial Public Class MainWindow
     ''' per piece holding its four marks and the shifted pass copies.
     ''' </summary>
     Private Sub OpenSVG_DIMA(Optional DoppioFoglio As Boolean = False)
-        listaLetture.Clear()
-        VariabiliGlobali.listaPosTeoricheCrocini.Clear()
-
-        CanvasPP.Children.Clear()
-
-        VariabiliGlobali.MyPassP.PassElements.Clear()
-
-        VariabiliGlobali.UNDO = False
-        addStepToUndoRedoList(True)
-
         Dim lw, lh As Double
 
 
@@ -94,6 +84,15 @@ Partial Public Class MainWindow
             MsgBox("Invalid file format" & vbCrLf & "Filename:#" & filename & "#", MsgBoxStyle.Critical)
             Exit Sub
         End If
+        listaLetture.Clear()
+        VariabiliGlobali.listaPosTeoricheCrocini.Clear()
+
+        CanvasPP.Children.Clear()
+
+        VariabiliGlobali.MyPassP.PassElements.Clear()
+
+        VariabiliGlobali.UNDO = False
+        addStepToUndoRedoList(True)
         addTo10Recent(filename & "/n")
 
 
