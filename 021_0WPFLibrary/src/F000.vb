@@ -73,7 +73,8 @@ Public Class F000
         Me.Width = W
         Me.Height = H
 
-        Call Redraw(W, H, CornerW, CornerH, Me.OriginalCornerPath, NLayer, Distances)
+        ' No corner is loaded here, so the panel is drawn only by a later Redraw that gets one.
+        If Me.OriginalCornerPath IsNot Nothing Then Call Redraw(W, H, CornerW, CornerH, Me.OriginalCornerPath, NLayer, Distances)
     End Sub
 
     Public Sub New(ByVal W As Double,
@@ -103,7 +104,7 @@ Public Class F000
         Me.Width = W
         Me.Height = H
 
-        Call Redraw(W, H, CornerW, CornerH, Me.OriginalCornerPath, NLayer, Distances, ox, oy)
+        If Me.OriginalCornerPath IsNot Nothing Then Call Redraw(W, H, CornerW, CornerH, Me.OriginalCornerPath, NLayer, Distances, ox, oy)
     End Sub
 
     Public Sub New(ByVal W As Double,
