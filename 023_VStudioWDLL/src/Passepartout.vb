@@ -148,11 +148,11 @@ Public Class Passepartout
     ''' <summary>
     ''' Returns the far right and bottom edges of the openings, each measured from the origin as
     ''' position plus bottom bounds. Example: an opening at X 50 with width 200 gives 250. With no
-    ''' openings both values stay at -10000, and the WPF Size constructor throws on negative sizes.
+    ''' openings both values stay at 0, which keeps them non-negative as Size requires.
     ''' </summary>
     Public Function GetGlobalBounds() As Size
-        Dim X As Double = -10000
-        Dim Y As Double = -10000
+        Dim X As Double = 0
+        Dim Y As Double = 0
         For Each elem As PassElement In PassElements
             If elem.Position.X + elem.bottomBoundsreal.Width > X Then
                 X = elem.Position.X + elem.bottomBoundsreal.Width
