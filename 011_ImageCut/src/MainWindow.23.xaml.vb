@@ -179,6 +179,8 @@ Partial Public Class MainWindow
 
             End If
             If filename.ToUpper.EndsWith("PDF") Then
+                ' As in the XML branch, an Import.svg left by an earlier import is removed first.
+                IO.File.Delete(My.Application.Info.DirectoryPath & "\Import.svg")
                 Using pdfProc As Process = Process.Start(My.Application.Info.DirectoryPath & "\PDF2SVG", Chr(34) & filename & Chr(34))
                     pdfProc.WaitForExit()
                 End Using
