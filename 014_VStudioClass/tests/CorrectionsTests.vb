@@ -47,6 +47,23 @@ Public Class CorrectionsTests
     End Sub
 
     <Fact>
+    Public Sub FaceDownAdjustmentsOfAMergedEntryAreKept()
+        Using f As New Fixture(True)
+            OldFiles(f)
+            f.Write("CUTTINGPARAMETER.XML", Fixture.Doc("CuttingParameter",
+                "Key=M1_T45RED_R|MatCode=M1|ToolCode=T45RED|StartAdjustment=0|" & CP.Replace("ExternalAdjustmentX=0", "ExternalAdjustmentX=0.5").Replace("ExternalAdjustmentY=0", "ExternalAdjustmentY=-0.25"),
+                "Key=M1_T45RED_N|MatCode=M1|ToolCode=T45RED|StartAdjustment=0|" & CP.Replace("ExternalAdjustmentX=0", "ExternalAdjustmentX=0.125")))
+            MatDBCorrections.LoadFromFile(f.PathOf("MatdbCorrections.xml"))
+            ' The face-down and face-up entries of one material and tool become one entry.
+            Dim merged = CuttingParameter.loadMatDet(f.PathOf("CUTTINGPARAMETER.XML")).Single(Function(c) c.MatCode = "M1")
+            Assert.Equal("M1_T45RED", merged.Key)
+            Assert.Equal(0.125, merged.ExternalAdjustmentX)
+            Assert.Equal(0.5, merged.ExternalAdjustmentXFDCut)
+            Assert.Equal(-0.25, merged.ExternalAdjustmentYFDCut)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MaterialCorrectionsFileIsMadeWithoutOldFiles()
         Using f As New Fixture(True)
             Dim p = f.PathOf("MatdbCorrections.xml")

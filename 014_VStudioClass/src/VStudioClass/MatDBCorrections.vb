@@ -997,10 +997,17 @@ Public Class MatDBCorrections
         Next
         Dim ListCP As New List(Of CuttingParameter)
         Dim ListCPFaceDown As New List(Of CuttingParameter)
+        ' A face-down "_R" entry is dropped below when its "_N" twin exists, so its face-down
+        ' adjustments go to the twin, which keeps them under the bare key. loadMatDet has already
+        ' moved a legacy "_R" entry's ExternalAdjustmentX/Y into the FDCut fields.
         For Each cp As CuttingParameter In ListCuttingParameter
             If cp.Key.EndsWith("_R") Then
-                cp.ExternalAdjustmentXFDCut = cp.ExternalAdjustmentX
-                cp.ExternalAdjustmentYFDCut = cp.ExternalAdjustmentY
+                For Each CpN As CuttingParameter In ListCuttingParameter
+                    If CpN.Key = cp.Key.Replace("_R", "_N") And CpN.MatCode = cp.MatCode Then
+                        CpN.ExternalAdjustmentXFDCut = cp.ExternalAdjustmentXFDCut
+                        CpN.ExternalAdjustmentYFDCut = cp.ExternalAdjustmentYFDCut
+                    End If
+                Next
             End If
         Next
         ' "_N" entries are always kept and renamed to the bare key below.
@@ -1055,6 +1062,8 @@ Public Class MatDBCorrections
                     ' "_FaceDownCut" parts.
                     CpXml.Element("Key").Value = CpXml.Element("Key").Value.ToString.Replace("_N", "").Replace("_R", "")
                     CpXml.Element("Description").Value = CpXml.Element("Description").Value.ToString.Replace("_FaceUpCut", "").Replace("_FaceDownCut", "")
+                    CpXml.Element("ExternalAdjustmentXFDCut").SetValue(Str(cp.ExternalAdjustmentXFDCut))
+                    CpXml.Element("ExternalAdjustmentYFDCut").SetValue(Str(cp.ExternalAdjustmentYFDCut))
                     Exit For
                 End If
             Next
