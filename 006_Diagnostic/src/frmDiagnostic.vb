@@ -218,6 +218,9 @@ Partial Public Class frmDiagnostic
         ' Other PLC types get no command and no state refresh.
         If macchina.PLCBy = EnumClass.PLCBYCODE.PPC Then
             PlcRetVal = CallTxCnc("%81 Q106" & Chr(13), PlcResponse)
+            ' A failed command, or a reply with nothing before its last character, leaves Q106 and
+            ' the states as they were.
+            If PlcRetVal <> 0 OrElse PlcResponse.Length < 2 Then Exit Sub
             ' The last character of the reply is dropped before the numeric conversion. A reply
             ' that is not a number makes this line throw.
             retvar = PlcResponse.ToString.Substring(0, PlcResponse.ToString.Length - 1)
