@@ -267,7 +267,12 @@ Partial Public Class MainWindow
                             ' default fill rule, EvenOdd.
                             pg.FillRule = DirectCast(ODGChild.Geometry, PathGeometry).FillRule
                             Dim pg3 As PathGeometry = pg.Clone ' --old
-                            If predott Then NPGPREV = pg.Clone()
+                            If predott Then
+                                NPGPREV = pg.Clone()
+                                ' The elements made from this fill-only path are the ones
+                                ' added to PassElements after this count.
+                                NPGPREVPassCount = CType(MyPassP, Passepartout).PassElements.Count
+                            End If
                             ' Figures whose source markup ends in "z" are closed with an
                             ' explicit segment back to their start point. pg must have the
                             ' same figures in the same order as the source.
@@ -293,7 +298,7 @@ Partial Public Class MainWindow
                             Dim toolcode As String
                             ' A stroke-only path with the same shape as the fill-only path
                             ' just before it does not become a new element. Its stroke colour
-                            ' only sets the cut type and tool of the element already made from
+                            ' only sets the cut type and tool of the elements already made from
                             ' that fill. pg3 and NPGPREV are both taken before closing
                             ' segments, the transform and OffsetY are applied, so the two
                             ' shapes are compared at the same stage.
@@ -325,11 +330,13 @@ Partial Public Class MainWindow
                                         End If
                                     End If
                                     toolcode = FunzioniGeneriche.GetToolDefaultPerTipoTaglio(CurType)
-                                    ' The element made from the previous fill-only path is
-                                    ' taken to be the last one in PassElements, and
-                                    ' PassElements must not be empty here.
-                                    CType(MyPassP, Passepartout).PassElements(CType(MyPassP, Passepartout).PassElements.Count - 1).Apertures(0).CutType = CurType
-                                    CType(MyPassP, Passepartout).PassElements(CType(MyPassP, Passepartout).PassElements.Count - 1).Apertures(0).UtensileCode = toolcode
+                                    ' Every element made from the previous fill-only path, one
+                                    ' per kept figure, gets the cut type and tool. A path whose
+                                    ' figures were all dropped made none, so none is changed.
+                                    For k As Integer = NPGPREVPassCount To CType(MyPassP, Passepartout).PassElements.Count - 1
+                                        CType(MyPassP, Passepartout).PassElements(k).Apertures(0).CutType = CurType
+                                        CType(MyPassP, Passepartout).PassElements(k).Apertures(0).UtensileCode = toolcode
+                                    Next
                                     colore = Nothing
                                 End If
                                 NPGPREV = Nothing

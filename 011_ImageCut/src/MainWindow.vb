@@ -75,6 +75,7 @@ Partial Public Class MainWindow
     Private listaLetture As New List(Of Lettura) 'la lista di persort dei crocini, le misure e le altezze (se possibile)
 
     Private NPGPREV As System.Windows.Media.PathGeometry
+    Private NPGPREVPassCount As Integer
     Private PrevNoStroke As Boolean
 
     Private ODG As Object
