@@ -171,7 +171,7 @@ Partial Public Class MainWindow
 
             If Not AssiReady Then
                 ' A CNCException is shown to the operator and appended to Emergency.log. Any other
-                ' exception from Roxy ends the attempt without a message.
+                ' exception from Roxy ends the attempt with its message shown, as cmdRoxy_Click does.
                 Try
                     Roxy()
                 Catch cncEx As CNCException
@@ -180,7 +180,9 @@ Partial Public Class MainWindow
                     MsgBx.ShowDialog()
                     File.AppendAllText(LavorazioneShared.VSettings.DataRecordingPath & "\Emergency.log", Now.ToShortDateString & " " & Now.ToLongTimeString & " - " & cncEx.Description.ToString & " | " & cncEx.Message.ToString & vbCrLf)
                 Catch ex As Exception
-
+                    Dim MsgBx As New frmEmergenza
+                    MsgBx.Mess = ex.Message
+                    MsgBx.ShowDialog()
                 End Try
             End If
         End If
