@@ -7,7 +7,7 @@ Public Class frmWindowOpening
     Private _LGap As Double
 
     Public Sub New()
-        ToolCodeO = VariabiliGlobali.VSettings.PerforatingCutTool
+        ToolCodeO = VariabiliGlobali.VSettings.CutTool
         ToolCodeP = VariabiliGlobali.VSettings.PerforatingCutTool
         InitializeComponent()
     End Sub
