@@ -101,13 +101,12 @@ Partial Public Class MainWindow
         frmSize.ShowDialog()
 
 
-        ' Counted before the selection is deleted, then used at the end to reselect that many
-        ' children from the end of CanvasPP.Children.
-        Dim NumSelEl As Integer = VariabiliGlobali.selectedElements.Count
-
         If frmSize.ok = True Then
 
             cmdElimina_Click(Me, Nothing)
+            ' Children left after the delete. The end reselects every child added after this, the
+            ' new shapes or the group images that replace them.
+            Dim baseCount As Integer = CanvasPP.Children.Count
 
             Dim NewObj As New List(Of PassElement)
 
@@ -437,9 +436,8 @@ Partial Public Class MainWindow
 
             DeselectAll()
 
-            ' Index 1 is the last child, so this reselects the NumSelEl most recently added
-            ' children.
-            For index As Integer = 1 To NumSelEl Step 1
+            ' Index 1 is the last child, so this reselects the children added since baseCount.
+            For index As Integer = 1 To CanvasPP.Children.Count - baseCount Step 1
                 SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - index), False)
             Next
         End If

@@ -60,9 +60,6 @@ Partial Public Class MainWindow
         frmScelta.TipoDiTaglio = ""
         frmScelta.ShowDialog()
 
-        ' zz is counted before cmdElimina_Click runs. At the end, the last zz canvas children are
-        ' reselected, which relies on the rebuilt pieces having been appended to the canvas last.
-        Dim zz As Integer = VariabiliGlobali.selectedElements.Count
         ' When the dialog returns no code, nothing is rebuilt, but the undo step recorded above
         ' remains.
         If frmScelta.ChosenCode <> "" Then
@@ -96,6 +93,10 @@ Partial Public Class MainWindow
 
             'Elimina i PassElement selezionati
             cmdElimina_Click(Me, Nothing)
+            ' zz is counted after cmdElimina_Click runs. At the end, every canvas child added after
+            ' it is reselected, which relies on the rebuilt pieces, or the group images that
+            ' replace them, having been appended to the canvas last.
+            Dim zz As Integer = CanvasPP.Children.Count
 
             Dim NewPassElements As New List(Of PassElement)
 
@@ -342,7 +343,7 @@ Partial Public Class MainWindow
             DeselectAll()
 
             'Riseleziono gli ultimi PassElements
-            For i = 1 To zz
+            For i = 1 To CanvasPP.Children.Count - zz
                 SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - i), False)
             Next
 

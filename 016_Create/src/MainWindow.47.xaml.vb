@@ -343,15 +343,15 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Rebuilds every selected element with the layers and cut types NewLayers gives for it, as
     ''' changeLayersMulti does: one undo step, tools kept where they fit the new cut type, groups
-    ''' remade and the same number of elements selected again.
+    ''' remade and the new elements or their group images selected again.
     ''' </summary>
     Private Sub CambiaLayerSelezione(ByVal NewLayers As Func(Of PassElement, Tuple(Of List(Of Short), List(Of EnumClass.TypeOfCut))))
         addStepToUndoRedoList(True)
         VariabiliGlobali.UNDO = False
         ScatenaSelectionChangedComboBox = False
-        Dim selCount As Integer = VariabiliGlobali.selectedElements.Count
         Dim oldPasses As New List(Of PassElement)(SelectedPassElements)
         cmdElimina_Click(Me, Nothing)
+        Dim baseCount As Integer = CanvasPP.Children.Count
         VariabiliGlobali.UNDO = False
         Dim newPasses As New List(Of PassElement)
         For Each pe As PassElement In oldPasses
@@ -405,7 +405,7 @@ Partial Public Class MainWindow
         Catch ex As Exception
         End Try
         DeselectAll()
-        For j As Integer = 1 To selCount
+        For j As Integer = 1 To CanvasPP.Children.Count - baseCount
             SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - j), False)
         Next
         AutoSize(False)

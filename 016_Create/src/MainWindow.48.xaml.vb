@@ -28,11 +28,14 @@ Partial Public Class MainWindow
             PEsselect.Add(pp)
         Next
         Dim nuov As New List(Of PassElement)
-        Dim countsel As Integer = VariabiliGlobali.selectedElements.Count
+        Dim countsel As Integer
         ' An empty TemplateScelto means no template was picked. Nothing is deleted or drawn, but
         ' regrouping and label refresh still run.
         If sceta.TemplateScelto <> "" Then
             cmdElimina_Click(Me, Nothing)
+            ' Children left after the delete. Every child added after this, the new shapes or
+            ' the group images that replace them, is reselected at the end.
+            countsel = CanvasPP.Children.Count
             For Each pp As PassElement In PEsselect
                 Dim w1 As Double = pp.ObjTemplate.width
                 Dim h1 As Double = pp.ObjTemplate.height
@@ -136,7 +139,7 @@ Partial Public Class MainWindow
         End Try
         If sceta.TemplateScelto <> "" Then
             DeselectAll()
-            For i As Integer = 1 To countsel
+            For i As Integer = 1 To CanvasPP.Children.Count - countsel
 
                 SelectUIElement(CanvasPP.Children(CanvasPP.Children.Count - i), False)
             Next
