@@ -17,8 +17,8 @@ Partial Public Class MainWindow
     ''' then rebuilt to match.
     ''' </summary>
     Private Sub chkL_Click(sender As Object, e As RoutedEventArgs)
-        ' Kept False while this handler changes combo boxes itself. It is set back to True only
-        ' after the whole rebuild succeeds.
+        ' Kept False while this handler changes combo boxes itself. It is set back to True after
+        ' the rebuild, also when the rebuild fails.
         ScatenaSelectionChangedComboBox = False
         ' The undo step is recorded before any level control is changed.
         addStepToUndoRedoList(True)
@@ -154,7 +154,9 @@ Partial Public Class MainWindow
             UNDO = True
             ScatenaSelectionChangedComboBox = True
         Catch ex As Exception
+            MsgBox(ex.Message)
             UNDO = True
+            ScatenaSelectionChangedComboBox = True
         End Try
     End Sub
 
