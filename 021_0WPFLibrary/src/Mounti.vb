@@ -332,6 +332,10 @@ Public Class M001 ' Cut
         newM.P1 = Me.P1
         newM.P2 = Me.P2
         newM.P3 = Me.P3
+        newM.Cuttable = Me.Cuttable
+        newM.WithParameters = Me.WithParameters
+        newM.LargeVG = Me.LargeVG
+        newM.UseSeXSeY = Me.UseSeXSeY
 
         newM.PathGeo.Clear()
         newM.Distances.Clear()
@@ -714,6 +718,10 @@ Public Class M002 ' Cut
         newM.P1 = Me.P1
         newM.P2 = Me.P2
         newM.P3 = Me.P3
+        newM.Cuttable = Me.Cuttable
+        newM.WithParameters = Me.WithParameters
+        newM.LargeVG = Me.LargeVG
+        newM.UseSeXSeY = Me.UseSeXSeY
 
         newM.PathGeo.Clear()
         newM.Distances.Clear()
@@ -1087,6 +1095,10 @@ Public Class M003 ' Cut
         newM.P1 = Me.P1
         newM.P2 = Me.P2
         newM.P3 = Me.P3
+        newM.Cuttable = Me.Cuttable
+        newM.WithParameters = Me.WithParameters
+        newM.LargeVG = Me.LargeVG
+        newM.UseSeXSeY = Me.UseSeXSeY
 
         newM.PathGeo.Clear()
         newM.Distances.Clear()
