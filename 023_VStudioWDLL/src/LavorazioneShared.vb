@@ -994,9 +994,9 @@ Public Class LavorazioneShared
         Bloccaggio(EnumClass.Bloccaggi.T64_RitiraOnStartPezzo, EnumClass.Stazioni.Left, False)
         ' T6 is part of the single-line If and is sent only on two-station machines.
         If Machine.Stations = 2 Then Bloccaggio(EnumClass.Bloccaggi.T64_RitiraOnStartPezzo, EnumClass.Stazioni.Right, False) : OutCommand("T6")
-        ' Sent directly, so Machine.lastAcc is not updated. A later Accelerazione call whose text
-        ' equals the old lastAcc will not resend.
-        OutCommand("@57 X400 Y400 Z350")
+        ' Sent directly, so Machine.lastAcc is set to it here; a later Accelerazione call then
+        ' resends any other acceleration.
+        OutCommand("@57 X400 Y400 Z350") : Machine.lastAcc = "@57 X400 Y400 Z350"
         OutCommand("@3X2Y2") : OutCommand("@4X2Y2")
         OutCommand("@6X1Y1Z0")
         OutCommand("G51 X+ Y+ Z+ F" & Machine.Velocità_Roxy)   'INIZIO RICERCA ZERI FORZANDO L'HOME
