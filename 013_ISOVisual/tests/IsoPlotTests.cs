@@ -1,9 +1,15 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Reflection;
+using System.Text;
+using System.Threading;
 using System.Windows.Forms;
 using System.Windows.Forms.DataVisualization.Charting;
+using Timer = System.Windows.Forms.Timer;
 using Xunit;
 
 namespace ISOVisual.Tests
@@ -139,6 +145,41 @@ namespace ISOVisual.Tests
                 Call(f, "xZToolStripMenuItem_Click");
                 Chart chart = Plot(f, "G00 X0 Y50 Z0", "G01 X10 Y60 Z-3");
                 Assert.Equal(-3.0, chart.Series[0].Points.Single().YValues[0]);
+            }
+        }
+
+        [Fact]
+        public void MachinePositionMarkReadsThePointOfTheReply()
+        {
+            // An Italian Windows (decimal comma) polls a machine that writes its numbers with a point.
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            TcpListener machine = new TcpListener(IPAddress.Loopback, 0);
+            machine.Start();
+            try
+            {
+                Thread.CurrentThread.CurrentCulture = new CultureInfo("it-IT");
+                using (Form1 f = new Form1())
+                using (TcpClient client = new TcpClient())
+                {
+                    client.Connect(IPAddress.Loopback, ((IPEndPoint)machine.LocalEndpoint).Port);
+                    using (TcpClient link = machine.AcceptTcpClient())
+                    {
+                        byte[] reply = Encoding.ASCII.GetBytes("ASSI;12.5;0;0;1;1;7.25;0;0;1;1");
+                        link.GetStream().Write(reply, 0, reply.Length);
+                        SetField(f, "client", client);
+                        Call(f, "timer2_Tick_1");
+                    }
+                    // The trace point and the strip lines that mark it stand at X 12.5, Y 7.25.
+                    Chart chart = (Chart)Field(f, "chart1");
+                    Assert.Equal(12.5, chart.Series[4].Points.Single().XValue, 3);
+                    Assert.Equal(12.5, chart.ChartAreas[0].AxisX.StripLines.Single().IntervalOffset, 3);
+                    Assert.Equal(7.25, chart.ChartAreas[0].AxisY.StripLines.Single().IntervalOffset, 3);
+                }
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+                machine.Stop();
             }
         }
     }

@@ -587,7 +587,7 @@ namespace ISOVisual
                 // strip is cleared first so only the latest position is shown.
                 System.Windows.Forms.DataVisualization.Charting.StripLine xx = new System.Windows.Forms.DataVisualization.Charting.StripLine();
                 xx.Interval = 0f;
-                xx.IntervalOffset = Single.Parse(words[1]);
+                xx.IntervalOffset = Single.Parse(words[1].Replace(nDecIn, nDecOut));
                 xx.StripWidth = 1f;
                 xx.BackColor = System.Drawing.Color.Blue;
                 chart1.ChartAreas[0].AxisX.StripLines.Clear();
@@ -597,11 +597,11 @@ namespace ISOVisual
                 xy.Interval = 0f;
                 if (piano == 0)
                 {
-                    xy.IntervalOffset = Single.Parse(words[6]);
+                    xy.IntervalOffset = Single.Parse(words[6].Replace(nDecIn, nDecOut));
                 }
                 else if (piano == 1)
                 {
-                    xy.IntervalOffset = Single.Parse(words[11]);
+                    xy.IntervalOffset = Single.Parse(words[11].Replace(nDecIn, nDecOut));
                 }
                 xy.StripWidth = 1f;
                 xy.BackColor = System.Drawing.Color.Blue;
