@@ -15,7 +15,8 @@ using Xunit;
 namespace ISOVisual.Tests
 {
     /// <summary>
-    /// The ISO plot job: the file is read again and drawn by timer1_Tick, as "Load ISO" and "Replot" start it.
+    /// The ISO plot job: the file is read again and drawn by timer1_Tick, as "Load ISO" and "Replot" start it;
+    /// the machine's position drawn from its ASSI reply; and the ISO program written from a DXF drawing.
     /// </summary>
     [Collection("X display")]
     public class IsoPlotTests
@@ -180,6 +181,43 @@ namespace ISOVisual.Tests
             {
                 Thread.CurrentThread.CurrentCulture = culture;
                 machine.Stop();
+            }
+        }
+
+        [Fact]
+        public void CompensatedLongArcKeepsItsLongWayRound()
+        {
+            // An arc of R10 round (0,0) from 0 to 270 degrees (counter-clockwise, the long way), then
+            // a line turning right by 45 degrees, converted with a tool offset of 1 to the right: the
+            // inner corner pulls the arc's end back a little, and it still sweeps about 268 degrees.
+            string dir = Path.Combine(Path.GetTempPath(), "isovisual_dxf_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Path.Combine(dir, "DXF"));
+            try
+            {
+                foreach (string part in new[] { "InitProg", "EndProg", "PreG0", "PostG0" })
+                    File.WriteAllText(Path.Combine(dir, "DXF", part + ".iso"), "");
+                string dxf = Path.Combine(dir, "pezzo.dxf");
+                File.WriteAllLines(dxf, new[] { "0", "SECTION", "2", "ENTITIES",
+                    "0", "ARC", "10", "0.0", "20", "0.0", "40", "10.0", "50", "0.0", "51", "270.0",
+                    "0", "LINE", "10", "0.0", "20", "-10.0", "11", "20.0", "21", "-30.0",
+                    "0", "ENDSEC", "0", "EOF" });
+
+                Type conv = typeof(Form1).Assembly.GetType("CNC.DXF_ISO");
+                Type optType = conv.GetNestedType("optionDXF");
+                object opt = Activator.CreateInstance(optType);
+                optType.GetField("CompensazioneUt").SetValue(opt, -1.0);
+                optType.GetField("tollerance").SetValue(opt, 0.1);
+                optType.GetField("fDec").SetValue(opt, "0.000");
+                optType.GetField("ApplicationFolder").SetValue(opt, dir);
+                string[] iso = (string[])conv.GetMethod("DXF2ISO").Invoke(Activator.CreateInstance(conv), new object[] { dxf, opt });
+
+                // Counter-clockwise and over 180 degrees: G03 with a negative R of the offset radius.
+                string arc = iso.Single(l => l.Contains("R"));
+                Assert.Matches("^N[0-9]+G03X.*R-11\\.010$", arc);
+            }
+            finally
+            {
+                Directory.Delete(dir, true);
             }
         }
     }

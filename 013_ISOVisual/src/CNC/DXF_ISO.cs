@@ -958,7 +958,8 @@ namespace CNC
                                     objectlistTemp[index2].ini.yy = objectlistTemp[j].fine.yy;
                                     double angold = Math.Atan2(objectlistTemp[j].ini.yy - objectlistTemp[j].centro.yy, objectlistTemp[j].ini.xx - objectlistTemp[j].centro.xx);
                                     double angn = Math.Atan2(objectlistTemp[j].fine.yy - objectlistTemp[j].centro.yy, objectlistTemp[j].fine.xx - objectlistTemp[j].centro.xx);
-                                    double drot = quadra(angn - angold);
+                                    objectlistsort[index1].G2G3(out short sgn, out short G2G3);
+                                    double drot = giro(G2G3 * (angn - angold) * 180 / Math.PI) * Math.PI / 180;
                                     // After the end point moves the arc's sweep can go the other
                                     // way round its centre, so tipo is swapped between 2 and 3 to
                                     // keep the short or long choice in line with it.
@@ -1026,7 +1027,8 @@ namespace CNC
 
                                     double angold = Math.Atan2(objectlistTemp[j].ini.yy - objectlistTemp[j].centro.yy, objectlistTemp[j].ini.xx - objectlistTemp[j].centro.xx);
                                     double angn = Math.Atan2(objectlistTemp[j].fine.yy - objectlistTemp[j].centro.yy, objectlistTemp[j].fine.xx - objectlistTemp[j].centro.xx);
-                                    double drot = quadra(angn - angold);
+                                    objectlistsort[index1].G2G3(out short sgn, out short G2G3);
+                                    double drot = giro(G2G3 * (angn - angold) * 180 / Math.PI) * Math.PI / 180;
                                     if (objectlistTemp[j].tipo == 2 && drot < Math.PI)
                                         objectlistTemp[j].tipo = 3;
                                     if (objectlistTemp[j].tipo == 3 && drot > Math.PI)
