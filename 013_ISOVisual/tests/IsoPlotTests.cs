@@ -184,12 +184,15 @@ namespace ISOVisual.Tests
             }
         }
 
-        [Fact]
-        public void CompensatedLongArcKeepsItsLongWayRound()
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void CompensatedLongArcKeepsItsLongWayRound(bool openLineFirst)
         {
             // An arc of R10 round (0,0) from 0 to 270 degrees (counter-clockwise, the long way), then
             // a line turning right by 45 degrees, converted with a tool offset of 1 to the right: the
             // inner corner pulls the arc's end back a little, and it still sweeps about 268 degrees.
+            // An open line ahead of them must not change how the arc is read.
             string dir = Path.Combine(Path.GetTempPath(), "isovisual_dxf_" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(dir, "DXF"));
             try
@@ -197,10 +200,11 @@ namespace ISOVisual.Tests
                 foreach (string part in new[] { "InitProg", "EndProg", "PreG0", "PostG0" })
                     File.WriteAllText(Path.Combine(dir, "DXF", part + ".iso"), "");
                 string dxf = Path.Combine(dir, "pezzo.dxf");
-                File.WriteAllLines(dxf, new[] { "0", "SECTION", "2", "ENTITIES",
+                File.WriteAllLines(dxf, new[] { "0", "SECTION", "2", "ENTITIES" }.Concat(openLineFirst
+                    ? new[] { "0", "LINE", "10", "-50.0", "20", "0.0", "11", "-50.0", "21", "10.0" } : new string[0]).Concat(new[] {
                     "0", "ARC", "10", "0.0", "20", "0.0", "40", "10.0", "50", "0.0", "51", "270.0",
                     "0", "LINE", "10", "0.0", "20", "-10.0", "11", "20.0", "21", "-30.0",
-                    "0", "ENDSEC", "0", "EOF" });
+                    "0", "ENDSEC", "0", "EOF" }));
 
                 Type conv = typeof(Form1).Assembly.GetType("CNC.DXF_ISO");
                 Type optType = conv.GetNestedType("optionDXF");

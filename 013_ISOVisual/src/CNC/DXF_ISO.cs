@@ -876,9 +876,15 @@ namespace CNC
                         if (!objectlistTemp[j].fine.inToll(objectlistTemp[index2].ini, 0.1))
                         {
                             // An open chain, whose original last end does not touch its first
-                            // start within 0.1, gets no closing joint between end and start.
+                            // start within 0.1, gets no closing joint between end and start; the
+                            // next chain still starts after it, as at the end of this loop.
                             if (index2 == indexstart && !objectlistsort[index1].fine.inToll(objectlistsort[indexsi1].ini, 0.1))
+                            {
+                                indexstart = j + 1;
+                                indexsi1 = index1 + 1;
+                                index1 = index1 + 1;
                                 continue;
+                            }
                             if (objectlistTemp[j].tipo == 1 && objectlistTemp[index2].tipo == 1)  //SEGUENTE e PRECEDENTE SONO LINEE
                             {
                                 // angolo is the heading change from the end of j to the start of
