@@ -619,7 +619,7 @@ namespace ISOVisual
                         reply = Exchange(request);
                         fields = reply.Split(';');
                         FrmCoil.COIL coil = default(FrmCoil.COIL);
-                        coil.quota = float.Parse(fields[1]);
+                        coil.quota = float.Parse(fields[1].Replace(nDecIn, nDecOut));
                         coil.pwm = int.Parse(fields[2]);
                         coil.adc = int.Parse(fields[3]);
                         coil.qTasta = int.Parse(fields[4]);
