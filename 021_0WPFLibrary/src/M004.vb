@@ -235,6 +235,10 @@ Public Class M004
         Temp.P2 = P2
         Temp.P3 = P3
         Temp.P4 = P4
+        Temp.Cuttable = Cuttable
+        Temp.WithParameters = WithParameters
+        Temp.LargeVG = LargeVG
+        Temp.UseSeXSeY = UseSeXSeY
 
         Temp.PathGeo.Clear()
         Temp.Distances.Clear()

@@ -284,6 +284,10 @@ Imports System.Windows.Media
         res.P5 = Me.P5
         res.P6 = Me.P6
         res.P7 = Me.P7
+        res.Cuttable = Me.Cuttable
+        res.WithParameters = Me.WithParameters
+        res.LargeVG = Me.LargeVG
+        res.UseSeXSeY = Me.UseSeXSeY
         res.PathGeo.Clear()
         res.Distances.Clear()
         For Each d As Double In _Distances

@@ -189,6 +189,10 @@ Public Class M008
         ris.Position = Me.Position
         ris.P1 = Me.P1
         ris.P2 = Me.P2
+        ris.Cuttable = Me.Cuttable
+        ris.WithParameters = Me.WithParameters
+        ris.LargeVG = Me.LargeVG
+        ris.UseSeXSeY = Me.UseSeXSeY
         ris.PathGeo.Clear()
         ris.Distances.Clear()
         For Each item In Me.Distances
@@ -409,6 +413,10 @@ Public Class M009
         ris.Position = Me.Position
         ris.P1 = Me.P1
         ris.P2 = Me.P2
+        ris.Cuttable = Me.Cuttable
+        ris.WithParameters = Me.WithParameters
+        ris.LargeVG = Me.LargeVG
+        ris.UseSeXSeY = Me.UseSeXSeY
         ris.PathGeo.Clear()
         ris.Distances.Clear()
         For Each item In Me.Distances

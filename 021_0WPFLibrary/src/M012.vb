@@ -244,6 +244,10 @@ Public Class M012
         m.P3 = P3
         m.P4 = P4
         m.P5 = P5
+        m.Cuttable = Cuttable
+        m.WithParameters = WithParameters
+        m.LargeVG = LargeVG
+        m.UseSeXSeY = UseSeXSeY
         m.PathGeo.Clear()
         m.Distances.Clear()
 

@@ -355,6 +355,10 @@ Public Class M015
         retM.Position = Position
         retM.P1 = P1
         retM.P2 = P2
+        retM.Cuttable = Cuttable
+        retM.WithParameters = WithParameters
+        retM.LargeVG = LargeVG
+        retM.UseSeXSeY = UseSeXSeY
         retM.PathGeo.Clear()
         retM.Distances.Clear()
         For Each d As Double In Distances

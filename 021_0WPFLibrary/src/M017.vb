@@ -444,6 +444,10 @@ Public Class M017
         Risp.Position = Position
         Risp.P1 = P1
         Risp.P2 = P2
+        Risp.Cuttable = Cuttable
+        Risp.WithParameters = WithParameters
+        Risp.LargeVG = LargeVG
+        Risp.UseSeXSeY = UseSeXSeY
         Risp.PathGeo.Clear
         Risp.Distances.Clear
         For Each el In Distances
